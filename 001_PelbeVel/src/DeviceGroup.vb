@@ -1,0 +1,31 @@
+Public Enum ThresholdCheckType
+  Equal '= 0,
+  Less '= 1,
+  Greater '= 2,
+  ''' <summary>
+  ''' These numbers continue implicitly from 2, so LessThan is 4 and GreaterThan is 5.
+  ''' </summary>
+  NotEqual
+  LessThan
+  GreaterThan
+End Enum
+
+Public Enum PredefinedTimeRange
+  Min5
+  Min10
+  Min15
+  Min20
+  Min25
+  Min30
+  Min45
+  Min60
+  Hour2
+  Hour3
+  Hour4
+  Hour5
+  Hour6
+  Hour7
+  Hour8
+  Hour9
+  Hour10
+End Enum

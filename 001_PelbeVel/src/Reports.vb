@@ -1,0 +1,38 @@
+Public Enum SeverityTypes
+  ' 0=Emergency [EMERG], 1=Alert [ALERT], 2=Critical [CRIT],
+  SyslogEmergency = 0
+  SyslogAlert = 1
+  SyslogCritical = 2
+
+  ' 3=Error [ERR], 4=Warning [WARNING], 5=Notice [NOTICE],
+  SyslogError = 3
+  SyslogWarning = 4
+  SyslogNotice = 5
+
+  ' 6=Informational [INFO], 7=Debug [DEBUG]
+  SyslogInformational = 6
+  SyslogDebug = 7
+
+  ' EventLog
+  EvtLogError
+  EvtLogWarning
+  EvtLogInformation
+  EvtLogSuccessAudit
+  EvtLogFailureAudit
+End Enum
+
+Public Enum ViewType
+  Events = 0
+  Alerts = 1
+  AdvancedSearchEvents = 2
+  ForensicsEvents = 3
+  StatEvents = 4
+End Enum
+
+  Public Enum TemplateType
+    EventLog = 0
+    DeviceSettings = 1
+    SNMPEventLog = 2
+    SNMPMonitor = 3
+    MonitorDefinition = 4
+  End Enum

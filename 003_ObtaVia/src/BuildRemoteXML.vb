@@ -1,0 +1,8 @@
+Imports System.ServiceModel
+
+
+Public Class BuildRemoteXML
+
+
+
+End Class

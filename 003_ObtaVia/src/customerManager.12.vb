@@ -1,0 +1,431 @@
+Imports System.Runtime.InteropServices
+Imports Microsoft.Win32
+Imports Microsoft.VisualBasic.FileIO
+
+Imports System.Data
+Imports System.Security.Cryptography
+Imports PelbeVel
+Imports MySql.Data.Types
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
+Imports System.Net
+Imports System.Data.SqlClient
+Imports RedFishApiStandard.Redfish_Methods
+Imports NSSWRemoteFileGenerel.SWRemoteFileGenerelService
+Imports FGAlerter
+Imports PelbeVel.mdColours
+Imports System.Reflection.Emit
+Imports PelbeVel.FG_Enums
+
+Partial Friend Class CustomerManager
+    Inherits MarshalByRefObject
+    Implements ISyslogServerManager
+
+
+#Region "Network Interfaces"
+
+    ''' <summary>
+    ''' VLAN defaults to 0 when omitted. Any failure, including an unknown DeviceID, returns
+    ''' Nothing.
+    ''' </summary>
+    Public Function getSNMP_MacAddresTableAsList(ByVal DeviceID As String, Optional ByVal VLAN As Integer = 0) As List(Of SNMP_MacAddressTable) Implements ISyslogServerManager.getSNMP_MacAddresTableAsList
+        Try
+            Dim d = getDeviceSettingsByDeviceID(DeviceID)
+            Return mHostObject(d.IPAddress).getSNMP_MacAddressTableList(VLAN)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+
+
+    End Function
+    ''' <summary>
+    ''' Any exception yields Nothing rather than a failed ActionResult, so callers must check for
+    ''' Nothing.
+    ''' </summary>
+    Public Function SNMPRemoveAllInterfacesByDeviceID(ByVal DeviceID As String) As ActionResult Implements ISyslogServerManager.SNMPRemoveAllInterfacesByDeviceID
+        Try
+            Dim d = getDeviceSettingsByDeviceID(DeviceID)
+            Return mHostObject(d.IPAddress).ClearAllNetworkInterfaces
+        Catch ex As Exception
+            Return Nothing
+        End Try
+
+
+    End Function
+    ''' <summary>
+    ''' Rebuilds the stored interface list for the device keyed by Device. It gathers interfaces
+    ''' from SNMP, WMI or the agent, Fibre Channel and virtual host connections into one list. It
+    ''' removes stored interfaces that were not found, then updates or adds every discovered one. It
+    ''' returns a fresh read of the stored list, or Nothing on any unhandled exception.
+    ''' </summary>
+    Public Function SNMPReDiscoverAllInterfacesReturnList(ByVal Device As String) As List(Of SNMP_Interface) Implements ISyslogServerManager.SNMPReDiscoverAllInterfacesReturnList
+        Dim CustomerSNMPInn As New List(Of SNMP_IfIndexOperationalStatus)
+        Dim CustomerWMIInn As New List(Of SNMP_IfIndexOperationalStatus)
+        Dim CustomerSNMPFibreInn As ArrayList = Nothing
+
+        Dim ExistingInterfaces As List(Of SNMP_Interface)
+        Dim DeviceConfig As DeviceSettings
+
+        Try
+            ServerDBlog.SendErrorMessage("SNMPReDiscoveryAllInterfaces", "Device = " & Device)
+
+            DeviceConfig = mHostObject(Device).DeviceConfiguration
+            If DeviceConfig.AgentEnabled = False Then
+                If String.IsNullOrEmpty(DeviceConfig.CredentialSNMP_ID) = False Then
+                    ' Without an SNMP credential the list stays the empty one created above, so
+                    ' WMI, agent, fibre and VM results can still be appended to it.
+                    CustomerSNMPInn = mHostObject(Device).getSNMPAllinterfaces
+                End If
+                If IsNothing(CustomerSNMPInn) = False Then
+                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & CustomerSNMPInn.Count & " Interfaces ")
+                Else
+                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " No Interfaces found")
+                End If
+            End If
+            ' WMI is read only when the agent is off, and the agent only when WMI is off. When
+            ' both are enabled, neither branch runs and only SNMP, fibre and VM results remain.
+            If DeviceConfig.WMIEnable = True And DeviceConfig.AgentEnabled = False Then
+
+                CustomerWMIInn = mHostObject(Device).WMIgetAllInterfacesFromDevice
+                If IsNothing(CustomerWMIInn) = False Then
+                    For Each sinn In CustomerWMIInn
+                        CustomerSNMPInn.Add(sinn)
+                    Next
+                End If
+            ElseIf DeviceConfig.WMIEnable = False And DeviceConfig.AgentEnabled = True Then
+                CustomerWMIInn = AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
+                If IsNothing(CustomerWMIInn) = False Then
+                    For Each sinn In CustomerWMIInn
+                        CustomerSNMPInn.Add(sinn)
+
+                    Next
+                End If
+            End If
+            If IsNothing(CustomerWMIInn) = False Then
+                ' The count logged is the whole merged list, including SNMP entries, not only the
+                ' WMI ones.
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & CustomerSNMPInn.Count & " WMI Interfaces ")
+            Else
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " No WMI Interfaces found")
+            End If
+
+            ' Fibre Channel lookup errors are caught and logged here so the rest of the
+            ' rediscovery still runs.
+            Try
+                If IsNothing(mHostObject(Device).SNMPObjectID) = False Then
+                    Dim s As String
+                    s = mHostObject(Device).SNMPObjectID
+                    ' Left returns the whole string when it is shorter than 16 characters, so a
+                    ' short sysObjectID just fails the comparison. Only IDs starting with this
+                    ' prefix are queried for fibre interfaces.
+                    s = Left(s, 16)
+                    If s.Equals("1.3.6.1.4.1.1588") Then CustomerSNMPFibreInn = mHostObject(Device).getSNMPAllFibreInterfaces
+
+                End If
+                If IsNothing(CustomerSNMPFibreInn) = False Then
+                    For Each sinn As SNMP_IfIndexOperationalStatus In CustomerSNMPFibreInn
+                        CustomerSNMPInn.Add(sinn)
+                    Next
+                End If
+            Catch ex As Exception
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Error when checking for Fibre Channel Interfaces " & ex.Message)
+            End Try
+
+            ' VM host NICs are added only for devices of type "VMHOST" that have an infrastructure
+            ' host record. Any failure here is ignored so discovery carries on without them.
+            Try
+
+                'add any vm infrastructure nics
+
+                If DeviceConfig.DeviceType = "VMHOST" Then
+                    If vmCheckIfExistVirtualInfrastructureHostByDeviceID(DeviceConfig.DeviceID) = True Then
+                        Dim h = vm_getInfrastructureHostByDeviceID(DeviceConfig.DeviceID)
+
+                        If IsNothing(h) = False Then
+                            CustomerSNMPInn.AddRange(VirtualInfrastructureConnections.vmInfrastructure_DiscoverHostNicsFromConnection(h.vmInfrastructureID, h.vmInstanceUUID))
+                        End If
+
+                    End If
+                End If
+
+            Catch ex As Exception
+
+            End Try
+
+            ' This snapshot is taken before any removal or add, and the same snapshot decides
+            ' update versus add further down.
+            ExistingInterfaces = Me.SNMPGetAllInterfacesByDeviceAsList(Device)
+
+            If IsNothing(ExistingInterfaces) = False Then
+                'Make sure all selected interfaces are discovered
+                For Each snms As SNMP_Interface In ExistingInterfaces
+                    Dim IfIndechs As Integer
+                    Dim IfIndechsNames As String = 0
+
+                    Dim ifindexfound As Boolean = False
+                    Dim InterfaceType As Integer
+                    Select Case snms.InterfaceType
+                        ' WMI entries are matched on NodeIfName; all other types are matched on
+                        ' NodeIndex against the stored IfIndex. A stored interface is removed only
+                        ' when no discovered entry has the same key and the same InterfaceType.
+                        Case SNMP_InterfaceType.cWMIInterface
+
+                            IfIndechsNames = snms.NodeIfName
+                            IfIndechs = snms.IfIndex
+                            InterfaceType = snms.InterfaceType
+
+                            For Each SNMPInn In CustomerSNMPInn
+
+                                If SNMPInn.NodeIfName = IfIndechsNames Then
+                                    If SNMPInn.InterfaceType = InterfaceType Then
+                                        ifindexfound = True
+                                        Exit For
+                                    Else
+                                        ifindexfound = False
+                                    End If
+                                End If
+                            Next
+                            If ifindexfound = False Then
+                                'Get the Interface by the name show the name and the Interface ID
+                                If ServerDBlog.SNMP_RemoveInterfaceByIfName(INET_ATON(Device), IfIndechsNames, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Removed Succesfully")
+                                Else
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Could not be removed")
+                                End If
+
+                            End If
+
+                        Case Else
+                            IfIndechs = snms.IfIndex
+                            InterfaceType = snms.InterfaceType
+
+                            For Each SNMPInn In CustomerSNMPInn
+                                If SNMPInn.NodeIndex = IfIndechs Then
+                                    If SNMPInn.InterfaceType = InterfaceType Then
+                                        ifindexfound = True
+                                        Exit For
+                                    Else
+                                        ifindexfound = False
+                                    End If
+                                End If
+                            Next
+                            If ifindexfound = False Then
+                                If ServerDBlog.SNMP_RemoveInterface(INET_ATON(Device), IfIndechs, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Removed Succesfully")
+                                Else
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Could not be removed")
+                                End If
+
+                            End If
+
+                    End Select
+                Next
+
+            End If
+
+
+
+            'Add/update any new rules
+            If IsNothing(CustomerSNMPInn) = False Then
+
+                ' Matching here uses only the key: name for agent interfaces, NodeIndex for the
+                ' rest. InterfaceType is not compared, unlike the removal pass above. A match is
+                ' updated in place; otherwise the entry is added. A failed add is not logged.
+                For Each SNMPInn In CustomerSNMPInn
+                    Select Case SNMPInn.InterfaceType
+
+                        Case SNMP_InterfaceType.cAgentInterface
+                            Dim snmpresult As List(Of SNMP_Interface)
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIfName.Equals(SNMPInn.NodeIfName)).ToList
+                            If snmpresult.Count > 0 Then
+
+                                If ServerDBlog.SNMP_UpdateInterfaceByIfName(INET_ATON(Device), SNMPInn) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface WMI " & SNMPInn.NodeIfName)
+                                End If
+                            Else
+
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                End If
+                            End If
+
+
+                        Case Else
+                            Dim snmpresult As List(Of SNMP_Interface)
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIndex.Equals(SNMPInn.NodeIndex)).ToList
+                            If snmpresult.Count > 0 Then
+
+                                If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), SNMPInn) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface SNMP " & SNMPInn.NodeIndex)
+                                End If
+                            Else
+
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                End If
+                            End If
+                    End Select
+                Next
+
+                ' The result is re-read from the store, so callers see the state after removals,
+                ' updates and adds, not the merged discovery list.
+                Return SNMPGetAllInterfacesByDeviceAsList(Device)
+
+            Else
+                Return Nothing
+            End If
+
+
+        Catch ex As Exception
+            Return Nothing
+
+        Finally
+            ' Runs on every return path, including the exception path.
+            DeviceConfig = Nothing
+            CustomerWMIInn = Nothing
+            CustomerSNMPInn = Nothing
+            CustomerSNMPFibreInn = Nothing
+            ExistingInterfaces = Nothing
+        End Try
+
+    End Function
+
+
+    Public Function SNMPGetSelectedInterfaces(ByVal Device As String) As ArrayList Implements ISyslogServerManager.SNMPGetSelectedInterfaces
+        Try
+            Return mHostObject(Device).getSNMPselectedinterfaces
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+    Public Function SNMPAddStatisticsInterfaces(ByVal Device As String, ByVal SNMPInterfaces As System.Collections.ArrayList) As Boolean Implements ISyslogServerManager.SNMPAddStatisticsInterfaces
+
+        Try
+            ' In a single-line If, both statements after Else belong to the Else, so the log entry
+            ' and Return False happen only on failure.
+            If mHostObject(Device).SNMPAddInterfaces(SNMPInterfaces) = True Then Return True Else ServerDBlog.SendErrorMessage("SNMPAddStatisticsInterfaces", "Device " & Device & " Failed") : Return False
+        Catch ex As Exception
+            ServerDBlog.SendErrorMessage("SNMPAddStatisticsInterfaces", "Device " & Device & " Failed" & ex.Message)
+            Return False
+        End Try
+
+    End Function
+    Public Function UpdateNetworkInterfaceByDevice(ByVal Device As String, ByVal NetworkInterface As SNMP_Interface) As Boolean Implements ISyslogServerManager.UpdateNetworkInterfaceByDevice
+
+        Try
+            ' Same single-line If form: logging and Return False run only when the update fails.
+            If mHostObject(Device).UpdateNetworkInterface(NetworkInterface) = True Then Return True Else ServerDBlog.SendErrorMessage("UpdateNetworkInterfaceByDevice", "Device " & Device & " Failed") : Return False
+        Catch ex As Exception
+            ServerDBlog.SendErrorMessage("UpdateNetworkInterfaceByDevice", "Device " & Device & " Failed" & ex.Message)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Device is a Long here and is passed straight to the database lookup, unlike the string
+    ''' device keys used elsewhere.
+    ''' </summary>
+    Public Function SNMPgetInterfaceDescription(ByVal Device As Long, ByVal InterfaceId As Integer) As String Implements ISyslogServerManager.SNMPgetInterfaceDescription
+
+        Try
+            Return ServerDBlog.SNMPgetInterfacesDescription(Device, InterfaceId)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Reads basic SNMP system details. It returns Nothing if the sysObjectID read fails, if the ID
+    ''' is not numeric, or if an exception occurs.
+    ''' </summary>
+    Public Function getSNMPInfo(ByVal Device As String, ByVal ReadCommunity As String, ByVal snmpversion As Integer) As SNMP_SystemInfo Implements ISyslogServerManager.getSNMPInfo
+        Try
+            Dim snmpinfo As New NSSnmpInfo.SNMP_Info
+            Dim Result As New SNMP_SystemInfo
+            Dim oResults As New SNMP_Data
+            ' The last argument, 3000, is passed only on this first request; the later reads use
+            ' the callee's defaults.
+            oResults = snmpinfo.getSNMP_SysObjectID(Device, ReadCommunity, "", snmpversion, 3000)
+            If oResults.Status = True Then
+                Result.SysObjectID = oResults.Value
+
+                ' The remaining queries run only when the returned sysObjectID passes IsNumeric.
+                If IsNumeric(Result.SysObjectID) Then
+                    Dim snmpResults As New SNMP_Data
+                    snmpResults = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
+                    ' Each field falls back to an empty string when its read fails, so one missing
+                    ' value does not discard the others.
+                    If snmpResults.Status = True Then
+                        Result.SysContact = Trim(snmpResults.Value)
+
+                    Else
+                        Result.SysContact = ""
+                    End If
+
+                    Dim snmpResults2 As New SNMP_Data
+                    snmpResults2 = snmpinfo.getSNMP_SysDescr(Device, ReadCommunity, "", snmpversion)
+                    If snmpResults2.Status = True Then
+                        Result.SysDescription = Trim(snmpResults2.Value)
+
+                    Else
+                        Result.SysDescription = ""
+                    End If
+                    Dim snmpResults3 As New SNMP_Data
+                    ' Location and uptime take the version as the sixth argument, with the
+                    ' optional middle arguments left at their defaults. Location is stored
+                    ' untrimmed.
+                    snmpResults3 = snmpinfo.getSNMP_SysLocation(Device, ReadCommunity, , , , snmpversion)
+                    If snmpResults3.Status = True Then
+                        Result.SysLocation = snmpResults3.Value
+
+                    Else
+                        Result.SysLocation = ""
+                    End If
+                    Dim snmpResults4 As New SNMP_Data
+                    snmpResults4 = snmpinfo.getSNMP_SysName(Device, ReadCommunity, "", snmpversion)
+                    If snmpResults4.Status = True Then
+                        Result.SysName = Trim(snmpResults4.Value)
+
+                    Else
+                        Result.SysName = ""
+                    End If
+
+                    Dim snmpResults5 As New Int64
+                    snmpResults5 = snmpinfo.get_snmpuptime(Device, ReadCommunity, , , , snmpversion)
+                    ' Only a positive uptime is converted; zero or a negative value leaves
+                    ' SysUptime empty.
+                    If snmpResults5 > 0 Then
+                        Result.SysUptime = snmpinfo.convertSysuptimeToStr(snmpResults5)
+
+                    Else
+                        Result.SysUptime = ""
+                    End If
+
+                    ServerDBlog.SendErrorMessage("getSNMPInfo", "Syscontact " & Result.SysContact)
+                    ServerDBlog.SendErrorMessage("getSNMPInfo", "SysDescription " & Result.SysDescription)
+                    ServerDBlog.SendErrorMessage("getSNMPInfo", "SysLocation " & Result.SysLocation)
+                    ServerDBlog.SendErrorMessage("getSNMPInfo", "SysName " & Result.SysName)
+                    ServerDBlog.SendErrorMessage("getSNMPInfo", "SysUptime " & Result.SysUptime)
+                    Return Result
+                Else
+                    ServerDBlog.SendErrorMessage("Error in getSNMPInfo", "SysobjectID not Numeric")
+                    Return Nothing
+                End If
+
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            ServerDBlog.SendErrorMessage("Error in getSNMPInfo", ex.Message.ToString)
+            Return Nothing
+
+        End Try
+
+    End Function
+
+
+#End Region
+
+
+
+End Class

@@ -1,0 +1,7 @@
+Imports NSWMI
+
+Partial Class frmWebUI
+    Inherits System.Windows.Forms.Form
+
+    Friend WebBrowser1 As WebBrowser
+End Class
