@@ -1,0 +1,5 @@
+''' <summary>
+''' A hotfix installed on a Windows device.
+''' </summary>
+<Serializable()> Public Class InstalledHotfixInfo
+End Class
