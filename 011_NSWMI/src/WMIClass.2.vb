@@ -3,7 +3,6 @@ Imports PelbeVel
 Imports System.Diagnostics
 
 Partial Public Class WMIClass
-    Private mServer As String
 
     ''' <summary>
     ''' Backslashes must be doubled before quotes are escaped; in the other order the backslash
