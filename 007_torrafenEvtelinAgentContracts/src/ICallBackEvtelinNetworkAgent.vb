@@ -11,6 +11,9 @@ Public Interface ICallBackEvtelinNetworkAgent
     Function NetworkAgentSNMPget(ByVal IPAddress As String, ByVal SNMP_OID As String, ByVal Cred As PelbeVel.DeviceCredential, ByVal Timeout As Integer) As SNMP_Data
 
     <OperationContract()>
+    Function NetworkAgentSNMPGetNext(ByVal IPAddress As String, ByVal OID As String, ByVal Cred As PelbeVel.DeviceCredential) As SNMP_Walk_Data
+
+    <OperationContract()>
     Function NetworkAgentSNMPset(ByVal IPAddress As String, ByVal SNMP_Values As List(Of SNMP_Data_Value), ByVal Cred As PelbeVel.DeviceCredential, ByVal Timeout As Integer) As SNMP_Data
 
     <OperationContract()>

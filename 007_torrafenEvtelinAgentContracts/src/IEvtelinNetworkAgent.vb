@@ -24,6 +24,9 @@ Public Interface IEvtelinNetworkAgent
     <OperationContract()>
     Function NetworkAgentGetServerTime() As Date
 
+    <OperationContract()>
+    Sub NetworkAgentConnect(ByVal NetworkAgentID As String)
+
     '******************************************
     'Syslog part
     '******************************************
