@@ -34,7 +34,7 @@ namespace nsvmware
             }
         }
 
-        public VMwareAgent(VMwareSessionType ConnectionType = VMwareSessionType.vcenter)
+        public VMwareAgent(VMwareSessionType ConnectionType = VMwareSessionType.VirtualCenter)
         {
             _SessionType = ConnectionType;
         }
@@ -202,7 +202,7 @@ namespace nsvmware
                         try
                         {
 
-                            if (_SessionType == VMwareSessionType.vcenter)
+                            if (_SessionType == VMwareSessionType.VirtualCenter)
                             {
                                 if (vmSessionMgr.SessionIsActive(_SesstionID, _vmCredential.Username))
                                 {
