@@ -364,7 +364,7 @@ namespace nsvmware
                 for (int i = 0; i < pnics.Length; i++)
                 {
                     var nic = new PelbeVel.SNMP_IfIndexOperationalStatus();
-                    nic.InterfaceType = (int)PelbeVel.SNMP_InterfaceType.VMwareInterfaces;
+                    nic.InterfaceType = PelbeVel.SNMP_InterfaceType.VMwareInterfaces;
                     nic.NodeIndex = i + 1;
                     nic.NodeIfName = pnics[i].Device;
                     nic.NodeDescr = host.Name + " " + pnics[i].Device + " " + pnics[i].Driver;
