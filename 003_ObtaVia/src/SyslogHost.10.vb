@@ -530,7 +530,7 @@ Partial Public Class SyslogHost
         Try
             ServerDBlog.SendErrorMessage("EnterManagement", "EnterManagement Called for Device : " & DeviceConfiguration.IPAddress)
             DeviceConfiguration.State = DeviceState.Managed
-            DeviceConfiguration.Status = MonitorState.Normal 'set status to normal
+            DeviceConfiguration.Status = DeviceStatus.Up 'set status to normal
             DeviceConfiguration.AvailabilityMonitorEnable = True 'start availability monitors
             DeviceConfiguration.SNMPInterfaces = getAllSNMPInterfaces()
 

@@ -26,7 +26,7 @@ Partial Public Class SyslogHost
             ' Disabled devices get status Unknown and return without logging or saving, so this
             ' method does not persist that status.
             If DeviceConfiguration.State = PelbeVel.DeviceState.Disabled Then
-                DeviceConfiguration.Status = PelbeVel.SyslogServer_Status.Unknown
+                DeviceConfiguration.Status = PelbeVel.DeviceStatus.NotManaged
                 Exit Sub
             End If
 
@@ -34,7 +34,7 @@ Partial Public Class SyslogHost
             ' Devices with discovery turned off, or not Online, skip every query but still reach
             ' the stop log and the save below.
             If DeviceConfiguration.SNMPDiscoveryEnable = True Then
-                If DeviceConfiguration.Status = PelbeVel.SyslogServer_Status.Online Then
+                If DeviceConfiguration.Status = PelbeVel.DeviceStatus.Up Then
                     ' Devices with an installed agent take their details only from it. The fields
                     ' are updated, the device is saved and the method returns before any WMI or
                     ' SNMP query.

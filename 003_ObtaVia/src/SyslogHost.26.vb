@@ -69,7 +69,7 @@ Partial Public Class SyslogHost
                         LogMessageAlert.TimeLastEventUtcTime = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToShortTimeString, Date.Now.Year) 'date of the last event received
                         LogMessageAlert.UTCTime = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToShortTimeString, Date.Now.Year)
                         LogMessageAlert.Severity = SeverityTypes.Warning
-                        LogMessageAlert.Facility = FacilityTypes.StorageUnits
+                        LogMessageAlert.Facility = PelbeVel.Facilitys.local0
                         LogMessageAlert.EventMessage = Message
                         LogMessageAlert.DeviceType = DeviceConfiguration.DeviceType
                         LogMessageAlert.EventCount = 1
@@ -105,7 +105,7 @@ Partial Public Class SyslogHost
                             LogMessageAlert.TimeFirstEventUtcTime = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToShortTimeString, Date.Now.Year) 'date whan the first event was received
                             LogMessageAlert.UTCTime = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToShortTimeString, Date.Now.Year)
                             LogMessageAlert.Severity = SeverityTypes.Warning
-                            LogMessageAlert.Facility = FacilityTypes.StorageUnits
+                            LogMessageAlert.Facility = PelbeVel.Facilitys.local0
                             LogMessageAlert.EventMessage = Message
                             LogMessageAlert.DeviceType = DeviceConfiguration.DeviceType
                             LogMessageAlert.EventCount = LogMessageReturn.EventCount

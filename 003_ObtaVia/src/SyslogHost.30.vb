@@ -60,13 +60,13 @@ Partial Public Class SyslogHost
                 Catch ex As Exception
 
                 End Try
-                snmpconf.Status = SNMPMonitorStatus.OK
+                snmpconf.Status = PelbeVel.MonitorStatus.Up
                 snmpconf.StatusText = "OK"
                 snmpconf.LastValue = val
                 snmpconf.LastTextValue = "Used " & val & "%"
             Else
                 ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(StatTime, INET_ATON(IPAddress), 0)
-                snmpconf.Status = SNMPMonitorStatus.Error
+                snmpconf.Status = PelbeVel.MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -94,7 +94,7 @@ Partial Public Class SyslogHost
             ' and persisted, so a failed poll never stays marked OK.
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPQNAP_CPU ", ex.Message)
 
-            snmpconf.Status = SNMPMonitorStatus.Error
+            snmpconf.Status = PelbeVel.MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
             ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -249,7 +249,7 @@ Partial Public Class SyslogHost
                 Catch ex As Exception
 
                 End Try
-                snmpconf.Status = SNMPMonitorStatus.OK
+                snmpconf.Status = PelbeVel.MonitorStatus.Up
                 snmpconf.StatusText = "OK"
                 ' LastValue holds used bytes only until the status text block below replaces it
                 ' with the used percent. If that block throws, the byte count remains.
@@ -257,7 +257,7 @@ Partial Public Class SyslogHost
             Else
                 ServerDBlog.WriteDataDeviceMemUsageStatisticsToDB(StatTime, INET_ATON(IPAddress), 0, 0, 0)
 
-                snmpconf.Status = SNMPMonitorStatus.Error
+                snmpconf.Status = PelbeVel.MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -298,7 +298,7 @@ Partial Public Class SyslogHost
             ' This message includes the device, unlike the CPU handler's message.
             RaiseEvent WriteToErrorLog("MonitorSNMPQNAP_Memory", "Error in MonitorSNMPQNAP_Memory : Device : " & snmpconf.Device & " : " & ex.Message)
 
-            snmpconf.Status = SNMPMonitorStatus.Error
+            snmpconf.Status = PelbeVel.MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
             ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -346,7 +346,7 @@ Partial Public Class SyslogHost
                 Catch ex As Exception
 
                 End Try
-                snmpconf.Status = SNMPMonitorStatus.OK
+                snmpconf.Status = PelbeVel.MonitorStatus.Up
                 snmpconf.StatusText = "OK"
                 snmpconf.LastValue = cpuLoad
                 snmpconf.LastTextValue = "Used " & cpuLoad & "%"
@@ -355,7 +355,7 @@ Partial Public Class SyslogHost
                 ' poll; the threshold check is skipped.
                 ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(StatTime, INET_ATON(IPAddress), 0)
 
-                snmpconf.Status = SNMPMonitorStatus.Error
+                snmpconf.Status = PelbeVel.MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -379,7 +379,7 @@ Partial Public Class SyslogHost
         Catch ex As Exception
             RaiseEvent WriteToErrorLog("Error in MonitorSNMP_HP_Procurve_CPU ", ex.Message)
 
-            snmpconf.Status = SNMPMonitorStatus.Error
+            snmpconf.Status = PelbeVel.MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
             ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -540,7 +540,7 @@ Partial Public Class SyslogHost
 
                 End Try
 
-                snmpconf.Status = SNMPMonitorStatus.OK
+                snmpconf.Status = PelbeVel.MonitorStatus.Up
                 snmpconf.StatusText = "OK"
                 ' As in the QNAP handler, the status text block below replaces this byte count
                 ' with the used percent. It stays in bytes only if that block throws.
@@ -548,7 +548,7 @@ Partial Public Class SyslogHost
             Else
                 ServerDBlog.WriteDataDeviceMemUsageStatisticsToDB(StatTime, INET_ATON(IPAddress), 0, 0, 0)
 
-                snmpconf.Status = SNMPMonitorStatus.Error
+                snmpconf.Status = PelbeVel.MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -590,7 +590,7 @@ Partial Public Class SyslogHost
             ' leaves the status as OK.
             RaiseEvent WriteToErrorLog("MonitorSNMP_HP_Procurve_Memory", "Error in MonitorSNMP_HP_Procurve_Memory : Device : " & snmpconf.Device & " : " & ex.Message)
 
-            snmpconf.Status = SNMPMonitorStatus.Error
+            snmpconf.Status = PelbeVel.MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
             ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)

@@ -32,7 +32,7 @@ Partial Public Class SyslogHost
                 ' response time, so the history shows the gap instead of skipping it.
                 If IsNothing(snmpvalue) = True Then '1 if
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                    snmpconf.Status = MonitorStateEnum.Critical
+                    snmpconf.Status = MonitorStatus.Down
                     snmpconf.StatusText = "No SNMP Data available"
                     snmpconf.LastTextValue = ""
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -108,7 +108,7 @@ Partial Public Class SyslogHost
                     ' Status is set to Normal for any mapped reading, including "Critical". Only
                     ' the threshold check below may change it, and the final
                     ' SNMP_UpdateMonitorStatus saves the outcome.
-                    snmpconf.Status = MonitorStateEnum.Normal
+                    snmpconf.Status = MonitorStatus.Up
                     snmpconf.StatusText = "OK"
                     snmpconf.LastValue = MNumValue
                     snmpconf.LastTextValue = mText
@@ -116,7 +116,7 @@ Partial Public Class SyslogHost
                 End If 'end of if1
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                snmpconf.Status = MonitorStateEnum.Critical
+                snmpconf.Status = MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
 
@@ -147,7 +147,7 @@ Partial Public Class SyslogHost
             ' with the exception message as its status text. Data already written before the
             ' exception stays stored.
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPHW_Lenovo_BMC_Temp ", ex.Message)
-            snmpconf.Status = MonitorStateEnum.Critical
+            snmpconf.Status = MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
 
@@ -179,7 +179,7 @@ Partial Public Class SyslogHost
 
                 If IsNothing(snmpvalue) = True Then '1 if
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                    snmpconf.Status = MonitorStateEnum.Critical
+                    snmpconf.Status = MonitorStatus.Down
                     snmpconf.StatusText = "No SNMP Data available"
                     snmpconf.LastTextValue = ""
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -241,14 +241,14 @@ Partial Public Class SyslogHost
 
                         ' Normal here only means a value was read; alerting on the health state is
                         ' left to the threshold action.
-                        snmpconf.Status = MonitorStateEnum.Normal
+                        snmpconf.Status = MonitorStatus.Up
                         snmpconf.StatusText = "OK"
                         snmpconf.LastValue = MNumValue
                         snmpconf.LastTextValue = mText
 
                     Else
                         mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                        snmpconf.Status = MonitorStateEnum.Critical
+                        snmpconf.Status = MonitorStatus.Down
                         snmpconf.StatusText = "SNMP Agent No Value"
                         snmpconf.LastTextValue = ""
                         mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -260,7 +260,7 @@ Partial Public Class SyslogHost
                 End If 'end of if1
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                snmpconf.Status = MonitorStateEnum.Critical
+                snmpconf.Status = MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -283,7 +283,7 @@ Partial Public Class SyslogHost
 
         Catch ex As Exception 'Try'MonitorSNMPHW_Lenovo_BMC_Voltage
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPHW_Lenovo_BMC_Voltage ", ex.Message)
-            snmpconf.Status = MonitorStateEnum.Critical
+            snmpconf.Status = MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
 
@@ -315,7 +315,7 @@ Partial Public Class SyslogHost
 
                 If IsNothing(snmpvalue) = True Then '1 if
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                    snmpconf.Status = MonitorStateEnum.Critical
+                    snmpconf.Status = MonitorStatus.Down
                     snmpconf.StatusText = "No SNMP Data available"
                     snmpconf.LastTextValue = ""
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -372,14 +372,14 @@ Partial Public Class SyslogHost
 
                         End Try
 
-                        snmpconf.Status = MonitorStateEnum.Normal
+                        snmpconf.Status = MonitorStatus.Up
                         snmpconf.StatusText = "OK"
                         snmpconf.LastValue = MNumValue
                         snmpconf.LastTextValue = mText
 
                     Else
                         mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                        snmpconf.Status = MonitorStateEnum.Critical
+                        snmpconf.Status = MonitorStatus.Down
                         snmpconf.StatusText = "SNMP Agent No Value"
                         snmpconf.LastTextValue = ""
                         mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -390,7 +390,7 @@ Partial Public Class SyslogHost
                 End If 'end of if1
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                snmpconf.Status = MonitorStateEnum.Critical
+                snmpconf.Status = MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -413,7 +413,7 @@ Partial Public Class SyslogHost
 
         Catch ex As Exception 'Try'MonitorSNMPHW_Lenovo_BMC_CPU
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPHW_Lenovo_BMC_CPU ", ex.Message)
-            snmpconf.Status = MonitorStateEnum.Critical
+            snmpconf.Status = MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
 
@@ -499,7 +499,7 @@ Partial Public Class SyslogHost
 
                     ' Status is Normal even when the text reads "Critical" or "Shutdown". Alerting
                     ' depends on the action found below.
-                    snmpconf.Status = MonitorStateEnum.Normal
+                    snmpconf.Status = MonitorStatus.Up
                     snmpconf.StatusText = "OK"
                     snmpconf.LastValue = MNumValue
                     snmpconf.LastTextValue = mText
@@ -509,7 +509,7 @@ Partial Public Class SyslogHost
                     ' A Nothing reply is reported with the same "SNMP Agent Not available" text as
                     ' an unset snmpTime, so the two cases look alike in the status.
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                    snmpconf.Status = MonitorStateEnum.Critical
+                    snmpconf.Status = MonitorStatus.Down
                     snmpconf.StatusText = "SNMP Agent Not available"
                     snmpconf.LastTextValue = ""
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -519,7 +519,7 @@ Partial Public Class SyslogHost
 
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                snmpconf.Status = MonitorStateEnum.Critical
+                snmpconf.Status = MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
 
@@ -545,7 +545,7 @@ Partial Public Class SyslogHost
 
         Catch ex As Exception 'Try'MonitorSNMPHWH_Cisco_PSU
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPHWH_Cisco_PSU ", ex.Message)
-            snmpconf.Status = MonitorStateEnum.Critical
+            snmpconf.Status = MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
 
@@ -633,14 +633,14 @@ Partial Public Class SyslogHost
 
                     ' As in the other monitors, Normal reflects a successful read, not the fan
                     ' state; the threshold action decides alerts.
-                    snmpconf.Status = MonitorStateEnum.Normal
+                    snmpconf.Status = MonitorStatus.Up
                     snmpconf.StatusText = "OK"
                     snmpconf.LastValue = MNumValue
                     snmpconf.LastTextValue = mText
 
                 Else
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                    snmpconf.Status = MonitorStateEnum.Critical
+                    snmpconf.Status = MonitorStatus.Down
                     ' This status text differs from the temperature and voltage monitors, so
                     ' anything matching on StatusText must handle it separately.
                     snmpconf.StatusText = "No Value return from device"
@@ -652,7 +652,7 @@ Partial Public Class SyslogHost
 
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
-                snmpconf.Status = MonitorStateEnum.Critical
+                snmpconf.Status = MonitorStatus.Down
                 snmpconf.StatusText = "SNMP Agent Not available"
                 snmpconf.LastTextValue = ""
                 mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -677,7 +677,7 @@ Partial Public Class SyslogHost
 
         Catch ex As Exception 'Try'MonitorSNMPHWH_Cisco_FAN
             RaiseEvent WriteToErrorLog("Error in MonitorSNMPHWH_Cisco_FAN ", ex.Message)
-            snmpconf.Status = MonitorStateEnum.Critical
+            snmpconf.Status = MonitorStatus.Down
             snmpconf.StatusText = ex.Message
             snmpconf.LastTextValue = ""
 

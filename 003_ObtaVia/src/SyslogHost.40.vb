@@ -178,7 +178,7 @@ Partial Public Class SyslogHost
                     ' baseline exists. Example: poll 1 reads 1000, so LastValue is 0 and 1000 is
                     ' stored; poll 2 reads 1250, so LastValue is CalcDeltaNumeric(1000, 1250) and
                     ' 1250 becomes the new baseline.
-                    If snmpconf.DataType = SNMPMonitorDataType.CounterNumericDelta Then
+                    If snmpconf.DataType = MonitorDataType.Delta Then
                         ' Do the Calculation for the delta if it is a counter
 
                         If snmpconf.RunFirstTime = False Then

@@ -29,7 +29,7 @@ Partial Public Class SyslogHost
             ' treated as a reboot. On the first call OldSNMPSysuptime is still 0, so any reading
             ' of zero or more goes to the Else branch and no reboot is reported.
             If inSNMPTime < OldSNMPSysuptime Then
-                DeviceConfiguration.Status = SummaryStatus.snmpservility_normal
+                DeviceConfiguration.Status = DeviceStatus.Up
                 'went from uptime to uptime, means reboot
 
                 Dim mevent As String = "UPTIME_CHANGED"
@@ -141,7 +141,7 @@ Partial Public Class SyslogHost
             Else
                 ' No drop in uptime means the device is simply available. The recovery block below
                 ' may still raise it to normal.
-                DeviceConfiguration.Status = SummaryStatus.snmpservility_available
+                DeviceConfiguration.Status = DeviceStatus.Up
             End If
 
             ' This file only clears the flag. While it is True, a success is handled as a
@@ -157,7 +157,7 @@ Partial Public Class SyslogHost
                 SNMP_Notavailable = False
                 ' Overrides the status set by the uptime check above, so a recovering device ends
                 ' as normal even when its uptime did not drop.
-                DeviceConfiguration.Status = SummaryStatus.snmpservility_normal
+                DeviceConfiguration.Status = DeviceStatus.Up
 
                 'check alert state
                 Dim mevent As String = "TIMEOUT_UP"
@@ -435,7 +435,7 @@ Partial Public Class SyslogHost
                 ' Cleared only after the downtime is booked, so the recovery block runs once per
                 ' outage.
                 SNMP_Notavailable = False
-                DeviceConfiguration.Status = SummaryStatus.snmpservility_normal
+                DeviceConfiguration.Status = DeviceStatus.Up
 
                 'check alert state
                 Dim mevent As String = "TIMEOUT_UP"
@@ -534,7 +534,7 @@ Partial Public Class SyslogHost
                 End If
             Else
                 ' No outage was pending, so the device is marked available rather than normal.
-                DeviceConfiguration.Status = SummaryStatus.snmpservility_available
+                DeviceConfiguration.Status = DeviceStatus.Up
                 ' On ordinary successes the last successful time moves forward every poll, so the
                 ' next outage is measured from the final good poll seen here.
                 DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime = Date.Now

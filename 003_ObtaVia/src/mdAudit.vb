@@ -16,7 +16,7 @@ Module mdAudit
             QueueData.Device = getLocalIPAddress.ToString
             ' The time comes from the local clock and is converted to UTC.
             QueueData.UTCTime = DateTimeToUtc(Date.Now)
-            QueueData.Facility = PelbeVel.Facilities.LOCAL4
+            QueueData.Facility = PelbeVel.Facilitys.LOCAL4
             QueueData.Severity = Severity
             ' Only the message text goes through CheckSQLStr before queueing.
             QueueData.EventMessage = CheckSQLStr(Message)
@@ -43,7 +43,7 @@ Module mdAudit
             QueueData.EventID = getAlertGuid.ToString
             QueueData.Device = AgentIP
             QueueData.UTCTime = DateTimeToUtc(Date.Now)
-            QueueData.Facility = PelbeVel.Facilities.LOCAL4
+            QueueData.Facility = PelbeVel.Facilitys.LOCAL4
             QueueData.Severity = Severity
             QueueData.EventMessage = CheckSQLStr(Message)
             QueueData.EventUser = DeviceID
@@ -67,7 +67,7 @@ Module mdAudit
             QueueData.EventID = getAlertGuid.ToString
             QueueData.Device = IPAddress
             QueueData.UTCTime = DateTimeToUtc(Date.Now)
-            QueueData.Facility = PelbeVel.Facilities.LOCAL4
+            QueueData.Facility = PelbeVel.Facilitys.LOCAL4
             QueueData.Severity = Severity
             QueueData.EventMessage = CheckSQLStr(Message)
             QueueData.EventUser = User

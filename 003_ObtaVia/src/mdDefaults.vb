@@ -675,7 +675,7 @@ Module mdDefaults
         Dim currentDevice As DictionaryEntry
         Dim myArray As ArrayList
         Dim currentcustomer As String
-        Dim myDiscoveredDeviceTypeList As List(Of DiscoveredDeviceType)
+        Dim myDiscoveredDeviceTypeList As List(Of DiscoveredDevice)
         Dim rootpath As String = Nothing
         Dim devicename As String = Nothing
         Try

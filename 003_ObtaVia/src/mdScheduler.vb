@@ -966,7 +966,7 @@ Module mdScheduler
         End Try
     End Function
     ''' <summary>
-    ''' Now reboots only. Permanent enters open-ended maintenance mode first. Schedule enters
+    ''' None reboots only. Manual enters open-ended maintenance mode first. Scheduled enters
     ''' maintenance until the computed TimeToDate first. Agent-enabled devices are rebooted through
     ''' AgentService, the others through mHostObject. Exceptions are discarded and return False.
     ''' </summary>
@@ -975,7 +975,7 @@ Module mdScheduler
         Try
             If Not IsNothing(Settings) Then
                 Select Case Settings.RebootMaintenanceMode
-                    Case MaintenanceMode.Now
+                    Case MaintenanceMode.None
                         If Not IsNothing(Settings.DeviceGroups) Then
                             For Each DeviceGroupID In Settings.DeviceGroups
                                 Dim Devices As List(Of DeviceSettings) = getDeviceSettingsByDeviceGroup(DeviceGroupID)
@@ -1010,7 +1010,7 @@ Module mdScheduler
                             Next
                         End If
                         Return True
-                    Case MaintenanceMode.Permanent
+                    Case MaintenanceMode.Manual
                         If Not IsNothing(Settings.DeviceGroups) Then
                             For Each DeviceGroupID In Settings.DeviceGroups
                                 Dim Devices As List(Of DeviceSettings) = getDeviceSettingsByDeviceGroup(DeviceGroupID)
@@ -1046,7 +1046,7 @@ Module mdScheduler
                             Next
                         End If
                         Return True
-                    Case MaintenanceMode.Schedule
+                    Case MaintenanceMode.Scheduled
                         Dim Report As ReportTime = SetPredefinedTimeRange(Settings.MaintenanceTimeRange, TimeNow)
                         If Not IsNothing(Settings.DeviceGroups) Then
                             For Each DeviceGroupID In Settings.DeviceGroups
