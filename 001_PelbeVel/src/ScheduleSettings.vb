@@ -5,7 +5,7 @@ Imports System.Xml.Serialization
 ''' action works on (ScheduleData) and its state. The server keeps these in schedules.xml.
 ''' </summary>
 <Serializable()>
-<XmlInclude(GetType(ReportData)), XmlInclude(GetType(ReportDataCollectionHeader)), XmlInclude(GetType(DiscoverySettings))>
+<XmlInclude(GetType(ReportData)), XmlInclude(GetType(ReportDataCollectionHeader)), XmlInclude(GetType(DiscoverySettings)), XmlInclude(GetType(MaintenanceModeSettings)), XmlInclude(GetType(RebootDeviceMaintenanceModeSettings)), XmlInclude(GetType(SchWindowsServicesBaselineSettings))>
 Public Class ScheduleSettings
     Public ScheduleSettingsID As String
     Public Description As String
