@@ -6,6 +6,14 @@ Public Enum DeviceStatus
     Up
     Maintenance
     NotManaged
+
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    Available = Up
+    Unreachable = Down
+
+    UnrelatedEvent = 4
 End Enum
 
 ''' <summary>
@@ -18,6 +26,10 @@ Public Enum AgentState
     Updating = 2
     WaitingforID = 3
 
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    LoggedIn = Connected
 End Enum
 ''' <summary>
 ''' No member is 0 and 6 is unused, so an unset value is not a named state. Keep the explicit
@@ -39,6 +51,25 @@ Public Enum DeviceState
     Disabled = 0
     Enabled = 1
     Maintenance = 2
+
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    Active = Enabled
+    Activated = Enabled
+    MaintenanceMode = Maintenance
+
+    Added = 3
+    Available
+    Unavailable
+    Unresponsive
+    Warning
+    Deleting
+    Managed
+    NotManaged
+    Present
+    SNMPDisable
+    Unknown
 End Enum
 ''' <summary>
 ''' Members are numbered from 0 in declared order, so inserting or reordering changes the
@@ -68,6 +99,7 @@ Public Enum DashboardObjectStyle
     DEVICESTATUSMAINT
     INTERFACESTATUSDOWN
 
+    Value
 End Enum
 Public Enum AvailabilityMonitor
     PING
@@ -112,6 +144,17 @@ Public Enum DashboardReportQueryInterval
     MIN120
     MIN3600
 
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    _5min = MIN5
+    _10min = MIN10
+    _15min = MIN15
+    _30min = MIN30
+    _45min = MIN45
+    _1hour = MIN60
+    _2hours = MIN120
+    _1day = MIN3600
 End Enum
 
 ''' <summary>
@@ -135,12 +178,29 @@ Public Enum DeviceCredentialType
     ODBC
     FTP
     Redfish
+    WindowsOS
+    GuestOS
 End Enum
 
 Public Enum DriveSpaceThreshold
     Normal
     Warning
     Alert
+
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    NONE = Normal
+    NormalState = Normal
+    MoreThanLimit = Normal
+    NotEnoughSpace = Alert
+    LessThanLimit = Alert
+
+    ''' <summary>
+    ''' Alert levels of the server's own drive.
+    ''' </summary>
+    _25 = 3
+    _20
 End Enum
 
 Public Enum Devicetype
@@ -176,6 +236,11 @@ Public Enum FlashFileArea
     Flash
     PDM
 
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    Image = Flash
+    ASDM = PDM
 End Enum
 Public Enum DatabaseType
     Local
@@ -183,11 +248,26 @@ Public Enum DatabaseType
     MYSQL
     WMI
     POWERSHELL
+
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    SQL = MSSQL
+    MSSQL_SERVER = MSSQL
+    MYSQL_SERVER = MYSQL
 End Enum
 Public Enum EventProtocol
     Syslog
     SNMPTrap
     WindowsAgent
+
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    UDP = Syslog
+    AgentEvtelin = WindowsAgent
+    WinEventLog = WindowsAgent
+    WINDOWSEVENTLOG = WindowsAgent
 End Enum
 Public Enum IPSLA_RTT_Monitor_Types
     ''' <summary>

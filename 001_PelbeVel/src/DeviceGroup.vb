@@ -8,6 +8,19 @@ Public Enum ThresholdCheckType
   NotEqual
   LessThan
   GreaterThan
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Equal_To = Equal
+  Not_Equal_To = NotEqual
+  Less_Than = LessThan
+  Greater_Than = GreaterThan
+
+  GreaterThanOrEqual = 6
+  CheckHigher
+  Activated
+  InActivated
 End Enum
 
 Public Enum PredefinedTimeRange

@@ -24,4 +24,22 @@ Public Enum SNMP_InterfaceType
   WMIInterface
   ' vm
   VMwareInterfaces
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Network = NormalInterface
+  StorageFibre = FiberChannelInterface
+  WMI = WMIInterface
+  WMINetwork = WMIInterface
+
+  Ethernet = 4
+  [Interface]
+  Physical_Interface
+  vFirewall_Interface
+  VLANinterface
+  Tunnel
+  PORT_Unclassified
+  PORT_Uplink
+  PORT_Trunk
 End Enum

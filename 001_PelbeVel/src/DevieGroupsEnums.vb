@@ -3,6 +3,17 @@ Public Enum MonitorDataType
   Text
   Gauge
   Delta
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  NumericType = Numeric
+  ValueBased = Numeric
+  TextBased = Text
+  Counter = Delta
+
+  Int = 4
+  ValueTextBased
 End Enum
 
 ''' <summary>
@@ -13,6 +24,20 @@ Public Enum MonitorStatus
   Up
   ThresholdReached
   NotActive
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  OK = Up
+  Disabled = NotActive
+
+  Unknown = 4
+  [Default]
+  Normal
+  Warning
+  Critical
+  NotAvaiable
+  Performance
 End Enum
 
 Public Enum MonitorAgentType
@@ -22,6 +47,20 @@ Public Enum MonitorAgentType
   PORT
   VMWARE
   REDFISH
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  SNMPAgent = SNMP
+  SNMP1_V2 = SNMP
+  WMIMon = WMI
+  Powershell = WINRM
+  VMWareDsMon = VMWARE
+
+  None = 6
+  CORE
+  NetworkAgent
+  Agent_ESXHost
 End Enum
 
 Public Enum MaintenanceMode
@@ -34,6 +73,17 @@ Public Enum ScaleType
   None
   Divide
   Multiply
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Division = Divide
+  Multiplication = Multiply
+
+  Addig = 3
+  NewValue
+  PercentageValue
+  ValuesPerSecond
 End Enum
 
 Public Enum ScaleFormat

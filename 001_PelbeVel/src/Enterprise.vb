@@ -57,12 +57,43 @@ Public Enum vmInfrastructureType
   ESXi = 2
   SCVMM = 3
   HyperV = 4
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  VMwareVirtualCenter = vCenter
+  VMwareESXi = ESXi
+  MicrosoftHyperV = HyperV
+  vmWareVcenter = vCenter
+
+  VMWARE = 5
+  AZURE
+  MicrosoftAzure = AZURE
+  AWS = 7
+  KVM
+  ProxmoxVE
 End Enum
 
 
 Public Enum SNMPWalkMethod
   WalkDefault
   WalkWithinSubtree
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  WalkNext = WalkDefault
+  GetNext = WalkDefault
+  SNMPv1 = WalkDefault
+  WithinSubtree = WalkWithinSubtree
+  WalkSubTree2 = WalkWithinSubtree
+
+  ''' <summary>
+  ''' Walks with GetBulk requests (SNMP v2c).
+  ''' </summary>
+  GetBulk = 2
+  BULK = GetBulk
+  BulkWalk = GetBulk
 End Enum
 
 Public Enum SNMP_DataType
@@ -78,6 +109,19 @@ Public Enum SNMP_DataType
   SNMPNetAddress
   SNMPObjectIdentifier
   SNMPUnknown
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  [Integer] = SNMPInteger
+  sInteger = SNMPInteger
+  SNMP_Integer = SNMPInteger
+  ASN1_INTEGER = SNMPInteger
+  OctetString = SNMPOctetString
+  OctetStr = SNMPOctetString
+  SNMP_Str = SNMPOctetString
+  AsciiString = SNMPOctetString
+  SNMP_NotSet = SNMPUnknown
 End Enum
 
 Public Enum SNMP_Linux_Process_Status
@@ -102,6 +146,16 @@ Public Enum Interface_TrunkState
   Unknown = 0
   Trunking = 1
   NotTrunking = 2
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Trunk = Trunking
+  Enable = Trunking
+
+  Access = 3
+  Off
+  VLan
 End Enum
 
 Public Enum StpProtocolSpecification
@@ -142,6 +196,17 @@ Public Enum vtpVlanType
   fddiNet = 4
   trNet = 5
   deprecated = 6
+
+
+  ''' <summary>
+  ''' VLAN kinds the server code sets; they count up from 7.
+  ''' </summary>
+  normal = 7
+  reserved
+  internal
+  secondary
+  trunk
+  normal_mode_remapped_vlans
 End Enum
 
 Public Enum LldpChassisIdSubtype

@@ -2033,6 +2033,15 @@ Public Class SNMP_Data_Value
 
     End Sub
 
+    ''' <summary>
+    ''' An OID alone, as a GET request names it; the type and value come with the answer.
+    ''' </summary>
+    Public Sub New(ByVal OID As String)
+
+        _OID = OID
+
+    End Sub
+
 End Class
 ''' <summary>
 ''' Report Tress View Object that contains a collection of report items

@@ -8,4 +8,12 @@ Public Enum LogFileType
   KIWI ' = 3,
   PIX ' = 4,
   Webtrends ' = 5,
+
+  ''' <summary>
+  ''' What a device log file holds.
+  ''' </summary>
+  FullOutPut = 6
+  OnlyEventData
+  StatusTypeOutPut
+  UnKnown
 End Enum

@@ -8,6 +8,12 @@
     ''' True when the occurrence writes no event: too few occurrences yet, or collapsed.
     ''' </summary>
     Public FilterEventStatus As Boolean
+    ''' <summary>
+    ''' CreateEvent: the occurrence writes an event; CreateEventAlertMapping: that event belongs to the
+    ''' current alert.
+    ''' </summary>
+    Public CreateEvent As Boolean
+    Public CreateEventAlertMapping As Boolean
     Public CreateAlert As Boolean
     Public HasAlertID As Boolean
     Public AlertID As String

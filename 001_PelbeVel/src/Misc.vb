@@ -12,4 +12,15 @@ Public Enum UserCredentialsStatus
   LoginFailed
   LoggedOut
   ChangePassword
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Login = LoginPassed
+  LoggedIn = LoginPassed
+  UserNotFound = LoginFailed
+  UserforcechangedPW = ChangePassword
+
+  PasswordExpired = 4
+  Disabled
 End Enum

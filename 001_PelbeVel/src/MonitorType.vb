@@ -81,4 +81,111 @@ Public Enum MonitorType
 
   Custom = 1000
   CustomCommandLine
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Proccessor = CPU
+  MemoryMon = Memory
+  VirtualMemoryMon = VirtualMemory
+  DiskSpace = Storage
+  STORAGEMONITOR = Storage
+  TCP = TCPMon
+  LDAP = LDAPMon
+  ftp = FTPMon
+  FileExist = FileExistMon
+  DHCPMONITOR = DHCPScopeMon
+  DHCPFAILOVERSTATUS = DHCPFailoverStatusMon
+  HTTPSCertificate = HTTPSCertMon
+  HWHDISKMONITOR = HWHDiskMon
+  HWHPSUMONITOR = HWHPSUMon
+  HWHTEMPMONITOR = HWHTempMon
+
+  ''' <summary>
+  ''' Monitor and data bucket types the server code adds; they count up from 2000.
+  ''' </summary>
+  OID = 2000
+  SNMP
+  SNMPInt
+  SnmpOnChange
+  Number
+  Counter
+  Percent
+  Bytes
+  BytesType
+  BytesTotalType
+  PercentageTotalType
+  INTDEC
+  USAGEPERCENT
+  GenericNumeric
+  NUMERICCPUUTIL
+  NUMERICSTORAGESIZE
+  TEXTALERTSTATUS
+  Thresholdbased300
+  GeneralCPU
+  CPUPercent
+  MonitorBaseCPT
+  MonitorCPUPercent
+  MemoryTotal
+  VirtualMemoryTotal
+  ResourceMemory
+  ResourceStorage
+  HR_STORAGE_OID
+  SNMPCPUTotal
+  SNMPHostStorage
+  SNMPWindowsCPU
+  SNMPWindowsMemory
+  ServicesInstallState
+  TOTALDHCPADDR
+  PowershellDHCP_UsagePercent
+  PowershellDHCPServerFailoverStatus
+  VMWareDsUsedSpace
+  OPC
+  HWHealth
+  HWHealthText
+  HWFan
+  HWPowerSupply
+  HWStorage
+  HW_Memory
+  HW_PhysicalDisk
+  HW_PowerSupply
+  HW_FAN
+  HW_Temp
+  HW_Voltage
+  CISCO_PSU
+  CISCO_FAN
+  SNMP_HW_Cisco_PSU
+  SNMP_Poller_HW_IDRAC_Memory
+  SNMP_Poller_HW_IDRAC_Disk
+  SNMP_Poller_HW_IDRAC_PSU
+  SNMP_Poller_HW_IDRAC_FAN
+  SNMP_Poller_HW_IDRAC_Temp
+  SNMP_Poller_HW_IDRAC_Voltage
+  IBM_IMM_Memory
+  IBM_IMM_Disk
+  IBM_IMM_PSU
+  IBM_IMM_FAN
+  IBM_IMM_Temp
+  IBM_IMM_Voltage
+  monHWH_IBM_IMM_Voltage
+  Lenovo_BMC_HW_Processor
+  Lenovo_BMC_HW_Memory
+  Lenovo_BMC_HW_Disk
+  Lenovo_BMC_HW_PowerSupply
+  Lenovo_BMC_HW_PhysicalFAN
+  Lenovo_BMC_HW_Temp
+  Lenovo_BMC_HW_Voltage
+  SNMP_HW_Lenovo_CPU
+  SNMP_HW_Lenovo_BMC_Temp
+  SNMP_HW_Lenovo_BMC_Voltage
+  monHWH_Lenovo_BMC_MEM
+  monHWH_Lenovo_BMC_DISK
+  monHWH_Lenovo_BMC_PSU
+  monHWH_Lenovo_BMC_FAN
+  TYPE_MemoryHealth
+  TYPE_DiskHealth
+  TYPE_PSUHealth
+  TYPE_FANHealth
+  TYPE_TemperatureHealth
+  StorageTable
 End Enum

@@ -39,6 +39,10 @@
     Public InternalIPnetRanges As New List(Of ReportInternIPData)
 
     Public Data As DataSetData
+    ''' <summary>
+    ''' The server's database type, set before the report is rendered.
+    ''' </summary>
+    Public DatabaseType As DatabaseType
 
     Public EnableChart As Boolean
     Public EnableTable As Boolean

@@ -19,6 +19,25 @@ Public Enum SeverityTypes
   EvtLogInformation
   EvtLogSuccessAudit
   EvtLogFailureAudit
+
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  Alert = SyslogAlert
+  Critical = SyslogCritical
+  Warning = SyslogWarning
+  Notice = SyslogNotice
+  Informational = SyslogInformational
+  Information = SyslogInformational
+  Info = SyslogInformational
+  Audit_Success = EvtLogSuccessAudit
+  SEVERITYTYPE_CRITICAL = SyslogAlert
+  SEVERITYTYPE_WARNING = SyslogWarning
+  SEVERITYTYPE_CLEAR = SyslogInformational
+
+  minor = 13
+  Visable
+  LogAlways
 End Enum
 
 Public Enum ViewType

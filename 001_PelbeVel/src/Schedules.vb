@@ -1,16 +1,3 @@
-Public Enum StartScheduleStatus
-  Started
-  NoDate
-  NoTime
-  Stopped
-  EndScheduleTimeReached
-End Enum
-
-Public Enum StopScheduleStatus
-  NotStarted
-  Stopped
-End Enum
-
 ''' <summary>
 ''' Values follow position, so IamAlive is 9 and NetworkScanning is 13; blank lines do not affect
 ''' numbering.
@@ -32,6 +19,8 @@ Public Enum ScheduleActions
   ServicesBaseline
 
   NetworkScanning
+
+  GETPUBLICSERVERINFO
 End Enum
 
 Public Enum ScheduleStatus
@@ -39,6 +28,8 @@ Public Enum ScheduleStatus
   Stopped
   Waiting
   Failed
+  Disabled
+  Notstarted
 End Enum
 
 Public Enum ScheduleInterval
@@ -102,16 +93,15 @@ Public Enum PredefinedReportTime
   Last45Minutes
   ByDateTime_Day  ' = Day
   ByDateTime_Month  ' = month
-End Enum
 
-Public Enum ScheduleType
-  Once
-  Minute
-  Hourly
-  Dayli
-  Weekly
-  Monthly
-  Yearly
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  ThisDay = Today
+  PerLastHour = LastHour
+  Realtime_Hour = LastHour
+
+  Undefined = -1
 End Enum
 
 ''' <summary>

@@ -6,4 +6,12 @@ Public Enum ServerStatisticsType
   TotalSyslogWrites
   TotalSyslogWritesDB
   CpuPerformance
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  CPUPercent = CpuPerformance
+  Syslogwrites = TotalSyslogWrites
+  ServerNewSyslogMessages = TotalSyslogWrites
+
+  Memory = 4
 End Enum

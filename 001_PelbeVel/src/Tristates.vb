@@ -5,4 +5,10 @@ Public Enum Tristates
   TriNull = -1
   TriFalse = 0
   TriTrue = 1
+  ''' <summary>
+  ''' Names the server code uses for the members above.
+  ''' </summary>
+  dbnulls = TriNull
+  dbfalse = TriFalse
+  dbtrue = TriTrue
 End Enum

@@ -86,6 +86,8 @@
                 End If
             End If
 
+            Result.CreateEvent = Not Result.FilterEventStatus
+            Result.CreateEventAlertMapping = Result.CreateEvent And Not Result.CreateAlert And Not String.IsNullOrEmpty(Result.AlertID)
             Result.EventCount = EventCounts
             Result.TimeFirstEvent = TimeFirstEvent
             Result.TimeLastEvent = TimeLastEvent

@@ -308,7 +308,7 @@ Partial Friend Class CustomerManager
         ' Only devices with Status = 1 are collected. There is no Try here, so an exception
         ' from one collector ends the loop, and later devices and later collectors are
         ' skipped. The Boolean results are discarded.
-        For Each Device In getDeviceSettingsByDeviceType(Devicetype.Windows_Device_Type)
+        For Each Device In getDeviceSettingsByDeviceType(PelbeVel.Devicetype.WINDOWSAGENT)
             If Device.Status = 1 Then
 
                 Asset_Windows.Asset_WindowsComputerSystemDatabase(Device.DeviceID)

@@ -55,8 +55,8 @@ Module mdScheduler
             CallSchedulerSettings1.Action = ScheduleActions.clearallstatistics
             CallSchedulerSettings1.EndDateTime = Nothing
             CallSchedulerSettings1.Every = 1
-            CallSchedulerSettings1.Interval = ScheduleInterval.day
-            CallSchedulerSettings1.ScheduleDatetimeType = ScheduleDateTimeType.FixedDateTime
+            CallSchedulerSettings1.Interval = ScheduleInterval.Daily
+            CallSchedulerSettings1.ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime
             CallSchedulerSettings1.StartdateTime = Sysdatetimenow
 
 
@@ -161,7 +161,7 @@ Module mdScheduler
                         RaiseEvent DebugError("Scheduler ", "ClearAllStatistics Failed " & ex.Message)
                     End Try
 
-                Case PelbeVel.ScheduleActions.UPDATESERVERSTATISTICS
+                Case PelbeVel.ScheduleActions.getstatistics
                     Try
                         Dim Start As Date = Date.Now
 
@@ -199,7 +199,7 @@ Module mdScheduler
                     Catch ex As Exception
                         RaiseEvent DebugError("Scheduler_Event - Checkspace", ex.Message)
                     End Try
-                Case PelbeVel.ScheduleActions.SENDREALTIMEREPORT
+                Case PelbeVel.ScheduleActions.InstantReport
                     Try
                         Dim Schedulerservice As Scheduler
                         ' A missing key returns Nothing, so reading Description throws and lands
@@ -264,7 +264,7 @@ Module mdScheduler
                         RaiseEvent DebugError("Scheduler_Event - Instant Report", ex.Message)
                     End Try
 
-                Case PelbeVel.ScheduleActions.SENDREPORTCOLLECTION
+                Case PelbeVel.ScheduleActions.ReportCollection
                     Try
                         Dim Schedulerservice As Scheduler
                         Schedulerservice = ScheduleList.Item(SchedulerID)
@@ -314,7 +314,7 @@ Module mdScheduler
                     Catch ex As Exception
                         RaiseEvent DebugError("Scheduler_Event - ReportCollection", ex.Message)
                     End Try
-                Case PelbeVel.ScheduleActions.STARTMAINTENANCEMODE
+                Case PelbeVel.ScheduleActions.MaintenanceMode
                     ' This case has no Try of its own. A missing key or a wrong item type ends in
                     ' the outer Catch without a log entry.
                     Dim Schedulerservice As Scheduler = ScheduleList.Item(SchedulerID)
@@ -338,7 +338,7 @@ Module mdScheduler
                         End If
                     End If
 
-                Case PelbeVel.ScheduleActions.SCHWINDOWSSERVICESBASELINE
+                Case PelbeVel.ScheduleActions.ServicesBaseline
                     Dim Schedulerservice As Scheduler = ScheduleList.Item(SchedulerID)
 
                     If Not IsNothing(Schedulerservice.ScheduleSettings) Then
@@ -356,7 +356,7 @@ Module mdScheduler
                                             If Not IsNothing(Device) Then
                                                 ' DeviceType is stored as text, so it is compared
                                                 ' with the enum member's name.
-                                                If Device.DeviceType = PelbeVel.Devicetype.Windows.ToString Then
+                                                If Device.DeviceType = PelbeVel.Devicetype.WINDOWSAGENT.ToString Then
                                                     Dim Baseline As WindowsServicesBaseline = WindowsServicesBaselineModule.CreateWindowsServicesBaselineByDeviceSettings(Device)
                                                     If Not IsNothing(Baseline) Then Baselines.Add(Baseline)
                                                 End If
@@ -369,7 +369,7 @@ Module mdScheduler
                                             ' ToList iterates over a copy of the group's device
                                             ' list.
                                             For Each GroupDevice As DeviceSettings In Devices.ToList
-                                                If GroupDevice.DeviceType = PelbeVel.Devicetype.Windows.ToString Then
+                                                If GroupDevice.DeviceType = PelbeVel.Devicetype.WINDOWSAGENT.ToString Then
                                                     Dim GroupBaseline As WindowsServicesBaseline = WindowsServicesBaselineModule.CreateWindowsServicesBaselineByDeviceSettings(GroupDevice)
                                                     If Not IsNothing(GroupBaseline) Then Baselines.Add(GroupBaseline)
                                                 End If
@@ -380,7 +380,7 @@ Module mdScheduler
                             End If
                         End If
                     End If
-                Case PelbeVel.ScheduleActions.SCHDISCOVERY
+                Case PelbeVel.ScheduleActions.NetworkScanning
                     Dim Schedulerservice As Scheduler = ScheduleList.Item(SchedulerID)
 
                     If Not IsNothing(Schedulerservice.ScheduleSettings) Then
@@ -407,7 +407,7 @@ Module mdScheduler
                             End If
                         End If
                     End If
-                Case PelbeVel.ScheduleActions.SCHREBOOTDEVICE
+                Case PelbeVel.ScheduleActions.RebootDevice
                     Dim Schedulerservice As Scheduler = ScheduleList.Item(SchedulerID)
 
                     If Not IsNothing(Schedulerservice.ScheduleSettings) Then
@@ -662,7 +662,7 @@ Module mdScheduler
 
                 Dim StartSchedulerstatus As StartScheduleStatus = ScheduleList.Item(ScheduleID).startscheduler
 
-                If StartSchedulerstatus = StartScheduleStatus.startedok Then
+                If StartSchedulerstatus = StartScheduleStatus.Started Then
                     RaiseEvent DebugError("StartSchedule - Successful", ScheduleID)
                     Return True
                 Else

@@ -107,7 +107,7 @@ Public Class Scheduler
                 ' run per tick.
                 AddHandler SchTimer.Elapsed,
                     AddressOf Timer_Event
-                If mScheduleDateTimeType = ScheduleDateTimeType.Relative Then
+                If mScheduleDateTimeType = ScheduleDateTimeType.Now Then
                     Select Case ScheduleInterval
                         Case ScheduleInterval.RunOnce
                             ' A relative one-time run fires one minute after start.
@@ -131,7 +131,7 @@ Public Class Scheduler
                         Case Else
 
                     End Select
-                ElseIf mScheduleDateTimeType = ScheduleDateTimeType.Exact Then
+                ElseIf mScheduleDateTimeType = ScheduleDateTimeType.ByDateTime Then
                     If ScheduleInterval = ScheduleInterval.RunOnce Then  'seçili seçeneğe göre ileriye dönük zaman hesaplama yap
                         If mStartDateTime > Date.Now Then
                             'devam et
@@ -141,7 +141,7 @@ Public Class Scheduler
                             RaiseEvent ScheduleError("Schedule has gone")
                             ScheduleSettings.status = ScheduleStatus.Stopped
                             RaiseEvent ScheduleUpdate()
-                            Return StartScheduleStatus.Scheduler_EndTimeExpired
+                            Return StartScheduleStatus.EndScheduleTimeReached
                         End If
 
                     ElseIf ScheduleInterval = ScheduleInterval.Hourly Then
@@ -196,12 +196,12 @@ Public Class Scheduler
                 ScheduleSettings.status = ScheduleStatus.Running
                 RaiseEvent ScheduleUpdate()
 
-                Return StartScheduleStatus.Scheduler_Started
+                Return StartScheduleStatus.Started
             Else
                 If mEndDateTime < Date.Now Then
                     ScheduleSettings.status = ScheduleStatus.Stopped
                     RaiseEvent ScheduleUpdate()
-                    Return StartScheduleStatus.Scheduler_EndTimeExpired
+                    Return StartScheduleStatus.EndScheduleTimeReached
                 End If
             End If
         Catch ex As Exception
@@ -228,12 +228,12 @@ Public Class Scheduler
             SchTimer.Enabled = False
             ScheduleSettings.status = ScheduleStatus.Stopped
             RaiseEvent ScheduleUpdate()
-            Return StopScheduleStatus.Scheduler_Stopped
+            Return StopScheduleStatus.Stopped
         ElseIf SchTimer.Enabled = False Then
             ' When the timer is already stopped, the status becomes Disabled and no ScheduleUpdate
             ' is raised.
             ScheduleSettings.status = ScheduleStatus.Disabled
-            Return StopScheduleStatus.Scheduler_AlreadyStopped
+            Return StopScheduleStatus.NotStarted
         End If
 
     End Function
@@ -308,7 +308,7 @@ Public Class Scheduler
             If tmpdate = 0 Then
                 ' Relative schedules step from the current clock, so each run can land up to a
                 ' tick later than planned.
-                If mScheduleDateTimeType = ScheduleDateTimeType.Relative Then
+                If mScheduleDateTimeType = ScheduleDateTimeType.Now Then
 
                     Select Case mScheduleinterval
                         Case ScheduleInterval.Daily
@@ -340,7 +340,7 @@ Public Class Scheduler
                     ScheduleSettings.LastDatetime = mlastTime
 
                     RaiseEvent ScheduleEvent(mscheduleID.ToString, DateAndTime.Now, LastTime, mDescription, mAction)
-                ElseIf mScheduleDateTimeType = ScheduleDateTimeType.Exact Then
+                ElseIf mScheduleDateTimeType = ScheduleDateTimeType.ByDateTime Then
                     Select Case mScheduleinterval
                         Case ScheduleInterval.Daily
                             newdate = DateAdd(DateInterval.Day, mEvery, mStartDateTime)

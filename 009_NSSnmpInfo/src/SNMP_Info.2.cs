@@ -56,7 +56,7 @@ namespace NSSnmpInfo
                                     // decides how the raw chassis value is decoded.
                                     switch (Temp.lldpRemChassisIdSubtype)
                                     {
-                                        case LldpChassisIdSubtype.MacAddress:
+                                        case LldpChassisIdSubtype.macAddress:
                                             {
                                                 // MAC-type chassis IDs are formatted from the raw
                                                 // bytes rather than from the string value.
