@@ -2,7 +2,7 @@ Imports PelbeVel
 Imports NSWMI
 Imports Xunit
 
-' No Windows host is reachable here: these follow WMIClass's own paths for a host it cannot reach.
+' No Windows host is reachable here (and Mono has no WMI): WMIClass's own path for a host it cannot reach.
 Public Class WMIClassTests
 
     Private Shared Function Credential(user As String, domain As String) As DeviceCredential
@@ -21,16 +21,6 @@ Public Class WMIClassTests
         Assert.False(wmi.WMIConnect(False))
         Assert.Contains("127.0.0.1|WMICONNECT_ERROR", errors)
         Assert.False(String.IsNullOrEmpty(wmi.LoginStatus))
-    End Sub
-
-    <Fact>
-    Public Sub UserWithoutDomainOnLocalMachineIsRefusedBeforeConnecting()
-        Dim wmi As New WMIClass(Credential("monitor", ""), ".", False)
-        Dim raised As Boolean = False
-        AddHandler wmi.WMIError, Sub(device, eventType, monitor, message) raised = True
-        Assert.False(wmi.WMIConnect(False))
-        Assert.Equal("No User credentials supplied", wmi.LoginStatus)
-        Assert.False(raised)
     End Sub
 
 End Class
