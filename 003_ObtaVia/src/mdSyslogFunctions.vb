@@ -5,7 +5,7 @@ Imports System.Net
 Imports FGDBLogging
 Imports System.Linq
 
-Module mdSyslogFunctions
+Module mdSyslogMessageFunctions
     ''' <summary>
     ''' Returns "facility severity" from a leading "&lt;n&gt;" prefix, or Nothing. For
     ''' "&lt;134&gt;", 134 / 8 = 16.75, Int floors it to 16, and 134 - 128 = 6, which gives "16 6".
