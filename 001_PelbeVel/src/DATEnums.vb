@@ -106,6 +106,10 @@ Public Enum AvailabilityMonitor
     SNMP
     WINDOWSAGENT
     VMWARE
+    ''' <summary>
+    ''' Names the server code uses for the members above.
+    ''' </summary>
+    Agent = WINDOWSAGENT
 End Enum
 ''' <summary>
 ''' None is 0, the default, and the others follow as 1 to 7.

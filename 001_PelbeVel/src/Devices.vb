@@ -32,6 +32,7 @@ Public Enum SNMP_InterfaceType
   StorageFibre = FiberChannelInterface
   WMI = WMIInterface
   WMINetwork = WMIInterface
+  cWMIInterface = WMIInterface
 
   Ethernet = 4
   [Interface]
@@ -42,4 +43,5 @@ Public Enum SNMP_InterfaceType
   PORT_Unclassified
   PORT_Uplink
   PORT_Trunk
+  cAgentInterface
 End Enum

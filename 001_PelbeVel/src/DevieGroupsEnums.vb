@@ -11,9 +11,12 @@ Public Enum MonitorDataType
   ValueBased = Numeric
   TextBased = Text
   Counter = Delta
+  Absolute = Numeric
+  TextualType = Text
 
   Int = 4
   ValueTextBased
+  Calculated
 End Enum
 
 ''' <summary>
@@ -56,11 +59,17 @@ Public Enum MonitorAgentType
   WMIMon = WMI
   Powershell = WINRM
   VMWareDsMon = VMWARE
+  SNMPMon = SNMP
+  Agent_win = WMI
+  Agent_powershell = WINRM
+  Agent_tcpPort = PORT
+  Agent_ESXHost = VMWARE
 
   None = 6
   CORE
   NetworkAgent
-  Agent_ESXHost
+  SyslogAgent
+  WSA
 End Enum
 
 Public Enum MaintenanceMode
@@ -79,6 +88,7 @@ Public Enum ScaleType
   ''' </summary>
   Division = Divide
   Multiplication = Multiply
+  AbsoluteValue = None
 
   Addig = 3
   NewValue

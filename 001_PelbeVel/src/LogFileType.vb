@@ -16,4 +16,5 @@ Public Enum LogFileType
   OnlyEventData
   StatusTypeOutPut
   UnKnown
+  TextFile = STD
 End Enum
