@@ -184,6 +184,25 @@ End Class
 ''' <remarks></remarks>
 <Serializable> Public Class SNMP_InterfaceTraffic
     Public InterfaceID As Integer 'The interfaceID from Interface Object
+    ''' <summary>
+    ''' The interface index, the same value as InterfaceID.
+    ''' </summary>
+    Public Property IfInterface As Integer
+        Get
+            Return InterfaceID
+        End Get
+        Set(value As Integer)
+            InterfaceID = value
+        End Set
+    End Property
+    Public Property ifIndex As Integer
+        Get
+            Return InterfaceID
+        End Get
+        Set(value As Integer)
+            InterfaceID = value
+        End Set
+    End Property
     Public InterfaceName As String 'The Name of this interface
     ''' <summary>
     ''' Holds the time of the sample that the old fields belong to. It is the base that the
@@ -625,6 +644,11 @@ End Class
 
     'To identify IPv4 og IPv6
     Public IpVersion As Integer
+
+    ''' <summary>
+    ''' The lldpRemIndex of the remote system (lldpRemTable) this address belongs to.
+    ''' </summary>
+    Public lldpRemIndex As Integer
 
 End Class
 

@@ -11,4 +11,16 @@
     Public PathName As String
     Public StartName As String
     Public ProcessID As Integer
+
+    ''' <summary>
+    ''' The service name, the same value as Name.
+    ''' </summary>
+    Public Property ServiceName As String
+        Get
+            Return Name
+        End Get
+        Set(value As String)
+            Name = value
+        End Set
+    End Property
 End Class
