@@ -9,53 +9,6 @@ namespace NSSnmpInfo
 	{
 
 
-		// -- Start get SNMP HW Lenovo BMC Voltage Health
-
-		public PelbeVel.SNMP_Data getSNMPHW_Lenovo_BMC_Voltage(string IPAddress, PelbeVel.DeviceCredential Cred, string VoltageIndex)
-		{
-			PelbeVel.SNMP_Walk_Data WalkData = default;
-			try
-			{
-				if (Cred.Timeout == 0)
-					Cred.Timeout = 10000;;
-				//-->> get BMC Detail
-				WalkData = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.2.2.1.11." + VoltageIndex, Cred.Timeout);
-				if (Microsoft.VisualBasic.Information.IsNothing(WalkData) == false)
-				{
-					return new PelbeVel.SNMP_Data()
-					{
-						Status = true,
-						DataType = WalkData.DataType,
-						Value = RuntimeHelpers.GetObjectValue(WalkData.Value),
-						OID = WalkData.OID,
-						DataLoss = 0,
-						StatusText = "TRUE"
-					};
-				}
-				else
-				{
-					return new PelbeVel.SNMP_Data()
-					{
-						Status = false,
-						StatusText = "Failed to get Lenovo BMC Voltage Health"
-					};
-				}
-			}
-			catch (Exception ex)
-			{
-				ProjectData.SetProjectError(ex);
-				Exception e = ex;
-				ProjectData.ClearProjectError();
-			}
-
-
-			// This is reached only after an exception is swallowed, so the caller receives null
-			// instead of an SNMP_Data with Status false.
-			return default;
-		} // End Function getSNMPHW_Lenovo_BMC_Voltage
-
-		// -- end get SNMP HW Lenovo BMC Voltage Health
-
 		public PelbeVel.SNMP_Data getSNMPNetscaler_CPU(string IPAddress, PelbeVel.DeviceCredential Cred)
 		{
 			
