@@ -113,10 +113,10 @@ namespace Org.Snmp.Snmp_pp
                         IPEndPoint from = null;
                         data = _client.Receive(ref from);
                     }
-                    catch (SocketException ex) when (ex.SocketErrorCode == SocketError.TimedOut || ex.SocketErrorCode == SocketError.ConnectionReset || ex.SocketErrorCode == SocketError.WouldBlock)
+                    catch (SocketException ex) when (ex.SocketErrorCode == SocketError.TimedOut || ex.SocketErrorCode == SocketError.ConnectionReset || ex.SocketErrorCode == SocketError.ConnectionRefused || ex.SocketErrorCode == SocketError.WouldBlock)
                     {
-                        // ConnectionReset is the ICMP "port unreachable" of a closed port: wait out the timeout as for a lost reply.
-                        if (ex.SocketErrorCode == SocketError.ConnectionReset) Thread.Sleep(Math.Min(left, 50));
+                        // ConnectionReset/Refused is the ICMP "port unreachable" of a closed port: wait out the timeout as for a lost reply.
+                        if (ex.SocketErrorCode != SocketError.TimedOut) Thread.Sleep(Math.Min(left, 50));
                         continue;
                     }
                     Pdu response;
