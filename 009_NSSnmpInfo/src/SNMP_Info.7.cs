@@ -90,7 +90,8 @@ namespace NSSnmpInfo
 
         /// <summary>
         /// Integers become Int32, unsigned types Int64, Counter64 UInt64, strings and
-        /// addresses text. Octet strings also keep their bytes in Raw.
+        /// addresses text, binary octet strings Base64. Octet strings also keep their bytes in
+        /// Raw.
         /// </summary>
         private static PelbeVel.SNMP_Walk_Data ToWalkData(Vb vb)
         {
@@ -105,12 +106,28 @@ namespace NSSnmpInfo
                 WD.Value = ((Counter64)vb.Value).Value;
             else if (vb.Value is OctetStr && !(vb.Value is Opaque))
             {
+                // Text stays text; binary octets (MAC addresses, bitmaps) are given as Base64.
                 WD.Raw = ((OctetStr)vb.Value).Data;
-                WD.Value = vb.Value.ToString();
+                WD.Value = IsText(WD.Raw) ? vb.Value.ToString() : Convert.ToBase64String(WD.Raw);
             }
             else
                 WD.Value = vb.Value.ToString();
             return WD;
+        }
+
+        private static bool IsText(byte[] Data)
+        {
+            if (!Array.TrueForAll(Data, b => b >= 0x20 || b == 0x09 || b == 0x0A || b == 0x0D))
+                return false;
+            try
+            {
+                new System.Text.UTF8Encoding(false, true).GetString(Data);
+                return true;
+            }
+            catch (ArgumentException)
+            {
+                return false;
+            }
         }
 
         /// <summary>
