@@ -50,13 +50,14 @@ namespace NSSnmpInfo
         /// </summary>
         private Pdu SNMPRequest(string IPAddress, string readcommunity, string writecommunity, int version, PduType pType, Vb[] vbs, int Timeout, int Retries, int Port)
         {
-            SnmpTarget.DefaultTimeout = Timeout > 0 ? Timeout : _GlobalTimeout;
-            SnmpTarget.DefaultRetries = Retries;
             using (Snmp snmp = new Snmp(false))
             {
                 // Port 0 (not set on the credential) is the standard SNMP port.
                 UdpAddress AgentURL = new UdpAddress(IPAddress + "/" + (Port > 0 ? Port : 161));
                 CTarget target = new CTarget(AgentURL, ToSnmpVersion(version), readcommunity, writecommunity);
+                // Set on the target, not through the static defaults, so parallel requests keep their own.
+                target.Timeout = Timeout > 0 ? Timeout : _GlobalTimeout;
+                target.Retries = Retries;
                 Pdu response = snmp.Invoke(new Pdu(pType, vbs), target);
                 if (response.ErrorStatus != 0)
                     throw new SnmpException("SNMP error status " + SNMPErrorText(response.ErrorStatus) + " (index " + response.ErrorIndex + ") from " + IPAddress);
