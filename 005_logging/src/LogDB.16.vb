@@ -6,7 +6,7 @@ Imports System.Xml.Serialization
 Imports PelbeVel
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 #Region "Declarations"
 
 

@@ -11,7 +11,6 @@ Partial Public Class LogDB
 #Region "Depeendencies"
 #End Region
 #Region "Enums, Types, and Constants"
-    Public Property CommandTimeout As Integer
 #End Region
 
 #Region ""
@@ -73,7 +72,7 @@ Partial Public Class LogDB
 
             ' If SelectedDatabaseType matches neither backend, no branch runs and the function
             ' returns False, the Visual Basic default for Boolean.
-            If SelectedDatabaseType = LogDB.DatabaseType.MSSQL Then
+            If SelectedDatabaseType = DatabaseType.MSSQL Then
                 Dim SQLString As String = "update devices with (ROWLOCK) set hostname = @hostname, ipaddress = " & INET_ATON(devicesettings.IPAddress) & " , devicetype= " & intDeviceType & " ,active= " & devicesettings.State & ", devicegroup= " & devicesettings.DeviceGroup & ", status= " & devicesettings.Status & ", description=@description, serialnumber=@serialnumber, devicevendor=@devicevendor, devicemodel = @devicemodel, softwareversion = @softwareversion, firmwareversion = @firmwareversion, deviceoid = @deviceoid, deviceid = @deviceid, systemuptime = " & devicesettings.AvailabilitySysUptime & " where ipaddress = " & INET_ATON(devicesettings.IPAddress)
                 Try
                     Using connection As New SqlConnection(mConnectionsString)
@@ -114,7 +113,7 @@ Partial Public Class LogDB
                     RaiseEvent LogDBError("UpdateDeviceSettings : Writing data failed ", ex.ToString)
                     Return False
                 End Try
-            ElseIf SelectedDatabaseType = LogDB.DatabaseType.MYSQL Then
+            ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
                 Dim SQLString As String = "update devices set hostname = @hostname, ipaddress = @ipaddress , devicetype = " & intDeviceType & " ,active = " & devicesettings.Active & ", devicegroup = " & devicesettings.DeviceGroup & ", status = " & devicesettings.Status & " where deviceid = @deviceid"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
@@ -157,7 +156,7 @@ Partial Public Class LogDB
     Public Function UpdateDeviceStatus(ByVal devicesettings As DeviceSettings) As Boolean Implements mdInterface.LogDbClass.UpdateDeviceStatus
         Try
 
-            If SelectedDatabaseType = LogDB.DatabaseType.MSSQL Then
+            If SelectedDatabaseType = DatabaseType.MSSQL Then
                 Dim SQLString As String = "update devices with (ROWLOCK) set active = " & devicesettings.State & ", status = " & devicesettings.Status & ", systemuptime = " & devicesettings.AvailabilitySysUptime & " where deviceid = @deviceid"
                 Try
                     Using connection As New SqlConnection(mConnectionsString)
@@ -180,7 +179,7 @@ Partial Public Class LogDB
                     RaiseEvent LogDBError("UpdateDeviceSettings : Writing data failed ", ex.ToString)
                     Return False
                 End Try
-            ElseIf SelectedDatabaseType = LogDB.DatabaseType.MYSQL Then
+            ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
                 Dim SQLString As String = "update devices set active = " & devicesettings.Active & ", status = " & devicesettings.Status & " where deviceid = @deviceid"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
@@ -217,7 +216,7 @@ Partial Public Class LogDB
     ''' </summary>
     Public Function DeleteDevice(ByVal DeviceID As String, ByVal IPAddress As String) As Boolean Implements mdInterface.LogDbClass.DeleteDevice
         Try
-            If SelectedDatabaseType = LogDB.DatabaseType.MSSQL Then
+            If SelectedDatabaseType = DatabaseType.MSSQL Then
                 Dim SQLString As String = "Delete from devices where deviceid = @deviceid and ipaddress = " & INET_ATON(IPAddress)
                 Try
                     Using connection As New SqlConnection(mConnectionsString)
@@ -239,7 +238,7 @@ Partial Public Class LogDB
                     RaiseEvent LogDBError("DeleteDevice : reading data failed ", ex.Message)
                     Return False
                 End Try
-            ElseIf SelectedDatabaseType = LogDB.DatabaseType.MYSQL Then
+            ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
                 Dim SQLString As String = "Delete from devices where deviceid = @deviceid and ipaddress = " & INET_ATON(IPAddress)
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
@@ -336,7 +335,7 @@ Partial Public Class LogDB
     ''' </summary>
     Public Function DeleteDeviceGroup(ByVal GroupID As Integer) As Boolean Implements mdInterface.LogDbClass.DeleteDeviceGroup
         Try
-            If SelectedDatabaseType = LogDB.DatabaseType.MSSQL Then
+            If SelectedDatabaseType = DatabaseType.MSSQL Then
                 Dim SQLString As String = "Delete from devicegroups where id = '" & GroupID & "'"
                 Try
                     Using connection As New SqlConnection(mConnectionsString)
@@ -359,7 +358,7 @@ Partial Public Class LogDB
                 Catch ex As Exception
                     RaiseEvent LogDBError("DeleteDeviceGroup : reading data failed ", ex.ToString)
                 End Try
-            ElseIf SelectedDatabaseType = LogDB.DatabaseType.MYSQL Then
+            ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
                 Dim SQLString As String = "Delete from devicegroups where id =" & GroupID
 
                 Try

@@ -7,7 +7,7 @@ Imports PelbeVel.General
 
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     ''' <summary>
     ''' Inserts one row into ipaddresslocal from a DNS cache entry. A Nothing MAC address is stored

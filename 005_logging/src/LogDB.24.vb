@@ -3,7 +3,7 @@ Imports MySql.Data.MySqlClient
 Imports PelbeVel
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
 #Region "Class data"

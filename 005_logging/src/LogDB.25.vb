@@ -6,7 +6,7 @@ Imports fgGlobalSettings
 Imports MySql.Data
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
 
 

@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports System.Data.SqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 #Region "Select"
     ''' <summary>

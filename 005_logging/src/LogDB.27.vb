@@ -4,12 +4,11 @@ Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
     Implements mdInterface.LogDbClass
-    Public Event LogDBErrorEvent As LogDBErrorEventHandler 'ErrorEvent dient zur Übergabe einer Fehlermeldung an die App.
 
     ''' <summary>
     ''' Returns the configuration of the monitor with this ID on this device, or Nothing. Nothing
     ''' comes back when no row matches, when a read or conversion fails, or when the database type
-    ''' is neither MSSQL nor MYSQL. Errors are reported through LogDBErrorEvent and are never thrown
+    ''' is neither MSSQL nor MYSQL. Errors are reported through LogDBError and are never thrown
     ''' to the caller.
     ''' </summary>
     Public Function SNMPgetMonitorByDevice(Device As Long, ID As Integer) As SNMPMonitorConfiguration
@@ -179,7 +178,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    RaiseEvent LogDBErrorEvent("SNMPgetMonitorByDevice : reading data failed ", ex.Message)
+                    RaiseEvent LogDBError("SNMPgetMonitorByDevice : reading data failed ", ex.Message)
                     Return Nothing
                 End Try
             ElseIf Me.mDBDatabaseType = DatabaseType.MYSQL Then
@@ -313,7 +312,7 @@ Partial Public Class LogDB
                     End Using
                 Catch ex As Exception
                     ' Only the exception message is reported, not the SQL text.
-                    RaiseEvent LogDBErrorEvent("SNMPgetMonitorByDevice", ex.Message)
+                    RaiseEvent LogDBError("SNMPgetMonitorByDevice", ex.Message)
                     Return Nothing
                 End Try
             End If
@@ -322,7 +321,7 @@ Partial Public Class LogDB
             Return Nothing
         Catch ex As Exception
             ' Catches failures that happen outside the inner Try blocks.
-            RaiseEvent LogDBErrorEvent("SNMPgetMonitorByDevice", ex.Message)
+            RaiseEvent LogDBError("SNMPgetMonitorByDevice", ex.Message)
             Return Nothing
         Finally
             sql = Nothing
@@ -374,7 +373,7 @@ Partial Public Class LogDB
                     ' The report includes the full exception and the statement text. The text
                     ' holds the numeric values, but the bound strings appear only as their @
                     ' names.
-                    RaiseEvent LogDBErrorEvent("SNMP_AddMonitor : Writing data failed ", ex.ToString & " SQLString " & sql)
+                    RaiseEvent LogDBError("SNMP_AddMonitor : Writing data failed ", ex.ToString & " SQLString " & sql)
                     Return False
                 End Try
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
@@ -399,13 +398,13 @@ Partial Public Class LogDB
                     Return True
                 Catch ex As Exception
                     ' Unlike the SQL Server branch, only the exception message is reported here.
-                    RaiseEvent LogDBErrorEvent("SNMP_AddMonitor : Writing data failed ", ex.Message)
+                    RaiseEvent LogDBError("SNMP_AddMonitor : Writing data failed ", ex.Message)
                     Return False
                 End Try
             End If
 
         Catch ex As Exception
-            RaiseEvent LogDBErrorEvent("SNMP_AddMonitor ", ex.ToString)
+            RaiseEvent LogDBError("SNMP_AddMonitor ", ex.ToString)
             Return False
         Finally
             sql = Nothing

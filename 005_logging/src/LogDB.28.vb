@@ -13,7 +13,7 @@ Imports fgLogging.basefunctions
 Imports fgLogging.clsLogging
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
 

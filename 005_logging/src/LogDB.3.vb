@@ -5,7 +5,7 @@ Imports PelbeVel.PelbeVel
 Imports fgLogging.Log
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 #Region "Variables"
 

@@ -4,7 +4,7 @@ Imports fglogging.mdFunctions
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 #Region "Networkagent"
     ''' <summary>
     ''' Reads every row of NetworkAgent. Errors never propagate: the caller gets the list built so

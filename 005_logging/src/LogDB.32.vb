@@ -6,7 +6,7 @@ Imports MySql.Data.MySqlClient
 
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     'This class contains all routines for accesing the logdatabase
 

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     '****************************************************************************************
     '*  SNMP

@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports mdInterface
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
 
     Public Function CheckIfExistSNMPInterfaceVlan(DeviceID As String, IfIndex As Long) As Boolean

@@ -3,7 +3,7 @@ Imports System.Data.OleDb
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
     ''' <summary>

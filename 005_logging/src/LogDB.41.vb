@@ -6,7 +6,7 @@ Imports System.Collections.Generic
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     ''' <summary>
     ''' Returns an empty list when DeviceID is empty, but Nothing when a query fails or

@@ -11,7 +11,7 @@ Imports System.Data.Odbc
 
 Partial Public Class LogDB
 
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 #Region "User Management"
 

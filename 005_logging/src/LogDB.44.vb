@@ -11,7 +11,7 @@ Imports PelbeVel
 Imports mdInterface
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
 
     ''' <summary>

@@ -10,7 +10,7 @@ Imports logging.data
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     ''' <summary>
     ''' Returns the newest memperf row for the device, or Nothing when there is no row, the query

@@ -4,7 +4,7 @@ Imports mdInterface
 
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
     ''' <summary>

@@ -10,7 +10,7 @@ Imports System.Xml.XPath
 
 Partial Public Class LogDB
 
-	Inherits mdInterface.LogDbClass
+	Implements mdInterface.LogDbClass
 
 #Region "vmInfrastructureDevice"
 

@@ -68,23 +68,22 @@ Partial Public Class LogDB
 
             End If
 
-            ' Only these seven strings are replaced by LoggingDeviceTypes members, and the three
-            ' Meraki strings map to members with different names. Any other value is written as it
+            ' Only these seven strings are replaced by Devicetype members. Any other value is written as it
             ' arrives.
             If indata.DeviceType.Equals("PIX") Then
-                indata.DeviceType = LoggingDeviceTypes.PIX
+                indata.DeviceType = Devicetype.PIX
             ElseIf indata.DeviceType.Equals("CISCOVPN") Then
-                indata.DeviceType = LoggingDeviceTypes.CISCOVPN
+                indata.DeviceType = Devicetype.CISCOVPN
             ElseIf indata.DeviceType.Equals("CISCOACS") Then
-                indata.DeviceType = LoggingDeviceTypes.CISCOACS
+                indata.DeviceType = Devicetype.CISCOACS
             ElseIf indata.DeviceType.Equals("MERAKIFW") Then
-                indata.DeviceType = LoggingDeviceTypes.MERAKIMX
+                indata.DeviceType = Devicetype.MERAKIFW
             ElseIf indata.DeviceType.Equals("MERAKIWIFI") Then
-                indata.DeviceType = LoggingDeviceTypes.MERAKIMR
+                indata.DeviceType = Devicetype.MERAKIWIFI
             ElseIf indata.DeviceType.Equals("MERAKISW") Then
-                indata.DeviceType = LoggingDeviceTypes.MERAKIMS
+                indata.DeviceType = Devicetype.MERAKISW
             ElseIf indata.DeviceType.Equals("CISCOFTD") Then
-                indata.DeviceType = LoggingDeviceTypes.CISCOFTD
+                indata.DeviceType = Devicetype.CISCOFTD
             End If
 
             ' Both the null and the empty case become "" so the INET_ATON call for @gblip below

@@ -5,7 +5,7 @@ Imports mdInterface
 
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
 #Region "vmInfrastructureHost handling"
     ''' <summary>

@@ -693,7 +693,7 @@ Partial Public Class LogDB
 
     End Function
 
-    Private Shared Sub AddDatastoreSqlParameters(ByVal CMD As Common.DbCommand, ByVal Datastore As vmDatastore, ByVal accesabletoInt As Integer)
+    Private Shared Sub AddDatastoreSqlParameters(ByVal CMD As System.Data.Common.DbCommand, ByVal Datastore As vmDatastore, ByVal accesabletoInt As Integer)
         AddDatastoreSqlParameter(CMD, "@vmInfrastructureID", If(Datastore.vmInfrastructureID, ""))
         AddDatastoreSqlParameter(CMD, "@vmMoref", If(Datastore.vmID, ""))
         AddDatastoreSqlParameter(CMD, "@Name", If(Datastore.Name, ""))
@@ -709,8 +709,8 @@ Partial Public Class LogDB
     ''' Uses DbCommand.CreateParameter so one helper serves both SqlCommand and MySqlCommand. The
     ''' parameter comes from the command's own provider.
     ''' </summary>
-    Private Shared Sub AddDatastoreSqlParameter(ByVal CMD As Common.DbCommand, ByVal ParameterName As String, ByVal Value As Object)
-        Dim Parameter As Common.DbParameter = CMD.CreateParameter()
+    Private Shared Sub AddDatastoreSqlParameter(ByVal CMD As System.Data.Common.DbCommand, ByVal ParameterName As String, ByVal Value As Object)
+        Dim Parameter As System.Data.Common.DbParameter = CMD.CreateParameter()
         Parameter.ParameterName = ParameterName
         Parameter.Value = Value
         CMD.Parameters.Add(Parameter)

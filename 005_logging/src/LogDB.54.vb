@@ -5,7 +5,7 @@ Imports PelbeVel
 
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
     ''' <summary>

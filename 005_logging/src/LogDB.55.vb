@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports PelbeVel.mdSyslogFunctions
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     ''' <summary>
     ''' Returning a list of all snapshots for specific infrastructure

@@ -6,7 +6,7 @@ Imports System.Text
 Imports Microsoft.VisualBasic
 Imports System.Data.SqlClient
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
 
 

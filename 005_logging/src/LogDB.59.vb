@@ -7,7 +7,7 @@ Imports PelbeVel
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
     'Variables
 

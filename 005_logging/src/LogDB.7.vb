@@ -3,7 +3,7 @@ Imports PelbeVel
 Imports MySql.Data.MySqlClient
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     ''' <summary>
     ''' Returns the stored entity-physical rows for one device, optionally limited to one

@@ -10,7 +10,7 @@ Imports System.Data.Common
 Imports mdInterface
 
 Partial Public Class LogDB
-    Inherits LogDbClass
+    Implements LogDbClass
 
 
     'Declare variables

@@ -13,7 +13,7 @@ Imports System.Collections.Concurrent
 #End Region
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     Private mQueueTimerInterval As Integer
     Private mRetryDBConnectionTimerInterval As Integer

@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports PelbeVel.DB
 
 Partial Public Class LogDB
-    Inherits mdInterface.LogDbClass
+    Implements mdInterface.LogDbClass
 
     'Start Partial class for Database functions
 
