@@ -217,7 +217,7 @@ Partial Public Class LogDB
     End Function
 
     ''' <summary>
-    ''' Always writes to SQL Server through ConnEvents, whatever mDBDatabaseType holds. Failures are
+    ''' Writes to SQL Server through ConnEvents, or to MySQL on its own connection. Failures are
     ''' reported only when DebugDBClass is set, and the caller gets no result.
     ''' </summary>
     Public Sub SaveAlertview(ByVal AlertViewName As String, ByVal SQLAlertView As String, Optional ByVal AlertViewDescription As String = "") Implements mdInterface.LogDbClass.SaveAlertview
@@ -226,6 +226,18 @@ Partial Public Class LogDB
 
         Try
 
+            If mDBDatabaseType = DatabaseType.MYSQL Then
+                Using MyConn As New MySqlConnection(mConnectionsString)
+                    MyConn.Open()
+                    Using MyComm As New MySqlCommand(SQLstring, MyConn)
+                        MyComm.Parameters.AddWithValue("@name", If(AlertViewName, ""))
+                        MyComm.Parameters.AddWithValue("@description", If(AlertViewDescription, ""))
+                        MyComm.Parameters.AddWithValue("@sqlstring", If(SQLAlertView, ""))
+                        MyComm.ExecuteNonQuery()
+                    End Using
+                End Using
+                Return
+            End If
             ' ConnEvents must already be open; this method neither opens nor closes it.
             Using myComm As New SqlCommand(SQLstring, ConnEvents)
                 myComm.Parameters.AddWithValue("@name", If(AlertViewName, ""))

@@ -358,20 +358,30 @@ Partial Public Class LogDB
     End Function
 
     ''' <summary>
-    ''' This always queries through the SQL Server connection ConnEvents, whatever
-    ''' SelectedDatabaseType is. A Nothing device is sent as an empty string.
+    ''' Queries through the SQL Server connection ConnEvents, or for MySQL on its own
+    ''' connection. A Nothing device is sent as an empty string.
     ''' </summary>
     Public Function getFirstStatsDataEntry(ByVal device As String) As String
         Dim dataset As New DataSet
         Dim getData As New DataSetData
         Try
             Dim strSql = "SELECT min(timecollected) from srcdststats where device = @device"
+            If mDBDatabaseType = DatabaseType.MYSQL Then
+                Using MyConn As New MySql.Data.MySqlClient.MySqlConnection(mConnectionsString)
+                    Dim MyCmd As New MySql.Data.MySqlClient.MySqlCommand(strSql, MyConn)
+                    MyCmd.Parameters.AddWithValue("@device", If(device, ""))
+                    MyCmd.CommandTimeout = 120
+                    Dim MyDa As New MySql.Data.MySqlClient.MySqlDataAdapter(MyCmd)
+                    MyDa.Fill(dataset)
+                End Using
+            Else
             Dim cmd = New SqlCommand(strSql, ConnEvents)
             cmd.Parameters.AddWithValue("@device", If(device, ""))
             Dim da = New SqlDataAdapter
             da.SelectCommand = cmd
             da.SelectCommand.CommandTimeout = 120
             da.Fill(dataset)
+            End If
             If Not IsNothing(dataset.Tables(0).Rows.Count) Then
                 Return dataset.Tables(0).Rows(0).Item(0)
             End If

@@ -28,8 +28,10 @@ Partial Public Class LogDB
 
             dbStatsWritesPrMinutes += 1
 
-            If dbConnection.State = ConnectionState.Closed Or
-               dbConnection.State = ConnectionState.Broken Then
+            ' The shared connection of the chosen type tells whether the database is reachable.
+            Dim SharedState As ConnectionState = If(mDBDatabaseType = DatabaseType.MYSQL, MySqlEvents.State, dbConnection.State)
+            If SharedState = ConnectionState.Closed Or
+               SharedState = ConnectionState.Broken Then
                 mDBRetryConnectionState = True
                 Return False
             End If
@@ -680,7 +682,7 @@ Partial Public Class LogDB
         Try
 
 
-            If ConnEvents.ServerVersion.Length <> 0 Then
+            If If(mDBDatabaseType = DatabaseType.MYSQL, MySqlEvents.ServerVersion, ConnEvents.ServerVersion).Length <> 0 Then
                 mDBConnectionState = True
 
                 Try

@@ -123,7 +123,7 @@ Partial Public Class LogDB
 
                         ' mDBConnectionState is checked for each entry, so a connection drop
                         ' partway through affects the rest of that pass. When it is False, the
-                        ' dequeued entry is not re-enqueued here.
+                        ' dequeued entry goes to the file queue (a .dbtr file in DBFileQueueFolder).
                         If mDBConnectionState = True Then
                             'Write to db Here
                             If Not DbWriteAlertWithEventLog(dbDataValue, ConnEvents) = True Then
@@ -147,6 +147,7 @@ Partial Public Class LogDB
                             End If
                         Else
                             'No connection
+                            WriteDBQueueDataToFileQueue(dbDataValue)
                             If mDBConnectionState = False Then
                                 If mDBRetryConnectionState = False Then
                                     mDBRetryConnectionState = True
