@@ -332,7 +332,7 @@ Partial Public Class LogDB
                 If mDBDatabaseType = DatabaseType.MYSQL Then
                     ' ROWLOCK is SQL Server syntax, so the statement is rebuilt without it for
                     ' MySQL. The columns and parameters stay the same.
-                    sqlstring = "update snmpmonitors set oid = @oid, description = @description, interval = " & Interval & ",active = " & _Active & ", legend = @legend, datatype = " & Datatype & " where id = " & monitorid
+                    sqlstring = "update snmpmonitors set oid = @oid, description = @description, `interval` = " & Interval & ",active = " & _Active & ", legend = @legend, datatype = " & Datatype & " where id = " & monitorid
 
                     Try
                         Using SQLconnection As New MySqlConnection(mConnectionsString)
@@ -460,7 +460,7 @@ Partial Public Class LogDB
                         "wql = @wql, " &
                         "oid = @oid, " &
                         "description = @description, " &
-                        "interval = " & SNMPMonitor.Interval & "," &
+                        "`interval` = " & SNMPMonitor.Interval & "," &
                         "active = " & _Active & "," &
                         " legend = @legend," &
                         " datatype = " & SNMPMonitor.DataType & ", " &

@@ -619,7 +619,7 @@ Partial Public Class LogDB
                 "device as 'Device', " & _
                 "oid as 'OID', " & _
                 "description as 'Description', " & _
-                "interval as 'Interval', " & _
+                "`interval` as 'Interval', " & _
                 "active as 'Active', " & _
                 "legend as 'Legend', " & _
                 "datatype as 'Datatype', " & _

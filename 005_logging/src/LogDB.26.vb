@@ -305,7 +305,7 @@ Partial Public Class LogDB
                 End Try
             End If
             If mDBDatabaseType = DatabaseType.MYSQL Then
-                SQLString = "Select id, device, oid, description, interval, active, legend, datatype from snmpmonitors where device = " & Device & " and OID = @OID"
+                SQLString = "Select id, device, oid, description, `interval`, active, legend, datatype from snmpmonitors where device = " & Device & " and OID = @OID"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
                         connection.Open()

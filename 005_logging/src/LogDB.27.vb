@@ -183,7 +183,7 @@ Partial Public Class LogDB
                 End Try
             ElseIf Me.mDBDatabaseType = DatabaseType.MYSQL Then
                 'SQL Commando zusammenstellen
-                sql = "Select id, device, oid, description, interval, active, legend, datatype, enablethreshold, thresholdvalue, thresholdchecktype, " _
+                sql = "Select id, device, oid, description, `interval`, active, legend, datatype, enablethreshold, thresholdvalue, thresholdchecktype, " _
                     & "thresholdalarmcount, enableclearthreshold, clearthresholdvalue, alertseveritylevel, monitortype, monitoragent, " _
                     & "statusseverity, statustext, thresholdstrvalue, clearthresholdstrvalue,valuescale, valuescaletype, lastvalue, lasttextvalue, wql, enablenotification, " _
                     & "notificationlistid from snmpmonitors where device = " & Device & " and id = " & ID
@@ -378,7 +378,7 @@ Partial Public Class LogDB
                 End Try
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
                 'MySQL
-                sql = "INSERT INTO snmpmonitors (device,oid,description,interval,active,legend,datatype) VALUES "
+                sql = "INSERT INTO snmpmonitors (device,oid,description,`interval`,active,legend,datatype) VALUES "
                 ' The statement is rebuilt identically for MySQL. MySQL Connector/NET accepts the
                 ' same @ parameter names, so the text is shared in form.
                 sql = sql & "(" & Device & ",@oid,@description," & Interval & "," & myActive & ",@legend," & Datatype & ")"
