@@ -82,9 +82,9 @@ Partial Public Class LogDB
                     End Try
 
                 End If
-                ' The MySQL string uses a 300 second timeout and turns batching off, unlike the
-                ' SQL Server string.
-                mConnectionsString = "user id=" & dbUsername & ";" & "password=" & dbPassword & ";initial catalog=" & dbDatabaseName & ";data source=" & dbDSN & ";Connect Timeout=300; Pooling =true; Max Pool Size=100; Allow Batch = false"
+                ' The MySQL string uses a 300 second timeout and allows batches: the alert, event and
+                ' insert-id commands send several statements in one command.
+                mConnectionsString = "user id=" & dbUsername & ";" & "password=" & dbPassword & ";initial catalog=" & dbDatabaseName & ";data source=" & dbDSN & ";Connect Timeout=300; Pooling =true; Max Pool Size=100; Allow Batch = true"
                 MySqlEvents.ConnectionString = mConnectionsString
                 MySqlEvents.Open()
 

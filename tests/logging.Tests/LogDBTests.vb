@@ -1,0 +1,70 @@
+Imports System.IO
+
+''' <summary>LogDB against MariaDB through its MYSQL branch.</summary>
+Public Class LogDBTests
+
+    <Fact>
+    Public Sub CreateDevice_IsFoundByAddress()
+        Dim Db = NewLogDB()
+        Dim Address As String = "10.78." & New Random().Next(0, 255) & "." & New Random().Next(1, 254)
+        Assert.False(Db.checkIfDeviceExist(Address))
+        Assert.True(Db.CreateDevice(Guid.NewGuid.ToString, Address, "testhost", 6, CType(1, DeviceState), 0, "test device"))
+        Assert.True(Db.checkIfDeviceExist(Address))
+    End Sub
+
+    <Fact>
+    Public Sub QueuedEventAndAlert_ReachTheDatabase()
+        Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
+        Dim Data = NewEventAlert("10.77.2.1")
+        Db.StartDBWriteThread()
+        Db.PutToDBQueue(Data)
+        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 15), String.Join(Environment.NewLine, Errors))
+        Dim EventRow = Db.getEventProperties(Data.EventID.ToString)
+        Assert.Equal(1, EventRow.Data.Tables(0).Rows.Count)
+        Assert.Equal(Data.EventMessage, EventRow.Data.Tables(0).Rows(0)("event").ToString)
+        Assert.Equal(0, Db.DBQueueCount)
+    End Sub
+
+    <Fact>
+    Public Sub MonitorData_LatestValueIsReadBack()
+        Dim Db = NewLogDB()
+        Dim MonitorID As Integer = New Random().Next(100000, 900000)
+        Assert.True(Db.SNMP_AddMonitorData(167772161, 1000, MonitorID, 12.5, "12.5", 0, 3))
+        Assert.True(Db.SNMP_AddMonitorData(167772161, 2000, MonitorID, 42.25, "42.25", 0, 4))
+        Dim Latest = Db.getLatestMonitorData(MonitorID)
+        Assert.NotNull(Latest)
+        Assert.Equal(42.25, CDbl(Latest.avgval))
+        Assert.Equal(2000L, CLng(Latest.LastCheck))
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseDown_QueueGoesToDbtrFiles_AndIsReplayedAfterReconnect()
+        Dim Folder As String = NewFolder()
+        Dim Db = NewLogDB("wrong-password")
+        Assert.False(Db.ConnectionStatus)
+        Db.DBFileQueueFolder = Folder
+        Db.StartDBWriteThread()
+        Dim Data = NewEventAlert("10.77.3.1")
+        Db.PutToDBQueue(Data)
+        Assert.True(WaitFor(Function() Directory.GetFiles(Folder, "*.dbtr").Length = 1, 10))
+
+        ' The credentials are corrected; the reconnect timer (10 s) brings the connection back.
+        Db.refreshDBConnectionCredentials(DbUser, DbPassword, DbHost, DbName, DatabaseType.MYSQL)
+        Assert.True(WaitFor(Function() Db.ConnectionStatus, 25))
+        Db.DBQueueFileDataCounter = 100
+        Db.dbFileLogDataTimerState = True
+        Assert.True(WaitFor(Function() Db.FileQueueCount = 1, 10))
+        Db.dbQueueTimerState = True
+        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 20))
+        Assert.Empty(Directory.GetFiles(Folder, "*.dbtr"))
+    End Sub
+
+    <Fact>
+    Public Sub WrongPassword_InitDBFails()
+        Dim Db = NewLogDB("wrong-password")
+        Assert.False(Db.ConnectionStatus)
+        Assert.False(Db.checkIfDeviceExist("10.77.9.9"))
+    End Sub
+End Class
