@@ -198,7 +198,7 @@ Partial Public Class LogDB
                         Using Command As MySqlClient.MySqlCommand = New MySqlClient.MySqlCommand
 
                             Command.Connection = conn
-                            Command.CommandText = sSQL
+                            Command.CommandText = sSQL.Replace(" with (ROWLOCK)", "")
                             Command.ExecuteNonQuery()
 
                         End Using
@@ -278,7 +278,7 @@ Partial Public Class LogDB
                         Using Command As MySqlClient.MySqlCommand = New MySqlClient.MySqlCommand
 
                             Command.Connection = conn
-                            Command.CommandText = sSQL
+                            Command.CommandText = sSQL.Replace(" with (ROWLOCK)", "")
                             Command.ExecuteNonQuery()
 
                         End Using

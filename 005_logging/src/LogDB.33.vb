@@ -62,7 +62,7 @@ Partial Public Class LogDB
 
                         Using MyCmd = New MySqlCommand()
                             MyCmd.Connection = MyConn
-                            MyCmd.CommandText = SQLString
+                            MyCmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             MyCmd.ExecuteNonQuery()
                         End Using
                     End Using
@@ -367,7 +367,7 @@ Partial Public Class LogDB
 
                         Using MyCmd = New MySqlCommand()
                             MyCmd.Connection = MyConn
-                            MyCmd.CommandText = SQLString
+                            MyCmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             MyCmd.Parameters.AddWithValue("@ifdescr", TextValue(Trim(IFData.NodeDescr)))
                             MyCmd.Parameters.AddWithValue("@ifphysaddress", TextValue(IFData.NodePhysAddress))
                             MyCmd.Parameters.AddWithValue("@iflastchange", TextValue(IFData.NodeLastChange))
@@ -441,7 +441,7 @@ Partial Public Class LogDB
 
                         Using MyCmd = New MySqlCommand()
                             MyCmd.Connection = MyConn
-                            MyCmd.CommandText = SQLString
+                            MyCmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             MyCmd.Parameters.AddWithValue("@ifdescr", TextValue(Trim(IFData.NodeDescr)))
                             MyCmd.Parameters.AddWithValue("@ifphysaddress", TextValue(IFData.NodePhysAddress))
                             MyCmd.Parameters.AddWithValue("@iflastchange", TextValue(IFData.NodeLastChange))

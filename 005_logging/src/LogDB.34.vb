@@ -61,7 +61,7 @@ Partial Public Class LogDB
 
                         Using sqlcmd As New MySqlCommand
                             sqlcmd.Connection = sqlconn
-                            sqlcmd.CommandText = SQLString
+                            sqlcmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             sqlcmd.Parameters.AddWithValue("@IfAlias", If(IfAlias, ""))
                             sqlcmd.ExecuteNonQuery()
                         End Using
@@ -125,7 +125,7 @@ Partial Public Class LogDB
 
                         Using sqlcmd As New MySqlCommand
                             sqlcmd.Connection = sqlconn
-                            sqlcmd.CommandText = SQLString
+                            sqlcmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             sqlcmd.ExecuteNonQuery()
                         End Using
                     End Using
@@ -193,7 +193,7 @@ Partial Public Class LogDB
 
                         Using sqlcmd As New MySqlCommand
                             sqlcmd.Connection = sqlconn
-                            sqlcmd.CommandText = SQLString
+                            sqlcmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             sqlcmd.Parameters.AddWithValue("@StatusText", If(StatusText, ""))
                             sqlcmd.ExecuteNonQuery()
                         End Using
@@ -263,7 +263,7 @@ Partial Public Class LogDB
 
                         Using sqlcmd As New MySqlCommand
                             sqlcmd.Connection = sqlconn
-                            sqlcmd.CommandText = SQLString
+                            sqlcmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             sqlcmd.Parameters.AddWithValue("@StatusText", If(StatusText, ""))
                             sqlcmd.Parameters.AddWithValue("@ifName", If(ifName, ""))
                             sqlcmd.ExecuteNonQuery()
@@ -333,7 +333,7 @@ Partial Public Class LogDB
 
                         Using sqlcmd As New MySqlCommand
                             sqlcmd.Connection = sqlconn
-                            sqlcmd.CommandText = SQLString
+                            sqlcmd.CommandText = SQLString.Replace(" with (ROWLOCK)", "")
                             sqlcmd.ExecuteNonQuery()
                         End Using
                     End Using

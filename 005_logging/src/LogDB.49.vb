@@ -124,7 +124,7 @@ Partial Public Class LogDB
 
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
 
-                strSQLCmd = "Update vmInfrastructureDevice with (ROWLOCK) set ConfiguredOS = @ConfiguredOS" &
+                strSQLCmd = "Update vmInfrastructureDevice set ConfiguredOS = @ConfiguredOS" &
                     ", RunningOS = @RunningOS" &
                     ", SnapShotState = " & CStr(iSnapShotState) &
                     ", GuestState = @GuestState" &
@@ -257,7 +257,7 @@ Partial Public Class LogDB
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
 
                 ' This statement writes DeviceID only.
-                strSQLCmd = "Update vmInfrastructureDevice with (ROWLOCK) set DeviceID = @DeviceID " &
+                strSQLCmd = "Update vmInfrastructureDevice set DeviceID = @DeviceID " &
                     " where vmInstanceUUID = @vmInstanceUUID and vmInfrastructureID =@vmInfrastructureID"
                 Try
 
@@ -340,7 +340,7 @@ Partial Public Class LogDB
 
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
 
-                strSQLCmd = "Update vmInfrastructureDevice with (ROWLOCK) set DeviceID = '' , CredentialID = ''" &
+                strSQLCmd = "Update vmInfrastructureDevice set DeviceID = '' , CredentialID = ''" &
                     " where vmInstanceUUID = @vmInstanceUUID and vmInfrastructureID =@vmInfrastructureID"
 
                 Try
@@ -431,7 +431,7 @@ Partial Public Class LogDB
 
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
 
-                strSQLCmd = "Update vmInfrastructureDevice with (ROWLOCK) set PowerState = @PowerState, GuestState = @GuestState, GuestToolsState = @GuestToolsState, GuestToolsVersion = @GuestToolsVersion, SnapshotState = " & iSnapShotState & " where DeviceID = @DeviceID"
+                strSQLCmd = "Update vmInfrastructureDevice set PowerState = @PowerState, GuestState = @GuestState, GuestToolsState = @GuestToolsState, GuestToolsVersion = @GuestToolsVersion, SnapshotState = " & iSnapShotState & " where DeviceID = @DeviceID"
                 Try
                     Using connection = New MySqlConnection(mConnectionsString)
 

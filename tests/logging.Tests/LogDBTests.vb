@@ -30,9 +30,11 @@ Public Class LogDBTests
     <Fact>
     Public Sub MonitorData_LatestValueIsReadBack()
         Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
         Dim MonitorID As Integer = New Random().Next(100000, 900000)
-        Assert.True(Db.SNMP_AddMonitorData(167772161, 1000, MonitorID, 12.5, "12.5", 0, 3))
-        Assert.True(Db.SNMP_AddMonitorData(167772161, 2000, MonitorID, 42.25, "42.25", 0, 4))
+        Assert.True(Db.SNMP_AddMonitorData(167772161, 1000, MonitorID, 12.5, "12.5", 0, 3), String.Join(Environment.NewLine, Errors))
+        Assert.True(Db.SNMP_AddMonitorData(167772161, 2000, MonitorID, 42.25, "42.25", 0, 4), String.Join(Environment.NewLine, Errors))
         Dim Latest = Db.getLatestMonitorData(MonitorID)
         Assert.NotNull(Latest)
         Assert.Equal(42.25, CDbl(Latest.avgval))

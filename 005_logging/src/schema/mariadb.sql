@@ -2,656 +2,655 @@
 -- of LogDB (005_logging) reads and writes. Load it with: mysql < mariadb.sql
 -- Addresses (device, srcip, dstip) are INET_ATON numbers; times are Unix epoch seconds.
 -- MariaDB needs lower_case_table_names = 1: the code names tables in mixed case.
+-- Columns default to 0 or an empty string, because the readers convert column values without NULL checks.
 CREATE DATABASE IF NOT EXISTS `logging`;
 USE `logging`;
 
 CREATE TABLE IF NOT EXISTS `ad_audit_connection` (
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `name` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `credentialid` VARCHAR(64) NULL,
-  `networkagentid` VARCHAR(255) NULL,
-  `basedn` VARCHAR(255) NULL,
-  `hostnames` TEXT NULL,
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `credentialid` VARCHAR(64) NULL DEFAULT '',
+  `networkagentid` VARCHAR(255) NULL DEFAULT '',
+  `basedn` VARCHAR(255) NULL DEFAULT '',
+  `hostnames` TEXT NULL DEFAULT '',
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `alerteventcol` (
-  `alertid` VARCHAR(64) NULL,
-  `eventid` VARCHAR(64) NULL
+  `alertid` VARCHAR(64) NULL DEFAULT '',
+  `eventid` VARCHAR(64) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `alerts` (
-  `alertid` VARCHAR(64) NULL,
-  `resolution` BIGINT NULL,
-  `timemodified` BIGINT NULL,
-  `device` BIGINT NULL,
-  `alertcount` BIGINT NULL,
-  `alertsource` VARCHAR(255) NULL,
-  `timelastevent` BIGINT NULL,
-  `timeresolved` BIGINT NULL,
-  `modifiedby` VARCHAR(255) NULL,
-  `alertname` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `resolvedby` VARCHAR(255) NULL,
-  `severity` BIGINT NULL,
-  `timecreated` BIGINT NULL,
-  `timecollected` BIGINT NULL,
-  `timefirstevent` BIGINT NULL,
-  `historycreated` VARCHAR(255) NULL
+  `alertid` VARCHAR(64) NULL DEFAULT '',
+  `resolution` BIGINT NULL DEFAULT 0,
+  `timemodified` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `alertcount` BIGINT NULL DEFAULT 0,
+  `alertsource` VARCHAR(255) NULL DEFAULT '',
+  `timelastevent` BIGINT NULL DEFAULT 0,
+  `timeresolved` BIGINT NULL DEFAULT 0,
+  `modifiedby` VARCHAR(255) NULL DEFAULT '',
+  `alertname` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `resolvedby` VARCHAR(255) NULL DEFAULT '',
+  `severity` BIGINT NULL DEFAULT 0,
+  `timecreated` BIGINT NULL DEFAULT 0,
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `timefirstevent` BIGINT NULL DEFAULT 0,
+  `historycreated` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `alertview` (
-  `name` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `sqlstring` TEXT NULL
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `sqlstring` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `asset_hw_computersystem` (
-  `deviceid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `domain` VARCHAR(255) NULL,
-  `model` VARCHAR(255) NULL,
-  `manufacturer` VARCHAR(255) NULL,
-  `logicalprocessors` BIGINT NULL,
-  `processorcores` BIGINT NULL,
-  `physicalmemory` BIGINT NULL,
-  `domainrole` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `domain` VARCHAR(255) NULL DEFAULT '',
+  `model` VARCHAR(255) NULL DEFAULT '',
+  `manufacturer` VARCHAR(255) NULL DEFAULT '',
+  `logicalprocessors` BIGINT NULL DEFAULT 0,
+  `processorcores` BIGINT NULL DEFAULT 0,
+  `physicalmemory` BIGINT NULL DEFAULT 0,
+  `domainrole` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `asset_hw_entityphysical` (
-  `deviceid` VARCHAR(64) NULL,
-  `entindex` BIGINT NULL,
-  `entphysicalindex` BIGINT NULL,
-  `entphysicaldescr` TEXT NULL,
-  `entphysicalvendortype` BIGINT NULL,
-  `physicalindex` BIGINT NULL,
-  `entphysicalcontainedin` BIGINT NULL,
-  `entphysicalclass` BIGINT NULL,
-  `entphysicalparentrelpos` BIGINT NULL,
-  `description` TEXT NULL,
-  `entphysicalname` VARCHAR(255) NULL,
-  `entphysicalhardwarerev` VARCHAR(255) NULL,
-  `entphysicalfirmwarerev` VARCHAR(255) NULL,
-  `vendortype` BIGINT NULL,
-  `entphysicalsoftwarerev` VARCHAR(255) NULL,
-  `entphysicalserialnum` VARCHAR(255) NULL,
-  `entphysicalmfgname` VARCHAR(255) NULL,
-  `containedin` BIGINT NULL,
-  `entphysicalmodelname` VARCHAR(255) NULL,
-  `entphysicalalias` VARCHAR(255) NULL,
-  `entphysicalassetid` VARCHAR(255) NULL,
-  `class` BIGINT NULL,
-  `entphysicalfru` BIGINT NULL,
-  `parentrelpos` BIGINT NULL,
-  `name` VARCHAR(255) NULL,
-  `hardwarerev` VARCHAR(255) NULL,
-  `firmwarerev` VARCHAR(255) NULL,
-  `softwarerev` VARCHAR(255) NULL,
-  `serialnumber` VARCHAR(255) NULL,
-  `mfgname` VARCHAR(255) NULL,
-  `modelname` VARCHAR(255) NULL,
-  `alias` VARCHAR(255) NULL,
-  `assetid` VARCHAR(255) NULL,
-  `fru` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `entindex` BIGINT NULL DEFAULT 0,
+  `entphysicalindex` BIGINT NULL DEFAULT 0,
+  `entphysicaldescr` TEXT NULL DEFAULT '',
+  `entphysicalvendortype` BIGINT NULL DEFAULT 0,
+  `physicalindex` BIGINT NULL DEFAULT 0,
+  `entphysicalcontainedin` BIGINT NULL DEFAULT 0,
+  `entphysicalclass` BIGINT NULL DEFAULT 0,
+  `entphysicalparentrelpos` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT '',
+  `entphysicalname` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalhardwarerev` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalfirmwarerev` VARCHAR(255) NULL DEFAULT '',
+  `vendortype` BIGINT NULL DEFAULT 0,
+  `entphysicalsoftwarerev` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalserialnum` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalmfgname` VARCHAR(255) NULL DEFAULT '',
+  `containedin` BIGINT NULL DEFAULT 0,
+  `entphysicalmodelname` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalalias` VARCHAR(255) NULL DEFAULT '',
+  `entphysicalassetid` VARCHAR(255) NULL DEFAULT '',
+  `class` BIGINT NULL DEFAULT 0,
+  `entphysicalfru` BIGINT NULL DEFAULT 0,
+  `parentrelpos` BIGINT NULL DEFAULT 0,
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `hardwarerev` VARCHAR(255) NULL DEFAULT '',
+  `firmwarerev` VARCHAR(255) NULL DEFAULT '',
+  `softwarerev` VARCHAR(255) NULL DEFAULT '',
+  `serialnumber` VARCHAR(255) NULL DEFAULT '',
+  `mfgname` VARCHAR(255) NULL DEFAULT '',
+  `modelname` VARCHAR(255) NULL DEFAULT '',
+  `alias` VARCHAR(255) NULL DEFAULT '',
+  `assetid` VARCHAR(255) NULL DEFAULT '',
+  `fru` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `asset_hw_logicaldisk` (
-  `deviceid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `totalsize` BIGINT NULL,
-  `freespace` DOUBLE NULL,
-  `usedspace` DOUBLE NULL,
-  `filesystem` VARCHAR(255) NULL,
-  `mediatype` BIGINT NULL,
-  `serialnumber` VARCHAR(255) NULL,
-  `description` TEXT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `totalsize` BIGINT NULL DEFAULT 0,
+  `freespace` DOUBLE NULL DEFAULT 0,
+  `usedspace` DOUBLE NULL DEFAULT 0,
+  `filesystem` VARCHAR(255) NULL DEFAULT '',
+  `mediatype` BIGINT NULL DEFAULT 0,
+  `serialnumber` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `asset_hw_physicaldisk` (
-  `deviceid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `size` BIGINT NULL,
-  `description` TEXT NULL,
-  `serialnumber` VARCHAR(255) NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `size` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT '',
+  `serialnumber` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `asset_hw_processor` (
-  `deviceid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `datawidth` BIGINT NULL,
-  `cores` BIGINT NULL,
-  `clockspeed` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `datawidth` BIGINT NULL DEFAULT 0,
+  `cores` BIGINT NULL DEFAULT 0,
+  `clockspeed` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `asset_servicecontract` (
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `number` VARCHAR(255) NULL,
-  `name` VARCHAR(255) NULL,
-  `description` TEXT NULL,
+  `number` VARCHAR(255) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
   `startdate` DATETIME NULL,
   `enddate` DATETIME NULL,
-  `type` BIGINT NULL,
-  `status` BIGINT NULL,
-  `createdby` VARCHAR(255) NULL,
+  `type` BIGINT NULL DEFAULT 0,
+  `status` BIGINT NULL DEFAULT 0,
+  `createdby` VARCHAR(255) NULL DEFAULT '',
   `renewdate` DATETIME NULL,
-  `renewedby` VARCHAR(255) NULL,
-  `vendorid` VARCHAR(255) NULL,
+  `renewedby` VARCHAR(255) NULL DEFAULT '',
+  `vendorid` VARCHAR(255) NULL DEFAULT '',
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `asset_servicecontract_device` (
-  `serialnumber` VARCHAR(255) NULL,
-  `servicecontractid` VARCHAR(255) NULL,
-  `deviceid` VARCHAR(64) NULL
+  `serialnumber` VARCHAR(255) NULL DEFAULT '',
+  `servicecontractid` VARCHAR(255) NULL DEFAULT '',
+  `deviceid` VARCHAR(64) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `asset_sw_featurerole` (
-  `deviceid` VARCHAR(64) NULL,
-  `roleid` BIGINT NULL,
-  `rolename` VARCHAR(255) NULL,
-  `parentroleid` BIGINT NULL,
-  `name` VARCHAR(255) NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `roleid` BIGINT NULL DEFAULT 0,
+  `rolename` VARCHAR(255) NULL DEFAULT '',
+  `parentroleid` BIGINT NULL DEFAULT 0,
+  `name` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `asset_sw_windowsservices` (
-  `deviceid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `ipaddress` VARCHAR(255) NULL,
-  `displayname` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `startmode` VARCHAR(255) NULL,
-  `state` BIGINT NULL,
-  `processpath` TEXT NULL,
-  `username` VARCHAR(255) NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `displayname` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `startmode` VARCHAR(255) NULL DEFAULT '',
+  `state` BIGINT NULL DEFAULT 0,
+  `processpath` TEXT NULL DEFAULT '',
+  `username` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `cpuperf` (
-  `timecollected` BIGINT NULL,
-  `value` DOUBLE NULL,
-  `device` BIGINT NULL,
-  `cpuid` BIGINT NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `value` DOUBLE NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `cpuid` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `credentials` (
-  `credentialid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `credentialtype` BIGINT NULL,
-  `username` VARCHAR(255) NULL,
-  `password` VARCHAR(255) NULL,
-  `enablepassword` BIGINT NULL,
-  `readcommunity` VARCHAR(255) NULL,
-  `writecommunity` VARCHAR(255) NULL,
-  `protocolversion` BIGINT NULL,
-  `domain` VARCHAR(255) NULL,
-  `port` BIGINT NULL,
-  `timeout` BIGINT NULL,
-  `authprotocol` VARCHAR(255) NULL,
-  `authpassword` VARCHAR(255) NULL,
-  `privprotocol` VARCHAR(255) NULL,
-  `privpassword` VARCHAR(255) NULL,
-  `contextname` VARCHAR(255) NULL
+  `credentialid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `credentialtype` BIGINT NULL DEFAULT 0,
+  `username` VARCHAR(255) NULL DEFAULT '',
+  `password` VARCHAR(255) NULL DEFAULT '',
+  `enablepassword` BIGINT NULL DEFAULT 0,
+  `readcommunity` VARCHAR(255) NULL DEFAULT '',
+  `writecommunity` VARCHAR(255) NULL DEFAULT '',
+  `protocolversion` BIGINT NULL DEFAULT 0,
+  `domain` VARCHAR(255) NULL DEFAULT '',
+  `port` BIGINT NULL DEFAULT 0,
+  `timeout` BIGINT NULL DEFAULT 0,
+  `authprotocol` VARCHAR(255) NULL DEFAULT '',
+  `authpassword` VARCHAR(255) NULL DEFAULT '',
+  `privprotocol` VARCHAR(255) NULL DEFAULT '',
+  `privpassword` VARCHAR(255) NULL DEFAULT '',
+  `contextname` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `devicegroups` (
-  `description` TEXT NULL,
+  `description` TEXT NULL DEFAULT '',
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `devicetype` BIGINT NULL,
-  `bindtodevicetype` BIGINT NULL,
+  `devicetype` BIGINT NULL DEFAULT 0,
+  `bindtodevicetype` BIGINT NULL DEFAULT 0,
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `devices` (
-  `ipaddress` VARCHAR(255) NULL,
-  `hostname` VARCHAR(255) NULL,
-  `deviceid` VARCHAR(64) NULL,
-  `active` BIGINT NULL,
-  `devicevendor` VARCHAR(255) NULL,
-  `devicetype` BIGINT NULL,
-  `devicegroup` BIGINT NULL,
-  `status` BIGINT NULL,
-  `description` TEXT NULL
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `hostname` VARCHAR(255) NULL DEFAULT '',
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `active` BIGINT NULL DEFAULT 0,
+  `devicevendor` VARCHAR(255) NULL DEFAULT '',
+  `devicetype` BIGINT NULL DEFAULT 0,
+  `devicegroup` BIGINT NULL DEFAULT 0,
+  `status` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `devicetypes` (
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `devicetypename` VARCHAR(255) NULL,
-  `devicetype` BIGINT NULL,
+  `devicetypename` VARCHAR(255) NULL DEFAULT '',
+  `devicetype` BIGINT NULL DEFAULT 0,
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `events` (
-  `eventid` VARCHAR(64) NULL,
-  `datetime` BIGINT NULL,
-  `device` BIGINT NULL,
-  `logmessage` TEXT NULL,
-  `severity` BIGINT NULL,
-  `facility` BIGINT NULL,
-  `status` BIGINT NULL,
-  `event` TEXT NULL,
-  `devicetype` VARCHAR(255) NULL,
-  `eventcount` BIGINT NULL,
-  `childid` BIGINT NULL,
-  `parentid` BIGINT NULL,
-  `acktime` BIGINT NULL,
-  `timecollected` BIGINT NULL,
-  `ackuser` VARCHAR(255) NULL,
-  `name` VARCHAR(255) NULL,
-  `msgid` VARCHAR(255) NULL,
-  `source` VARCHAR(255) NULL,
-  `category` VARCHAR(255) NULL,
-  `eventuser` VARCHAR(255) NULL,
-  `eventcode` BIGINT NULL
+  `eventid` VARCHAR(64) NULL DEFAULT '',
+  `datetime` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `logmessage` TEXT NULL DEFAULT '',
+  `severity` BIGINT NULL DEFAULT 0,
+  `facility` BIGINT NULL DEFAULT 0,
+  `status` BIGINT NULL DEFAULT 0,
+  `event` TEXT NULL DEFAULT '',
+  `devicetype` VARCHAR(255) NULL DEFAULT '',
+  `eventcount` BIGINT NULL DEFAULT 0,
+  `childid` BIGINT NULL DEFAULT 0,
+  `parentid` BIGINT NULL DEFAULT 0,
+  `acktime` BIGINT NULL DEFAULT 0,
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `ackuser` VARCHAR(255) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `msgid` VARCHAR(255) NULL DEFAULT '',
+  `source` VARCHAR(255) NULL DEFAULT '',
+  `category` VARCHAR(255) NULL DEFAULT '',
+  `eventuser` VARCHAR(255) NULL DEFAULT '',
+  `eventcode` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `ipaddresslocal` (
-  `ipaddress` VARCHAR(255) NULL,
-  `dnsname` VARCHAR(255) NULL,
-  `macaddress` VARCHAR(255) NULL,
-  `inittime` BIGINT NULL
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `dnsname` VARCHAR(255) NULL DEFAULT '',
+  `macaddress` VARCHAR(255) NULL DEFAULT '',
+  `inittime` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `ipnets` (
-  `device` BIGINT NULL,
-  `ipnetid` VARCHAR(255) NULL,
-  `description` TEXT NULL,
-  `ipnetstart` BIGINT NULL,
-  `ipnetend` BIGINT NULL
+  `device` BIGINT NULL DEFAULT 0,
+  `ipnetid` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
+  `ipnetstart` BIGINT NULL DEFAULT 0,
+  `ipnetend` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `lldp_interfaces` (
-  `deviceid` VARCHAR(64) NULL,
-  `ifindex` BIGINT NULL,
-  `portindex` BIGINT NULL,
-  `portdescription` VARCHAR(255) NULL,
-  `devicesystem` VARCHAR(255) NULL,
-  `chassisid` VARCHAR(255) NULL,
-  `managementaddress` VARCHAR(255) NULL,
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `ifindex` BIGINT NULL DEFAULT 0,
+  `portindex` BIGINT NULL DEFAULT 0,
+  `portdescription` VARCHAR(255) NULL DEFAULT '',
+  `devicesystem` VARCHAR(255) NULL DEFAULT '',
+  `chassisid` VARCHAR(255) NULL DEFAULT '',
+  `managementaddress` VARCHAR(255) NULL DEFAULT '',
   `discovertime` DATETIME NULL,
-  `hostname` VARCHAR(255) NULL
+  `hostname` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `logfiles` (
-  `device` BIGINT NULL,
-  `filename` VARCHAR(255) NULL,
-  `md5` VARCHAR(255) NULL,
-  `archived` BIGINT NULL,
-  `archivestatus` BIGINT NULL,
-  `timearchivestart` BIGINT NULL,
-  `timearchivestop` BIGINT NULL,
-  `filepath` TEXT NULL,
-  `timecreated` BIGINT NULL,
-  `archivefilepath` TEXT NULL
+  `device` BIGINT NULL DEFAULT 0,
+  `filename` VARCHAR(255) NULL DEFAULT '',
+  `md5` VARCHAR(255) NULL DEFAULT '',
+  `archived` BIGINT NULL DEFAULT 0,
+  `archivestatus` BIGINT NULL DEFAULT 0,
+  `timearchivestart` BIGINT NULL DEFAULT 0,
+  `timearchivestop` BIGINT NULL DEFAULT 0,
+  `filepath` TEXT NULL DEFAULT '',
+  `timecreated` BIGINT NULL DEFAULT 0,
+  `archivefilepath` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `memperf` (
-  `timecollected` BIGINT NULL,
-  `device` BIGINT NULL,
-  `used` DOUBLE NULL,
-  `free` DOUBLE NULL,
-  `largest` DOUBLE NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `used` DOUBLE NULL DEFAULT 0,
+  `free` DOUBLE NULL DEFAULT 0,
+  `largest` DOUBLE NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `monitorgroups` (
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `description` TEXT NULL,
+  `description` TEXT NULL DEFAULT '',
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `monitorlist` (
-  `device` BIGINT NULL,
-  `monitorgroupid` BIGINT NULL,
-  `monitorid` BIGINT NULL,
-  `monitortype` BIGINT NULL,
-  `description` TEXT NULL
+  `device` BIGINT NULL DEFAULT 0,
+  `monitorgroupid` BIGINT NULL DEFAULT 0,
+  `monitorid` BIGINT NULL DEFAULT 0,
+  `monitortype` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `networkagent` (
-  `id` BIGINT NULL,
-  `uniqeid` VARCHAR(64) NULL,
-  `hostname` VARCHAR(255) NULL,
+  `id` BIGINT NULL DEFAULT 0,
+  `uniqeid` VARCHAR(64) NULL DEFAULT '',
+  `hostname` VARCHAR(255) NULL DEFAULT '',
   `lastactive` DATETIME NULL,
-  `description` TEXT NULL,
-  `ipaddress` VARCHAR(255) NULL,
-  `active` BIGINT NULL,
-  `state` BIGINT NULL,
-  `macaddress` VARCHAR(255) NULL,
+  `description` TEXT NULL DEFAULT '',
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `active` BIGINT NULL DEFAULT 0,
+  `state` BIGINT NULL DEFAULT 0,
+  `macaddress` VARCHAR(255) NULL DEFAULT '',
   `timeadded` DATETIME NULL,
-  `version` BIGINT NULL
+  `version` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `notificationlist` (
-  `notificationlistid` VARCHAR(64) NULL,
-  `notificationid` VARCHAR(64) NULL
+  `notificationlistid` VARCHAR(64) NULL DEFAULT '',
+  `notificationid` VARCHAR(64) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `processperf` (
-  `timecollected` BIGINT NULL,
-  `device` BIGINT NULL,
-  `id` BIGINT NULL,
-  `cpuusage` DOUBLE NULL,
-  `processid` BIGINT NULL,
-  `memusage` DOUBLE NULL,
-  `memusagepercent` DOUBLE NULL,
-  `pagefileusage` DOUBLE NULL,
-  `pagefileusagepercent` DOUBLE NULL,
-  `virtualmemusage` DOUBLE NULL,
-  `virtualmemusagepercent` DOUBLE NULL,
-  `responsetime` BIGINT NULL,
-  `loss` BIGINT NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `id` BIGINT NULL DEFAULT 0,
+  `cpuusage` DOUBLE NULL DEFAULT 0,
+  `processid` BIGINT NULL DEFAULT 0,
+  `memusage` DOUBLE NULL DEFAULT 0,
+  `memusagepercent` DOUBLE NULL DEFAULT 0,
+  `pagefileusage` DOUBLE NULL DEFAULT 0,
+  `pagefileusagepercent` DOUBLE NULL DEFAULT 0,
+  `virtualmemusage` DOUBLE NULL DEFAULT 0,
+  `virtualmemusagepercent` DOUBLE NULL DEFAULT 0,
+  `responsetime` BIGINT NULL DEFAULT 0,
+  `loss` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `reportcollections` (
-  `reporttoken` VARCHAR(64) NULL,
-  `reportcollectionname` VARCHAR(255) NULL,
-  `reportcollectiondescription` VARCHAR(255) NULL,
-  `checkedin` BIGINT NULL
+  `reporttoken` VARCHAR(64) NULL DEFAULT '',
+  `reportcollectionname` VARCHAR(255) NULL DEFAULT '',
+  `reportcollectiondescription` VARCHAR(255) NULL DEFAULT '',
+  `checkedin` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `reportfiles` (
-  `reportid` VARCHAR(64) NULL,
-  `reporttype` BIGINT NULL,
-  `timecollected` BIGINT NULL,
-  `reportdescription` VARCHAR(255) NULL
+  `reportid` VARCHAR(64) NULL DEFAULT '',
+  `reporttype` BIGINT NULL DEFAULT 0,
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `reportdescription` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `resolutiontypes` (
-  `resolution` BIGINT NULL,
-  `resolutionname` VARCHAR(255) NULL
+  `resolution` BIGINT NULL DEFAULT 0,
+  `resolutionname` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `serverstatistics` (
-  `datetime` BIGINT NULL,
-  `serverid` VARCHAR(255) NULL,
-  `stattype` BIGINT NULL,
-  `statdata` TEXT NULL
+  `datetime` BIGINT NULL DEFAULT 0,
+  `serverid` VARCHAR(255) NULL DEFAULT '',
+  `stattype` BIGINT NULL DEFAULT 0,
+  `statdata` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `severitytypes` (
-  `severity` BIGINT NULL,
-  `severityname` VARCHAR(255) NULL
+  `severity` BIGINT NULL DEFAULT 0,
+  `severityname` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `snmpdata` (
-  `timecollected` BIGINT NULL,
-  `loss` BIGINT NULL,
-  `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `avgval` DOUBLE NULL,
-  `minval` DOUBLE NULL,
-  `maxval` DOUBLE NULL,
-  `valuestr` TEXT NULL,
-  `response` BIGINT NULL,
-  PRIMARY KEY (`id`)
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `loss` BIGINT NULL DEFAULT 0,
+  `id` BIGINT NULL DEFAULT 0,
+  `avgval` DOUBLE NULL DEFAULT 0,
+  `minval` DOUBLE NULL DEFAULT 0,
+  `maxval` DOUBLE NULL DEFAULT 0,
+  `valuestr` TEXT NULL DEFAULT '',
+  `response` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpinterfaces` (
-  `device` BIGINT NULL,
-  `ifname` VARCHAR(255) NULL,
-  `nodeid` BIGINT NULL,
-  `ifdescr` VARCHAR(255) NULL,
-  `ifalias` VARCHAR(255) NULL,
-  `iftype` BIGINT NULL,
-  `ifmtu` BIGINT NULL,
-  `interfacetype` BIGINT NULL,
-  `ifspeed` BIGINT NULL,
-  `ifphysaddress` VARCHAR(255) NULL,
-  `ifadminstatus` BIGINT NULL,
-  `ifoperstatus` BIGINT NULL,
-  `iflastchange` BIGINT NULL,
-  `statusseverity` BIGINT NULL,
-  `statustext` TEXT NULL,
-  `collectstats` BIGINT NULL,
-  `ifinbps` DOUBLE NULL,
-  `ifoutbps` DOUBLE NULL
+  `device` BIGINT NULL DEFAULT 0,
+  `ifname` VARCHAR(255) NULL DEFAULT '',
+  `nodeid` BIGINT NULL DEFAULT 0,
+  `ifdescr` VARCHAR(255) NULL DEFAULT '',
+  `ifalias` VARCHAR(255) NULL DEFAULT '',
+  `iftype` BIGINT NULL DEFAULT 0,
+  `ifmtu` BIGINT NULL DEFAULT 0,
+  `interfacetype` BIGINT NULL DEFAULT 0,
+  `ifspeed` BIGINT NULL DEFAULT 0,
+  `ifphysaddress` VARCHAR(255) NULL DEFAULT '',
+  `ifadminstatus` BIGINT NULL DEFAULT 0,
+  `ifoperstatus` BIGINT NULL DEFAULT 0,
+  `iflastchange` BIGINT NULL DEFAULT 0,
+  `statusseverity` BIGINT NULL DEFAULT 0,
+  `statustext` TEXT NULL DEFAULT '',
+  `collectstats` BIGINT NULL DEFAULT 0,
+  `ifinbps` DOUBLE NULL DEFAULT 0,
+  `ifoutbps` DOUBLE NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpinterfacetraffic` (
-  `timecollected` BIGINT NULL,
-  `interfaceid` BIGINT NULL,
-  `device` BIGINT NULL,
-  `ifinbps` DOUBLE NULL,
-  `ifoutbps` DOUBLE NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `interfaceid` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `ifinbps` DOUBLE NULL DEFAULT 0,
+  `ifoutbps` DOUBLE NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpinterfacevlan` (
-  `deviceid` VARCHAR(64) NULL,
-  `ifindex` BIGINT NULL,
-  `vlan` BIGINT NULL,
-  `vlantype` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `ifindex` BIGINT NULL DEFAULT 0,
+  `vlan` BIGINT NULL DEFAULT 0,
+  `vlantype` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpmonitors` (
   `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `wql` TEXT NULL,
-  `statustext` TEXT NULL,
-  `device` BIGINT NULL,
-  `oid` VARCHAR(255) NULL,
-  `statusseverity` BIGINT NULL,
-  `description` TEXT NULL,
-  `active` BIGINT NULL,
-  `interval` BIGINT NULL,
-  `legend` VARCHAR(255) NULL,
-  `datatype` BIGINT NULL,
-  `enablethreshold` BIGINT NULL,
-  `lastvalue` DOUBLE NULL,
-  `thresholdvalue` DOUBLE NULL,
-  `thresholdchecktype` BIGINT NULL,
-  `thresholdalarmcount` BIGINT NULL,
-  `enableclearthreshold` BIGINT NULL,
-  `clearthresholdvalue` DOUBLE NULL,
-  `alertseveritylevel` BIGINT NULL,
-  `lasttextvalue` TEXT NULL,
-  `monitortype` BIGINT NULL,
-  `thresholdstrvalue` TEXT NULL,
-  `monitoragent` BIGINT NULL,
-  `clearthresholdstrvalue` TEXT NULL,
-  `enablenotification` BIGINT NULL,
-  `notificationlistid` VARCHAR(64) NULL,
-  `valuescale` DOUBLE NULL,
-  `valuescaletype` BIGINT NULL,
+  `wql` TEXT NULL DEFAULT '',
+  `statustext` TEXT NULL DEFAULT '',
+  `device` BIGINT NULL DEFAULT 0,
+  `oid` VARCHAR(255) NULL DEFAULT '',
+  `statusseverity` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT '',
+  `active` BIGINT NULL DEFAULT 0,
+  `interval` BIGINT NULL DEFAULT 0,
+  `legend` VARCHAR(255) NULL DEFAULT '',
+  `datatype` BIGINT NULL DEFAULT 0,
+  `enablethreshold` BIGINT NULL DEFAULT 0,
+  `lastvalue` DOUBLE NULL DEFAULT 0,
+  `thresholdvalue` DOUBLE NULL DEFAULT 0,
+  `thresholdchecktype` BIGINT NULL DEFAULT 0,
+  `thresholdalarmcount` BIGINT NULL DEFAULT 0,
+  `enableclearthreshold` BIGINT NULL DEFAULT 0,
+  `clearthresholdvalue` DOUBLE NULL DEFAULT 0,
+  `alertseveritylevel` BIGINT NULL DEFAULT 0,
+  `lasttextvalue` TEXT NULL DEFAULT '',
+  `monitortype` BIGINT NULL DEFAULT 0,
+  `thresholdstrvalue` TEXT NULL DEFAULT '',
+  `monitoragent` BIGINT NULL DEFAULT 0,
+  `clearthresholdstrvalue` TEXT NULL DEFAULT '',
+  `enablenotification` BIGINT NULL DEFAULT 0,
+  `notificationlistid` VARCHAR(64) NULL DEFAULT '',
+  `valuescale` DOUBLE NULL DEFAULT 0,
+  `valuescaletype` BIGINT NULL DEFAULT 0,
   PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `srcdsteventcol` (
-  `srcdstid` VARCHAR(64) NULL,
-  `eventid` VARCHAR(64) NULL
+  `srcdstid` VARCHAR(64) NULL DEFAULT '',
+  `eventid` VARCHAR(64) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `srcdstforensics` (
-  `eventid` VARCHAR(64) NULL,
-  `timecollected` BIGINT NULL,
-  `eventtag` VARCHAR(255) NULL,
-  `device` BIGINT NULL,
-  `devicetype` VARCHAR(255) NULL,
-  `srcip` BIGINT NULL,
-  `srcport` BIGINT NULL,
-  `dstip` BIGINT NULL,
-  `dstport` BIGINT NULL,
-  `protocol` BIGINT NULL,
-  `ack` BIGINT NULL
+  `eventid` VARCHAR(64) NULL DEFAULT '',
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `eventtag` VARCHAR(255) NULL DEFAULT '',
+  `device` BIGINT NULL DEFAULT 0,
+  `devicetype` VARCHAR(255) NULL DEFAULT '',
+  `srcip` BIGINT NULL DEFAULT 0,
+  `srcport` BIGINT NULL DEFAULT 0,
+  `dstip` BIGINT NULL DEFAULT 0,
+  `dstport` BIGINT NULL DEFAULT 0,
+  `protocol` BIGINT NULL DEFAULT 0,
+  `ack` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `srcdststats` (
-  `timecollected` BIGINT NULL,
-  `timestarted` BIGINT NULL,
-  `device` BIGINT NULL,
-  `eventtag` VARCHAR(255) NULL,
-  `devicetype` VARCHAR(255) NULL,
-  `srcip` BIGINT NULL,
-  `srcport` BIGINT NULL,
-  `dstip` BIGINT NULL,
-  `dstport` BIGINT NULL,
-  `sendbytes` BIGINT NULL,
-  `recvbytes` BIGINT NULL,
-  `totalbytes` BIGINT NULL,
-  `totaltime` BIGINT NULL,
-  `reason` TEXT NULL,
-  `protocol` BIGINT NULL,
-  `user` VARCHAR(255) NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `timestarted` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `eventtag` VARCHAR(255) NULL DEFAULT '',
+  `devicetype` VARCHAR(255) NULL DEFAULT '',
+  `srcip` BIGINT NULL DEFAULT 0,
+  `srcport` BIGINT NULL DEFAULT 0,
+  `dstip` BIGINT NULL DEFAULT 0,
+  `dstport` BIGINT NULL DEFAULT 0,
+  `sendbytes` BIGINT NULL DEFAULT 0,
+  `recvbytes` BIGINT NULL DEFAULT 0,
+  `totalbytes` BIGINT NULL DEFAULT 0,
+  `totaltime` BIGINT NULL DEFAULT 0,
+  `reason` TEXT NULL DEFAULT '',
+  `protocol` BIGINT NULL DEFAULT 0,
+  `user` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `storageperf` (
-  `timecollected` BIGINT NULL,
-  `device` BIGINT NULL,
-  `id` BIGINT NULL,
-  `totalstorage` DOUBLE NULL,
-  `usedstorage` DOUBLE NULL,
-  `freestorage` DOUBLE NULL,
-  `loss` BIGINT NULL,
-  `percentfree` DOUBLE NULL,
-  `percentused` DOUBLE NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `id` BIGINT NULL DEFAULT 0,
+  `totalstorage` DOUBLE NULL DEFAULT 0,
+  `usedstorage` DOUBLE NULL DEFAULT 0,
+  `freestorage` DOUBLE NULL DEFAULT 0,
+  `loss` BIGINT NULL DEFAULT 0,
+  `percentfree` DOUBLE NULL DEFAULT 0,
+  `percentused` DOUBLE NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `tags` (
-  `tagid` VARCHAR(64) NULL,
-  `tagname` VARCHAR(255) NULL,
-  `tagdescription` VARCHAR(255) NULL
+  `tagid` VARCHAR(64) NULL DEFAULT '',
+  `tagname` VARCHAR(255) NULL DEFAULT '',
+  `tagdescription` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `tags_deviceid` (
-  `tagid` VARCHAR(64) NULL,
-  `deviceid` VARCHAR(64) NULL
+  `tagid` VARCHAR(64) NULL DEFAULT '',
+  `deviceid` VARCHAR(64) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `tags_monitors` (
-  `tagid` VARCHAR(64) NULL,
-  `monitorid` BIGINT NULL
+  `tagid` VARCHAR(64) NULL DEFAULT '',
+  `monitorid` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `tags_networkinterfaces` (
-  `deviceid` VARCHAR(64) NULL,
-  `tagid` VARCHAR(64) NULL,
-  `nodeid` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `tagid` VARCHAR(64) NULL DEFAULT '',
+  `nodeid` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `updatepaths` (
-  `path` TEXT NULL,
-  `id` BIGINT NOT NULL AUTO_INCREMENT,
-  `pathtype` BIGINT NULL,
-  `description` TEXT NULL,
-  PRIMARY KEY (`id`)
+  `path` TEXT NULL DEFAULT '',
+  `id` BIGINT NULL DEFAULT 0,
+  `pathtype` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `userroles` (
-  `role` BIGINT NULL,
-  `roledescription` VARCHAR(255) NULL
+  `role` BIGINT NULL DEFAULT 0,
+  `roledescription` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `users` (
-  `username` VARCHAR(255) NULL,
-  `password` VARCHAR(255) NULL,
-  `userid` VARCHAR(64) NULL,
-  `firstname` VARCHAR(255) NULL,
-  `changepassword` BIGINT NULL,
-  `lastname` VARCHAR(255) NULL,
-  `role` BIGINT NULL,
-  `email` VARCHAR(255) NULL,
-  `mobilenr` VARCHAR(255) NULL
+  `username` VARCHAR(255) NULL DEFAULT '',
+  `password` VARCHAR(255) NULL DEFAULT '',
+  `userid` VARCHAR(64) NULL DEFAULT '',
+  `firstname` VARCHAR(255) NULL DEFAULT '',
+  `changepassword` BIGINT NULL DEFAULT 0,
+  `lastname` VARCHAR(255) NULL DEFAULT '',
+  `role` BIGINT NULL DEFAULT 0,
+  `email` VARCHAR(255) NULL DEFAULT '',
+  `mobilenr` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `virtualmemperf` (
-  `timecollected` BIGINT NULL,
-  `device` BIGINT NULL,
-  `virtualmemused` BIGINT NULL,
-  `virtualmemfree` BIGINT NULL,
-  `virtualmemlargest` DOUBLE NULL
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `device` BIGINT NULL DEFAULT 0,
+  `virtualmemused` BIGINT NULL DEFAULT 0,
+  `virtualmemfree` BIGINT NULL DEFAULT 0,
+  `virtualmemlargest` DOUBLE NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructureconfiguration` (
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `hostname` VARCHAR(255) NULL,
-  `credentialid` VARCHAR(64) NULL,
-  `vminfrastructuretype` BIGINT NULL,
-  `description` TEXT NULL
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `hostname` VARCHAR(255) NULL DEFAULT '',
+  `credentialid` VARCHAR(64) NULL DEFAULT '',
+  `vminfrastructuretype` BIGINT NULL DEFAULT 0,
+  `description` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuredatastore` (
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vmmoref` VARCHAR(255) NULL,
-  `name` VARCHAR(255) NULL,
-  `totalstorage` DOUBLE NULL,
-  `freestorage` DOUBLE NULL,
-  `usedstorage` DOUBLE NULL,
-  `datastoretype` BIGINT NULL,
-  `version` BIGINT NULL,
-  `datastoreurl` VARCHAR(255) NULL,
-  `accessable` BIGINT NULL
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vmmoref` VARCHAR(255) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `totalstorage` DOUBLE NULL DEFAULT 0,
+  `freestorage` DOUBLE NULL DEFAULT 0,
+  `usedstorage` DOUBLE NULL DEFAULT 0,
+  `datastoretype` BIGINT NULL DEFAULT 0,
+  `version` BIGINT NULL DEFAULT 0,
+  `datastoreurl` VARCHAR(255) NULL DEFAULT '',
+  `accessable` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuredevice` (
-  `deviceid` VARCHAR(64) NULL,
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vminstanceuuid` VARCHAR(64) NULL,
-  `markedfordelete` BIGINT NULL,
-  `credentialid` VARCHAR(64) NULL,
-  `powerstate` VARCHAR(255) NULL,
-  `gueststate` VARCHAR(255) NULL,
-  `guesttoolsstate` BIGINT NULL,
-  `hostname` VARCHAR(255) NULL,
-  `guesttoolsversion` VARCHAR(255) NULL,
-  `snapshotstate` BIGINT NULL,
-  `guesthwversion` BIGINT NULL,
-  `ipaddresses` TEXT NULL,
-  `runningos` VARCHAR(255) NULL,
-  `numcpu` BIGINT NULL,
-  `configuredos` VARCHAR(255) NULL,
-  `vmpath` TEXT NULL,
-  `memorymb` BIGINT NULL,
-  `name` VARCHAR(255) NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vminstanceuuid` VARCHAR(64) NULL DEFAULT '',
+  `markedfordelete` BIGINT NULL DEFAULT 0,
+  `credentialid` VARCHAR(64) NULL DEFAULT '',
+  `powerstate` VARCHAR(255) NULL DEFAULT '',
+  `gueststate` VARCHAR(255) NULL DEFAULT '',
+  `guesttoolsstate` BIGINT NULL DEFAULT 0,
+  `hostname` VARCHAR(255) NULL DEFAULT '',
+  `guesttoolsversion` VARCHAR(255) NULL DEFAULT '',
+  `snapshotstate` BIGINT NULL DEFAULT 0,
+  `guesthwversion` BIGINT NULL DEFAULT 0,
+  `ipaddresses` TEXT NULL DEFAULT '',
+  `runningos` VARCHAR(255) NULL DEFAULT '',
+  `numcpu` BIGINT NULL DEFAULT 0,
+  `configuredos` VARCHAR(255) NULL DEFAULT '',
+  `vmpath` TEXT NULL DEFAULT '',
+  `memorymb` BIGINT NULL DEFAULT 0,
+  `name` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuredeviceguestnic` (
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vminstanceuuid` VARCHAR(64) NULL,
-  `name` VARCHAR(255) NULL,
-  `id` BIGINT NULL,
-  `connected` BIGINT NULL,
-  `ipaddress` VARCHAR(255) NULL,
-  `ipv6address` VARCHAR(255) NULL,
-  `macaddress` VARCHAR(255) NULL,
-  `networkname` VARCHAR(255) NULL,
-  `nictype` BIGINT NULL,
-  `switchport` BIGINT NULL
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vminstanceuuid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `id` BIGINT NULL DEFAULT 0,
+  `connected` BIGINT NULL DEFAULT 0,
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `ipv6address` VARCHAR(255) NULL DEFAULT '',
+  `macaddress` VARCHAR(255) NULL DEFAULT '',
+  `networkname` VARCHAR(255) NULL DEFAULT '',
+  `nictype` BIGINT NULL DEFAULT 0,
+  `switchport` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructurehost` (
-  `deviceid` VARCHAR(64) NULL,
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vminstanceuuid` VARCHAR(64) NULL,
-  `hostname` VARCHAR(255) NULL,
-  `powerstate` VARCHAR(255) NULL,
-  `hoststate` BIGINT NULL,
-  `hostversion` VARCHAR(255) NULL,
-  `ipaddress` VARCHAR(255) NULL,
-  `productname` VARCHAR(255) NULL,
-  `productversion` VARCHAR(255) NULL,
-  `productbuild` VARCHAR(255) NULL,
-  `cpucount` BIGINT NULL,
-  `cpucores` BIGINT NULL,
-  `cpumhz` BIGINT NULL
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vminstanceuuid` VARCHAR(64) NULL DEFAULT '',
+  `hostname` VARCHAR(255) NULL DEFAULT '',
+  `powerstate` VARCHAR(255) NULL DEFAULT '',
+  `hoststate` BIGINT NULL DEFAULT 0,
+  `hostversion` VARCHAR(255) NULL DEFAULT '',
+  `ipaddress` VARCHAR(255) NULL DEFAULT '',
+  `productname` VARCHAR(255) NULL DEFAULT '',
+  `productversion` VARCHAR(255) NULL DEFAULT '',
+  `productbuild` VARCHAR(255) NULL DEFAULT '',
+  `cpucount` BIGINT NULL DEFAULT 0,
+  `cpucores` BIGINT NULL DEFAULT 0,
+  `cpumhz` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructurenetwork` (
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vmmoref` VARCHAR(255) NULL,
-  `networkname` VARCHAR(255) NULL,
-  `switchtype` BIGINT NULL
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vmmoref` VARCHAR(255) NULL DEFAULT '',
+  `networkname` VARCHAR(255) NULL DEFAULT '',
+  `switchtype` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuresnapshot` (
-  `vminfrastructureid` VARCHAR(64) NULL,
-  `vmmoref` VARCHAR(255) NULL,
-  `vmuuid` VARCHAR(255) NULL,
-  `snapshotname` VARCHAR(255) NULL,
-  `description` TEXT NULL,
+  `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
+  `vmmoref` VARCHAR(255) NULL DEFAULT '',
+  `vmuuid` VARCHAR(255) NULL DEFAULT '',
+  `snapshotname` VARCHAR(255) NULL DEFAULT '',
+  `description` TEXT NULL DEFAULT '',
   `createtime` DATETIME NULL,
-  `vmparentsnapshotmoref` VARCHAR(255) NULL,
-  `vmname` VARCHAR(255) NULL,
-  `state` BIGINT NULL,
-  `id` BIGINT NULL,
-  `size` BIGINT NULL
+  `vmparentsnapshotmoref` VARCHAR(255) NULL DEFAULT '',
+  `vmname` VARCHAR(255) NULL DEFAULT '',
+  `state` BIGINT NULL DEFAULT 0,
+  `id` BIGINT NULL DEFAULT 0,
+  `size` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `archive_srcdststats` LIKE `srcdststats`;
