@@ -425,7 +425,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                 ' Same query as the SQL Server branch, but without the NOLOCK table hint, which is
                 ' T-SQL only.
                 msSQLstring = "select " &
-                   "convert(DECIMAL(15,2),(avail * 100.00)/ total) as 'Avail %'," &
+                   "convert((avail * 100.00)/ total, DECIMAL(15,2)) as 'Avail %'," &
                     "Loss as 'Packet Loss'," &
                     vbTab & "Total as 'Total Packets' " &
                 "From" & " " &

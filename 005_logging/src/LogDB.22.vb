@@ -56,7 +56,7 @@ Partial Public Class LogDB
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
                 ' The MySQL ordering uses id and filename only, not the creation-time alias used
                 ' in the SQL Server query.
-                strSQLComand = "select id, DATEADD([second], timecreated, '1/1/1970') AS 'Time Created', DATEADD([second], timearchivestart, '1/1/1970') AS 'Time Archive Start', DATEADD([second], timearchivestop, '1/1/1970') AS 'Time Archive Stop', filename as 'Filename', md5 as 'MD5 Checksum', archived as 'Archived', archivestatus as 'Archive Status' from logfiles where device = " & Device & " order by id desc, filename desc"
+                strSQLComand = "select id, from_unixtime(timecreated) AS 'Time Created', from_unixtime(timearchivestart) AS 'Time Archive Start', from_unixtime(timearchivestop) AS 'Time Archive Stop', filename as 'Filename', md5 as 'MD5 Checksum', archived as 'Archived', archivestatus as 'Archive Status' from logfiles where device = " & Device & " order by id desc, filename desc"
                 Try
                     Using sqlConnection1 As New MySqlClient.MySqlConnection(mConnectionsString)
                         sqlConnection1.Open()

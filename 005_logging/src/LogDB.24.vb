@@ -522,7 +522,7 @@ Partial Public Class LogDB
             End If
 
             If mDBDatabaseType = DatabaseType.MYSQL = True Then
-                SQLString = "select isnull(devices.hostname,dbo.inet_ntoa(snmpmonitors.device) ) as 'Hostname',devices.ipaddress, devices.deviceid, snmpmonitors.id, isnull(snmpmonitors.Description,'') as 'Monitor',StatusText, LastTextValue as 'Last Value',statusseverity, monitortype from snmpmonitors left outer join devices on snmpmonitors.device = devices.ipaddress where Devices.ipaddress = snmpmonitors.device And (statusseverity = 2 or statusseverity = 0) And Devices.active = 1 group by devices.hostname, devices.ipaddress, devices.deviceid, snmpmonitors.id,snmpmonitors.device, snmpmonitors.Description,statustext, LastTextValue, statusseverity, monitortype"
+                SQLString = "select ifnull(devices.hostname,inet_ntoa(snmpmonitors.device) ) as 'Hostname',devices.ipaddress, devices.deviceid, snmpmonitors.id, ifnull(snmpmonitors.Description,'') as 'Monitor',StatusText, LastTextValue as 'Last Value',statusseverity, monitortype from snmpmonitors left outer join devices on snmpmonitors.device = devices.ipaddress where Devices.ipaddress = snmpmonitors.device And (statusseverity = 2 or statusseverity = 0) And Devices.active = 1 group by devices.hostname, devices.ipaddress, devices.deviceid, snmpmonitors.id,snmpmonitors.device, snmpmonitors.Description,statustext, LastTextValue, statusseverity, monitortype"
                 Try
                     Using DBCon As New MySqlConnection(mConnectionsString), _
                     DBCmd As New MySqlCommand(SQLString, DBCon), _

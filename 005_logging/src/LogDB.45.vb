@@ -377,7 +377,7 @@ Partial Public Class LogDB
 
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
 
-                SQLString = "SELECT top 1 timecollected, device, used, free FROM memperf where device = " & INET_ATON(device) & " order by timecollected desc"
+                SQLString = "SELECT timecollected, device, used, free FROM memperf where device = " & INET_ATON(device) & " order by timecollected desc limit 1"
 
 
                 Try

@@ -196,7 +196,7 @@ Partial Public Class LogDB
             End If
             If mDBDatabaseType = DatabaseType.MYSQL Then
 
-                Dim sql = "INSERT INTO AD_Audit_Connection (Name, Description, CredentialID, NetworkAgentID, BaseDN, HostNames) OUTPUT Inserted.Id VALUES (@Name, @Description, @CredentialID, @NetworkAgentID, @BaseDN, @HostNames)"
+                Dim sql = "INSERT INTO AD_Audit_Connection (Name, Description, CredentialID, NetworkAgentID, BaseDN, HostNames) VALUES (@Name, @Description, @CredentialID, @NetworkAgentID, @BaseDN, @HostNames) RETURNING Id"
 
                 Try
                     Dim newGuid As Guid

@@ -7,14 +7,13 @@ CREATE DATABASE IF NOT EXISTS `logging`;
 USE `logging`;
 
 CREATE TABLE IF NOT EXISTS `ad_audit_connection` (
-  `id` BIGINT NOT NULL AUTO_INCREMENT,
+  `id` CHAR(36) NOT NULL DEFAULT (UUID()),
   `name` VARCHAR(255) NULL DEFAULT '',
   `description` TEXT NULL DEFAULT '',
   `credentialid` VARCHAR(64) NULL DEFAULT '',
   `networkagentid` VARCHAR(255) NULL DEFAULT '',
   `basedn` VARCHAR(255) NULL DEFAULT '',
-  `hostnames` TEXT NULL DEFAULT '',
-  PRIMARY KEY (`id`)
+  `hostnames` TEXT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `alerteventcol` (
@@ -124,6 +123,15 @@ CREATE TABLE IF NOT EXISTS `asset_hw_processor` (
   `datawidth` BIGINT NULL DEFAULT 0,
   `cores` BIGINT NULL DEFAULT 0,
   `clockspeed` BIGINT NULL DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS `asset_net_routetableipv4` (
+  `deviceid` VARCHAR(64) NULL DEFAULT '',
+  `name` VARCHAR(255) NULL DEFAULT '',
+  `destination` VARCHAR(255) NULL DEFAULT '',
+  `mask` VARCHAR(255) NULL DEFAULT '',
+  `gateway` VARCHAR(255) NULL DEFAULT '',
+  `metric` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `asset_servicecontract` (
