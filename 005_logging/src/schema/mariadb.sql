@@ -176,6 +176,17 @@ CREATE TABLE IF NOT EXISTS `asset_sw_windowsservices` (
   `username` VARCHAR(255) NULL DEFAULT ''
 );
 
+CREATE TABLE IF NOT EXISTS `availability` (
+  `device` BIGINT NULL DEFAULT 0,
+  `packetloss` BIGINT NULL DEFAULT 0,
+  `timecollected` BIGINT NULL DEFAULT 0,
+  `availmin` DOUBLE NULL DEFAULT 0,
+  `availavg` DOUBLE NULL DEFAULT 0,
+  `availmax` DOUBLE NULL DEFAULT 0,
+  `availability` DOUBLE NULL DEFAULT 0,
+  `maintenance` BIGINT NULL DEFAULT 0
+);
+
 CREATE TABLE IF NOT EXISTS `cpuperf` (
   `timecollected` BIGINT NULL DEFAULT 0,
   `value` DOUBLE NULL DEFAULT 0,
@@ -292,7 +303,9 @@ CREATE TABLE IF NOT EXISTS `logfiles` (
   `timearchivestop` BIGINT NULL DEFAULT 0,
   `filepath` TEXT NULL DEFAULT '',
   `timecreated` BIGINT NULL DEFAULT 0,
-  `archivefilepath` TEXT NULL DEFAULT ''
+  `archivefilepath` TEXT NULL DEFAULT '',
+  `id` BIGINT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (`id`)
 );
 
 CREATE TABLE IF NOT EXISTS `memperf` (
@@ -420,7 +433,20 @@ CREATE TABLE IF NOT EXISTS `snmpinterfacetraffic` (
   `interfaceid` BIGINT NULL DEFAULT 0,
   `device` BIGINT NULL DEFAULT 0,
   `ifinbps` DOUBLE NULL DEFAULT 0,
-  `ifoutbps` DOUBLE NULL DEFAULT 0
+  `ifoutbps` DOUBLE NULL DEFAULT 0,
+  `ifinoctets` BIGINT NULL DEFAULT 0,
+  `ifoutoctets` BIGINT NULL DEFAULT 0,
+  `interfacetype` BIGINT NULL DEFAULT 0,
+  `ifinucastpkts` BIGINT NULL DEFAULT 0,
+  `ifinnucastpkts` BIGINT NULL DEFAULT 0,
+  `ifindiscards` BIGINT NULL DEFAULT 0,
+  `ifinerrors` BIGINT NULL DEFAULT 0,
+  `ifinunknownprotos` BIGINT NULL DEFAULT 0,
+  `ifoutucastpkts` BIGINT NULL DEFAULT 0,
+  `ifoutnucastpkts` BIGINT NULL DEFAULT 0,
+  `ifoutdiscards` BIGINT NULL DEFAULT 0,
+  `ifouterrors` BIGINT NULL DEFAULT 0,
+  `ifoutqlen` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpinterfacevlan` (
