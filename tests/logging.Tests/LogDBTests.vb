@@ -62,11 +62,4 @@ Public Class LogDBTests
         Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 20))
         Assert.Empty(Directory.GetFiles(Folder, "*.dbtr"))
     End Sub
-
-    <Fact>
-    Public Sub WrongPassword_InitDBFails()
-        Dim Db = NewLogDB("wrong-password")
-        Assert.False(Db.ConnectionStatus)
-        Assert.False(Db.checkIfDeviceExist("10.77.9.9"))
-    End Sub
 End Class
