@@ -15,6 +15,10 @@ Public Interface ISyslogServerManager
 
     Function getDevices() As SyslogDevices
 
+    Function CreateNewDeviceinDB(ByVal deviceid As String, ByVal ipaddress As String, ByVal hostname As String, ByVal description As String, ByVal location As String) As Boolean
+
+    Function getDatabaseServerVersion() As String
+
 #End Region
 
 #Region " Syslogserver data "
@@ -61,11 +65,15 @@ Public Interface ISyslogServerManager
     ''' </summary>
     Function getMonitorAvailabilityByHour(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As DateTime = Nothing) As DataSet
 
+    Function getMonitorAvailabilityByHours()
+
     ''' <summary>
     ''' MinuteInterval becomes 2 only when the argument is left out. An explicit 0 or a negative
     ''' value is passed on unchanged.
     ''' </summary>
     Function getDeviceAvailabilityByMinuteInterval(Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As DateTime = Nothing, Optional MinuteInterval As Integer = 2) As DataSet
+
+    Function getDeviceAvailabilityByMinuteIntervalDateRange(ByVal Device As String, ByVal StartTime As DateTime, ByVal EndTime As DateTime, Optional ByVal MinuteInterval As Integer = 2) As DataSet
 
     ''' <summary>
     ''' Takes the same Device and TimeRange inputs as getDeviceAvailabilityByPercent and returns
@@ -891,6 +899,8 @@ Public Interface ISyslogServerManager
     Function RemoveAllEventActions(ByVal device As String, ByVal MessageType As String) As Boolean
 
     Function DeletePolicyTemplate(ByVal FileName As String) As RemoteFileReturnEvent
+
+    Function DeployTemplateToDevice(ByVal Template As PolicyTemplates, ByVal Device As String, ByVal replace As Boolean) As RemoteFileReturnEvent
 
 #End Region
 
@@ -2189,6 +2199,8 @@ Public Interface ISyslogServerManager
     ''' </summary>
     Function getSNMPRoutingTable(ByVal device As String, ByVal Community As String, ByVal Version As Integer) As SNMPWalkCollection
 
+    Function getSNMPArpTable(ByVal device As String, ByVal Community As String, ByVal Version As Integer) As List(Of SNMP_ipnetToMediaTable)
+
 #Region " File Functions "
 
     Function OpenMonitorFile(ByVal MonAgentType As MonitorAgentType) As RemoteFileReturnEvent
@@ -2506,6 +2518,10 @@ Public Interface ISyslogServerManager
     ''' Returns an untyped Array.
     ''' </summary>
     Function getDBQueueBufferStatistics() As Array
+
+    Function getDBQueueFileDataCounter() As Long
+
+    Sub SetDBQueueFileDataCounter(ByVal CounterTicks As Long)
 
 #End Region
 
@@ -3136,6 +3152,8 @@ Public Interface ISyslogServerManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Function getAllWindowsServicesDumpfilesByDevice(ByVal DeviceID As String) As List(Of WindowsServicesDumpHeaderFile)
+
+    Function getLatestWindowsServicesDumpFileByDevice(ByVal DeviceID As String) As WindowsServicesDumpHeaderFile
 
     ''' <summary>
     ''' Function to create and upload a dump of all installed and stopped 

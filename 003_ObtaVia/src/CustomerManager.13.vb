@@ -504,9 +504,9 @@ Partial Friend Class CustomerManager
         End Try
     End Function
     ''' <summary>
-    ''' Exposed through the interface member Runnow. Returns False on any exception.
+    ''' Returns False on any exception.
     ''' </summary>
-    Public Function RunnowSchedule(ByVal ScheduleID As String) As Boolean Implements PelbeVel.ISyslogServerManager.Runnow
+    Public Function RunnowSchedule(ByVal ScheduleID As String) As Boolean Implements PelbeVel.ISyslogServerManager.RunnowSchedule
         Try
 
             Return mdScheduler.Runnow(ScheduleID)

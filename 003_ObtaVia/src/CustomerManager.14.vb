@@ -116,7 +116,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to calculate from</param>
     ''' <returns>ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceAvailability(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceAvailability
+    Public Function getDeviceAvailability(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceAvailability
 
         Dim Reports As New ReportDataCollection
         Try
@@ -173,7 +173,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to run from if other then this day</param>
     ''' <returns>DataSet</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceAvailabilityByHour(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As System.Data.DataSet Implements ISyslogServerManager.getDeviceAvailabilityByHour
+    Public Function getDeviceAvailabilityByHour(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As System.Data.DataSet Implements ISyslogServerManager.getDeviceAvailabilityByHour
         Try
 
             ' TimeFrom and TimeTo are concatenated straight into the SQL and compared with
@@ -210,7 +210,7 @@ Partial Friend Class CustomerManager
     ''' <param name="MinuteInterval">Interval in minutes to group by</param>
     ''' <returns>DataSet</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceAvailabilityByMinuteInterval(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#, Optional ByVal MinuteInterval As Integer = 2) As System.Data.DataSet Implements ISyslogServerManager.getDeviceAvailabilityByMinuteInterval
+    Public Function getDeviceAvailabilityByMinuteInterval(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#, Optional ByVal MinuteInterval As Integer = 2) As System.Data.DataSet Implements ISyslogServerManager.getDeviceAvailabilityByMinuteInterval
 
         Try
 
@@ -361,7 +361,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to set from</param>
     ''' <returns>ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceCpuUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceCpuUsage
+    Public Function getDeviceCpuUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceCpuUsage
         ' These locals are cleared in Finally. The report the caller receives is still intact,
         ' because the return value is captured before Finally runs.
         Dim Reports As New ReportDataCollection
@@ -417,7 +417,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to start from</param>
     ''' <returns>Data as ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceMemoryUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceMemoryUsage
+    Public Function getDeviceMemoryUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceMemoryUsage
         Dim Reports As New ReportDataCollection
         Dim MyReport As New ReportData
         Dim ReportTime As New ReportTime
@@ -478,7 +478,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to start from</param>
     ''' <returns>Data as ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getDeviceVirtualMemoryUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceVirtualMemoryUsage
+    Public Function getDeviceVirtualMemoryUsage(ByVal Device As String, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getDeviceVirtualMemoryUsage
         Dim Reports As New ReportDataCollection
         Dim MyReport As New ReportData
         Dim ReportTime As New ReportTime
@@ -539,7 +539,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to set from</param>
     ''' <returns>ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getProcessAvailability(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getProcessAvailability
+    Public Function getProcessAvailability(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getProcessAvailability
         Dim Reports As New ReportDataCollection
         Dim MyReport As New ReportData
         Dim ReportTime As New ReportTime
@@ -596,7 +596,7 @@ Partial Friend Class CustomerManager
     ''' <param name="Time">Time to set from</param>
     ''' <returns>ReportData</returns>
     ''' <remarks></remarks>
-    Public Function getProcessMemUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.ThisDay, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getProcessMemUsage
+    Public Function getProcessMemUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional ByVal Time As DateTime = #12:00:00 AM#) As ReportData Implements ISyslogServerManager.getProcessMemUsage
         Dim Reports As New ReportDataCollection
         Dim MyReport As New ReportData
         Dim ReportTime As New ReportTime

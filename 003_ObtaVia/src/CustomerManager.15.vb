@@ -8,10 +8,10 @@ Partial Class CustomerManager
     ''' <summary>
     ''' Returns the PROCESS_CPUUSAGE report with its query filled in for one device and monitor, and
     ''' with its data loaded. Gives Nothing when that report name is absent or when any step throws,
-    ''' so callers cannot tell the two cases apart. TimeRange defaults to Undefined and Time to
+    ''' so callers cannot tell the two cases apart. TimeRange defaults to Last24Hours and Time to
     ''' Nothing, which for Date is its minimum value; both go to SetPredefinedReportTime unchanged.
     ''' </summary>
-    Public Function getProcessCPUUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessCPUUsage
+    Public Function getProcessCPUUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessCPUUsage
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
@@ -88,7 +88,7 @@ Partial Class CustomerManager
     ''' Same steps as getProcessCPUUsage, for the PROCESS_VIRTUALMEMUSAGE report; Nothing on a
     ''' missing report or any failure.
     ''' </summary>
-    Public Function getProcessVirtualMemUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessVirtualMemUsage
+    Public Function getProcessVirtualMemUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessVirtualMemUsage
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
@@ -148,7 +148,7 @@ Partial Class CustomerManager
     ''' Same steps as getProcessCPUUsage, for the PROCESS_PAGEFILEUSAGE report; Nothing on a missing
     ''' report or any failure.
     ''' </summary>
-    Public Function getProcessPageFileUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessPageFileUsage
+    Public Function getProcessPageFileUsage(ByVal Device As String, ByVal MonitorID As Integer, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getProcessPageFileUsage
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
@@ -208,7 +208,7 @@ Partial Class CustomerManager
     ''' interface's type, with its data loaded. Like the process reports, it gives Nothing on a
     ''' missing report or any exception.
     ''' </summary>
-    Public Function getInterfaceAvailability(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceAvailability
+    Public Function getInterfaceAvailability(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceAvailability
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreporttime As New PelbeVel.ReportTime
@@ -290,7 +290,7 @@ Partial Class CustomerManager
     ''' <summary>
     ''' Same steps as getInterfaceAvailability, for the SNMP_INTERFACE_STATISTICS_BPS report.
     ''' </summary>
-    Public Function getInterfaceBPS(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceBPS
+    Public Function getInterfaceBPS(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceBPS
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
         Dim myreporttime As New PelbeVel.ReportTime
@@ -364,7 +364,7 @@ Partial Class CustomerManager
     ''' <summary>
     ''' Same steps as getInterfaceAvailability, for the SNMP_INTERFACE_STATISTICS_BYTES report.
     ''' </summary>
-    Public Function getInterfaceBytes(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceBytes
+    Public Function getInterfaceBytes(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceBytes
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
         Dim myreporttime As New PelbeVel.ReportTime
@@ -438,7 +438,7 @@ Partial Class CustomerManager
     ''' <summary>
     ''' Same steps as getInterfaceAvailability, for the SNMP_INTERFACE_STATISTICS_ERRORS report.
     ''' </summary>
-    Public Function getInterfaceErrors(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceErrors
+    Public Function getInterfaceErrors(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceErrors
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData
@@ -513,7 +513,7 @@ Partial Class CustomerManager
     ''' <summary>
     ''' Same steps as getInterfaceAvailability, for the SNMP_INTERFACE_STATISTICS_DISCARDS report.
     ''' </summary>
-    Public Function getInterfaceDiscards(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Undefined, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceDiscards
+    Public Function getInterfaceDiscards(ByVal Device As String, ByVal InterfaceID As Integer, ByVal InterfaceType As PelbeVel.SNMP_InterfaceType, Optional ByVal TimeRange As PelbeVel.PredefinedReportTime = PelbeVel.PredefinedReportTime.Last24Hours, Optional ByVal Time As Date = Nothing) As PelbeVel.ReportData Implements PelbeVel.ISyslogServerManager.getInterfaceDiscards
 
         Dim myReportDataCollection As New PelbeVel.ReportDataCollection
         Dim myreport As New PelbeVel.ReportData

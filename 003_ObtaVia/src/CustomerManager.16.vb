@@ -31,7 +31,7 @@ Partial Friend Class CustomerManager
         ''' Builds the unicast traffic report for one interface of one device over the chosen range.
         ''' It returns Nothing when the definition is missing or any step throws.
         ''' </summary>
-        Public Function getInterfaceUnicast(Device As String, InterfaceID As Integer, InterfaceType As SNMP_InterfaceType, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getInterfaceUnicast
+        Public Function getInterfaceUnicast(Device As String, InterfaceID As Integer, InterfaceType As SNMP_InterfaceType, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getInterfaceUnicast
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -98,7 +98,7 @@ Partial Friend Class CustomerManager
         ''' Builds the multicast and broadcast traffic report for one interface of one device. It
         ''' follows the same steps and the same Nothing cases as the unicast report.
         ''' </summary>
-        Public Function getInterfaceMulticast(Device As String, InterfaceID As Integer, InterfaceType As SNMP_InterfaceType, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getInterfaceMulticast
+        Public Function getInterfaceMulticast(Device As String, InterfaceID As Integer, InterfaceType As SNMP_InterfaceType, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getInterfaceMulticast
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -152,7 +152,7 @@ Partial Friend Class CustomerManager
         ''' Builds the monitor result report. MonitorID is stored in SNMPInterface because the
         ''' definition's query uses the interface placeholders to select the monitor.
         ''' </summary>
-        Public Function getMonitorData(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getMonitorData
+        Public Function getMonitorData(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getMonitorData
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -196,7 +196,7 @@ Partial Friend Class CustomerManager
         ''' Builds the monitor availability report. This definition has no type placeholder, so only
         ''' the id, time and device placeholders are filled.
         ''' </summary>
-        Public Function getMonitorAvailability(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getMonitorAvailability
+        Public Function getMonitorAvailability(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getMonitorAvailability
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -244,7 +244,7 @@ Partial Friend Class CustomerManager
         ''' Returns one row per hour that holds at least one loss-free sample of the monitor within
         ''' the range. Rows are selected by monitor id and time only.
         ''' </summary>
-        Public Function getMonitorAvailabilityByHour(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As DataSet Implements ISyslogServerManager.getMonitorAvailabilityByHour
+        Public Function getMonitorAvailabilityByHour(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As DataSet Implements ISyslogServerManager.getMonitorAvailabilityByHour
             Try
                 Dim t As ReportTime
                 t = SetPredefinedReportTime(TimeRange, Time)
@@ -274,7 +274,7 @@ Partial Friend Class CustomerManager
         ''' Builds the storage availability report for one storage monitor. A missing definition or
         ''' an error gives Nothing.
         ''' </summary>
-        Public Function getStorageAvailability(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageAvailability
+        Public Function getStorageAvailability(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageAvailability
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -314,7 +314,7 @@ Partial Friend Class CustomerManager
         ''' <summary>
         ''' Builds the storage usage report for one storage monitor over the chosen range.
         ''' </summary>
-        Public Function getStorageUsage(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageUsage
+        Public Function getStorageUsage(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageUsage
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim t As ReportTime = New ReportTime()
             Dim ret As ReportData = New ReportData()
@@ -355,7 +355,7 @@ Partial Friend Class CustomerManager
         ''' Builds the storage usage report with its trend from the STORAGE_USAGE_TREND definition.
         ''' It uses the same placeholders as the plain usage report.
         ''' </summary>
-        Public Function getStorageUsageWithTrend(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageUsageWithTrend
+        Public Function getStorageUsageWithTrend(Device As String, MonitorID As Integer, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours, Optional Time As Date = Nothing) As ReportData Implements ISyslogServerManager.getStorageUsageWithTrend
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
@@ -396,7 +396,7 @@ Partial Friend Class CustomerManager
         ''' Builds the CPU usage report for a device. No reference time is accepted, so the range is
         ''' always resolved with Nothing.
         ''' </summary>
-        Public Function getCPUUsage(Device As String, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.PerLastHour) As ReportData Implements ISyslogServerManager.getCPUUsage
+        Public Function getCPUUsage(Device As String, Optional TimeRange As PredefinedReportTime = PredefinedReportTime.Last24Hours) As ReportData Implements ISyslogServerManager.getCPUUsage
             Dim ra As ReportDataCollection = New ReportDataCollection()
             Dim ret As ReportData = New ReportData()
             Dim ds As DataSetData = New DataSetData()

@@ -344,7 +344,7 @@ Partial Friend Class CustomerManager
 
                 Else
                     If checkNotGrantedHost(IPAddress) Then
-                        notGrantedHosts.Item(notGrantedHosts.Find(IPAddress)).syslogCount += 1
+                        notGrantedHosts.Items(notGrantedHosts.Find(IPAddress)).syslogCount += 1
                         Return ""
                     End If
                     Dim sHostnew As New notGrantedDeviceClass

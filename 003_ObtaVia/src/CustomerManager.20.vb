@@ -498,6 +498,334 @@ Partial Friend Class CustomerManager
         End Try
     End Function
 
+    ''' <summary>
+    ''' The functions below follow the same agent-or-direct routing as WMIgetPerformanceClasses:
+    ''' through AgentService when the device has an agent enabled, else through the device's host
+    ''' object. Missing settings and failures return Nothing.
+    ''' </summary>
+    Function WMIgetAllProcessFromDevice(Device As String) As List(Of ProcessInfo) Implements ISyslogServerManager.WMIgetAllProcessFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllWindowsProcessFromDevice(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllProcessFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetAllProcessWithExeFromDevice(Device As String) As List(Of ProcessInfo) Implements ISyslogServerManager.WMIgetAllProcessWithExeFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllWindowsProcessesWithExeFromDevice(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllProcessWithExeFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetAllProcessInformationFromDevice(Device As String) As List(Of ProcessInfo) Implements ISyslogServerManager.WMIgetAllProcessInformationFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllWindowsProcessInformationFromDevice(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllProcessInformationFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetWindowsMemoryInformation(Device As String) As MemoryData Implements ISyslogServerManager.WMIgetWindowsMemoryInformation
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIGetMemoryInformation(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetWindowsMemoryInformation()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetWindowsVirtualMemoryInformation(Device As String) As MemoryData Implements ISyslogServerManager.WMIgetWindowsVirtualMemoryInformation
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIGetVirtualMemoryInformation(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetWindowsVirtualMemoryInformation()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetAllWindowsServicesFromDevice(Device As String) As List(Of WindowsServiceInfo) Implements ISyslogServerManager.WMIgetAllWindowsServicesFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllWindowsServicesFromDevice(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllWindowsServicesFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetWindowsVersionInformation(Device As String) As String Implements ISyslogServerManager.WMIgetWindowsVersionInformation
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIGetWindowsVersionInformation(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetWindowsVersionInformation()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIrebootDevice(Device As String, Enhanced As Boolean, Optional Comment As String = "", Optional time As Integer = 0) As Boolean Implements ISyslogServerManager.WMIrebootDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIRebootDevice(settings.DeviceID, settings.IPAddress, Enhanced, Comment, time)
+                Else
+                    Return mHostObject.Item(Device).WMIRebootDevice(Enhanced, Comment, time)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIShutdownDevice(Device As String, Enhanced As Boolean, Optional Comment As String = "", Optional time As Integer = 0) As Boolean Implements ISyslogServerManager.WMIShutdownDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIShutdownDevice(settings.DeviceID, settings.IPAddress, Enhanced, Comment, time)
+                Else
+                    Return mHostObject.Item(Device).WMIShutdownDevice(Enhanced, Comment, time)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIStartWindowsServiceOnDevice(Device As String, ServiceName As String) As Integer Implements ISyslogServerManager.WMIStartWindowsServiceOnDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIStartWindowsServiceOnDevice(settings.DeviceID, settings.IPAddress, ServiceName)
+                Else
+                    Return mHostObject.Item(Device).WMIStartWindowsService(ServiceName)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIStopWindowsServiceOnDevice(Device As String, ServiceName As String) As Integer Implements ISyslogServerManager.WMIStopWindowsServiceOnDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIStopWindowsServiceOnDevice(settings.DeviceID, settings.IPAddress, ServiceName)
+                Else
+                    Return mHostObject.Item(Device).WMIStopWindowsService(ServiceName)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetWindowsServiceStatusFromDevice(Device As String, ServiceName As String) As WindowsServiceInfo Implements ISyslogServerManager.WMIgetWindowsServiceStatusFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetWindowsServiceStatusFromDevice(settings.DeviceID, settings.IPAddress, ServiceName)
+                Else
+                    Return mHostObject.Item(Device).WMIgetWindowsServiceStatus(ServiceName)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetWindowsServiceStatusDetailFromDevice(Device As String, ServiceName As String) As WindowsServiceInfo Implements ISyslogServerManager.WMIgetWindowsServiceStatusDetailFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetWindowsServiceStatusDetailFromDevice(settings.DeviceID, settings.IPAddress, ServiceName)
+                Else
+                    Return mHostObject.Item(Device).WMIgetWindowsServiceStatusDetail(ServiceName)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Resolves the DeviceID to the device's address and reads as WMIgetWindowsServiceStatusDetailFromDevice.
+    ''' </summary>
+    Function WMIgetWindowsServiceStatusDetailFromDeviceByDeviceID(DeviceID As String, ServiceName As String) As WindowsServiceInfo Implements ISyslogServerManager.WMIgetWindowsServiceStatusDetailFromDeviceByDeviceID
+        Try
+            Dim settings As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
+            If Not IsNothing(settings) Then
+                Return WMIgetWindowsServiceStatusDetailFromDevice(settings.IPAddress, ServiceName)
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Only an agent can start a process; for a device without an agent this returns False.
+    ''' </summary>
+    Function WMIStartProcess(Device As String, ProcessName As String, ProcessPath As String) As Boolean Implements ISyslogServerManager.WMIStartProcess
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIStartProcess(settings.DeviceID, settings.IPAddress, ProcessName, ProcessPath)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIEndProcessTask(Device As String, ProcessID As String) As Boolean Implements ISyslogServerManager.WMIEndProcessTask
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIEndProcessTaskOnDevice(settings.DeviceID, settings.IPAddress, ProcessID)
+                Else
+                    Return mHostObject.Item(Device).WMIEndProcessTask(ProcessID)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIEndAllProcessTask(Device As String, ProcessName As String) As Boolean Implements ISyslogServerManager.WMIEndAllProcessTask
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIEndAllProcessTaskOnDevice(settings.DeviceID, settings.IPAddress, ProcessName)
+                Else
+                    Return mHostObject.Item(Device).WMIEndAllProcessTask(ProcessName)
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetAllInstalledSoftwareFromDevice(Device As String) As List(Of InstalledSoftwareInfo) Implements ISyslogServerManager.WMIgetAllInstalledSoftwareFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllInstalledSoftware(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllInstalledSoftwareFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function WMIgetAllInstalledHotFixesFromDevice(Device As String) As List(Of InstalledHotfixInfo) Implements ISyslogServerManager.WMIgetAllInstalledHotFixesFromDevice
+        Try
+            Dim settings As DeviceSettings = mHostObject.Item(Device).GetDeviceSettings
+            If Not IsNothing(settings) Then
+                If settings.AgentEnabled Then
+                    Return AgentService.AgentServiceWMIgetAllInstalledHotFixes(settings.DeviceID, settings.IPAddress)
+                Else
+                    Return mHostObject.Item(Device).WMIgetAllInstalledHotFixesFromDevice()
+                End If
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
 #End Region
 
 End Class

@@ -61,7 +61,7 @@ Partial Friend Class CustomerManager
     ''' Takes a device ID rather than an address. Host objects are keyed by IP address, so the
     ''' ID is first resolved to its settings.
     ''' </summary>
-    Public Function SNMPgetUnixProcessList(DeviceID As String) As List(Of PelbeVel.ProcessInfo)
+    Public Function SNMPgetUnixProcessList(DeviceID As String) As List(Of PelbeVel.ProcessInfo) Implements ISyslogServerManager.SNMPgetUnixProcessList
         Try
             Dim _device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
             ' When no settings match the ID, the function ends without a Return and yields
@@ -78,7 +78,7 @@ Partial Friend Class CustomerManager
     ''' Agent-enabled devices are read through AgentService, using the device ID and IP. All
     ''' other devices are read directly from the host object.
     ''' </summary>
-    Public Function WMIGetStorageInformation(Device As String, StorageDevice As String) As StorageData
+    Public Function WMIGetStorageInformation(Device As String, StorageDevice As String) As StorageData Implements ISyslogServerManager.WMIGetStorageInformation
         Try
             Dim _Device As PelbeVel.DeviceSettings = mdConfig.mHostObject(Device).GetDeviceSettings
             If Not IsNothing(_Device) Then
@@ -99,7 +99,7 @@ Partial Friend Class CustomerManager
     ''' Every failure is swallowed and the function ends without a Return. The caller gets
     ''' Nothing, not an exception.
     ''' </summary>
-    Public Function WMIQuery(Device As String, QueryString As String) As Data.DataSet
+    Public Function WMIQuery(Device As String, QueryString As String) As Data.DataSet Implements ISyslogServerManager.WMIQuery
         Try
             Dim _Device As PelbeVel.DeviceSettings = mdConfig.mHostObject(Device).GetDeviceSettings
             If Not IsNothing(_Device) Then
@@ -118,7 +118,7 @@ Partial Friend Class CustomerManager
     ''' <summary>
     ''' Same routing as WMIQuery, but keyed by device ID instead of address.
     ''' </summary>
-    Public Function WMIQueryByDeviceID(DeviceID As String, QueryString As String) As Data.DataSet
+    Public Function WMIQueryByDeviceID(DeviceID As String, QueryString As String) As Data.DataSet Implements ISyslogServerManager.WMIQueryByDeviceID
         Try
             If Not String.IsNullOrEmpty(DeviceID) Then
                 Dim _Device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
@@ -155,7 +155,7 @@ Partial Friend Class CustomerManager
     ''' The agent path also needs the device's host name and WMI credential. The direct path
     ''' relies on the host object's own settings. Failures give Nothing.
     ''' </summary>
-    Public Function PowerShellQuery(Device As String, QueryString As String, Snapins As ArrayList, Authentication As String) As PelbeVel.DataSetData
+    Public Function PowerShellQuery(Device As String, QueryString As String, Snapins As ArrayList, Authentication As String) As PelbeVel.DataSetData Implements ISyslogServerManager.PowerShellQuery
         Try
             Dim _Device As PelbeVel.DeviceSettings = mdConfig.mHostObject(Device).GetDeviceSettings
             If Not IsNothing(_Device) Then
@@ -175,7 +175,7 @@ Partial Friend Class CustomerManager
     ''' <summary>
     ''' Returns Nothing when the device has no settings or any step throws.
     ''' </summary>
-    Public Function WMIGetFileExistInformation(Device As String, Path As String) As PelbeVel.SNMP_Data
+    Public Function WMIGetFileExistInformation(Device As String, Path As String) As PelbeVel.SNMP_Data Implements ISyslogServerManager.WMIGetFileExistInformation
         Try
             Dim _Device As PelbeVel.DeviceSettings = mdConfig.mHostObject(Device).GetDeviceSettings
             If Not IsNothing(_Device) Then
@@ -195,7 +195,7 @@ Partial Friend Class CustomerManager
     ''' are Query and BaseDN. Keep the call's argument order in step when editing either
     ''' signature. Limit defaults to 500 results.
     ''' </summary>
-    Public Function Ldap_Query(Hostname As String, Timeout As Integer, Cred As DeviceCredential, Optional Query As String = "", Optional BaseDN As String = "", Optional PropertiesToLoad As List(Of String) = Nothing, Optional Limit As Integer = 500) As LDAPResults
+    Public Function Ldap_Query(Hostname As String, Timeout As Integer, Cred As DeviceCredential, Optional Query As String = "", Optional BaseDN As String = "", Optional PropertiesToLoad As List(Of String) = Nothing, Optional Limit As Integer = 500) As LDAPResults Implements ISyslogServerManager.Ldap_Query
         Try
             Return LDAP.LDAPQuery(Hostname, Cred, Timeout, BaseDN, Query, PropertiesToLoad, Limit)
         Catch ex As Exception
@@ -206,7 +206,7 @@ Partial Friend Class CustomerManager
     ''' Always reads through SNMP on the host object; there is no agent path here. Failures give
     ''' Nothing.
     ''' </summary>
-    Public Function SNMPGetStorageInformation(Device As String, StorageDevice As String) As StorageData
+    Public Function SNMPGetStorageInformation(Device As String, StorageDevice As String) As StorageData Implements ISyslogServerManager.SNMPGetStorageInformation
         Try
 
             Return mdConfig.mHostObject(Device).SNMPgetStorageInformation(StorageDevice)
@@ -218,7 +218,7 @@ Partial Friend Class CustomerManager
     ''' Returns the monitor configuration as filled in by the host's WMI test, or Nothing on
     ''' failure.
     ''' </summary>
-    Public Function WMITestgetDataFromClassAndInstanceReturnMonitor(Device As String, Monitor As PelbeVel.SNMPMonitorConfiguration) As PelbeVel.SNMPMonitorConfiguration
+    Public Function WMITestgetDataFromClassAndInstanceReturnMonitor(Device As String, Monitor As PelbeVel.SNMPMonitorConfiguration) As PelbeVel.SNMPMonitorConfiguration Implements ISyslogServerManager.WMITestgetDataFromClassAndInstanceReturnMonitor
         Try
 
             Return mdConfig.mHostObject(Device).WMITestgetDataFromClassAndInstanceReturnMonitor(Monitor)
@@ -230,7 +230,7 @@ Partial Friend Class CustomerManager
     ''' <summary>
     ''' Returns Nothing when the device has no settings or any step throws.
     ''' </summary>
-    Public Function VMwareGetStorageInformation(Device As String, StorageDevice As String) As StorageData
+    Public Function VMwareGetStorageInformation(Device As String, StorageDevice As String) As StorageData Implements ISyslogServerManager.VMwareGetStorageInformation
         Try
             Dim _Device As PelbeVel.DeviceSettings = mdConfig.mHostObject(Device).GetDeviceSettings
             If Not IsNothing(_Device) Then
@@ -249,7 +249,7 @@ Partial Friend Class CustomerManager
     ''' <summary>
     ''' Nothing credentials return Nothing without touching the host object.
     ''' </summary>
-    Public Function VMwareTestCredentials(Device As String, Credentials As PelbeVel.DeviceCredential) As PelbeVel.SNMP_Data
+    Public Function VMwareTestCredentials(Device As String, Credentials As PelbeVel.DeviceCredential) As PelbeVel.SNMP_Data Implements ISyslogServerManager.VMwareTestCredentials
         Try
             If Not IsNothing(Credentials) Then
                 Return mdConfig.mHostObject(Device).VMwareTest(Credentials)
@@ -504,7 +504,70 @@ Partial Friend Class CustomerManager
         End Try
     End Function
 
+#Region " Redfish functions "
+    ''' <summary>
+    ''' Reads one Redfish URI from the device with its Redfish credential; the credential's
+    ''' AuthProtocol picks HTTP or HTTPS as in HWInventory_DMTF_Redfish. An unknown DeviceID, a
+    ''' missing credential or any failure returns Nothing.
+    ''' </summary>
+    Public Function Redfish_GetRedfishJsonData(DeviceID As String, RedfishUri As String) As RedfishApiStandardClasses.RedFishData Implements ISyslogServerManager.Redfish_GetRedfishJsonData
+        Try
+            Dim _Device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
+            If Not IsNothing(_Device) AndAlso Not IsNothing(_Device.CredentialRedfish) Then
+                Dim Cred As PelbeVel.DeviceCredential = _Device.CredentialRedfish
+                Dim RestApi As RedFishApiStandard.RedfishApiClass = Nothing
+                Select Case Cred.AuthProtocol
+                    Case "HTTP"
+                        RestApi = New RedFishApiStandard.RedfishApiClass(_Device.IPAddress & ":" & Cred.Port, Cred.Username, Cred.Password,
+                                        RedFishApiStandard.RedfishApiClass.HTTPProtocol.http, Cred.Timeout, False)
+                    Case "HTTPS"
+                        RestApi = New RedFishApiStandard.RedfishApiClass(_Device.IPAddress & ":" & Cred.Port, Cred.Username, Cred.Password,
+                                        RedFishApiStandard.RedfishApiClass.HTTPProtocol.https, Cred.Timeout, False)
+                End Select
+                Return RestApi.getRedfishJsonData(RedfishUri)
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
 
+    ''' <summary>
+    ''' The three functions below resolve the DeviceID to the device's address and Redfish
+    ''' credential and hand on to HWInventory_DMTF_Redfish, which answers a failed result rather
+    ''' than Nothing. An unknown DeviceID returns Nothing.
+    ''' </summary>
+    Public Function Redfish_DiscoverRootService(DeviceID As String) As RedfishApiStandardClasses.RedfishRootserviceResult Implements ISyslogServerManager.Redfish_DiscoverRootService
+        Try
+            Dim _Device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
+            If Not IsNothing(_Device) Then
+                Return HWInventory_DMTF_Redfish.Redfish_GetRootService(_Device.IPAddress, _Device.CredentialRedfish)
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
 
+    Public Function Redfish_GetChassisList(DeviceID As String, Root As RedfishApiStandardClasses.RootService) As RedfishApiStandardClasses.RedfishChassisListResult Implements ISyslogServerManager.Redfish_GetChassisList
+        Try
+            Dim _Device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
+            If Not IsNothing(_Device) Then
+                Return HWInventory_DMTF_Redfish.Redfish_GetChassisAsList(_Device.IPAddress, _Device.CredentialRedfish, Root)
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function Redfish_GetChassisByChassisURI(DeviceID As String, ChassisURI As String) As RedfishApiStandardClasses.RedfishChassisResult Implements ISyslogServerManager.Redfish_GetChassisByChassisURI
+        Try
+            Dim _Device As PelbeVel.DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
+            If Not IsNothing(_Device) Then
+                Return HWInventory_DMTF_Redfish.Redfish_GetChassisByChassisURI(_Device.IPAddress, _Device.CredentialRedfish, ChassisURI)
+            End If
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+#End Region
 
 End Class

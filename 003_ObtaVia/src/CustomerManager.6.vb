@@ -768,7 +768,7 @@ Partial Friend Class CustomerManager
     End Function
 
 
-    Function RemoteManagement_UploadFileToServer(Server As String, Username As String, Password As String, Filename As String) As Boolean Implements PelbeVel.ISyslogServerManager.UploadFileToServer
+    Function RemoteManagement_UploadFileToServer(Server As String, Username As String, Password As String, Filename As String) As Boolean Implements PelbeVel.ISyslogServerManager.RemoteManagement_UploadFileToServer
 
         Try
 

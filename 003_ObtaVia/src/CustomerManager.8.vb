@@ -320,7 +320,7 @@ Partial Friend Class CustomerManager
 
 #End Region
 
-    Public Function getMonitorStatus(device As String, monitorid As Integer) As SNMPMonitorConfiguration Implements ISyslogServerManager.SNMPGetMonitorStatus
+    Public Function getMonitorStatus(device As String, monitorid As Integer) As SNMPMonitorConfiguration Implements ISyslogServerManager.getMonitorStatus
         Try
             ' Nothing covers both "no such monitor" and a failed query.
             Return mdDefaults.ServerDBlog.SNMPgetMonitorByDevice(INET_ATON(device), monitorid)
@@ -329,7 +329,7 @@ Partial Friend Class CustomerManager
         End Try
     End Function
 
-    Public Function setMonitorActive(Device As String, monitorid As Integer, Active As Boolean) As Boolean Implements ISyslogServerManager.SNMPSetMonitorActive
+    Public Function setMonitorActive(Device As String, monitorid As Integer, Active As Boolean) As Boolean Implements ISyslogServerManager.setMonitorActive
         Try
             ' Any exception, including one raised while looking up the device in mHostObject,
             ' yields False. False therefore does not prove the monitor state was left unchanged by

@@ -25,7 +25,7 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     ''' 
 
-    Public Function SNMPgetAllMonitorsWithStatusWarning() As List(Of MonitorAvailabilityInfo)
+    Public Function SNMPgetAllMonitorsWithStatusWarning() As List(Of MonitorAvailabilityInfo) Implements ISyslogServerManager.SNMPgetAllMonitorsWithStatusWarning
         Dim myDSD As New DataSetData
         Dim mylist As New List(Of MonitorAvailabilityInfo)
         Try
@@ -271,7 +271,7 @@ Partial Friend Class CustomerManager
     End Function
 
 
-    Public Function SNMPAddMonitor(SNMPMonitor As SNMPMonitorConfiguration, Optional AllowDuplicateMonitor As Boolean = False) As SNMP_Data
+    Public Function SNMPAddMonitor(SNMPMonitor As SNMPMonitorConfiguration, Optional AllowDuplicateMonitor As Boolean = False) As SNMP_Data Implements ISyslogServerManager.SNMPAddMonitor
         Dim myData As New SNMP_Data
         Dim CheckMonitorresult As New SNMP_Data
         Try

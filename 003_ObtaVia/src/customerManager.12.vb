@@ -93,7 +93,7 @@ Partial Friend Class CustomerManager
                     Next
                 End If
             ElseIf DeviceConfig.WMIEnable = False And DeviceConfig.AgentEnabled = True Then
-                CustomerWMIInn = AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
+                CustomerWMIInn = AgentService.AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
                 If IsNothing(CustomerWMIInn) = False Then
                     For Each sinn In CustomerWMIInn
                         CustomerSNMPInn.Add(sinn)
@@ -251,7 +251,7 @@ Partial Friend Class CustomerManager
 
                         Case Else
                             Dim snmpresult As List(Of SNMP_Interface)
-                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIndex.Equals(SNMPInn.NodeIndex)).ToList
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.IfIndex.Equals(SNMPInn.NodeIndex)).ToList
                             If snmpresult.Count > 0 Then
 
                                 If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), SNMPInn) = False Then
