@@ -48,8 +48,8 @@ Public Module TestDatabase
         Dim Data As New DbQueueData
         Data.CreateEvent = True
         Data.CreateAlert = True
-        Data.AlertID = Guid.NewGuid
-        Data.EventID = Guid.NewGuid
+        Data.AlertID = Guid.NewGuid.ToString
+        Data.EventID = Guid.NewGuid.ToString
         Data.Device = Device
         Data.DeviceType = "6"
         Data.EventTag = "%ASA-4-106023"
