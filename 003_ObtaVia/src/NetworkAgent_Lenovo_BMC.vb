@@ -1,4 +1,5 @@
 Imports PelbeVel
+Imports ObtaVia.NetworkAgentService
 
 ''' <summary>
 ''' Hardware health reads from Lenovo controllers, one get per call. The index string is appended to

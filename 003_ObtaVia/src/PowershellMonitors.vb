@@ -260,7 +260,8 @@ Module PowerShellMonitors
             ' throws.
             Using rs As Runspace = RunspaceFactory.CreateRunspace(ci)
                 rs.Open()
-                Using ps As Pipeline = rs.CreatePipeline()
+                Using ps As PowerShell = PowerShell.Create()
+                    ps.Runspace = rs
                     If Not IsNothing(SnapIns) Then
                         For Each i As String In SnapIns
                             ps.Commands.AddScript("Add-PSSnapin " & i)
@@ -300,7 +301,8 @@ Module PowerShellMonitors
             End Select
             Using rs As Runspace = RunspaceFactory.CreateRunspace(ci)
                 rs.Open()
-                Using ps As Pipeline = rs.CreatePipeline()
+                Using ps As PowerShell = PowerShell.Create()
+                    ps.Runspace = rs
                     If Not IsNothing(SnapIns) Then
                         For Each i As String In SnapIns
                             ps.Commands.AddScript("Add-PSSnapin " & i)
@@ -310,7 +312,7 @@ Module PowerShellMonitors
                     ' Because it is added after the script, Out-String receives the script's
                     ' objects as pipeline input. The remote side then returns formatted text
                     ' instead of objects.
-                    ps.Commands.Add("Out-string")
+                    ps.Commands.AddCommand("Out-string")
                     ret = ps.Invoke()
                     If Not IsNothing(ret) Then
                         For Each m As PSObject In ret

@@ -60,6 +60,7 @@ Partial Public Class SyslogHost
 
                             remoteMAnAddr.lldpRemManAddrIfSubtype = line.Value()
                             remoteMAnAddr.lldpRemLocalPortNum = CInt(Split2(1))
+                            remoteMAnAddr.lldpRemIndex = CInt(Split2(2))
 
 
                             Select Case Split2(4)
@@ -243,7 +244,7 @@ Partial Public Class SyslogHost
                 Dim debugtext2 As String = ""
                 ' The interface list is read the same way on both paths. Only the VLAN access and
                 ' trunk queries go through the agent.
-                InterfaceList = SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
+                InterfaceList = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
                 If IsNothing(InterfaceList) = False Then
                     VLANAccess = mySNMPinfo.getCiscoVlanAccessByIfIndex(IPAddress, Me.DeviceConfiguration.CredentialSNMP, Me.DeviceConfiguration.CredentialSNMP.Timeout)
                     TrunkInfo = mySNMPinfo.getCiscoVlanTrunkStatusByIfIndex(IPAddress, Me.DeviceConfiguration.CredentialSNMP, Me.DeviceConfiguration.CredentialSNMP.Timeout)
@@ -257,7 +258,7 @@ Partial Public Class SyslogHost
                 ' an exception.
                 Return ReturnVLANList
             Else
-                InterfaceList = SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
+                InterfaceList = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
                 If IsNothing(InterfaceList) = False Then
                     VLANAccess = NetworkAgent_getCiscoVlanAccessByIfIndex(DeviceConfiguration.NetworkAgentID, mIPAddress, Me.DeviceConfiguration.CredentialSNMP, Me.DeviceConfiguration.CredentialSNMP.Timeout)
                     TrunkInfo = NetworkAgent_getCiscoVlanTrunkStatusByIfIndex(DeviceConfiguration.NetworkAgentID, mIPAddress, Me.DeviceConfiguration.CredentialSNMP, Me.DeviceConfiguration.CredentialSNMP.Timeout)

@@ -79,7 +79,7 @@ Partial Public Class SyslogHost
                     Console.WriteLine("LLDP Local Port ID " & singleLLDPLocal.lldpLocPortNum)
                 End If
                 ' The interface list is fetched again for every neighbour.
-                Dim tempInterfaces As List(Of SNMP_Interface) = SNMPInterfaces.getAllSNMPInterfacesByList(mIPAddress)
+                Dim tempInterfaces As List(Of SNMP_Interface) = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(mIPAddress)
                 ' When no local port row matched and the interface list is not empty, this lookup
                 ' throws and the whole call returns Nothing, not a partial list. The local IfIndex
                 ' is taken as the interface whose IfIndex equals lldpLocPortNum.

@@ -11,6 +11,7 @@ Imports PelbeVel
 Imports PelbeVel.mdSyslogFunctions
 Imports PelbeVel.datimeFunctions
 Imports PelbeVel.getsrcdst
+Imports ObtaVia.srcdstClass
 Imports PelbeVel.mdDefaults
 Imports PelbeVel.mdDNS
 Imports PelbeVel.mdSMTPmail

@@ -14,7 +14,7 @@ Partial Public Class SyslogHost
 
             ' One timestamp is taken for both database writes, so the CPU row and the memory row
             ' from this poll share the same StatTime.
-            Dim StatTime As Long = PelbeVel.datimeFunctions.DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToLongTimeString, DateTime.Now.Year)
+            Dim StatTime As Long = datimeFunctions.DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToLongTimeString, DateTime.Now.Year)
 
             'Do the SNMP monitoring here
 

@@ -3,5 +3,5 @@ Imports NSWMI
 Partial Class frmWebUI
     Inherits System.Windows.Forms.Form
 
-    Friend WebBrowser1 As WebBrowser
+    Friend WebBrowser1 As System.Windows.Forms.WebBrowser
 End Class

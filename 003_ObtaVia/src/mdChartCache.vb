@@ -312,7 +312,7 @@ Module mdChartCache
         Try
             MyChartCache.chartData = Chartdata
             MyChartCache.chartToken = chartToken
-            MyChartCache.LastQueryTime = PelbeVel.datimeFunctions.DateTimeToUtc(Date.Now)
+            MyChartCache.LastQueryTime = datimeFunctions.DateTimeToUtc(Date.Now)
             ' The check runs outside the lock. If another thread adds the same token in between,
             ' Add throws and this returns False. A token that already exists is left as it was,
             ' and the call still returns True.
@@ -358,7 +358,7 @@ Module mdChartCache
             If ChartCacheList.Contains(chartToken) Then
                 MyChartCache.chartData = ChartData
                 MyChartCache.chartToken = chartToken
-                MyChartCache.LastQueryTime = PelbeVel.datimeFunctions.DateTimeToUtc(Date.Now)
+                MyChartCache.LastQueryTime = datimeFunctions.DateTimeToUtc(Date.Now)
                 ChartCacheList(chartToken) = MyChartCache
                 Return True
             End If

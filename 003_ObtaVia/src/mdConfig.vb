@@ -335,7 +335,7 @@ Module mdConfig
             ' LoadDeviceTypesFromDB uses ServerDBlog, which is created in InitServerDB. If that
             ' call throws, its catch logs the error and the file fallback is not tried.
             Call LoadDeviceTypesFromDB()
-            Call LoadNotGrantedHosts(AppPath & "\notgrantedhosts.xml")
+            Call LoadNotGrantedHosts(AppPath & "\notgranted.xml")
             If Not System.IO.File.Exists(AppPath & "\" & "serverconfiguration.cfg") Then
             Else
 

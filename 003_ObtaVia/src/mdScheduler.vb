@@ -391,7 +391,7 @@ Module mdScheduler
                             If TypeOf ScheduleSettings.ScheduleData(0) Is DiscoverySettings Then
                                 Dim Settings As DiscoverySettings = CType(ScheduleSettings.ScheduleData(0), DiscoverySettings)
                                 If Not IsNothing(Settings) Then
-                                    Dim netScanner As New NSSnmpInfo.netScannerClass
+                                    Dim netScanner As New netScannerClass
                                     netScanner.ScanSettings = Settings
 
                                     ' The handler is attached before Scan so FinishedScan cannot

@@ -500,16 +500,16 @@ Public Class netScannerClass
     End Function
     Public Function ScanRedfish(ByVal device As String, ByVal Credentials As DeviceCredential, ByVal discovereddevice As DiscoveredDevice, ByVal NetworkAgentID As String) As DiscoveredDevice
         Dim redp As RedFishApiStandard.RedfishApiClass = Nothing
-        Dim rootresult As RedFishApiStandard.RedfishRootserviceResult
+        Dim rootresult As RedfishApiStandardClasses.RedfishRootserviceResult
         Try
             If Not IsNothing(Credentials) = True Then
                 If Not String.IsNullOrEmpty(NetworkAgentID) Then
                 Else
                     Select Case Credentials.AuthProtocol
                         Case "HTTP"
-                            redp = New RedFishApiStandard.RedfishApiClass(device + ":" + CStr(Credentials.Port), Credentials.Username, Credentials.Password, False, RedFishApiStandard.RedfishApiClass.HTTPProtocol.http)
+                            redp = New RedFishApiStandard.RedfishApiClass(device + ":" + CStr(Credentials.Port), Credentials.Username, Credentials.Password, RedFishApiStandard.RedfishApiClass.HTTPProtocol.http, debugstate:=False)
                         Case "HTTPS"
-                            redp = New RedFishApiStandard.RedfishApiClass(device + ":" + CStr(Credentials.Port), Credentials.Username, Credentials.Password, False, RedFishApiStandard.RedfishApiClass.HTTPProtocol.https)
+                            redp = New RedFishApiStandard.RedfishApiClass(device + ":" + CStr(Credentials.Port), Credentials.Username, Credentials.Password, RedFishApiStandard.RedfishApiClass.HTTPProtocol.https, debugstate:=False)
                     End Select
                     If Not IsNothing(redp) = True Then
                         rootresult = redp.redfishDiscoverRootService

@@ -18,7 +18,7 @@ Public Class srcdstClass
                 Return Nothing
         End Select
     End Function
-    Public Function getIPandPort(inEvent As String) As Object
+    Public Shared Function getIPandPort(inEvent As String) As Object
         Dim srcdst(1) As String, inSrcdst_pre() As String
         Dim Port As Integer, inBracket As Integer
 
@@ -296,7 +296,7 @@ Public Class srcdstClass
     ''' splitting on SplitDelimiter. The result is 0 when the token is empty, has no colon, is out
     ''' of range or does not parse.
     ''' </summary>
-    Public Function getSrcDstTimeInSec(inEvent As String, SplitDelimiter As String, SplitIndex As Integer) As Integer
+    Public Shared Function getSrcDstTimeInSec(inEvent As String, SplitDelimiter As String, SplitIndex As Integer) As Integer
         Dim inSrcdst_pre() As String
         Dim inSrcdst_Time_pre_date As String
         Dim ientries As Integer
@@ -352,7 +352,7 @@ Public Class srcdstClass
     ''' Reads the text after "Duration:" and returns it in seconds. It accepts "1h:02m:03s" and "2d
     ''' 3h:04m:05s". Anything that fails to parse returns 0.
     ''' </summary>
-    Public Function getTimeInSecASAVPN(inEvent As String, SplitDelimiter As String) As Integer
+    Public Shared Function getTimeInSecASAVPN(inEvent As String, SplitDelimiter As String) As Integer
         Dim ResultSec As Long
         Dim Helper = ""
 
@@ -1170,7 +1170,7 @@ Public Class srcdstClass
     ''' Maps a service name from log text to its port number. The name is matched exactly as
     ''' written.
     ''' </summary>
-    Public Function getPortNrFromPortDesc(portDesc As String) As Integer
+    Public Shared Function getPortNrFromPortDesc(portDesc As String) As Integer
 
 
         Try

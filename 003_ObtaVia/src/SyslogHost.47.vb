@@ -1,0 +1,140 @@
+Imports PelbeVel
+
+Partial Public Class SyslogHost
+
+#Region "Availability Monitor"
+
+    ''' <summary>
+    ''' Reads sysUpTime with the availability timeout and retries. Directly, SNMPUptimeWithResponse
+    ''' raises ReturnSNMPUptime or ReturnSNMPUptimeError, which SyslogHost.2 wires to
+    ''' SNMPUptime_Success and SNMPUptime_Error. Through a network agent the reply is handed to the
+    ''' same two handlers here.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_SNMP()
+        Try
+            If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
+                snmpTime.SNMPUptimeWithResponse(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, DeviceConfiguration.AvailabilityRetryCount, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Else
+                Dim snmpres As SNMP_Data = Nothing
+                If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
+                    snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, mIPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, DeviceConfiguration.AvailabilityTimeout)
+                End If
+                If Not IsNothing(snmpres) AndAlso snmpres.Status Then
+                    SNMPUptime_Success(CLng(snmpres.Value))
+                Else
+                    SNMPUptime_Error()
+                End If
+            End If
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_SNMP " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Pings the device from this server, up to AvailabilityRetryCount times. The first answer
+    ''' counts as reachable; when none answers, the last failure text goes to PingUptime_Error.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_PING()
+        Try
+            Dim PingResult As SNMP_Data = Nothing
+            For i As Integer = 1 To DeviceConfiguration.AvailabilityRetryCount
+                PingResult = PingModule.PingReachability(mIPAddress, DeviceConfiguration.AvailabilityTimeout, 128)
+                If PingResult.Status Then
+                    Reachability_Success()
+                    Exit Sub
+                End If
+            Next
+            PingUptime_Error(PingResult.StatusText)
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_PING " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The network agent pings on the device's behalf with the same timeout and retries. An agent
+    ''' that is not connected or does not answer counts as a failed ping.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_PING_NetworkAgent(NetworkAgentID As String)
+        Try
+            Dim PingResult As SNMP_Data = NetworkAgentService.NetworkAgent_AvailabilityPing(NetworkAgentID, mIPAddress, CStr(DeviceConfiguration.AvailabilityTimeout), CStr(DeviceConfiguration.AvailabilityRetryCount))
+            If IsNothing(PingResult) Then
+                PingUptime_Error("Network agent " & NetworkAgentID & " did not answer")
+            ElseIf PingResult.Status Then
+                Reachability_Success()
+            Else
+                PingUptime_Error(PingResult.StatusText)
+            End If
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_PING_NetworkAgent " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Windows agent is asked over its callback channel whether it is alive. When it answers,
+    ''' the system uptime it last sent (seconds, see Agent_SendSystemUptime) is handed on in SNMP
+    ''' time ticks, so a restart of the host is seen as with SNMP.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_Agent()
+        Try
+            Dim AgentPing As PingReplyStatus = AgentService.AgentServicePing(DeviceConfiguration.DeviceID, mIPAddress)
+            If Not IsNothing(AgentPing) AndAlso AgentPing.Status Then
+                SNMPUptime_Success(SystemUptime * 100)
+            Else
+                PingUptime_Error("Agent " & DeviceConfiguration.DeviceID & " is not connected or did not answer")
+            End If
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_Agent " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A virtual machine counts as available while its power state is poweredOn, as the
+    ''' infrastructure connection reports it.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_VMware()
+        Try
+            Dim vminfra As vmInfrastructureDevice = vmInfrastructure.vmGetVirttualInfrastructureDeviceByDeviceID(DeviceID)
+            If IsNothing(vminfra) Then
+                RaiseEvent WriteToErrorLog("AvailabilityMonitor_VMware " & IPAddress, "No virtual machine is mapped to device " & DeviceID)
+                Exit Sub
+            End If
+            Dim vmState As vmGuestInfoState = VirtualInfrastructureConnections.vmInfrastructure_getvmGuestInfoStateByInstanceUUID(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
+            If IsNothing(vmState) Then
+                PingUptime_Error("VMware guest " & vminfra.vmInstanceUUID & " not found")
+            ElseIf vmState.PowerState = "poweredOn" Then
+                Reachability_Success()
+            Else
+                PingUptime_Error("VMware guest " & vmState.PowerState)
+            End If
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_VMware " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A VMware host counts as available while it is connected and powered on. Its uptime
+    ''' (seconds) is handed on in SNMP time ticks, so a restart is seen as with SNMP.
+    ''' </summary>
+    Public Sub AvailabilityMonitor_VMwareHost()
+        Try
+            Dim vminfra As vmInfrastructureHost = vmInfrastructure.vmGetVirtualInfrastructureHostByDeviceID(DeviceID)
+            If IsNothing(vminfra) Then
+                RaiseEvent WriteToErrorLog("AvailabilityMonitor_VMwareHost " & IPAddress, "No VMware host is mapped to device " & DeviceID)
+                Exit Sub
+            End If
+            Dim vmStatus As SNMP_Data = VirtualInfrastructureConnections.vmInfrastructure_getvmHostAvailabilityState(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
+            If IsNothing(vmStatus) Then
+                PingUptime_Error("No connection to virtual infrastructure " & vminfra.vmInfrastructureID)
+            ElseIf vmStatus.Status Then
+                SNMPUptime_Success(MonitorVMware_Host_SysUptime() * 100)
+            Else
+                PingUptime_Error(vmStatus.StatusText)
+            End If
+        Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_VMwareHost " & IPAddress, ex.Message)
+        End Try
+    End Sub
+
+#End Region
+
+End Class
