@@ -96,9 +96,8 @@ Partial Friend Class CustomerManager
     End Function
     Public Function Get_AD_Audit_Connections() As List(Of AD_Audit_Connection) Implements ISyslogServerManager.Get_AD_Audit_Connections
         Try
-            ' This reads AD_Audit_Connections as a property rather than calling a method. On an
-            ' exception the caller gets Nothing, not an empty list.
-            Return ServerDBlog.AD_Audit_Connections
+            ' On an exception the caller gets Nothing, not an empty list.
+            Return ServerDBlog.get_AD_Audit_Connections()
 
         Catch ex As Exception
             Return Nothing

@@ -10,7 +10,7 @@ Imports System.Collections
     Implements ICollection
     Private NotGrantedArray As New ArrayList
 
-    Default Public ReadOnly Property Item(ByVal index As Integer) As notGrantedDeviceClass
+    Default Public ReadOnly Property Items(ByVal index As Integer) As notGrantedDeviceClass
         Get
             Return CType(NotGrantedArray(index), notGrantedDeviceClass)
         End Get

@@ -450,6 +450,36 @@ Partial Public Class LogDB
         End Try
     End Function
 
+    Public Function UpdateUpdatePath(ByVal PathData As UpdatePath) As Boolean
+        Dim s As String = "UPDATE updatepaths SET Path = @Path, PathType = @PathType, Description = @Description WHERE ID = @ID"
+        Try
+            Dim dbconn As Common.DbConnection
+            If mDBDatabaseType = DatabaseType.MSSQL Then
+                dbconn = New SqlClient.SqlConnection(mConnectionsString)
+            ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
+                dbconn = New MySqlConnection(mConnectionsString)
+            Else
+                Return False
+            End If
+            Using dbconn
+                dbconn.Open()
+                Using dbcmd = dbconn.CreateCommand
+                    dbcmd.CommandText = s
+                    For Each p In {New KeyValuePair(Of String, Object)("@ID", If(PathData.ID, "")), New KeyValuePair(Of String, Object)("@Path", If(PathData.Path, "")), New KeyValuePair(Of String, Object)("@PathType", PathData.PathType), New KeyValuePair(Of String, Object)("@Description", If(PathData.Description, ""))}
+                        Dim prm = dbcmd.CreateParameter
+                        prm.ParameterName = p.Key
+                        prm.Value = p.Value
+                        dbcmd.Parameters.Add(prm)
+                    Next
+                    Return dbcmd.ExecuteNonQuery() > 0
+                End Using
+            End Using
+        Catch ex As Exception
+            RaiseEvent LogDBError("UpdateUpdatePath : Writing data failed ", ex.Message)
+            Return False
+        End Try
+    End Function
+
     Public Function DeleteUpdatePath(UpdatePathID As String) As Boolean
         Dim SQLDeleteString As String
         Try
