@@ -49,6 +49,22 @@ namespace NSSnmpInfo
             return SNMPGetLong("getSNMPCiscoMemFree", IPAddress, readcommunity, 1, "1.3.6.1.4.1.9.9.48.1.1.1.6.1");
         }
 
+        /// <summary>
+        /// CPU busy percentage over five minutes of the old Cisco MIB (avgBusy5).
+        /// </summary>
+        public long getSNMPCiscoOldCPU5Min(string IPAddress, string readcommunity, string writecommunity, string OID)
+        {
+            return SNMPGetLong("getSNMPCiscoOldCPU5Min", IPAddress, readcommunity, 1, "1.3.6.1.4.1.9.2.1.58.0");
+        }
+
+        /// <summary>
+        /// Total memory in bytes of the old Cisco MIB; the free figure is getSNMPCiscoOldMemFree.
+        /// </summary>
+        public long getSNMPCiscoOldMemTotal(string IPAddress, string readcommunity, string writecommunity, string OID)
+        {
+            return SNMPGetLong("getSNMPCiscoOldMemTotal", IPAddress, readcommunity, 1, "1.3.6.1.4.1.9.3.6.6.0");
+        }
+
         public long getSNMPCiscoWLC_CPU(string IPAddress, string readcommunity, int version)
         {
             return SNMPGetLong("getSNMPCiscoWLC_CPU", IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.1.0");
@@ -387,6 +403,105 @@ namespace NSSnmpInfo
             return Monitors;
         }
 
+        /// <summary>
+        /// One storage monitor per row of a table column: the row index (what follows the column
+        /// OID) is the monitor's OID and the column's value its description.
+        /// </summary>
+        private ArrayList DiscoverStorageColumn(string IPAddress, string readcommunity, int version, string ColumnOID, int Timeout, ArrayList Monitors)
+        {
+            foreach (SNMP_Walk_Data Row in WalkSubTree2(IPAddress, readcommunity, version, ColumnOID, Timeout, 161))
+            {
+                Monitors.Add(new SNMPMonitorConfiguration
+                {
+                    MonAgentType = MonitorAgentType.SNMP,
+                    MonType = MonitorType.HWStorage,
+                    OID = Row.OID.TrimStart('.').Substring(ColumnOID.Length + 1),
+                    Description = Conversions.ToString(Row.Value),
+                    Active = true
+                });
+            }
+            return Monitors;
+        }
+
+        /// <summary>
+        /// One CPU monitor per processor (hrProcessorLoad, "CPU 0", "CPU 1" in walk order) and one
+        /// storage monitor per hrStorageTable row; null when the device can not be read.
+        /// </summary>
+        public ArrayList DiscoverHostResouces(string IPAddress, string readcommunity, int version)
+        {
+            try
+            {
+                ArrayList Monitors = new ArrayList();
+                int CPU_Index = 0;
+                foreach (SNMP_Walk_Data CPU in getHostRessources_CPU_OIDS(IPAddress, readcommunity, version))
+                {
+                    Monitors.Add(new SNMPMonitorConfiguration
+                    {
+                        MonAgentType = MonitorAgentType.SNMP,
+                        MonType = MonitorType.CPU,
+                        OID = CPU.OID,
+                        Description = "CPU " + CPU_Index.ToString(),
+                        Active = true
+                    });
+                    CPU_Index++;
+                }
+                return DiscoverStorageColumn(IPAddress, readcommunity, version, "1.3.6.1.2.1.25.2.3.1.3", 3000, Monitors);
+            }
+            catch (Exception ex)
+            {
+                ReturnErrorEvent?.Invoke("DiscoverHostResouces " + IPAddress, ex.Message);
+                return null;
+            }
+        }
+
+        /// <summary>
+        /// One storage monitor per UCD dskTable row (dskPath); null when the device can not be read.
+        /// </summary>
+        public ArrayList DiscoverHostResoucesUbuntuDisk(string IPAddress, string readcommunity, int version)
+        {
+            try
+            {
+                return DiscoverStorageColumn(IPAddress, readcommunity, version, "1.3.6.1.4.1.2021.9.1.2", 5000, new ArrayList());
+            }
+            catch (Exception ex)
+            {
+                ReturnErrorEvent?.Invoke("DiscoverHostResoucesUbuntuDisk " + IPAddress, ex.Message);
+                return null;
+            }
+        }
+
+        /// <summary>
+        /// One storage monitor per NetApp dfTable row (dfFileSys); null when the device can not be read.
+        /// </summary>
+        public ArrayList DiscoverHostResoucesNetApp(string IPAddress, string readcommunity, int version)
+        {
+            try
+            {
+                return DiscoverStorageColumn(IPAddress, readcommunity, version, "1.3.6.1.4.1.789.1.5.4.1.2", 10000, new ArrayList());
+            }
+            catch (Exception ex)
+            {
+                ReturnErrorEvent?.Invoke("DiscoverHostResoucesNetApp " + IPAddress, ex.Message);
+                return null;
+            }
+        }
+
+        /// <summary>
+        /// One storage monitor per QNAP volume (its name); null when the device can not be read.
+        /// </summary>
+        public ArrayList DiscoverHostResoucesQNAP(string IPAddress, string readcommunity, int version)
+        {
+            try
+            {
+                return DiscoverStorageColumn(IPAddress, readcommunity, version, "1.3.6.1.4.1.24681.1.2.17.1.2", 10000, new ArrayList());
+            }
+            catch (Exception ex)
+            {
+                ReturnErrorEvent?.Invoke("DiscoverHostResoucesQNAP " + IPAddress, ex.Message);
+                return null;
+            }
+        }
+
         #endregion
 
         #region LLDP
@@ -450,17 +565,20 @@ namespace NSSnmpInfo
                 List<SNMP_lldpRemManAddr> Addresses = new List<SNMP_lldpRemManAddr>();
                 foreach (SNMP_Walk_Data WD in WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.0.8802.1.1.2.1.4.2.1", Timeout, Cred.Port))
                 {
-                    // index: timeMark.localPortNum.remIndex.addrSubtype.addrLength.address...
+                    // column, then the index: timeMark.localPortNum.remIndex.addrSubtype.addrLength.address...
                     string[] Index = Strings.Split(WD.OID.Substring("1.0.8802.1.1.2.1.4.2.1.".Length), ".");
                     if (Index.Length < 7)
                         continue;
                     string Address = string.Join(".", Index, 6, Index.Length - 6);
-                    SNMP_lldpRemManAddr Entry = Addresses.Find(a => a.lldpRemManAddr == Address);
+                    int PortNum = Conversions.ToInteger(Index[2]);
+                    int RemIndex = Conversions.ToInteger(Index[3]);
+                    SNMP_lldpRemManAddr Entry = Addresses.Find(a => a.lldpRemManAddr == Address && a.lldpRemLocalPortNum == PortNum && a.lldpRemIndex == RemIndex);
                     if (Entry == null)
                     {
                         Entry = new SNMP_lldpRemManAddr
                         {
-                            lldpRemLocalPortNum = Conversions.ToInteger(Index[2]),
+                            lldpRemLocalPortNum = PortNum,
+                            lldpRemIndex = RemIndex,
                             lldpRemManAddrSubType = Conversions.ToInteger(Index[4]),
                             lldpRemManAddr = Address,
                             IpVersion = Index[5] == "16" ? 6 : 4

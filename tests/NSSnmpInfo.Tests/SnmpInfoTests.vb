@@ -75,6 +75,24 @@ Public Class SnmpInfoTests
     End Sub
 
     <Fact>
+    Public Sub DiscoversHostResourcesAsMonitorsTheStorageMonitorReads()
+        Dim snmp As New SNMP_Info
+        Dim monitors As ArrayList = snmp.DiscoverHostResouces(Agent, ReadCommunity, 2)
+        Assert.NotNull(monitors)
+        Dim list As List(Of SNMPMonitorConfiguration) = monitors.Cast(Of SNMPMonitorConfiguration).ToList
+        Dim cpu As SNMPMonitorConfiguration = list.Find(Function(m) m.Description = "CPU 0")
+        Assert.NotNull(cpu)
+        Assert.StartsWith("1.3.6.1.2.1.25.3.3.1.2.", cpu.OID)
+
+        ' the root file system's monitor holds its hrStorageTable row, which the storage monitor reads
+        Dim root As SNMPMonitorConfiguration = list.Find(Function(m) m.Description = "/")
+        Assert.NotNull(root)
+        Assert.Equal(MonitorType.Storage, root.MonType)
+        Dim used As SNMP_Data = snmp.getHostRessourcesStorageUsed(Agent, ReadCommunity, 2, root.OID)
+        Assert.True(used.Status, used.StatusText)
+    End Sub
+
+    <Fact>
     Public Sub TimeoutOnClosedPortRaisesReturnError()
         Dim snmp As New SNMP_Info
         Dim errors As New List(Of String)
