@@ -25,6 +25,7 @@ Public Class ServerBase
     Public Sub StartServer()
         Try
             ServerStartTime = Now
+            InitPerformanceCounters()
             dbFilelog = New logging.LogFile(PelbeVel.LogFileType.TextFile, "DebugLog", 5000)
             ' The handlers are attached right after the log object is created, so events it raises
             ' later reach the database handlers.
@@ -41,7 +42,6 @@ Public Class ServerBase
             DebugEventlog.WriteEntry("Debug EventLog Startet", EventLogEntryType.Information)
             AddHandler MailAlerter.SMTPError, AddressOf SMTPError
             AddHandler MailAlerter.SMTPDebug, AddressOf SMTPDebug
-            InitPerformanceCounters()
             LoadServerConfiguration()
             DebugEventlog.WriteEntry("Loading Server Configuration", EventLogEntryType.Information)
             InitServerDB()

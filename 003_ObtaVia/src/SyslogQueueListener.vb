@@ -160,7 +160,7 @@ Public Module SyslogQueueListener
         Catch ex As Exception
             ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("newSyslogQueueThread", "Error in newSyslogQueueThread - End " & ex.Message)
         Finally
-            Monitor.Exit(syslogFileThreadStart)
+            If Monitor.IsEntered(syslogFileThreadStart) Then Monitor.Exit(syslogFileThreadStart)
         End Try
     End Sub
 

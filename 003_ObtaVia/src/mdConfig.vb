@@ -23,10 +23,8 @@ Module mdConfig
             AddHandler ServerError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
             AppPath = mPath.Location
             AppPath = System.IO.Path.GetDirectoryName(AppPath)
-            ' Windows file names are case-insensitive, so both spellings of this name refer to the
-            ' same file.
-            If CheckFileExist(AppPath & "\ServerConfiguration.cfg") Then
-                Call GlobalServerConfiguration.LoadServerConfigurationFromDisk(AppPath & "\Serverconfiguration.cfg")
+            If CheckFileExist(AppPath & "\serverconfiguration.cfg") Then
+                Call GlobalServerConfiguration.LoadServerConfigurationFromDisk(AppPath & "\serverconfiguration.cfg")
             End If
             ' The ServerID is generated once and written by the final save, so later starts reuse
             ' it.

@@ -215,6 +215,7 @@ Public Class TCPSyslog
     Public Sub initRemote(ByVal port As Integer)
         mPort = port
         tRemote = New Thread(AddressOf StartRemote)
+        tRemote.IsBackground = True
         tRemote.Start()
     End Sub
     Public ReadOnly Property getRemoteClientCount() As Integer

@@ -448,7 +448,7 @@ Public Class LogFile
             If Not IsNothing(Me.FileTimer) Then
                 Me.FileTimer.Change(5000, 5000)
             End If
-            System.Threading.Monitor.Exit(Me.logFileThreadStart) '<== ALways release the lock no matter what
+            If System.Threading.Monitor.IsEntered(Me.logFileThreadStart) Then System.Threading.Monitor.Exit(Me.logFileThreadStart) '<== ALways release the lock no matter what
         End Try
 
     End Sub
@@ -560,7 +560,7 @@ Public Class LogFile
             If Not IsNothing(Me.ArchiveTimer) Then
                 Me.ArchiveTimer.Change(5000, 5000)
             End If
-            System.Threading.Monitor.Exit(Me.ArchiveThreadStart)
+            If System.Threading.Monitor.IsEntered(Me.ArchiveThreadStart) Then System.Threading.Monitor.Exit(Me.ArchiveThreadStart)
             LogData = Nothing
             Propdata = Nothing
         End Try
