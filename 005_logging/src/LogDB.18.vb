@@ -19,8 +19,8 @@ Partial Public Class LogDB
 #Region "Devices CRUD"
     ''' <summary>
     ''' On SQL Server the row is found by its numeric address, and deviceid is overwritten with the
-    ''' supplied value. On MySQL the row is found by deviceid, and ipaddress is written as the text
-    ''' given. Returns False without writing when IPAddress is empty.
+    ''' supplied value. On MySQL the row is found by deviceid, and ipaddress is written in the same numeric
+    ''' form. Returns False without writing when IPAddress is empty.
     ''' </summary>
     Public Function UpdateDeviceSettings(ByVal IPAddress As String, devicesettings As DeviceSettings) As Boolean Implements mdInterface.LogDbClass.UpdateDeviceSettings
         Try
@@ -114,7 +114,7 @@ Partial Public Class LogDB
                     Return False
                 End Try
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
-                Dim SQLString As String = "update devices set hostname = @hostname, ipaddress = @ipaddress , devicetype = " & intDeviceType & " ,active = " & devicesettings.Active & ", devicegroup = " & devicesettings.DeviceGroup & ", status = " & devicesettings.Status & " where deviceid = @deviceid"
+                Dim SQLString As String = "update devices set hostname = @hostname, ipaddress = inet_aton(@ipaddress) , devicetype = " & intDeviceType & " ,active = " & devicesettings.Active & ", devicegroup = " & devicesettings.DeviceGroup & ", status = " & devicesettings.Status & " where deviceid = @deviceid"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
                         connection.Open()

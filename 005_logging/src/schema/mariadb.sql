@@ -503,8 +503,8 @@ CREATE TABLE IF NOT EXISTS `srcdstforensics` (
   `srcport` BIGINT NULL DEFAULT 0,
   `dstip` BIGINT NULL DEFAULT 0,
   `dstport` BIGINT NULL DEFAULT 0,
-  `protocol` BIGINT NULL DEFAULT 0,
-  `ack` BIGINT NULL DEFAULT 0
+  `protocol` VARCHAR(255) NULL DEFAULT '',
+  `ack` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `srcdststats` (
@@ -522,7 +522,7 @@ CREATE TABLE IF NOT EXISTS `srcdststats` (
   `totalbytes` BIGINT NULL DEFAULT 0,
   `totaltime` BIGINT NULL DEFAULT 0,
   `reason` TEXT NULL DEFAULT '',
-  `protocol` BIGINT NULL DEFAULT 0,
+  `protocol` VARCHAR(255) NULL DEFAULT '',
   `user` VARCHAR(255) NULL DEFAULT ''
 );
 

@@ -1,0 +1,96 @@
+Imports System.Globalization
+
+''' <summary>
+''' One test a job, through the running server: syslog datagrams to UDP 514 and calls on the
+''' Remoting API as the admin console makes them.
+''' </summary>
+<Collection("Server")>
+Public Class ServerTests
+    Private ReadOnly Server As ServerFixture
+
+    Public Sub New(Fixture As ServerFixture)
+        Server = Fixture
+    End Sub
+
+    <Fact>
+    Public Sub Syslog_FromGrantedDevice_ReachesItsLogFile_AndMatchingRuleRaisesAlert()
+        Dim Marker As String = "obtatests-" & Guid.NewGuid.ToString("N")
+        ' A STDSYSLOG device keys its event rules on the severity; user.notice (PRI 13) is 5.
+        Server.Manager.RemoveEventAction("127.0.0.1", "5")
+        Server.Manager.AddEventAction("127.0.0.1", New mLogMessageEventAction With {
+            .LogMessageName = "5", .EventDescription = Marker, .EventEnabled = True, .AlertEnabled = True})
+
+        Server.SendSyslog("127.0.0.1", "<13>" & Date.Now.ToString("MMM dd HH:mm:ss", CultureInfo.InvariantCulture) & " obtatests: " & Marker)
+
+        Dim LogFolder As String = Path.Combine(Server.Folder, "logfiles", "127.0.0.1")
+        Assert.True(ServerFixture.WaitFor(Function() Directory.Exists(LogFolder) AndAlso
+            Directory.GetFiles(LogFolder, "*.log").Any(Function(f) ReadShared(f).Contains(Marker)), 30), "line in " & LogFolder)
+        Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM alerts WHERE alertsource = INET_ATON('127.0.0.1') AND description = @p", Marker) = 1, 30), "alert row")
+    End Sub
+
+    <Fact>
+    Public Sub Syslog_FromAddressNotGranted_IsCountedInNotGrantedList()
+        Server.SendSyslog("127.0.0.2", "<13>obtatests: not granted")
+
+        Assert.True(ServerFixture.WaitFor(Function() NotGrantedHosts().Contains("127.0.0.2"), 30))
+    End Sub
+
+    <Fact>
+    Public Sub AsaDeny_FromPixDevice_GivesDenyRow()
+        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings("127.0.0.1")
+        Dim OldType As String = Settings.DeviceType
+        Settings.DeviceType = "PIX"
+        Server.Manager.SaveDeviceSettings("127.0.0.1", Settings)
+        Try
+            Server.SendSyslog("127.0.0.1", "<164>%ASA-4-106023: Deny tcp src outside:10.9.8.7/4444 dst inside:192.168.5.6/22 by access-group ""outside_in"" [0x0, 0x0]")
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM srcdstforensics WHERE device = INET_ATON('127.0.0.1') AND eventtag = '106023' " &
+                "AND srcip = INET_ATON('10.9.8.7') AND srcport = 4444 AND dstip = INET_ATON('192.168.5.6') AND dstport = 22") = 1, 30))
+        Finally
+            Settings.DeviceType = OldType
+            Server.Manager.SaveDeviceSettings("127.0.0.1", Settings)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddedUser_LogsIn_WrongPasswordIsRefused()
+        Assert.True(Server.Manager.UsrMgmtAddUser(ServerFixture.TestUser, "s3cret", "Obta", "Tests", "obtatests@example.com", "", 1, False))
+
+        Assert.Equal(UserCredentialsStatus.LoggedIn, Server.Manager.ServerLogin(ServerFixture.TestUser, "s3cret").Status)
+        Assert.NotEqual(UserCredentialsStatus.LoggedIn, Server.Manager.ServerLogin(ServerFixture.TestUser, "wrong").Status)
+    End Sub
+
+    <Fact>
+    Public Sub AddedDevice_IsGrantedAndInDatabase_UntilDeleted()
+        Dim GrantedFile As String = Path.Combine(Server.Folder, "grantedhosts.xml")
+        Dim Result = Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = ServerFixture.TestDevice, .HostName = "obtatests-device", .DeviceType = "STDSYSLOG"})
+        Assert.True(Result.State, Result.ErrorString)
+        Assert.Contains(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
+        Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
+
+        Assert.True(Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID, ServerFixture.TestDevice))
+        Assert.DoesNotContain(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
+        Assert.Equal(0L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
+    End Sub
+
+    Private Function NotGrantedHosts() As List(Of String)
+        Dim List As Array = Server.Manager.getNotGrantedDevicesList()
+        Dim Hosts As New List(Of String)
+        If List IsNot Nothing AndAlso List.Rank = 2 Then
+            For i As Integer = 0 To List.GetUpperBound(1)
+                Hosts.Add(CStr(List.GetValue(0, i)))
+            Next
+        End If
+        Return Hosts
+    End Function
+
+    Private Shared Function ReadShared(FileName As String) As String
+        Try
+            Using Reader As New StreamReader(New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite Or FileShare.Delete))
+                Return Reader.ReadToEnd()
+            End Using
+        Catch ex As IOException
+            Return ""
+        End Try
+    End Function
+End Class
