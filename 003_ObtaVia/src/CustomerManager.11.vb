@@ -263,7 +263,7 @@ Partial Friend Class CustomerManager
         Try
             ServerDBlog.SendErrorMessage("SNMPReDiscoveryAllInterfaces", "Device = " & Device)
             Dim InterfaceList As New ArrayList
-            InterfaceList = CType(mHostObject.Item(Device).getSNMPAllinterfaces, ArrayList)
+            InterfaceList.AddRange(mHostObject.Item(Device).getSNMPAllinterfaces)
             If Not IsNothing(InterfaceList) Then
                 ServerDBlog.SendErrorMessage("SNMPReDiscoveryAllInterfaces", "Device = " & Device & " - found " & InterfaceList.Count & " Interfaces ")
             Else

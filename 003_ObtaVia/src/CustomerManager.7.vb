@@ -547,6 +547,7 @@ Partial Friend Class CustomerManager
     Public Function SNMPDiscovery(ByVal Device As String) As Boolean Implements ISyslogServerManager.SNMPDiscovery
         Try
             mHostObject.Item(Device).snmpdiscovery(Nothing)
+            Return True
         Catch ex As Exception
 
         End Try

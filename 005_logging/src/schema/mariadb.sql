@@ -201,7 +201,7 @@ CREATE TABLE IF NOT EXISTS `credentials` (
   `credentialtype` BIGINT NULL DEFAULT 0,
   `username` VARCHAR(255) NULL DEFAULT '',
   `password` VARCHAR(255) NULL DEFAULT '',
-  `enablepassword` BIGINT NULL DEFAULT 0,
+  `enablepassword` VARCHAR(255) NULL DEFAULT '',
   `readcommunity` VARCHAR(255) NULL DEFAULT '',
   `writecommunity` VARCHAR(255) NULL DEFAULT '',
   `protocolversion` BIGINT NULL DEFAULT 0,

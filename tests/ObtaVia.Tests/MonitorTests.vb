@@ -1,0 +1,239 @@
+Imports System.Net
+
+''' <summary>
+''' The monitor jobs on the granted device 127.0.0.1, whose snmpd answers to the community
+''' testread: the console gives the device an SNMP credential and saves its settings, which starts
+''' the device's timers (availability, statistics; first run 10 s after the start). Each test puts
+''' the device's settings back, which stops the timers again.
+''' </summary>
+<Collection("Server")>
+Public Class MonitorTests
+    Private Const Device As String = "127.0.0.1"
+    ''' <summary>No snmpd listens on this address, so the code's SNMP check sees it as down.</summary>
+    Private Const SilentDevice As String = "127.0.0.6"
+    Private Const CredentialID As String = "jmon-snmpd-testread"
+    Private Const SysUpTime As String = "1.3.6.1.2.1.1.3.0"
+    Private ReadOnly Server As ServerFixture
+    Private ReadOnly DeviceNumber As Long = INET_ATON(Device)
+
+    Public Sub New(Fixture As ServerFixture)
+        Server = Fixture
+        Server.Manager.DeleteDeviceCredential(CredentialID)
+        Assert.True(Server.Manager.CreateDeviceCredential(New DeviceCredential With {.ID = CredentialID, .Name = "snmpd on 127.0.0.1",
+            .CredentialType = DeviceCredentialType.SNMP, .CommunityRead = "testread", .CommunityWrite = "testwrite", .ProtocolVersion = 2}))
+    End Sub
+
+    <Fact>
+    Public Sub OidMonitor_AddedToDatabaseAndDevice_DuplicateRefused_DeleteRemovesBoth()
+        Dim Marker As String = "jmon-oid-" & Guid.NewGuid.ToString("N")
+        Dim Added As SNMP_Data = Server.Manager.SNMPAddMonitor(UptimeMonitor(Marker))
+        Assert.True(Added.Status, Added.StatusText)
+        Dim ID As Long = CType(Added.Value, SNMPMonitorConfiguration).MonitorID
+        Try
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND device = INET_ATON('127.0.0.1') AND oid = '" & SysUpTime & "' AND description = @p", Marker))
+            Assert.Contains(Server.Manager.getAllLoadedMonitors(Device).Cast(Of SNMPMonitorConfiguration), Function(m) m.MonitorID = ID)
+            Assert.Equal(Marker, Server.Manager.SNMPgetMonitor(Device, CInt(ID)).Description)
+            Assert.False(Server.Manager.SNMPAddMonitor(UptimeMonitor(Marker)).Status, "same monitor twice")
+        Finally
+            Assert.True(Server.Manager.SNMPDeleteMonitor(DeviceNumber, ID))
+        End Try
+        Assert.Equal(0L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE description = @p", Marker))
+        Assert.False(Server.Manager.getMonitorLoadedExist(Device, CInt(ID)))
+    End Sub
+
+    <Fact>
+    Public Sub Availability_SnmpDeviceUp_SilentDeviceDownThenUpByPing()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim Silent As Long = INET_ATON(SilentDevice)
+        Dim Existing As DeviceSettings = Server.Manager.getDeviceSettings(SilentDevice)
+        If Existing IsNot Nothing Then Server.Manager.DeleteDevice(Existing.DeviceID, SilentDevice)
+        Server.Sql("DELETE FROM events WHERE device = " & Silent)
+        Server.Sql("DELETE FROM alerts WHERE alertsource = " & Silent)
+        Try
+            Dim Settings As New DeviceSettings With {.IPAddress = SilentDevice, .HostName = "jmon-silent", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled,
+                .CredentialSNMP_ID = CredentialID, .AvailabilityMonitorEnable = True, .AvailabilityType = AvailabilityMonitor.SNMP, .AvailabilityMonitorInterval = 1}
+            Assert.True(Server.Manager.AddNewDevice(Settings).State)
+            For Each Tag As String In {"TIMEOUT_DOWN", "TIMEOUT_UP"}
+                Server.Manager.AddEventAction(SilentDevice, New mLogMessageEventAction With {.LogMessageName = Tag, .EventEnabled = True, .AlertEnabled = True})
+            Next
+            DeviceUp(Original)
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM alerts WHERE alertsource = " & Silent & " AND alertname = 'TIMEOUT_DOWN'") = 1, 45), "TIMEOUT_DOWN alert")
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & Silent & " AND logmessage = 'TIMEOUT_DOWN'"))
+            Assert.Equal(DeviceStatus.Down, Server.Manager.getDeviceSettings(SilentDevice).Status)
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = " & Silent & " AND status = 0"))
+
+            ' Checked by ping instead: 127.x answers ICMP. The timer is restarted by switching it off and on.
+            Settings = Server.Manager.getDeviceSettings(SilentDevice)
+            Settings.AvailabilityMonitorEnable = False
+            Server.Manager.SaveDeviceSettings(SilentDevice, Settings)
+            Settings.AvailabilityMonitorEnable = True
+            Settings.AvailabilityType = AvailabilityMonitor.PING
+            Server.Manager.SaveDeviceSettings(SilentDevice, Settings)
+            Assert.True(ServerFixture.WaitFor(Function() Server.Manager.getDeviceSettings(SilentDevice).Status = DeviceStatus.Up, 30), "up by ping")
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & Silent & " AND logmessage = 'TIMEOUT_UP'") = 1, 15), "TIMEOUT_UP event")
+        Finally
+            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(SilentDevice)
+            If Settings IsNot Nothing Then
+                Settings.AvailabilityMonitorEnable = False
+                Server.Manager.SaveDeviceSettings(SilentDevice, Settings)
+                Server.Manager.DeleteDevice(Settings.DeviceID, SilentDevice)
+            End If
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SnmpStatistics_WriteInterfaceAndMonitorRows_ReadBackThroughApi()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim Marker As String = "jmon-stats-" & Guid.NewGuid.ToString("N")
+        Dim ID As Long
+        Try
+            DeviceUp(Original)
+            Assert.NotNull(Server.Manager.SNMPReDiscoverAllInterfaces(Device))
+            Dim Loopback As SNMP_Interface = Server.Manager.SNMPGetAllInterfacesByDeviceAsList(Device).First(Function(i) i.IfDescr = "lo")
+            Assert.True(Server.Manager.SNMPAddStatisticsInterfaces(Device, New ArrayList From {
+                New SNMP_InterfaceTraffic With {.InterfaceID = Loopback.IfIndex, .InterfaceName = "lo", .InterfaceType = SNMP_InterfaceType.Network, .CollectStats = True}}))
+            ID = AddMonitorWithEventAction(UptimeMonitor(Marker))
+            Dim Since As Long = Server.Sql("SELECT COALESCE(MAX(timecollected), 0) FROM snmpinterfacetraffic WHERE device = " & DeviceNumber & " AND interfaceid = " & Loopback.IfIndex)
+
+            StartStatistics()
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM snmpinterfacetraffic WHERE device = " & DeviceNumber &
+                " AND interfaceid = " & Loopback.IfIndex & " AND timecollected > " & Since) > 0, 40), "interface statistics row")
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM snmpdata WHERE id = " & ID & " AND avgval > 0") > 0, 20), "monitor data row")
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND statusseverity = 1 AND lastvalue > 0"))
+            Assert.True(Server.Manager.getLatestMonitorData(CInt(ID)).avgval > 0)
+            Assert.NotNull(Server.Manager.getLatestNetworkInterfaceTrafficData(Device, Loopback.IfIndex))
+        Finally
+            RemoveMonitor(ID)
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MonitorOverThreshold_RaisesAlert()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim Marker As String = "jmon-threshold-" & Guid.NewGuid.ToString("N")
+        Dim ID As Long
+        Try
+            DeviceUp(Original)
+            Dim Monitor As SNMPMonitorConfiguration = UptimeMonitor(Marker)
+            Monitor.EnableThreshold = True
+            Monitor.ThresholdCheckType = ThresholdCheckType.Greater_Than
+            Monitor.ThresholdValue = 0
+            ID = AddMonitorWithEventAction(Monitor, AlertEnabled:=True)
+
+            StartStatistics()
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM alerts WHERE alertsource = " & DeviceNumber & " AND description = @p", Marker) = 1, 40), "threshold alert")
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND statusseverity = 2") = 1, 10), "monitor status Threshold Reached")
+        Finally
+            RemoveMonitor(ID)
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SnmpDiscovery_FillsSystemGroup_ChangedNameRaisesDiscChanged()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim OldName As String = "jmon-old-" & Guid.NewGuid.ToString("N")
+        Try
+            Dim Settings As DeviceSettings = DeviceUp(Original)
+            Settings.SNMPDiscoveryEnable = True
+            Settings.SNMP_SysObjectID = ""
+            Settings.SNMP_SysDescr = ""
+            Settings.SNMP_SysName = OldName
+            Server.Manager.SaveDeviceSettings(Device, Settings)
+            Server.Manager.RemoveEventAction(Device, "DISC_CHANGED")
+            Server.Manager.AddEventAction(Device, New mLogMessageEventAction With {.LogMessageName = "DISC_CHANGED", .EventEnabled = True, .AlertEnabled = True})
+
+            Assert.True(Server.Manager.SNMPDiscovery(Device))
+
+            Dim Found As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+            Assert.Equal("NSSnmpInfo test agent", Found.SNMP_SysDescr)
+            Assert.StartsWith("1.3.6.1.4.1.8072.", Found.SNMP_SysObjectID)
+            Assert.Equal(Environment.MachineName, Found.SNMP_SysName, ignoreCase:=True)
+            Assert.Contains("NSSnmpInfo test agent", File.ReadAllText(Path.Combine(Server.Folder, "profiles", Device & "_devconf.xml")))
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & DeviceNumber &
+                " AND logmessage = 'DISC_CHANGED' AND event LIKE @p", "%" & OldName & "%") = 1, 15), "DISC_CHANGED event")
+        Finally
+            Server.Manager.RemoveEventAction(Device, "DISC_CHANGED")
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DiscoverHostResources_CreatesMonitorsForDevice()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim Before As Long = Server.Sql("SELECT COALESCE(MAX(id), 0) FROM snmpmonitors")
+        Try
+            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+            Settings.CredentialSNMP_ID = CredentialID
+            Settings.StatisticsEnableSNMP = False
+            Server.Manager.SaveDeviceSettings(Device, Settings)
+
+            Assert.True(Server.Manager.DiscoverHostResources(Device))
+
+            Assert.True(Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE device = " & DeviceNumber & " AND id > " & Before) > 0)
+            Assert.Contains(Server.Manager.getAllLoadedMonitors(Device).Cast(Of SNMPMonitorConfiguration), Function(m) m.MonitorID > Before)
+        Finally
+            For Each Monitor As SNMPMonitorConfiguration In Server.Manager.getAllLoadedMonitors(Device).Cast(Of SNMPMonitorConfiguration).Where(Function(m) m.MonitorID > Before).ToList
+                Server.Manager.SNMPDeleteMonitor(DeviceNumber, Monitor.MonitorID)
+            Next
+            Server.Sql("DELETE FROM snmpmonitors WHERE device = " & DeviceNumber & " AND id > " & Before)
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Gives the device the SNMP credential and an SNMP availability check each minute, as the
+    ''' console saves them; the first check (10 s after the timer starts) marks it up.
+    ''' </summary>
+    Private Function DeviceUp(Original As DeviceSettings) As DeviceSettings
+        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Settings.CredentialSNMP_ID = CredentialID
+        Settings.Status = DeviceStatus.Down
+        Settings.AvailabilityMonitorEnable = True
+        Settings.AvailabilityType = AvailabilityMonitor.SNMP
+        Settings.AvailabilityMonitorInterval = 1
+        Settings.StatisticsEnableSNMP = False
+        Server.Manager.SaveDeviceSettings(Device, Settings)
+        Assert.True(ServerFixture.WaitFor(Function() Server.Manager.getDeviceSettings(Device).Status = DeviceStatus.Up, 30), "device up by SNMP")
+        Assert.True(Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = " & DeviceNumber & " AND status = 1") > 0)
+        Return Server.Manager.getDeviceSettings(Device)
+    End Function
+
+    ''' <summary>Starts the statistics timer with a one-minute period; its first run comes after 10 s.</summary>
+    Private Sub StartStatistics()
+        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Settings.StatisticsEnableSNMP = True
+        Settings.SNMPStatisticsInterval = 1
+        Server.Manager.SaveDeviceSettings(Device, Settings)
+    End Sub
+
+    Private Function UptimeMonitor(Description As String) As SNMPMonitorConfiguration
+        Return New SNMPMonitorConfiguration With {.Device = DeviceNumber, .OID = SysUpTime, .Description = Description, .Active = True,
+            .MonType = MonitorType.SNMP_Custom, .MonAgentType = MonitorAgentType.SNMP, .Interval = 1}
+    End Function
+
+    ''' <summary>A monitor's values are stored, and its threshold checked, through its event action SNMPMONITOR_id.</summary>
+    Private Function AddMonitorWithEventAction(Monitor As SNMPMonitorConfiguration, Optional AlertEnabled As Boolean = False) As Long
+        Dim Added As SNMP_Data = Server.Manager.SNMPAddMonitor(Monitor)
+        Assert.True(Added.Status, Added.StatusText)
+        Dim ID As Long = CType(Added.Value, SNMPMonitorConfiguration).MonitorID
+        Server.Manager.AddEventAction(Device, New mLogMessageEventAction With {.LogMessageName = "SNMPMONITOR_" & ID, .EventEnabled = True, .AlertEnabled = AlertEnabled})
+        Return ID
+    End Function
+
+    Private Sub RemoveMonitor(ID As Long)
+        If ID = 0 Then Return
+        Server.Manager.RemoveEventAction(Device, "SNMPMONITOR_" & ID)
+        Server.Manager.SNMPDeleteMonitor(DeviceNumber, ID)
+    End Sub
+
+    Private Shared Function INET_ATON(Address As String) As Long
+        Dim Bytes As Byte() = IPAddress.Parse(Address).GetAddressBytes()
+        Return (CLng(Bytes(0)) << 24) Or (CLng(Bytes(1)) << 16) Or (CLng(Bytes(2)) << 8) Or Bytes(3)
+    End Function
+End Class
