@@ -498,8 +498,8 @@ Partial Friend Class CustomerManager
             ' Server-wide counters are cleared before the per-host statistics.
             mStatistics.ClearAllStatistics()
 
-            StartProg.TotalSyslogCounts = 0
-            StartProg.TotalByteCounts = 0
+            AsyncSyslogServer.TotalSyslogCounts = 0
+            AsyncSyslogServer.TotalByteCounts = 0
 
             Dim test2 As IDictionaryEnumerator = mHostObject.GetEnumerator
             While test2.MoveNext

@@ -123,8 +123,8 @@ Partial Friend Class CustomerManager
     Public Function getServerStats() As PelbeVel.ServerStatsData Implements PelbeVel.ISyslogServerManager.getServerStats
         Try
             Dim tmpServerInfo As New PelbeVel.ServerStatsData
-            tmpServerInfo.TotalBytesToday = StartProg.TotalByteCounts
-            tmpServerInfo.TotalEventsToday = StartProg.TotalSyslogCounts
+            tmpServerInfo.TotalBytesToday = AsyncSyslogServer.TotalByteCounts
+            tmpServerInfo.TotalEventsToday = AsyncSyslogServer.TotalSyslogCounts
             tmpServerInfo.ServerName = UCase(LocalServername)
             Return tmpServerInfo
         Catch ex As Exception

@@ -48,6 +48,7 @@ Public Class getDataSQLModule
     ''' </summary>
     Public Function DBConnect(Username As String, Password As String, Hostname As String, DSNName As String) As Boolean
         Try
+            If mdConfig.ServerConfiguration.DSN_ConnectionTimeout = Nothing Then mdConfig.ServerConfiguration.DSN_ConnectionTimeout = 300
             If IsNothing(SyslogMySQLConnection) Then
                 Dim connectionString1 As String
                 connectionString1 = "user id=" & Username & ";password=" & Password & ";initial catalog=" & DSNName & ";data source=" & Hostname & ";Connect Timeout=" & mdConfig.ServerConfiguration.DSN_ConnectionTimeout & ";Protocol=tcp;Pooling=true;Max Pool Size=100;Allow Batch=false;"

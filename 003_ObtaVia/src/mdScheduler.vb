@@ -103,6 +103,7 @@ Module mdScheduler
             ' Windows file APIs accept both "/" and "\", so this and the "\schedules.xml" paths
             ' elsewhere name the same file.
             SaveScheduleSettingsToDisk(mdSyslogfilesfolders.AppPath & "/schedules.xml", ScheduleSettingsList)
+            Return True
         Catch ex As Exception
             RaiseEvent DebugError("Scheduler - AddSchedule", ex.Message)
         End Try
@@ -155,8 +156,8 @@ Module mdScheduler
                         mStatistics.ClearAllStatistics()
 
                         'clear all counters for the ncts
-                        StartProg.TotalByteCounts = 0
-                        StartProg.TotalSyslogCounts = 0
+                        AsyncSyslogServer.TotalByteCounts = 0
+                        AsyncSyslogServer.TotalSyslogCounts = 0
                     Catch ex As Exception
                         RaiseEvent DebugError("Scheduler ", "ClearAllStatistics Failed " & ex.Message)
                     End Try

@@ -689,6 +689,15 @@ CREATE TABLE IF NOT EXISTS `vminfrastructuresnapshot` (
 
 CREATE TABLE IF NOT EXISTS `archive_srcdststats` LIKE `srcdststats`;
 
+-- One row of today's counts; UpdateDServerStatistics (scheduled getstatistics) rewrites it.
+CREATE TABLE IF NOT EXISTS `statisticstoday` (
+  `Alertstoday` BIGINT NULL DEFAULT 0,
+  `ClosedAlertsToday` BIGINT NULL DEFAULT 0,
+  `OpenAlerts` BIGINT NULL DEFAULT 0,
+  `StatsToday` BIGINT NULL DEFAULT 0,
+  `ForensicsToday` BIGINT NULL DEFAULT 0
+);
+
 INSERT INTO `severitytypes` (`severity`, `severityname`)
 SELECT * FROM (SELECT 0, 'Emergency' UNION ALL SELECT 1, 'Alert' UNION ALL SELECT 2, 'Critical' UNION ALL SELECT 3, 'Error'
   UNION ALL SELECT 4, 'Warning' UNION ALL SELECT 5, 'Notice' UNION ALL SELECT 6, 'Informational' UNION ALL SELECT 7, 'Debug') AS s
@@ -697,3 +706,6 @@ WHERE NOT EXISTS (SELECT 1 FROM `severitytypes`);
 INSERT INTO `resolutiontypes` (`resolution`, `resolutionname`)
 SELECT * FROM (SELECT 0, 'Open' UNION ALL SELECT 255, 'Resolved') AS r
 WHERE NOT EXISTS (SELECT 1 FROM `resolutiontypes`);
+
+INSERT INTO `statisticstoday` (`Alertstoday`)
+SELECT 0 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM `statisticstoday`);

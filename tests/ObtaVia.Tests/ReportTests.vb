@@ -1,0 +1,178 @@
+Imports System.Diagnostics
+Imports System.Globalization
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>
+''' One test a job for reports, schedules, statistics, the chart cache and the file calls, through
+''' the running server's Remoting API as the admin console calls it.
+''' </summary>
+<Collection("Server")>
+Public Class ReportTests
+    Private Const Marker As String = "obtatests-jrep"
+    Private ReadOnly Server As ServerFixture
+
+    Public Sub New(Fixture As ServerFixture)
+        Server = Fixture
+    End Sub
+
+    <Fact>
+    Public Sub Dataset_ReturnsRows_AndReportIsWrittenToReports()
+        Dim Rows As DataSetData = Server.Manager.GetDataset("SELECT severityname FROM severitytypes WHERE severity = 3")
+        Assert.True(Rows.Status, Rows.StatusText)
+        Assert.Equal(1L, Rows.TotalRecords)
+        Assert.Equal("Error", Rows.Data.Tables(0).Rows(0)("severityname"))
+
+        Dim Report As New ReportData With {.ReportToken = Marker, .ReportGuid = Guid.NewGuid.ToString, .ReportDescription = Marker,
+            .SQLQuery = "SELECT COUNT(*) AS n FROM severitytypes", .SQLCreateQuery = ""}
+        Dim Result As DataSetData = Server.Manager.GetDataSetReport(Report)
+
+        Assert.True(Result.Status, Result.StatusText)
+        Dim ReportFile As String = Path.Combine(Server.Folder, "reports", Report.ReportGuid & ".xml")
+        Assert.True(File.Exists(ReportFile), ReportFile)
+        Assert.Contains(Marker, File.ReadAllText(ReportFile))
+    End Sub
+
+    <Fact>
+    Public Sub Schedule_UpdateServerStatistics_RunNow_CountsTodayIntoStatisticsRow()
+        Server.Sql("UPDATE statisticstoday SET OpenAlerts = -1")
+        Dim Id As String = AddSchedule(ScheduleActions.getstatistics, Nothing)
+        Try
+            Assert.True(Server.Manager.RunnowSchedule(Id))
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM statisticstoday WHERE OpenAlerts = " &
+                "(SELECT COUNT(*) FROM alerts WHERE timecreated >= UNIX_TIMESTAMP(CURDATE()))") = 1, 20))
+        Finally
+            Server.Manager.DeleteSchedule(Id)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReportSchedule_RunNow_MailsReportToUser_AndWritesReportFiles()
+        Dim MailFolder As String = Path.Combine(Path.GetTempPath(), Marker & "-mail-" & Guid.NewGuid.ToString("N"))
+        Dim SmtpPort As Integer = FreePort()
+        Dim Configuration As ServerConfigurationClass = Server.Manager.getServerConfiguration()
+        Dim OldSmtp As String = Configuration.SMTPServer
+        Dim User As String = Marker & "-user"
+        Server.Sql("DELETE FROM users WHERE username = @p", User)
+        Using Smtp As Process = StartStandIn("smtpreceiver/smtpreceiver.py", SmtpPort & " """ & MailFolder & """")
+            Configuration.SMTPServer = "127.0.0.1:" & SmtpPort
+            Server.Manager.SaveServerConfiguration(Configuration)
+            Dim Id As String = Nothing
+            Try
+                Assert.True(Server.Manager.UsrMgmtAddUser(User, "x", "Obta", "Tests", "jrep@example.com", "", 1, False))
+                Dim Report As New ReportData With {.ReportToken = Marker, .ReportGuid = Guid.NewGuid.ToString, .ChartTitle = Marker & " report",
+                    .SQLQuery = "SELECT 'obtatests-row' AS marker, 3 AS n", .SQLCreateQuery = "", .PredefinedTime = PredefinedReportTime.Today,
+                    .EnableTable = True, .EnableMailReport = True, .AttachDataFile = True, .ScheduleReport = True}
+                Report.MailRecepienst.Add(User)
+                Id = AddSchedule(ScheduleActions.InstantReport, Report)
+
+                Assert.True(Server.Manager.RunnowSchedule(Id))
+
+                Assert.True(ServerFixture.WaitFor(Function() Directory.Exists(MailFolder) AndAlso Directory.GetFiles(MailFolder, "*.eml").Length > 0, 30), "mail at the SMTP stand-in")
+                Dim Mail As String = File.ReadAllText(Directory.GetFiles(MailFolder, "*.eml")(0))
+                Assert.Contains("jrep@example.com", Mail)
+                Assert.Contains(Marker & " report", Mail)
+                Dim Written As String() = Directory.GetFiles(Path.Combine(Server.Folder, "reports"), Report.ReportGuid & ".*", SearchOption.AllDirectories)
+                Assert.Contains(Written, Function(f) f.EndsWith(".html"))
+                Assert.Contains(Written, Function(f) f.EndsWith(".csv") AndAlso File.ReadAllText(f).Contains("obtatests-row"))
+            Finally
+                If Id IsNot Nothing Then Server.Manager.DeleteSchedule(Id)
+                Configuration.SMTPServer = OldSmtp
+                Server.Manager.SaveServerConfiguration(Configuration)
+                Server.Sql("DELETE FROM users WHERE username = @p", User)
+                Smtp.Kill()
+                If Directory.Exists(MailFolder) Then Directory.Delete(MailFolder, True)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SyslogTraffic_IsCountedPerSecond_AndWrittenAsServerStatisticsRow()
+        Dim Start As Long = DateTimeOffset.UtcNow.ToUnixTimeSeconds() - 60
+        Dim Before As Long = Server.Manager.getServerStats().TotalEventsToday
+        For i As Integer = 1 To 3
+            Server.SendSyslog("127.0.0.1", "<13>" & Date.Now.ToString("MMM dd HH:mm:ss", CultureInfo.InvariantCulture) & " obtatests: statistics " & i)
+        Next
+
+        Assert.True(ServerFixture.WaitFor(Function() Server.Manager.getServerStats().TotalEventsToday >= Before + 3, 10), "events counted")
+        Assert.True(ServerFixture.WaitFor(Function() CType(Server.Manager.getSyslogGraphData(), Long()).Any(Function(n) n > 0), 10), "per-second count")
+        Dim ServerID As String = Server.Manager.getServerConfiguration().ServerID
+        Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM serverstatistics WHERE serverid = @p AND stattype = 2 " &
+            "AND statdata >= 3 AND datetime >= " & Start, ServerID) > 0, 75), "server statistics row (type 2: syslog writes)")
+    End Sub
+
+    <Fact>
+    Public Sub DashboardCacheEntry_IsComputed_AndServed()
+        Dim Reports As New ReportDataCollection
+        Reports.Add(New ReportData With {.ReportToken = Marker & "-chart", .SQLCreateQuery = "",
+            .SQLQuery = "SELECT 'obtatests-chart' AS marker, COUNT(*) AS n FROM severitytypes WHERE severity = 3"})
+        Assert.True(Server.Manager.SaveReportDataCollection(Reports))
+        Dim Id As String = Server.Manager.AddDashboardObjectToCacheList(New ChartCacheConf With {.ChartToken = Marker & "-chart",
+            .PredefinedTimerange = PredefinedReportTime.Today, .UpdateTimeRange = DashboardReportQueryInterval._5min})
+        Try
+            Assert.NotNull(Id)
+            Dim Cached As ReportData = Nothing
+            Assert.True(ServerFixture.WaitFor(Function()
+                                                  Cached = Server.Manager.getChartCacheData(Id)
+                                                  Return Cached IsNot Nothing
+                                              End Function, 30), "chart in cache")
+            Assert.Equal("obtatests-chart", Cached.Data.Data.Tables(0).Rows(0)("marker"))
+            Assert.Equal(1L, Convert.ToInt64(Cached.Data.Data.Tables(0).Rows(0)("n")))
+        Finally
+            Server.Manager.RemoveDashboardObjectFromCacheList(Id)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LogFileArchive_ZipsIntoArchive_AndUserProfileIsSavedAndRead()
+        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings("127.0.0.1")
+        Dim LogName As String = Marker & "-" & Guid.NewGuid.ToString("N") & ".log"
+        Directory.CreateDirectory(Settings.LogFileFolder)
+        File.WriteAllText(Path.Combine(Settings.LogFileFolder, LogName), "obtatests archived line" & vbLf)
+        Server.Sql("DELETE FROM logfiles WHERE filename LIKE 'obtatests-jrep-%'")
+
+        Dim Result As RemoteFileReturnEvent = Server.Manager.PutLogFileToArchive("127.0.0.1", LogName)
+
+        Assert.True(Result.Status, Result.StatusText)
+        Dim Zip As String = Path.Combine(Settings.Archivefolder, LogName & ".zip")
+        Assert.True(ServerFixture.WaitFor(Function() File.Exists(Zip) AndAlso Not File.Exists(Path.Combine(Settings.LogFileFolder, LogName)), 30), Zip)
+        Assert.Contains(Server.Manager.getAllLogfilesByDeviceByList(2130706433L), Function(l) l.Filename = LogName)
+        File.Delete(Zip)
+
+        Dim Profile As UserProfile = Server.Manager.loadRemoteUserProfile(Marker)
+        Assert.Equal(Marker, Profile.Username)
+        Assert.True(Server.Manager.saveRemoteUserProfile(Marker, Profile))
+        Assert.True(File.Exists(Path.Combine(Server.Manager.getServerConfiguration().UserProfilePath, Marker & ".xml")))
+        Assert.Equal(Marker, Server.Manager.loadRemoteUserProfile(Marker).Username)
+    End Sub
+
+    ''' <summary>A schedule due in a day, added through the API; its ID as getSchedules lists it.</summary>
+    Private Function AddSchedule(Action As ScheduleActions, Data As Object) As String
+        Dim Description As String = Marker & "-" & Guid.NewGuid.ToString("N")
+        Dim Settings As New ScheduleSettings With {.Description = Description, .Action = Action, .Every = 1, .Interval = ScheduleInterval.Daily,
+            .ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime, .StartdateTime = Date.Now.AddDays(1)}
+        If Data IsNot Nothing Then Settings.ScheduleData.Add(Data)
+        Assert.True(Server.Manager.AddSchedule(Settings).Status)
+        Return Server.Manager.getSchedules().Cast(Of ScheduleSettings).Single(Function(s) s.Description = Description).ScheduleSettingsID
+    End Function
+
+    Private Shared Function StartStandIn(Script As String, Arguments As String) As Process
+        Dim Root As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(Root, "stubs"))
+            Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Dim Info As New ProcessStartInfo("python3", """" & Path.Combine(Root, "stubs", Script) & """ " & Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim Started As Process = Process.Start(Info)
+        Assert.Equal("ready", Started.StandardOutput.ReadLine())
+        Return Started
+    End Function
+
+    Private Shared Function FreePort() As Integer
+        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+        Listener.Start()
+        Dim Port As Integer = CType(Listener.LocalEndpoint, IPEndPoint).Port
+        Listener.Stop()
+        Return Port
+    End Function
+End Class
