@@ -57,6 +57,7 @@ Public Enum DeviceState
     ''' </summary>
     Active = Enabled
     Activated = Enabled
+    Managed = Enabled
     MaintenanceMode = Maintenance
 
     Added = 3
@@ -65,7 +66,6 @@ Public Enum DeviceState
     Unresponsive
     Warning
     Deleting
-    Managed
     NotManaged
     Present
     SNMPDisable

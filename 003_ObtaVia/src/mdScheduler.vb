@@ -353,7 +353,7 @@ Module mdScheduler
                                     Dim Baselines As New List(Of WindowsServicesBaseline)
                                     If Not IsNothing(Settings.Devices) Then
                                         For Each DeviceID As String In Settings.Devices
-                                            Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                                            Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                                             If Not IsNothing(Device) Then
                                                 ' DeviceType is stored as text, so it is compared
                                                 ' with the enum member's name.
@@ -939,7 +939,7 @@ Module mdScheduler
 
                     If Not IsNothing(Settings.Devices) Then
                         For Each DeviceID As String In Settings.Devices
-                            Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                            Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                             If Not IsNothing(Device) Then
                                 If Device.State = DeviceState.Activated Then
                                     mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")
@@ -950,7 +950,7 @@ Module mdScheduler
                 Else
                     If Not IsNothing(Settings.Devices) Then
                         For Each DeviceID As String In Settings.Devices
-                            Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                            Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                             If Not IsNothing(Device) Then
                                 If Device.State = DeviceState.Activated Then
                                     mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
@@ -998,7 +998,7 @@ Module mdScheduler
 
                         If Not IsNothing(Settings.Devices) Then
                             For Each DeviceID As String In Settings.Devices
-                                Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                                Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                                 If Not IsNothing(Device) Then
                                     If Device.State = DeviceState.Activated Then
                                         If Device.AgentEnabled Then
@@ -1033,7 +1033,7 @@ Module mdScheduler
 
                         If Not IsNothing(Settings.Devices) Then
                             For Each DeviceID As String In Settings.Devices
-                                Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                                Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                                 If Not IsNothing(Device) Then
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
@@ -1070,7 +1070,7 @@ Module mdScheduler
 
                         If Not IsNothing(Settings.Devices) Then
                             For Each DeviceID As String In Settings.Devices
-                                Dim Device As DeviceSettings = getDeviceSettings(DeviceID)
+                                Dim Device As DeviceSettings = getDeviceSettingsByDeviceID(DeviceID)
                                 If Not IsNothing(Device) Then
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")

@@ -492,7 +492,7 @@ Partial Public Class LogDB
 
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
 
-                Dim sqlstring As String = "INSERT INTO vmInfrastructureConfiguration (vmInfrastructureID,Hostname,CredentialID,vmInfrastructureType,Description) VALUES (@vmInfrastructureID,@Hostname,@CredentialID," & vmConfiguration.vmInfrastructureType & ",@Description)"
+                Dim sqlstring As String = "INSERT INTO vmInfrastructureConfiguration (vmInfrastructureID,Hostname,CredentialID,vmInfrastructureType,Description,Enabled) VALUES (@vmInfrastructureID,@Hostname,@CredentialID," & vmInfrastructureType & ",@Description," & vmEnabled & ")"
 
                 Try
                     Using thisConnection As New MySqlConnection(mConnectionsString)
@@ -683,7 +683,7 @@ Partial Public Class LogDB
 
             ElseIf SelectedDatabaseType = DatabaseType.MYSQL Then
 
-                Dim sqlstring As String = "update vmInfrastructureConfiguration set hostname = @Hostname, CredentialID = @CredentialID, vmInfrastructureType = " & vmInfrastructureType & ", Description = @Description where vmInfrastructureID = @vmInfrastructureID"
+                Dim sqlstring As String = "update vmInfrastructureConfiguration set hostname = @Hostname, CredentialID = @CredentialID, vmInfrastructureType = " & vmInfrastructureType & ", Description = @Description, Enabled = " & vmEnabled & " where vmInfrastructureID = @vmInfrastructureID"
 
                 Try
                     Using thisConnection As New MySqlConnection(mConnectionsString)

@@ -51,13 +51,13 @@ Partial Public Class LogDB
                                         ' which ends the loop and goes to the Catch.
                                         Select Case CInt(dr(3))
                                             Case 1
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMWARE
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMwareESXi
                                             Case 2
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.AZURE
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMwareVirtualCenter
                                             Case 3
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.AWS
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.MicrosoftHyperV
                                             Case 4
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.KVM
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.ProxmoxVE
                                         End Select
                                         tVMInfrastructure.Description = dr(4).ToString
                                         ' NULL means disabled. Any value other than 0 or 1 leaves
@@ -97,8 +97,7 @@ Partial Public Class LogDB
 
             If mDBDatabaseType = DatabaseType.MYSQL Then
 
-                ' This select has no Enabled column, so this branch never sets Enabled.
-                sql = "Select vmInfrastructureID,Hostname,CredentialID,vmInfrastructureType,Description from vmInfrastructureConfiguration"
+                sql = "Select vmInfrastructureID,Hostname,CredentialID,vmInfrastructureType,Description,Enabled from vmInfrastructureConfiguration"
 
                 Try
 
@@ -119,15 +118,16 @@ Partial Public Class LogDB
 
                                         Select Case CInt(dr(3))
                                             Case 1
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMWARE
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMwareESXi
                                             Case 2
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.AZURE
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.VMwareVirtualCenter
                                             Case 3
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.AWS
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.MicrosoftHyperV
                                             Case 4
-                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.KVM
+                                                tVMInfrastructure.vmInfrastructureType = PelbeVel.vmInfrastructureType.ProxmoxVE
                                         End Select
                                         tVMInfrastructure.Description = dr(4).ToString
+                                        tVMInfrastructure.Enabled = Not IsDBNull(dr(5)) AndAlso CInt(dr(5)) = 1
 
                                         tVMInfrastructureList.Add(tVMInfrastructure)
 

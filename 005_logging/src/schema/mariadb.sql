@@ -597,7 +597,8 @@ CREATE TABLE IF NOT EXISTS `vminfrastructureconfiguration` (
   `hostname` VARCHAR(255) NULL DEFAULT '',
   `credentialid` VARCHAR(64) NULL DEFAULT '',
   `vminfrastructuretype` BIGINT NULL DEFAULT 0,
-  `description` TEXT NULL DEFAULT ''
+  `description` TEXT NULL DEFAULT '',
+  `enabled` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuredatastore` (
