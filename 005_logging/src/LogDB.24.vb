@@ -104,14 +104,15 @@ Partial Public Class LogDB
 
             If mDBDatabaseType = DatabaseType.MYSQL = True Then
 
-                ' This statement writes only status text, severity and last value; active,
-                ' lasttextvalue and NotificationListID keep whatever is already stored.
+                ' This statement writes status text, severity, last value and last text value;
+                ' active and NotificationListID keep whatever is already stored.
                 SQLString = "update snmpmonitors set " & _
                 "statustext = @statustext" & _
                 ", " & _
                 "statusseverity = " & SNMPMonitor.Status & _
                 ", " & _
                 "lastvalue = " & SNMPMonitor.LastValue & _
+                ", lasttextvalue = @lasttextvalue" & _
                 " where id = " & SNMPMonitor.MonitorID
 
                 Try
@@ -126,6 +127,7 @@ Partial Public Class LogDB
                                 ' Null status text is sent as an empty string so the parameter
                                 ' always carries a value.
                                 .Parameters.AddWithValue("@statustext", If(SNMPMonitor.StatusText, ""))
+                                .Parameters.AddWithValue("@lasttextvalue", If(SNMPMonitor.LastTextValue, ""))
                                 .ExecuteNonQuery()
                             End With
                         End Using
@@ -220,10 +222,8 @@ Partial Public Class LogDB
 
             If mDBDatabaseType = DatabaseType.MYSQL = True Then
 
-                ' Only device and OID are matched here, so a monitor with another agent, type
-                ' or description on the same OID also counts as found, and Value is never
-                ' filled.
-                SQLString = "SELECT device, OID from snmpmonitors where device = " & Device & " and OID = @OID"
+                ' Value is never filled here.
+                SQLString = "SELECT device, OID from snmpmonitors where device = " & Device & " and OID = @OID and monitoragent = " & MonAgent & " and monitortype = " & montype & " and description = @description"
 
                 Try
 
@@ -234,6 +234,7 @@ Partial Public Class LogDB
 
                         DBDa.SelectCommand = New MySqlCommand(SQLString, DBcon)
                         DBDa.SelectCommand.Parameters.AddWithValue("@OID", If(OID, ""))
+                        DBDa.SelectCommand.Parameters.AddWithValue("@description", If(monDescription, ""))
 
                         DBDa.Fill(Myds)
 
