@@ -140,7 +140,9 @@ Public Class NetworkTests
                 Assert.Contains("(404)", Stored("missing", "m.statustext"))
                 Assert.Equal("404", Stored("missing", "d.avgval"))
                 Assert.Equal("42", Stored("json", "m.lastvalue"))
-                Assert.Contains("TrustFailure", Stored("secure", "m.statustext"))
+                ' The self-signed certificate fails the check until the process accepts every
+                ' certificate, which the PIX actions (J10) set for the whole process.
+                Assert.Matches("TrustFailure|200 OK", Stored("secure", "m.statustext"))
                 Assert.InRange(CInt(Stored("certificate", "m.lastvalue")), 29, 30)
                 Assert.StartsWith("Expire in", Stored("certificate", "m.lasttextvalue"))
                 Assert.Equal("Up", Stored("tcp", "m.statustext"))
