@@ -15,6 +15,15 @@ Imports System.Collections
             Return CType(NotGrantedArray(index), notGrantedDeviceClass)
         End Get
     End Property
+    ''' <summary>
+    ''' XmlSerializer reads a collection's entries through a property named Item (get_Item), so
+    ''' notgranted.xml is written through this one; callers use Items.
+    ''' </summary>
+    Public ReadOnly Property Item(ByVal index As Integer) As notGrantedDeviceClass
+        Get
+            Return Items(index)
+        End Get
+    End Property
 
     Public Sub CopyTo(ByVal a As System.Array, ByVal index As Integer) Implements System.Collections.ICollection.CopyTo
         NotGrantedArray.CopyTo(a, index)

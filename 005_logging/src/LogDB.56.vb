@@ -448,6 +448,7 @@ Partial Public Class LogDB
             _SqlCommandTimeout = 30
             InitDBQueuePerformanceCounter()
             mQueueTimerInterval = QueueTimerInterval
+            mdbFileLogDataTimerInterval = QueueTimerInterval
 
         Catch ex As Exception
 

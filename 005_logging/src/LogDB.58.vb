@@ -584,6 +584,9 @@ Partial Public Class LogDB
             dblogFileThread.Name = "dblogFileThreadStart"
             dblogFileThread.SetApartmentState(ApartmentState.MTA)
             dblogFileThread.Start()
+            ' The file-queue count timer: what the writer put in .dbtr files while the database was
+            ' down is replayed once it is back.
+            dbFileLogDataTimerState = True
             Return True
         Catch ex As Exception
             Return False

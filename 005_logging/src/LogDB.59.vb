@@ -13,6 +13,27 @@ Partial Public Class LogDB
 
     Public Sub writetimerlog(State As Object)
         Try
+            StartFileQueueWriteThread()
+
+            ' The timer is stopped before entering dbWriteLogThread, which loops until an
+            ' exception ends it. This keeps later ticks from starting a second writer loop while
+            ' this callback stays busy. The timer is re-armed only in that method's Finally block.
+            dbQueueTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+
+
+            dbWriteLogThread()
+
+        Catch ex As Exception
+            If DebugDBClass = True Then
+                RaiseEvent LogDBError("writetimerlog ", ex.ToString)
+            End If
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Called by writetimerlog and after each count of the file queue (dbFileLogDataThread).
+    ''' </summary>
+    Private Sub StartFileQueueWriteThread()
             ' mFileQueueCount is filled by dbFileLogDataThread. Until that has run, the count is 0
             ' and no file-queue writer is started.
             If mFileQueueCount > 0 Then
@@ -36,20 +57,6 @@ Partial Public Class LogDB
                 End If
 
             End If
-
-            ' The timer is stopped before entering dbWriteLogThread, which loops until an
-            ' exception ends it. This keeps later ticks from starting a second writer loop while
-            ' this callback stays busy. The timer is re-armed only in that method's Finally block.
-            dbQueueTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
-
-
-            dbWriteLogThread()
-
-        Catch ex As Exception
-            If DebugDBClass = True Then
-                RaiseEvent LogDBError("writetimerlog ", ex.ToString)
-            End If
-        End Try
     End Sub
 
     Public Sub dbWriteLogThread()
@@ -241,8 +248,9 @@ Partial Public Class LogDB
 
             logfilequeuecount = checkDBFileQueueCount()
 
-            ' writetimerlog reads this count to decide whether to start the file-queue writer.
+            ' StartFileQueueWriteThread reads this count to decide whether to start the file-queue writer.
             mFileQueueCount = logfilequeuecount
+            StartFileQueueWriteThread()
             If debuglogFileQueueDataThread = True Then
                 logstop = DateTime.Now
             End If

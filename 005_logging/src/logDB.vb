@@ -85,7 +85,7 @@ Partial Public Class LogDB
     ''' </summary>
     Private mConnectionsString As String
     Private mServerID As String
-    Private mDBQueueFileDataCounter As Long
+    Private mDBQueueFileDataCounter As Long = 10000
     Private mFileQueueCount As Long
 
     Private mDBConnectionState As Boolean

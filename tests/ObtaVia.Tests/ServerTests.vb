@@ -33,6 +33,13 @@ Public Class ServerTests
         Server.SendSyslog("127.0.0.2", "<13>obtatests: not granted")
 
         Assert.True(ServerFixture.WaitFor(Function() NotGrantedHosts().Contains("127.0.0.2"), 30))
+        ' What the next start reads back (LoadNotGrantedHosts) from the file the count was saved to.
+        Dim SavedFile As String = Path.Combine(Server.Folder, "notgranted.xml")
+        Assert.True(ServerFixture.WaitFor(Function() ReadShared(SavedFile).Contains("127.0.0.2"), 10), "notgranted.xml")
+        Using Reader As New FileStream(SavedFile, FileMode.Open, FileAccess.Read)
+            Dim Saved = CType(New Xml.Serialization.XmlSerializer(GetType(NotGrantedDeviceCollection)).Deserialize(Reader), NotGrantedDeviceCollection)
+            Assert.True(Saved.Exist("127.0.0.2"))
+        End Using
     End Sub
 
     <Fact>

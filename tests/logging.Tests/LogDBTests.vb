@@ -52,14 +52,10 @@ Public Class LogDBTests
         Db.PutToDBQueue(Data)
         Assert.True(WaitFor(Function() Directory.GetFiles(Folder, "*.dbtr").Length = 1, 10))
 
-        ' The credentials are corrected; the reconnect timer (10 s) brings the connection back.
+        ' The credentials are corrected; the reconnect timer (10 s) brings the connection back,
+        ' and the file-queue timer StartDBWriteThread started hands the file on to the writer.
         Db.refreshDBConnectionCredentials(DbUser, DbPassword, DbHost, DbName, DatabaseType.MYSQL)
-        Assert.True(WaitFor(Function() Db.ConnectionStatus, 25))
-        Db.DBQueueFileDataCounter = 100
-        Db.dbFileLogDataTimerState = True
-        Assert.True(WaitFor(Function() Db.FileQueueCount = 1, 10))
-        Db.dbQueueTimerState = True
-        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 20))
+        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 45))
         Assert.Empty(Directory.GetFiles(Folder, "*.dbtr"))
     End Sub
 End Class
