@@ -263,6 +263,7 @@ Partial Friend Class CustomerManager
     End Function
     Public Function UsrMgmtcheckUserIDExist(ByVal UserID As Integer) As Boolean Implements ISyslogServerManager.UsrMgmtcheckUserIDExist
         Try
+            Return mdDefaults.ServerDBlog.UsrMgmt_checkUserIDExist(UserID)
         Catch ex As Exception
         End Try
     End Function

@@ -605,10 +605,35 @@ Partial Public Class LogDB
 
     End Function
 
+    ''' <summary>
+    ''' True when a row of users has this userid; False for an unknown id and on any failure.
+    ''' </summary>
     Public Function UsrMgmt_checkUserIDExist(ByVal UserID As Integer) As Boolean
         Dim RetResponse As Boolean
-
-
+        Dim sSQL As String = "select userid from users where userid = @userid"
+        Try
+            If mDBDatabaseType = DatabaseType.MSSQL Then
+                Using conn As New SqlConnection(mConnectionsString)
+                    conn.Open()
+                    Using cmd As New SqlCommand(sSQL, conn)
+                        cmd.Parameters.AddWithValue("@userid", UserID)
+                        RetResponse = cmd.ExecuteScalar() IsNot Nothing
+                    End Using
+                End Using
+            End If
+            If mDBDatabaseType = DatabaseType.MYSQL Then
+                Using conn As New MySqlConnection(mConnectionsString)
+                    conn.Open()
+                    Using cmd As New MySqlCommand(sSQL, conn)
+                        cmd.Parameters.AddWithValue("@userid", UserID)
+                        RetResponse = cmd.ExecuteScalar() IsNot Nothing
+                    End Using
+                End Using
+            End If
+        Catch ex As Exception
+            RaiseEvent LogDBError("UsrMgmt_checkUserIDExist ", ex.ToString)
+            Return False
+        End Try
         Return RetResponse
 
     End Function

@@ -410,6 +410,21 @@ Partial Public Class LogDB
                                 mydataAdapter.SelectCommand = mycmd
                                 mydataAdapter.Fill(mydataset)
                                 If mydataset.Tables.Count > 0 Then
+                                    For Each DataRow As DataRow In mydataset.Tables(0).Rows
+                                        Dim myUserpref As New PelbeVel.UserSettings
+                                        With myUserpref
+                                            .UserID = CInt(DataRow.Item(0))
+                                            .Username = DataRow.Item(1).ToString
+                                            .Firstname = DataRow.Item(2).ToString
+                                            .Lastname = DataRow.Item(3).ToString
+                                            If IsDBNull(DataRow.Item(4)) = False Then .Role = CInt(DataRow.Item(4))
+                                            .Email = DataRow.Item(5).ToString
+                                            .MobileNr = DataRow.Item(6).ToString
+                                            .ChangePassword = IsDBNull(DataRow.Item(7)) = False AndAlso CInt(DataRow.Item(7)) = 1
+                                        End With
+                                        MyDataSet2.Add(myUserpref)
+                                    Next
+                                    Return MyDataSet2
                                 Else
                                     Return Nothing
                                 End If
@@ -470,6 +485,8 @@ Partial Public Class LogDB
                 End Try
             End If
             If mDBDatabaseType = DatabaseType.MYSQL Then
+                mySQL = "select users.username as 'Username', concat(users.firstname, ' ', users.lastname) as 'User name', userroles.roledescription as 'User Role', users.email as 'E-mail', users.mobilenr as 'Mobile Nr.' from users " & _
+                "left outer join userroles on users.role = userroles.role"
                 Try
                     ' Fill opens a closed connection itself and closes it again when done, so this
                     ' branch never calls Open. The conn.Close below then acts on a connection that

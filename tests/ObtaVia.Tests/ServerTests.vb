@@ -58,6 +58,40 @@ Public Class ServerTests
 
         Assert.Equal(UserCredentialsStatus.LoggedIn, Server.Manager.ServerLogin(ServerFixture.TestUser, "s3cret").Status)
         Assert.NotEqual(UserCredentialsStatus.LoggedIn, Server.Manager.ServerLogin(ServerFixture.TestUser, "wrong").Status)
+
+        ' The user lists show the user with its role; its id is found, an unknown one is not.
+        Dim Listed As UserSettings = Server.Manager.UsrMgmtgetAllUsersList().Single(Function(u) u.Username = ServerFixture.TestUser)
+        Assert.Equal(UserRoles.User, Listed.Role)
+        Assert.Contains(Server.Manager.UsrMgmtgetAllUsers().Data.Tables(0).Rows.Cast(Of Data.DataRow),
+            Function(r) r("Username") = ServerFixture.TestUser AndAlso r("User Role") = "User")
+        Assert.Contains(Server.Manager.UsrMgmtgetAllUsersEmail().Data.Tables(0).Rows.Cast(Of Data.DataRow),
+            Function(r) r("Username") = ServerFixture.TestUser AndAlso r("User name") = "Obta Tests" AndAlso r("User Role") = "User")
+        Assert.True(Server.Manager.UsrMgmtcheckUserIDExist(Listed.UserID))
+        Assert.False(Server.Manager.UsrMgmtcheckUserIDExist(Listed.UserID + 1000000))
+    End Sub
+
+    <Fact>
+    Public Sub TagAndIPNet_AreReadEditedAndDeletedByID_AndMacGivesItsVendor()
+        Dim Name As String = "obtatests-" & Guid.NewGuid.ToString("N")
+        Assert.True(Server.Manager.Tags_Add_Tag(Name, "first").Status)
+        Dim Tag As TagData = Server.Manager.Tags_Get_Tag_ByTagName(Name)
+        Tag.TagDescription = "second"
+        Dim Edited As ActionResult = Server.Manager.Tags_Edit_Tag(Tag)
+        Assert.True(Edited.Status, Edited.StatusText)
+        Assert.Equal("second", Server.Manager.Tags_Get_Tag_ByTagID(Tag.TagID).TagDescription)
+        Assert.True(Server.Manager.Tags_Delete_ByTagId(Tag.TagID).Status)
+        Assert.DoesNotContain(Server.Manager.Tags_Get_All_Tags(), Function(t) t.TagName = Name)
+
+        Assert.True(Server.Manager.CreateIPnetRange("127.0.0.1", Name, "10.20.0.1", "10.20.0.254"))
+        Dim Net As ReportInternIPData = Server.Manager.GetAllIPNetRanges().IPnetRanges.Single(Function(n) n.Desctription = Name)
+        Net.IPnetEnd = "10.20.0.128"
+        Assert.True(Server.Manager.UpdateIPNetRange(Net))
+        Assert.Equal("10.20.0.128", Server.Manager.getIPNetRangeByID(Net.IPnetID).IPnetEnd)
+        Assert.True(Server.Manager.DeleteIPnet(Net.IPnetID))
+        Assert.DoesNotContain(Server.Manager.GetAllIPNetRanges().IPnetRanges, Function(n) n.IPnetID = Net.IPnetID)
+
+        ' The shipped MacOUI.db: a registered prefix gives its vendor.
+        Assert.Equal("Dell Inc.", Server.Manager.MAC_findMacVendorByMACPrefix("98:e7:43:12:34:56").Single().MacVendor)
     End Sub
 
     <Fact>

@@ -275,7 +275,7 @@ CREATE TABLE IF NOT EXISTS `ipaddresslocal` (
 
 CREATE TABLE IF NOT EXISTS `ipnets` (
   `device` BIGINT NULL DEFAULT 0,
-  `ipnetid` VARCHAR(255) NULL DEFAULT '',
+  `ipnetid` INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   `description` TEXT NULL DEFAULT '',
   `ipnetstart` BIGINT NULL DEFAULT 0,
   `ipnetend` BIGINT NULL DEFAULT 0
@@ -539,7 +539,7 @@ CREATE TABLE IF NOT EXISTS `storageperf` (
 );
 
 CREATE TABLE IF NOT EXISTS `tags` (
-  `tagid` VARCHAR(64) NULL DEFAULT '',
+  `tagid` CHAR(36) NOT NULL DEFAULT (UUID()),
   `tagname` VARCHAR(255) NULL DEFAULT '',
   `tagdescription` VARCHAR(255) NULL DEFAULT ''
 );
@@ -710,3 +710,7 @@ WHERE NOT EXISTS (SELECT 1 FROM `resolutiontypes`);
 
 INSERT INTO `statisticstoday` (`Alertstoday`)
 SELECT 0 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM `statisticstoday`);
+
+INSERT INTO `userroles` (`role`, `roledescription`)
+SELECT * FROM (SELECT 0, 'Administrator' UNION ALL SELECT 1, 'User' UNION ALL SELECT 2, 'ReportUser') AS u
+WHERE NOT EXISTS (SELECT 1 FROM `userroles`);
