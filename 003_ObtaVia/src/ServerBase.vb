@@ -282,6 +282,7 @@ Public Class ServerBase
         End Try
     End Sub
     Public Sub RemoteTCPSyslogCommand(ByVal sender As TCPSyslogClass, ByVal command As String)
+        PutToSyslogQueue(Date.Now, sender.RemoteIP, command)
     End Sub
 
     Public Sub PutToLogArchiveHandler(ByVal LogProp As PelbeVel.FileLogProperties)

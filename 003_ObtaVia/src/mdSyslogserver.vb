@@ -290,6 +290,7 @@ Public Class TCPSyslogClass
     Public Sub New(ByVal client As Net.Sockets.TcpClient)
         newTcpClient = client
         RealTimeData = False
+        RemoteIP = CType(client.Client.RemoteEndPoint, Net.IPEndPoint).Address.ToString
         newTcpClient.GetStream.BeginRead(mardata, 0, 1024, AddressOf DoStreamReceive, Nothing)
     End Sub
     Private Sub DoStreamReceive(ByVal ar As IAsyncResult)

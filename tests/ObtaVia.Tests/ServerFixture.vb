@@ -52,6 +52,15 @@ Public Class ServerFixture
         End Using
     End Sub
 
+    ''' <summary>Lines to the server's TCP 1470 on the machine's own address, sent from the given local address.</summary>
+    Public Sub SendTcpSyslog(FromAddress As String, Lines As String)
+        Using Client As New TcpClient(New IPEndPoint(IPAddress.Parse(FromAddress), 0))
+            Client.Connect(Dns.GetHostEntry(Dns.GetHostName).AddressList.First(Function(a) a.AddressFamily = AddressFamily.InterNetwork), 1470)
+            Dim Data As Byte() = Text.Encoding.ASCII.GetBytes(Lines)
+            Client.GetStream.Write(Data, 0, Data.Length)
+        End Using
+    End Sub
+
     ''' <summary>Runs a statement (or a count) on the server's database; @p is the one parameter.</summary>
     Public Function Sql(Statement As String, Optional Parameter As Object = Nothing) As Long
         Using Connection As New MySqlConnection("server=127.0.0.1;user id=logging;password=logging;database=logging")

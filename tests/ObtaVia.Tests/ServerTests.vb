@@ -36,6 +36,17 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub TcpSyslog_LinesFromGrantedDevice_ReachItsLogFile_OtherSenderIsCountedInNotGrantedList()
+        Dim Marker As String = "obtatests-tcp-" & Guid.NewGuid.ToString("N")
+        Server.SendTcpSyslog("127.0.0.1", "<14>obtatests: " & Marker & " one" & vbLf & "<14>obtatests: " & Marker & " two" & vbLf)
+        Server.SendTcpSyslog("127.0.0.3", "<14>obtatests: not granted" & vbLf)
+
+        Dim LogFile As String = Path.Combine(Server.Folder, "logfiles", "127.0.0.1", Date.Now.ToString("MMddyyyy") & ".log")
+        Assert.True(ServerFixture.WaitFor(Function() ReadShared(LogFile).Contains(Marker & " one") AndAlso ReadShared(LogFile).Contains(Marker & " two"), 30), "both lines in " & LogFile)
+        Assert.True(ServerFixture.WaitFor(Function() NotGrantedHosts().Contains("127.0.0.3"), 30))
+    End Sub
+
+    <Fact>
     Public Sub AsaDeny_FromPixDevice_GivesDenyRow()
         Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings("127.0.0.1")
         Dim OldType As String = Settings.DeviceType
