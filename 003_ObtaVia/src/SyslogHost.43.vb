@@ -93,6 +93,7 @@ Partial Public Class SyslogHost
 
 
                         End If
+                    End If
 
                         ' This WMI block sits outside the SNMP credential checks, so WMI monitors
                         ' still run when the SNMP credential is missing. It still requires Status
@@ -295,7 +296,6 @@ Partial Public Class SyslogHost
                                 RaiseEvent WriteToErrorLog("SNMPStatistics - VMware Host Monitor ", SNMPMonitorConfigurationCollection.Count.ToString + " VMware Host Monitors " + IPAddress + " " & sw.ElapsedMilliseconds & " ms - Stopped")
                             End If
                         End If
-                    End If
                 End If
             Else
                 If DeviceConfiguration.Status = 0 Then

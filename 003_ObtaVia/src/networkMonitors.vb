@@ -891,6 +891,14 @@ Module networkMonitors
 
                     Case Newtonsoft.Json.Linq.JTokenType.Float
 
+                        respData.DataType = "Integer"
+                        respData.DataLoss = 0
+                        respData.Status = True
+                        respData.ResponseTime = 0
+                        respData.Value = CDbl(jsonupdate)
+                        respData.StatusText = "OK"
+                        Return respData
+
                     Case Newtonsoft.Json.Linq.JTokenType.Guid
 
                     Case Newtonsoft.Json.Linq.JTokenType.Integer

@@ -66,6 +66,7 @@ Public Class InfrastructureTests
                 .Username = "obtatests", .Password = "bmc-secret", .Port = Bmc.Port, .AuthProtocol = "HTTP"})
             Try
                 Assert.True(Server.Manager.Netscanner_SaveDiscoverySettings(Settings).Status)
+                Assert.Equal(Settings.EndIP, Server.Manager.Netscanner_getDiscoverySettings(ScanID).EndIP)
                 Server.Manager.Netscanner_StartNetworkScan(ScanID)
 
                 Assert.True(ServerFixture.WaitFor(Function() Server.Manager.NetScanner_getAllNetworkScanFilesByID(ScanID).Count > 0, 60), "scan result file")
@@ -119,7 +120,15 @@ Public Class InfrastructureTests
             Dim Baseline As WindowsServicesBaseline = Server.Manager.getLatestWindowsServicesBaselineFileByDevice(Device.DeviceID)
             Assert.True(Baseline.ApprovalState)
             Assert.Equal("obtatests-user", Baseline.ApprovedBy)
+
+            ' An asset row as the SNMP asset collection stores it, its vendor type an OID.
+            Dim Stored As ActionResult = Server.Manager.Add_Asset_HW_EntityPhysical(New SNMP_CiscoEntityPhysical With {.DeviceID = Device.DeviceID, .Index = 1001,
+                .entPhysicalIndex = 1001, .entPhysicalVendorType = "1.3.6.1.4.1.9.12.3.1.3.1005", .entPhysicalSerialNum = "obtatests-sn", .entPhysicalClass = 3})
+            Assert.True(Stored.Status, Stored.StatusText)
+            Assert.Equal("TRUE", Server.Manager.CheckIfExist_Asset_HW_EntityPhysical(Device.DeviceID, 1001).StatusText)
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM asset_hw_entityphysical WHERE vendortype = '1.3.6.1.4.1.9.12.3.1.3.1005' AND deviceid = @p", Device.DeviceID))
         Finally
+            Server.Manager.Delete_Asset_HW_EntityPhysicalByDeviceID(Device.DeviceID)
             Directory.Delete(DeviceFolder, True)
         End Try
     End Sub

@@ -105,6 +105,10 @@ Public Class MonitorTests
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND statusseverity = 1 AND lastvalue > 0"))
             Assert.True(Server.Manager.getLatestMonitorData(CInt(ID)).avgval > 0)
             Assert.NotNull(Server.Manager.getLatestNetworkInterfaceTrafficData(Device, Loopback.IfIndex))
+            ' The v2c device is not marked for 64-bit counters, so its 32-bit counters give the rates,
+            ' from the second poll on (a minute after the first).
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM snmpinterfacetraffic WHERE device = " & DeviceNumber &
+                " AND interfaceid = " & Loopback.IfIndex & " AND timecollected > " & Since & " AND ifinbps > 0 AND ifoutbps > 0") > 0, 80), "traffic rate from 32-bit counters")
         Finally
             RemoveMonitor(ID)
             Server.Manager.SaveDeviceSettings(Device, Original)

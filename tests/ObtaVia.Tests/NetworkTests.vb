@@ -103,8 +103,6 @@ Public Class NetworkTests
         Server.Sql("DELETE FROM snmpdata WHERE id IN (SELECT id FROM snmpmonitors WHERE device = INET_ATON(@p))", MonitorDevice)
         Server.Sql("DELETE FROM snmpmonitors WHERE device = INET_ATON(@p)", MonitorDevice)
         Server.Sql("DELETE FROM devices WHERE ipaddress IN (@p, INET_ATON(@p))", MonitorDevice)
-        Dim Credential As New DeviceCredential With {.ID = Guid.NewGuid.ToString, .Name = "obtatests-snmp", .CredentialType = DeviceCredentialType.SNMP,
-            .CommunityRead = "testread", .ProtocolVersion = 2, .Timeout = 500}
         Using Web As New WebServers()
             Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = MonitorDevice, .HostName = "obtatests-monitors", .DeviceType = "STDSYSLOG"}).State)
             Try
@@ -113,6 +111,7 @@ Public Class NetworkTests
                     {"web", Monitor(MonitorType.WebPage, Url & "/index.html", "")},
                     {"missing", Monitor(MonitorType.WebPage, Url & "/missing", "")},
                     {"json", Monitor(MonitorType.WebPageJSON, Url & "/data.json", ",,,HTTP,sensor.value")},
+                    {"decimal", Monitor(MonitorType.WebPageJSON, Url & "/data.json", ",,,HTTP,sensor.ratio")},
                     {"secure", Monitor(MonitorType.SecureWebPage, "127.0.0.1:" & Web.HttpsPort & "/index.html", "")},
                     {"certificate", Monitor(MonitorType.HTTPS_Certificate_Expiry_Date, "127.0.0.1", ",,," & Web.HttpsPort)},
                     {"tcp", Monitor(MonitorType.TCPPORT, CStr(Web.HttpPort), "127.0.0.1")},
@@ -124,11 +123,9 @@ Public Class NetworkTests
                     Dim Added As SNMP_Data = Server.Manager.SNMPAddMonitor(Item.Value)
                     Assert.True(Added.Status, Item.Key & ": " & Added.StatusText)
                 Next
-                ' The statistics poll runs the port monitors of a device that is up and has an SNMP credential.
-                Server.Manager.CreateDeviceCredential(Credential)
+                ' The statistics poll runs the port monitors of a device that is up, with no SNMP credential.
                 Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(MonitorDevice)
                 Settings.Status = DeviceStatus.Up
-                Settings.CredentialSNMP_ID = Credential.ID
                 Settings.AvailabilityTimeout = 500
                 Settings.StatisticsEnableSNMP = True
                 Settings.SNMPStatisticsInterval = 1
@@ -140,6 +137,7 @@ Public Class NetworkTests
                 Assert.Contains("(404)", Stored("missing", "m.statustext"))
                 Assert.Equal("404", Stored("missing", "d.avgval"))
                 Assert.Equal("42", Stored("json", "m.lastvalue"))
+                Assert.Equal("17.5", Stored("decimal", "d.avgval"))
                 ' The self-signed certificate fails the check until the process accepts every
                 ' certificate, which the PIX actions (J10) set for the whole process.
                 Assert.Matches("TrustFailure|200 OK", Stored("secure", "m.statustext"))
@@ -153,7 +151,6 @@ Public Class NetworkTests
                 Assert.Equal("Up", Stored("ftp", "d.valuestr"))
             Finally
                 Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(MonitorDevice).DeviceID, MonitorDevice)
-                Server.Manager.DeleteDeviceCredential(Credential.ID)
             End Try
         End Using
     End Sub
@@ -226,7 +223,7 @@ Public Class NetworkTests
         Public Sub New()
             Directory.CreateDirectory(Folder)
             File.WriteAllText(Path.Combine(Folder, "index.html"), "<html>obtatests</html>")
-            File.WriteAllText(Path.Combine(Folder, "data.json"), "{""sensor"": {""value"": 42}}")
+            File.WriteAllText(Path.Combine(Folder, "data.json"), "{""sensor"": {""value"": 42, ""ratio"": 17.5}}")
             Servers = New PythonServer(RepoFile("tests", "ObtaVia.Tests", "netservers.py"), """" & Folder & """ " & HttpPort & " " & HttpsPort & " " & FtpPort)
         End Sub
 
