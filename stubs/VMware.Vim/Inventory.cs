@@ -1,4 +1,4 @@
-// Stand-in for the VMware vSphere SDK (VMware.Vim): the in-memory inventory that plays the server, read from VMware.Vim.inventory.xml.
+// Stand-in for the VMware vSphere SDK (VMware.Vim): the in-memory inventory that plays the server, read from VMware.Vim.inventory.xml beside this assembly.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -44,7 +44,7 @@ namespace VMware.Vim.StandIn
 
         private static readonly Lazy<Inventory> current = new Lazy<Inventory>(() =>
         {
-            var file = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VMware.Vim.inventory.xml");
+            var file = Path.Combine(Path.GetDirectoryName(new Uri(typeof(Inventory).Assembly.CodeBase).LocalPath), "VMware.Vim.inventory.xml");
             using (var reader = File.OpenRead(file))
             {
                 var inv = (Inventory)new XmlSerializer(typeof(Inventory)).Deserialize(reader);

@@ -188,6 +188,9 @@ namespace VMware.Vim
                     CmdLine = ("\"" + spec.ProgramPath + "\" " + spec.Arguments).Trim(),
                     StartTime = DateTime.UtcNow
                 };
+                // No guest code runs here: the program is recorded as having run and ended at once with exit code 0.
+                process.EndTime = process.StartTime;
+                process.ExitCode = 0;
                 guest.Running.Add(process);
                 return process.Pid;
             }

@@ -55,7 +55,9 @@ Public Class VMwareAgentTests
 
         Dim run = agent.RunProcessInGuestByInstanceUUID(WinVM, guestCred, "C:\Windows\System32\cmd.exe", "/c exit", "")
         Assert.True(run.Status, run.StatusText)
-        Assert.Equal("TRUE", agent.checkIfExistRunningProcessInGuestByInstanceUUID(WinVM, guestCred, "cmd.exe").StatusText)
+        ' Only processes that have not ended count as running: cmd.exe /c exit has ended, vmtoolsd.exe has not
+        Assert.Equal("FALSE", agent.checkIfExistRunningProcessInGuestByInstanceUUID(WinVM, guestCred, "cmd.exe").StatusText)
+        Assert.Equal("TRUE", agent.checkIfExistRunningProcessInGuestByInstanceUUID(WinVM, guestCred, "VMTOOLSD.exe").StatusText)
         Assert.Equal("File not found", agent.RunProcessInGuestByInstanceUUID(WinVM, guestCred, "C:\missing.exe", "", "").StatusText)
         Assert.False(agent.RunProcessInGuestByInstanceUUID(WinVM, Credential("Administrator", "wrong", DeviceCredentialType.GuestOS), "C:\Windows\System32\cmd.exe", "", "").Status)
     End Sub
