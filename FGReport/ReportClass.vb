@@ -84,7 +84,10 @@ Public Class ReportClass
                     g.DrawString(ReportTable.Rows(r)(0).ToString, ChartFont, Brushes.Black, GroupLeft, ChartHeight - Margin + 4)
                 Next
             End If
-            Chart.Save(Path.Combine(ReportFolder, Report.ReportGuid & ".png"), ImageFormat.Png)
+            ' Through a file stream: GDI+ on Mono does not map the backslashes of a folder path as file IO does.
+            Using ChartFile As FileStream = File.Create(Path.Combine(ReportFolder, Report.ReportGuid & ".png"))
+                Chart.Save(ChartFile, ImageFormat.Png)
+            End Using
         End Using
     End Sub
 

@@ -63,7 +63,7 @@ Public Class ReportTests
                 Assert.True(Server.Manager.UsrMgmtAddUser(User, "x", "Obta", "Tests", "jrep@example.com", "", 1, False))
                 Dim Report As New ReportData With {.ReportToken = Marker, .ReportGuid = Guid.NewGuid.ToString, .ChartTitle = Marker & " report",
                     .SQLQuery = "SELECT 'obtatests-row' AS marker, 3 AS n", .SQLCreateQuery = "", .PredefinedTime = PredefinedReportTime.Today,
-                    .EnableTable = True, .EnableMailReport = True, .AttachDataFile = True, .ScheduleReport = True}
+                    .EnableTable = True, .EnableChart = True, .EnableMailReport = True, .AttachDataFile = True, .ScheduleReport = True}
                 Report.MailRecepienst.Add(User)
                 Id = AddSchedule(ScheduleActions.InstantReport, Report)
 
@@ -75,6 +75,7 @@ Public Class ReportTests
                 Assert.Contains(Marker & " report", Mail)
                 Dim Written As String() = Directory.GetFiles(Path.Combine(Server.Folder, "reports"), Report.ReportGuid & ".*", SearchOption.AllDirectories)
                 Assert.Contains(Written, Function(f) f.EndsWith(".html"))
+                Assert.Contains(Written, Function(f) f.EndsWith(".png"))
                 Assert.Contains(Written, Function(f) f.EndsWith(".csv") AndAlso File.ReadAllText(f).Contains("obtatests-row"))
             Finally
                 If Id IsNot Nothing Then Server.Manager.DeleteSchedule(Id)
