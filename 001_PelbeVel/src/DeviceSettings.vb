@@ -16,7 +16,11 @@
     Public NetworkAgentID As String
     Public Active As Boolean
     Public State As DeviceState
-    Public Status As DeviceStatus
+    ''' <summary>
+    ''' The server sets DeviceStatus and DeviceState members and plain numbers (0, 1, 3) here, so
+    ''' it is a number: every one of them is saved to and read back from the device profile.
+    ''' </summary>
+    Public Status As Integer
     Public AgentEnabled As Boolean
     Public AgentVersion As String
 

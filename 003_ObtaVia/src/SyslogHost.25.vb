@@ -23,7 +23,7 @@ Partial Public Class SyslogHost
         Dim SNMPSysnameChanged As Boolean = False
         Try
 
-            ' Disabled devices get status Unknown and return without logging or saving, so this
+            ' Disabled devices get status NotManaged and return without logging or saving, so this
             ' method does not persist that status.
             If DeviceConfiguration.State = PelbeVel.DeviceState.Disabled Then
                 DeviceConfiguration.Status = PelbeVel.DeviceStatus.NotManaged
@@ -31,7 +31,7 @@ Partial Public Class SyslogHost
             End If
 
             RaiseEvent WriteToErrorLog("Discovery", "Discovery Started for " & DeviceConfiguration.IPAddress)
-            ' Devices with discovery turned off, or not Online, skip every query but still reach
+            ' Devices with discovery turned off, or not Up, skip every query but still reach
             ' the stop log and the save below.
             If DeviceConfiguration.SNMPDiscoveryEnable = True Then
                 If DeviceConfiguration.Status = PelbeVel.DeviceStatus.Up Then

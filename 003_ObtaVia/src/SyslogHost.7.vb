@@ -139,8 +139,7 @@ Partial Public Class SyslogHost
                     End If
                 End If
             Else
-                ' No drop in uptime means the device is simply available. The recovery block below
-                ' may still raise it to normal.
+                ' No drop in uptime means the device is simply up.
                 DeviceConfiguration.Status = DeviceStatus.Up
             End If
 
@@ -155,8 +154,6 @@ Partial Public Class SyslogHost
                 mDiffTime = DeviceConfiguration.AvailabilityLastMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime)
                 DeviceConfiguration.AvailabilityDownTime = DeviceConfiguration.AvailabilityDownTime + CLng(mDiffTime.TotalSeconds)
                 SNMP_Notavailable = False
-                ' Overrides the status set by the uptime check above, so a recovering device ends
-                ' as normal even when its uptime did not drop.
                 DeviceConfiguration.Status = DeviceStatus.Up
 
                 'check alert state
@@ -533,7 +530,7 @@ Partial Public Class SyslogHost
 
                 End If
             Else
-                ' No outage was pending, so the device is marked available rather than normal.
+                ' No outage was pending, so the device is marked up.
                 DeviceConfiguration.Status = DeviceStatus.Up
                 ' On ordinary successes the last successful time moves forward every poll, so the
                 ' next outage is measured from the final good poll seen here.
