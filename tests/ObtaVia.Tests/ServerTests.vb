@@ -6,6 +6,7 @@ Imports System.Globalization
 ''' </summary>
 <Collection("Server")>
 Public Class ServerTests
+    Private Const DiscoveredDevice As String = "127.0.0.5"
     Private ReadOnly Server As ServerFixture
 
     Public Sub New(Fixture As ServerFixture)
@@ -67,11 +68,48 @@ Public Class ServerTests
         Assert.True(Result.State, Result.ErrorString)
         Assert.Contains(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
         Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
+        Assert.Equal("obtatests-device", ReadProfile(ServerFixture.TestDevice).HostName)
+        Dim DeviceID As String = Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID
+        Dim Entered As ActionResult = Server.Manager.Maint_DeviceEnterMaintenanceModeByDeviceID(DeviceID, "obtatests", "obtatests")
+        Assert.True(Entered.Status, Entered.StatusText)
+        Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByDeviceID(DeviceID).StatusText)
+
+        ' With auto-discovery on, a sender not granted is added as well; its host starts with the
+        ' status DeviceState.Unknown, which its profile keeps.
+        Dim Config As ServerConfigurationClass = Server.Manager.getServerConfiguration()
+        Dim OldAutoDiscovery As Boolean = Config.DeviceAutoDiscovery
+        Config.DeviceAutoDiscovery = True
+        Server.Manager.SaveServerConfiguration(Config)
+        File.Delete(ProfileFile(DiscoveredDevice))
+        Try
+            Server.SendSyslog(DiscoveredDevice, "<13>obtatests: discovered")
+
+            Assert.True(ServerFixture.WaitFor(Function() File.Exists(ProfileFile(DiscoveredDevice)) AndAlso New FileInfo(ProfileFile(DiscoveredDevice)).Length > 0, 30), "profile of " & DiscoveredDevice)
+            Dim Discovered As DeviceSettings = ReadProfile(DiscoveredDevice)
+            Assert.Equal(DiscoveredDevice, Discovered.HostName)
+            Assert.True(Discovered.SaveSyslogToFile AndAlso Discovered.ArchiveLogfile)
+            Assert.Equal(CInt(DeviceState.Unknown), Discovered.Status)
+        Finally
+            Config.DeviceAutoDiscovery = OldAutoDiscovery
+            Server.Manager.SaveServerConfiguration(Config)
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(DiscoveredDevice)?.DeviceID, DiscoveredDevice)
+        End Try
 
         Assert.True(Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID, ServerFixture.TestDevice))
         Assert.DoesNotContain(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
         Assert.Equal(0L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
     End Sub
+
+    Private Function ProfileFile(Device As String) As String
+        Return Path.Combine(Server.Folder, "profiles", Device & "_devconf.xml")
+    End Function
+
+    ''' <summary>A device's profile read as the server's start reads it.</summary>
+    Private Function ReadProfile(Device As String) As DeviceSettings
+        Using Reader As New FileStream(ProfileFile(Device), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            Return CType(New Xml.Serialization.XmlSerializer(GetType(DeviceSettings)).Deserialize(Reader), DeviceSettings)
+        End Using
+    End Function
 
     Private Function NotGrantedHosts() As List(Of String)
         Dim List As Array = Server.Manager.getNotGrantedDevicesList()
