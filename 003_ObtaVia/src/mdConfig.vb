@@ -505,6 +505,7 @@ Module mdConfig
                 th.Hostname = HostName
             End If
             th.IPAddress = mIpAddress
+            th.DeviceID = GrantedHosts.FindLast(Function(g) g.IPAddress = mIpAddress).deviceID
             mHostObject.Add(mIpAddress, th)
 
             th.DeviceConfiguration.ArchiveLogfile = True

@@ -121,10 +121,6 @@ Public Class ServerTests
         Assert.Contains(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
         Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
         Assert.Equal("obtatests-device", ReadProfile(ServerFixture.TestDevice).HostName)
-        Dim DeviceID As String = Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID
-        Dim Entered As ActionResult = Server.Manager.Maint_DeviceEnterMaintenanceModeByDeviceID(DeviceID, "obtatests", "obtatests")
-        Assert.True(Entered.Status, Entered.StatusText)
-        Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByDeviceID(DeviceID).StatusText)
 
         ' With auto-discovery on, a sender not granted is added as well; its host starts with the
         ' status DeviceState.Unknown, which its profile keeps.
@@ -141,6 +137,13 @@ Public Class ServerTests
             Assert.Equal(DiscoveredDevice, Discovered.HostName)
             Assert.True(Discovered.SaveSyslogToFile AndAlso Discovered.ArchiveLogfile)
             Assert.Equal(CInt(DeviceState.Unknown), Discovered.Status)
+            Assert.False(String.IsNullOrEmpty(Discovered.DeviceID))
+
+            ' Maintenance by DeviceID finds the added device with the discovered one in the list.
+            Dim DeviceID As String = Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID
+            Dim Entered As ActionResult = Server.Manager.Maint_DeviceEnterMaintenanceModeByDeviceID(DeviceID, "obtatests", "obtatests")
+            Assert.True(Entered.Status, Entered.StatusText)
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByDeviceID(DeviceID).StatusText)
         Finally
             Config.DeviceAutoDiscovery = OldAutoDiscovery
             Server.Manager.SaveServerConfiguration(Config)
