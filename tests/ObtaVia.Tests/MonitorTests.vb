@@ -105,6 +105,16 @@ Public Class MonitorTests
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND statusseverity = 1 AND lastvalue > 0"))
             Assert.True(Server.Manager.getLatestMonitorData(CInt(ID)).avgval > 0)
             Assert.NotNull(Server.Manager.getLatestNetworkInterfaceTrafficData(Device, Loopback.IfIndex))
+
+            ' History through the report definitions shipped in mysqlreports.xml: the polled rows come back.
+            Dim Polled As Long = Server.Sql("SELECT MAX(timecollected) FROM snmpdata WHERE id = " & ID)
+            Dim MonitorHistory As ReportData = Server.Manager.getMonitorData(Device, CInt(ID), PredefinedReportTime.Today)
+            Assert.True(MonitorHistory.Data.Status, MonitorHistory.Data.StatusText)
+            Assert.Contains(MonitorHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = Polled AndAlso CDbl(r("avgval")) > 0)
+            Dim PolledTraffic As Long = Server.Sql("SELECT MAX(timecollected) FROM snmpinterfacetraffic WHERE device = " & DeviceNumber & " AND interfaceid = " & Loopback.IfIndex)
+            Dim TrafficHistory As ReportData = Server.Manager.getInterfaceBPS(Device, Loopback.IfIndex, SNMP_InterfaceType.Interface, PredefinedReportTime.Today)
+            Assert.True(TrafficHistory.Data.Status, TrafficHistory.Data.StatusText)
+            Assert.Contains(TrafficHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic)
         Finally
             RemoveMonitor(ID)
             Server.Manager.SaveDeviceSettings(Device, Original)
