@@ -419,9 +419,8 @@ getfinish:
     End Function
 
     ''' <summary>
-    ''' MSSQL writes all counters plus loss and InterfaceType. The MYSQL statement leaves out the
-    ''' loss and InterfaceType columns, so IfLoss and InterfaceType are not stored there. Keep the
-    ''' column list and the value list in the same order in each branch.
+    ''' Both branches write all counters plus loss and InterfaceType. Keep the column list and the
+    ''' value list in the same order in each branch.
     ''' </summary>
     Public Function SNMP_AddInterfaceTrafficAllCounters(ByVal Device As Long, ByVal Timecollected As Long, ByVal interfaceid As Integer, ByVal IfInbps As ULong, ByVal IfInBytes As ULong, ByVal Ifoutbps As ULong, ByVal IfOutBytes As ULong, ByVal IfInUcastPkts As ULong, ByVal IfInNUcastPkts As ULong, ByVal IfInDiscards As Long, ByVal IfInErrors As Long, ByVal IfInUnknownProtos As Long, ByVal IfOutUcastPkts As ULong,
    ByVal IfOutNUcastPkts As ULong, ByVal IfOutDiscards As Long, ByVal IfOutErrors As Long, ByVal IfOutQLen As Long, ByVal IfLoss As Integer, ByVal InterfaceType As Integer) As Boolean
@@ -458,11 +457,11 @@ getfinish:
                 End Try
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
                 sql = "INSERT INTO snmpinterfacetraffic (device,timecollected,interfaceid, ifinbps,ifinoctets,ifoutbps,ifoutoctets,IfInUcastPkts, IfInNUcastPkts, "
-                sql = sql & " IfInDiscards, IfInErrors, IfInUnknownProtos, IfOutUcastPkts, IfOutNUcastPkts, IfOutDiscards, IfOutErrors, IfOutQLen) VALUES "
+                sql = sql & " IfInDiscards, IfInErrors, IfInUnknownProtos, IfOutUcastPkts, IfOutNUcastPkts, IfOutDiscards, IfOutErrors, IfOutQLen, loss, InterfaceType) VALUES "
                 sql = sql & "(" & Device & "," & Timecollected & "," & interfaceid & "," & IfInbps & "," & IfInBytes & "," & Ifoutbps & "," & IfOutBytes & ","
 
                 sql = sql & IfInUcastPkts & "," & IfInNUcastPkts & "," & IfInDiscards & "," & IfInErrors & "," & IfInUnknownProtos & ","
-                sql = sql & IfOutUcastPkts & "," & IfOutNUcastPkts & "," & IfOutDiscards & "," & IfOutErrors & "," & IfOutQLen & ")"
+                sql = sql & IfOutUcastPkts & "," & IfOutNUcastPkts & "," & IfOutDiscards & "," & IfOutErrors & "," & IfOutQLen & ", " & IfLoss & "," & InterfaceType & ")"
                 Try
                     Using sqlConnection1 As New MySqlConnection(mConnectionsString)
                         sqlConnection1.Open()

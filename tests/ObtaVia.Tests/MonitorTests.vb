@@ -119,6 +119,9 @@ Public Class MonitorTests
             Dim TrafficHistory As ReportData = Server.Manager.getInterfaceBPS(Device, Loopback.IfIndex, SNMP_InterfaceType.Interface, PredefinedReportTime.Today)
             Assert.True(TrafficHistory.Data.Status, TrafficHistory.Data.StatusText)
             Assert.Contains(TrafficHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic)
+            Dim InterfaceAvailability As ReportData = Server.Manager.getInterfaceAvailability(Device, Loopback.IfIndex, SNMP_InterfaceType.Interface, PredefinedReportTime.Today)
+            Assert.True(InterfaceAvailability.Data.Status, InterfaceAvailability.Data.StatusText)
+            Assert.Contains(InterfaceAvailability.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic AndAlso CInt(r("availability")) = 100)
         Finally
             RemoveMonitor(ID)
             Server.Manager.SaveDeviceSettings(Device, Original)

@@ -105,7 +105,7 @@ Public Class ReportTests
 
     <Fact>
     Public Sub DashboardCacheEntry_IsComputed_AndServed()
-        Dim Reports As New ReportDataCollection
+        Dim Reports As ReportDataCollection = Server.Manager.OpenReportDataCollection()
         Reports.Add(New ReportData With {.ReportToken = Marker & "-chart", .SQLCreateQuery = "",
             .SQLQuery = "SELECT 'obtatests-chart' AS marker, COUNT(*) AS n FROM severitytypes WHERE severity = 3"})
         Assert.True(Server.Manager.SaveReportDataCollection(Reports))

@@ -446,7 +446,8 @@ CREATE TABLE IF NOT EXISTS `snmpinterfacetraffic` (
   `ifoutnucastpkts` BIGINT NULL DEFAULT 0,
   `ifoutdiscards` BIGINT NULL DEFAULT 0,
   `ifouterrors` BIGINT NULL DEFAULT 0,
-  `ifoutqlen` BIGINT NULL DEFAULT 0
+  `ifoutqlen` BIGINT NULL DEFAULT 0,
+  `loss` BIGINT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS `snmpinterfacevlan` (
