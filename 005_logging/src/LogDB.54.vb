@@ -493,7 +493,7 @@ Partial Public Class LogDB
                                         Return retActionresult
                                     End If
                                 Else
-                                    retActionresult.Status = False
+                                    retActionresult.Status = True
                                     retActionresult.StatusText = "FALSE"
                                     Return retActionresult
                                 End If

@@ -30,11 +30,18 @@ Public Class InfrastructureTests
             Dim Connected As VMActionResult = Server.Manager.vm_ConnectVirtualInfrastructureConnectionToVirtualInfrastructure(ID)
             Assert.True(Connected.Status, Connected.StatusText)
 
-            Assert.NotEmpty(Server.Manager.vm_DiscoverHostsFromVirtualInfrastructureConnection(ID))
+            Dim Hosts As List(Of vmHost) = Server.Manager.vm_DiscoverHostsFromVirtualInfrastructureConnection(ID)
+            Assert.NotEmpty(Hosts)
             Dim Guests As List(Of vmGuest) = Server.Manager.vm_DiscoverVMsFromVirtualInfrastructureConnection(ID)
             Assert.NotEmpty(Guests)
             Assert.True(Server.Manager.vm_DiscoverVirtualResourcesFromVirtualInfrastructureConnection(ID).Status)
             Assert.Equal(CLng(Guests.Count), Server.Sql("SELECT COUNT(*) FROM vminfrastructuredevice WHERE vminfrastructureid = @p", ID))
+            Assert.Equal(CLng(Hosts.Count), Server.Sql("SELECT COUNT(*) FROM vminfrastructurehost WHERE vminfrastructureid = @p", ID))
+            ' The snapshot pass runs on the connection's own timer; it is called here as the timer calls it.
+            GetType(ServerBase).Assembly.GetType("ObtaVia.mdDefaults").GetField("VirtualInfrastructureConnections").GetValue(Nothing).vmInfrastructure_DiscoverVirtualResourcesFromConnectionGuestSnapshots(ID)
+            For Each Table As String In {"deviceguestnic", "datastore", "network", "snapshot"}
+                Assert.True(Server.Sql("SELECT COUNT(*) FROM vminfrastructure" & Table & " WHERE vminfrastructureid = @p", ID) > 0, Table)
+            Next
 
             Dim Guest As vmGuest = Guests.First(Function(g) g.PowerState = "poweredOn")
             Assert.True(Server.Manager.vm_PowerOffvmGuestByInstanceUUID(ID, Guest.vmInstanceUUID))

@@ -608,7 +608,7 @@ CREATE TABLE IF NOT EXISTS `vminfrastructuredatastore` (
   `totalstorage` DOUBLE NULL DEFAULT 0,
   `freestorage` DOUBLE NULL DEFAULT 0,
   `usedstorage` DOUBLE NULL DEFAULT 0,
-  `datastoretype` BIGINT NULL DEFAULT 0,
+  `datastoretype` VARCHAR(255) NULL DEFAULT '',
   `version` BIGINT NULL DEFAULT 0,
   `datastoreurl` VARCHAR(255) NULL DEFAULT '',
   `accessable` BIGINT NULL DEFAULT 0
@@ -646,7 +646,7 @@ CREATE TABLE IF NOT EXISTS `vminfrastructuredeviceguestnic` (
   `ipv6address` VARCHAR(255) NULL DEFAULT '',
   `macaddress` VARCHAR(255) NULL DEFAULT '',
   `networkname` VARCHAR(255) NULL DEFAULT '',
-  `nictype` BIGINT NULL DEFAULT 0,
+  `nictype` VARCHAR(255) NULL DEFAULT '',
   `switchport` BIGINT NULL DEFAULT 0
 );
 
@@ -656,7 +656,7 @@ CREATE TABLE IF NOT EXISTS `vminfrastructurehost` (
   `vminstanceuuid` VARCHAR(64) NULL DEFAULT '',
   `hostname` VARCHAR(255) NULL DEFAULT '',
   `powerstate` VARCHAR(255) NULL DEFAULT '',
-  `hoststate` BIGINT NULL DEFAULT 0,
+  `hoststate` VARCHAR(255) NULL DEFAULT '',
   `hostversion` VARCHAR(255) NULL DEFAULT '',
   `ipaddress` VARCHAR(255) NULL DEFAULT '',
   `productname` VARCHAR(255) NULL DEFAULT '',
@@ -671,7 +671,7 @@ CREATE TABLE IF NOT EXISTS `vminfrastructurenetwork` (
   `vminfrastructureid` VARCHAR(64) NULL DEFAULT '',
   `vmmoref` VARCHAR(255) NULL DEFAULT '',
   `networkname` VARCHAR(255) NULL DEFAULT '',
-  `switchtype` BIGINT NULL DEFAULT 0
+  `switchtype` VARCHAR(255) NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS `vminfrastructuresnapshot` (
@@ -680,10 +680,10 @@ CREATE TABLE IF NOT EXISTS `vminfrastructuresnapshot` (
   `vmuuid` VARCHAR(255) NULL DEFAULT '',
   `snapshotname` VARCHAR(255) NULL DEFAULT '',
   `description` TEXT NULL DEFAULT '',
-  `createtime` DATETIME NULL,
+  `createtime` BIGINT NULL DEFAULT 0,
   `vmparentsnapshotmoref` VARCHAR(255) NULL DEFAULT '',
   `vmname` VARCHAR(255) NULL DEFAULT '',
-  `state` BIGINT NULL DEFAULT 0,
+  `state` VARCHAR(255) NULL DEFAULT '',
   `id` BIGINT NULL DEFAULT 0,
   `size` BIGINT NULL DEFAULT 0
 );
