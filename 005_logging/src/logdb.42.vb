@@ -337,59 +337,7 @@ Partial Public Class LogDB
                                 mydataAdapter.SelectCommand = mycmd
                                 mydataAdapter.Fill(mydataset)
                                 If mydataset.Tables.Count > 0 Then
-                                    For Each DataRow As DataRow In mydataset.Tables(0).Rows
-                                        Dim myUserpref As New PelbeVel.UserSettings
-                                        With myUserpref
-                                            ' CInt throws on a NULL userid. The catch then reports
-                                            ' the error and the whole call returns Nothing.
-                                            .UserID = CInt(DataRow.Item(0))
-                                            ' DBNull.ToString is "", so a NULL and an empty string
-                                            ' both end up as "".
-                                            If String.IsNullOrEmpty(DataRow.Item(1).ToString) = False Then
-                                                .Username = DataRow.Item(1).ToString
-                                            Else
-                                                .Username = ""
-                                            End If
-                                            If String.IsNullOrEmpty(DataRow.Item(2).ToString) = False Then
-                                                .Firstname = DataRow.Item(2).ToString
-                                            Else
-                                                .Firstname = ""
-                                            End If
-                                            If String.IsNullOrEmpty(DataRow.Item(3).ToString) = False Then
-                                                .Lastname = DataRow.Item(3).ToString
-                                            Else
-                                                .Lastname = ""
-                                            End If
-                                            ' When the column is NULL, Role keeps the default
-                                            ' value of UserSettings.
-                                            If IsDBNull(DataRow.Item(4)) = False Then .Role = CInt(DataRow.Item(4))
-
-                                            If String.IsNullOrEmpty(DataRow.Item(5).ToString) = False Then
-                                                .Email = DataRow.Item(5).ToString
-                                            Else
-                                                .Email = ""
-                                            End If
-                                            If String.IsNullOrEmpty(DataRow.Item(6).ToString) = False Then
-                                                .MobileNr = DataRow.Item(6).ToString
-                                            Else
-                                                .MobileNr = ""
-                                            End If
-                                            If IsDBNull(DataRow.Item(7)) = False Then
-                                                ' Only a value that converts to 1 sets
-                                                ' ChangePassword. NULL, 0 or any other number all
-                                                ' leave it False.
-                                                If CInt(DataRow.Item(7)) = 1 Then
-                                                    .ChangePassword = True
-                                                Else
-                                                    .ChangePassword = False
-                                                End If
-                                            Else
-                                                .ChangePassword = False
-                                            End If
-                                        End With
-                                        MyDataSet2.Add(myUserpref)
-                                    Next
-                                    Return MyDataSet2
+                                    Return UsersFromDataSet(mydataset)
                                 Else
                                     Return Nothing
                                 End If
@@ -410,21 +358,7 @@ Partial Public Class LogDB
                                 mydataAdapter.SelectCommand = mycmd
                                 mydataAdapter.Fill(mydataset)
                                 If mydataset.Tables.Count > 0 Then
-                                    For Each DataRow As DataRow In mydataset.Tables(0).Rows
-                                        Dim myUserpref As New PelbeVel.UserSettings
-                                        With myUserpref
-                                            .UserID = CInt(DataRow.Item(0))
-                                            .Username = DataRow.Item(1).ToString
-                                            .Firstname = DataRow.Item(2).ToString
-                                            .Lastname = DataRow.Item(3).ToString
-                                            If IsDBNull(DataRow.Item(4)) = False Then .Role = CInt(DataRow.Item(4))
-                                            .Email = DataRow.Item(5).ToString
-                                            .MobileNr = DataRow.Item(6).ToString
-                                            .ChangePassword = IsDBNull(DataRow.Item(7)) = False AndAlso CInt(DataRow.Item(7)) = 1
-                                        End With
-                                        MyDataSet2.Add(myUserpref)
-                                    Next
-                                    Return MyDataSet2
+                                    Return UsersFromDataSet(mydataset)
                                 Else
                                     Return Nothing
                                 End If
@@ -443,6 +377,67 @@ Partial Public Class LogDB
             MyDataSet2 = Nothing
             mySQL = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' One UserSettings per row of UsrMgmt_getAllUsersList's SELECT (item indexes 0 to 7), for both
+    ''' database types.
+    ''' </summary>
+    Private Function UsersFromDataSet(ByVal mydataset As DataSet) As List(Of PelbeVel.UserSettings)
+        Dim MyDataSet2 As New List(Of PelbeVel.UserSettings)
+        For Each DataRow As DataRow In mydataset.Tables(0).Rows
+            Dim myUserpref As New PelbeVel.UserSettings
+            With myUserpref
+                ' CInt throws on a NULL userid. The catch then reports
+                ' the error and the whole call returns Nothing.
+                .UserID = CInt(DataRow.Item(0))
+                ' DBNull.ToString is "", so a NULL and an empty string
+                ' both end up as "".
+                If String.IsNullOrEmpty(DataRow.Item(1).ToString) = False Then
+                    .Username = DataRow.Item(1).ToString
+                Else
+                    .Username = ""
+                End If
+                If String.IsNullOrEmpty(DataRow.Item(2).ToString) = False Then
+                    .Firstname = DataRow.Item(2).ToString
+                Else
+                    .Firstname = ""
+                End If
+                If String.IsNullOrEmpty(DataRow.Item(3).ToString) = False Then
+                    .Lastname = DataRow.Item(3).ToString
+                Else
+                    .Lastname = ""
+                End If
+                ' When the column is NULL, Role keeps the default
+                ' value of UserSettings.
+                If IsDBNull(DataRow.Item(4)) = False Then .Role = CInt(DataRow.Item(4))
+
+                If String.IsNullOrEmpty(DataRow.Item(5).ToString) = False Then
+                    .Email = DataRow.Item(5).ToString
+                Else
+                    .Email = ""
+                End If
+                If String.IsNullOrEmpty(DataRow.Item(6).ToString) = False Then
+                    .MobileNr = DataRow.Item(6).ToString
+                Else
+                    .MobileNr = ""
+                End If
+                If IsDBNull(DataRow.Item(7)) = False Then
+                    ' Only a value that converts to 1 sets
+                    ' ChangePassword. NULL, 0 or any other number all
+                    ' leave it False.
+                    If CInt(DataRow.Item(7)) = 1 Then
+                        .ChangePassword = True
+                    Else
+                        .ChangePassword = False
+                    End If
+                Else
+                    .ChangePassword = False
+                End If
+            End With
+            MyDataSet2.Add(myUserpref)
+        Next
+        Return MyDataSet2
     End Function
 
     ''' <summary>
