@@ -66,12 +66,9 @@ Public Enum vmInfrastructureType
   MicrosoftHyperV = HyperV
   vmWareVcenter = vCenter
 
-  VMWARE = 5
-  AZURE
+  AZURE = 6
   MicrosoftAzure = AZURE
-  AWS = 7
-  KVM
-  ProxmoxVE
+  ProxmoxVE = 9
 End Enum
 
 

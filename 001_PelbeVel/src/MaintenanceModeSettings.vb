@@ -1,5 +1,5 @@
 ''' <summary>
-''' The data of a STARTMAINTENANCEMODE schedule: the devices (by ID) and device groups to put in
+''' The data of a MaintenanceMode schedule: the devices (by ID) and device groups to put in
 ''' maintenance, either open-ended (ManualMaintenanceMode) or until the end of
 ''' MaintenanceTimeRange.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The data of a SCHREBOOTDEVICE schedule: the devices and groups to reboot, and whether they
+''' The data of a RebootDevice schedule: the devices and groups to reboot, and whether they
 ''' enter maintenance mode first (RebootMaintenanceMode).
 ''' </summary>
 <Serializable()> Public Class RebootDeviceMaintenanceModeSettings

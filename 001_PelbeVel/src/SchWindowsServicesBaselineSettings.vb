@@ -1,5 +1,5 @@
 ''' <summary>
-''' The data of a SCHWINDOWSSERVICESBASELINE schedule: the devices (by ID) and device groups whose
+''' The data of a ServicesBaseline schedule: the devices (by ID) and device groups whose
 ''' Windows services get a baseline.
 ''' </summary>
 <Serializable()> Public Class SchWindowsServicesBaselineSettings

@@ -97,11 +97,7 @@ Public Enum PredefinedReportTime
   ''' <summary>
   ''' Names the server code uses for the members above.
   ''' </summary>
-  ThisDay = Today
-  PerLastHour = LastHour
   Realtime_Hour = LastHour
-
-  Undefined = -1
 End Enum
 
 ''' <summary>

@@ -6,7 +6,6 @@ Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 Imports NSSnmpInfo
 Imports RedFishApiStandard
-Imports ObtaVia.NetworkAgentService
 
 
 Module NetworkAgent_DiscoverHostRessourcesHWLenovo

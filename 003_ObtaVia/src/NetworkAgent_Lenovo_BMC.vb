@@ -1,5 +1,4 @@
 Imports PelbeVel
-Imports ObtaVia.NetworkAgentService
 
 ''' <summary>
 ''' Hardware health reads from Lenovo controllers, one get per call. The index string is appended to

@@ -1,7 +1,6 @@
 Imports System.Net
 Imports PelbeVel
 Imports System.Threading
-Imports ObtaVia.NetworkAgentService
 ''' <summary>
 ''' Linux host readings through a network agent. The numeric reads report 0 for every kind of
 ''' failure, so a reading of 0 cannot be told apart from a host that did not answer.

@@ -11,7 +11,6 @@ Imports PelbeVel
 Imports PelbeVel.mdSyslogFunctions
 Imports PelbeVel.datimeFunctions
 Imports PelbeVel.getsrcdst
-Imports ObtaVia.srcdstClass
 Imports PelbeVel.mdDefaults
 Imports PelbeVel.mdDNS
 Imports PelbeVel.mdSMTPmail

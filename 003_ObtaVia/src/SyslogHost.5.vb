@@ -405,7 +405,7 @@ Partial Public Class SyslogHost
                     ''####################################################################
                     ''#### Check Availability using Agent (UPTIME)                   ####
                     ''####################################################################
-                ElseIf DeviceConfiguration.AvailabilityType = AvailabilityMonitor.WINDOWSAGENT Then
+                ElseIf DeviceConfiguration.AvailabilityType = AvailabilityMonitor.Agent Then
 
                     AvailabilityMonitor_Agent()
 

@@ -29,7 +29,7 @@ Partial Public Class LogDB
             ' it even when the write later fails.
             RaiseEvent LogDBError("SNMP_UpdateInterfaceCollect : Info ", "Device " & Device & " NodeID " & NodeID & " Collect Status " & CS & " InterfaceType " & InterfaceType)
 
-            ' The same statement text is sent to both database types.
+            ' MYSQL gets this text without the ROWLOCK hint.
             SQLString = "Update snmpinterfaces with (ROWLOCK) set collectstats = " & CS & " where device = " & Device & " and nodeid = " & NodeID & " and InterfaceType = " & InterfaceType
 
 

@@ -459,32 +459,56 @@ Partial Public Class LogDB
     End Function
 
     Public Function UpdateUpdatePath(ByVal PathData As UpdatePath) As Boolean
-        Dim s As String = "UPDATE updatepaths SET Path = @Path, PathType = @PathType, Description = @Description WHERE ID = @ID"
+        Dim s As New System.Text.StringBuilder
         Try
-            Dim dbconn As Common.DbConnection
+            s.Append("UPDATE updatepaths SET Path = @Path, PathType = @PathType, Description = @Description ")
+            s.Append("WHERE ID = @ID")
+            ' True only when a row with that ID was updated.
             If mDBDatabaseType = DatabaseType.MSSQL Then
-                dbconn = New SqlClient.SqlConnection(mConnectionsString)
+                Try
+                    Using dbconn = New SqlClient.SqlConnection(mConnectionsString)
+                        dbconn.Open()
+                        Using dbcmd = New SqlClient.SqlCommand
+                            dbcmd.Connection = dbconn
+                            dbcmd.CommandText = s.ToString
+                            dbcmd.Parameters.AddWithValue("@ID", If(PathData.ID, ""))
+                            dbcmd.Parameters.AddWithValue("@Path", If(PathData.Path, ""))
+                            dbcmd.Parameters.AddWithValue("@PathType", PathData.PathType)
+                            dbcmd.Parameters.AddWithValue("@Description", If(PathData.Description, ""))
+                            Return dbcmd.ExecuteNonQuery() > 0
+                        End Using
+                    End Using
+                Catch ex As Exception
+                    RaiseEvent LogDBError("UpdateUpdatePath : Writing data failed ", ex.ToString & "SQLString " & s.ToString)
+                    Return False
+                End Try
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
-                dbconn = New MySqlConnection(mConnectionsString)
-            Else
-                Return False
+                Try
+                    Using dbconn = New MySqlConnection(mConnectionsString)
+                        dbconn.Open()
+                        Using dbcmd = New MySqlCommand
+                            dbcmd.Connection = dbconn
+                            dbcmd.CommandText = s.ToString
+                            dbcmd.Parameters.AddWithValue("@ID", If(PathData.ID, ""))
+                            dbcmd.Parameters.AddWithValue("@Path", If(PathData.Path, ""))
+                            dbcmd.Parameters.AddWithValue("@PathType", PathData.PathType)
+                            dbcmd.Parameters.AddWithValue("@Description", If(PathData.Description, ""))
+                            Return dbcmd.ExecuteNonQuery() > 0
+                        End Using
+                    End Using
+                Catch ex As Exception
+                    RaiseEvent LogDBError("UpdateUpdatePath : Writing data failed ", ex.Message)
+                    Return False
+                End Try
             End If
-            Using dbconn
-                dbconn.Open()
-                Using dbcmd = dbconn.CreateCommand
-                    dbcmd.CommandText = s
-                    For Each p In {New KeyValuePair(Of String, Object)("@ID", If(PathData.ID, "")), New KeyValuePair(Of String, Object)("@Path", If(PathData.Path, "")), New KeyValuePair(Of String, Object)("@PathType", PathData.PathType), New KeyValuePair(Of String, Object)("@Description", If(PathData.Description, ""))}
-                        Dim prm = dbcmd.CreateParameter
-                        prm.ParameterName = p.Key
-                        prm.Value = p.Value
-                        dbcmd.Parameters.Add(prm)
-                    Next
-                    Return dbcmd.ExecuteNonQuery() > 0
-                End Using
-            End Using
+
         Catch ex As Exception
-            RaiseEvent LogDBError("UpdateUpdatePath : Writing data failed ", ex.Message)
+            If DebugDBClass = True Then
+                RaiseEvent LogDBError("UpdateUpdatePath ", ex.ToString)
+            End If
             Return False
+        Finally
+            s = Nothing
         End Try
     End Function
 

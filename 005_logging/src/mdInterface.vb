@@ -1,4 +1,4 @@
-' The interface LogDB implements (its partial files say Implements/Inherits mdInterface.LogDbClass),
+' The interface LogDB implements (its partial files say Implements mdInterface.LogDbClass),
 ' with the delegate of its error event. Members are those LogDB declares with Implements LogDbClass.X.
 Imports System.Data.SqlClient
 
