@@ -28,11 +28,6 @@ Public Class PerformanceClass
         PerfTimer.Enabled = True
     End Sub
 
-    Public Sub StopPerf()
-        If Not IsNothing(PerfTimer) Then PerfTimer.Enabled = False
-        If Not IsNothing(PerfCounter) Then PerfCounter.Dispose()
-    End Sub
-
     Private Sub PerfTimer_Elapsed(sender As Object, e As ElapsedEventArgs) Handles PerfTimer.Elapsed
         Try
             Dim PerfValue As Single = PerfCounter.NextValue()

@@ -4,7 +4,7 @@ Imports System.IO
 Imports FGReport
 
 ''' <summary>
-''' J17 scheduled reports: the report data becomes an HTML table beside its chart, and a PNG chart file.
+''' Scheduled reports: the report data becomes an HTML table beside its chart, and a PNG chart file.
 ''' </summary>
 Public Class ReportTests
 

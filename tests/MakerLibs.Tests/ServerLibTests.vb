@@ -6,7 +6,7 @@ Imports NSSWRemoteFileGenerel
 Public Class ServerLibTests
 
     ''' <summary>
-    ''' J19: the processor counter is sampled on the timer and a value above the threshold raises an alert.
+    ''' The processor counter is sampled on the timer and a value above the threshold raises an alert.
     ''' </summary>
     <Fact>
     Public Sub PerformanceClass_SamplesProcessorLoadAndAlertsAboveThreshold()
@@ -26,17 +26,14 @@ Public Class ServerLibTests
         PerfClass.PerformanceSeverity = AgentSeverity.Critical
         PerfClass.TimerInterval = 200
         PerfClass.StartPerf()
-        Try
-            Assert.True(Sampled.WaitOne(5000))
-            Assert.True(Alerted.WaitOne(5000))
-            Assert.Equal(AgentSeverity.Critical, AlertSeverity)
-        Finally
-            PerfClass.StopPerf()
-        End Try
+
+        Assert.True(Sampled.WaitOne(5000))
+        Assert.True(Alerted.WaitOne(5000))
+        Assert.Equal(AgentSeverity.Critical, AlertSeverity)
     End Sub
 
     ''' <summary>
-    ''' J32/J7: listings return only the files matching the pattern; a missing folder is a failed listing.
+    ''' Remote file listings (services dumps, baselines) return only the files matching the pattern; a missing folder is a failed listing.
     ''' </summary>
     <Fact>
     Public Sub RemoteFileClass_ListsMatchingFilesOnly()
@@ -58,7 +55,7 @@ Public Class ServerLibTests
     End Sub
 
     ''' <summary>
-    ''' J7: a policy collection saved to a file opens again as a collection.
+    ''' A policy collection saved to a file opens again as a collection.
     ''' </summary>
     <Fact>
     Public Sub RemoteFileClass_SavedPolicyCollectionOpensAgain()

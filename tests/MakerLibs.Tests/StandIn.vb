@@ -35,22 +35,10 @@ Public Class StandIn
         Return FoundPort
     End Function
 
-    ''' <summary>
-    ''' Lines the receiver recorded, waiting up to five seconds for the first.
-    ''' </summary>
-    Public Function Received() As String()
-        For i As Integer = 1 To 50
-            If File.Exists(OutPath) AndAlso File.ReadAllText(OutPath).Length > 0 Then Return File.ReadAllLines(OutPath)
-            Threading.Thread.Sleep(100)
-        Next
-        Return New String() {}
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Proc.HasExited Then Proc.Kill()
         Proc.WaitForExit()
         Proc.Dispose()
         If Directory.Exists(OutPath) Then Directory.Delete(OutPath, True)
-        If File.Exists(OutPath) Then File.Delete(OutPath)
     End Sub
 End Class

@@ -42,33 +42,26 @@ Public Class PIXActionsTests
         StandIn.WaitForExit()
     End Sub
 
-    Private Function Device(Password As String) As PIXActions
+    Private Function Device() As PIXActions
         Dim obj As New PIXActions
-        Assert.True(obj.InitCredentials("admin", Password))
+        Assert.True(obj.InitCredentials("admin", "cisco"))
         obj.Host = "127.0.0.1"
         obj.Port = Port
         Return obj
     End Function
 
+    ' Show, push with write memory and a refused login go through the server's API in
+    ' ObtaVia.Tests (InfrastructureTests.PixActions_ShowVersionAndPushedLines_ThroughTheApi);
+    ' here only the paths that test does not take.
+
     <Fact>
-    Public Sub PushedLinesAreSavedAndShown()
-        Dim obj As PIXActions = Device("cisco")
-        Dim Lines As New ArrayList From {"hostname fw-test", "isakmp key secret address 192.0.2.9"}
-
-        Dim Pushed As String = obj.PIX_Push_CLI(Lines, True)
-
-        Assert.Contains("fw-test(config)# write memory", Pushed)
-        Assert.DoesNotContain("<PRE>", Pushed)
-        Assert.Equal(2, Lines.Count)
-        Assert.Contains("hostname fw-test", obj.PIX_Write_Terminal())
-        Assert.Contains("192.0.2.9", obj.PIX_Show_Crypto_ISAKMP())
-        Assert.Contains("""outside"" is up", obj.PIX_Show_Interface())
-        Assert.Contains("hostname fw-test", obj.CiscoSwitch_Show_Configuration())
+    Public Sub SwitchCommandGoesAsPathWordsAtLevel15()
+        Assert.Contains("hostname pix", Device().CiscoSwitch_Show_Configuration())
     End Sub
 
     <Fact>
     Public Sub ImageUploadReachesFlash()
-        Dim obj As PIXActions = Device("cisco")
+        Dim obj As PIXActions = Device()
         Dim Image As String = Path.GetTempFileName()
         File.WriteAllBytes(Image, New Byte(1233) {})
 
@@ -85,16 +78,19 @@ Public Class PIXActionsTests
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordRaisesPIXError()
-        Dim obj As PIXActions = Device("wrong")
+    Public Sub MissingPasswordAndRefusedLoginRaisePIXError()
+        Dim obj As New PIXActions
         Dim Errors As New List(Of String)
         AddHandler obj.PIXError, Sub(SubRoutine As String, Message As String) Errors.Add(SubRoutine)
 
-        Dim Result As String = obj.PIX_Show_Version()
+        Assert.False(obj.InitCredentials("admin", ""))
+        Assert.Equal({"InitCredentials"}, Errors)
+        Assert.True(obj.InitCredentials("admin", "wrong"))
+        obj.Host = "127.0.0.1"
+        obj.Port = Port
+        obj.PIX_Show_Version()
 
-        Assert.Contains("401", Result)
         Assert.Contains("CiscoPIX_HTTPS_Action - Cert", Errors)
-        Assert.False(New PIXActions().InitCredentials("admin", ""))
     End Sub
 
 End Class

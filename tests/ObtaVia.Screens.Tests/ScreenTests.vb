@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Xunit
 
-' J33: the server's screens are built and shown (under Xvfb in CI).
+' The server's screens are built and shown (under Xvfb in CI).
 Public Class ScreenTests
 
     Private Shared Function Texts(Parent As Control) As List(Of String)
