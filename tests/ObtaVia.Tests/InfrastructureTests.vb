@@ -181,7 +181,6 @@ Public Class InfrastructureTests
 
     <Fact>
     Public Sub LogFileToArchive_IsZippedWithItsHash()
-        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(LocalDevice)
         Dim Name As String = "obtatests-" & Guid.NewGuid.ToString("N") & ".log"
         Dim LogFolder As String = Path.Combine(Server.Folder, "logfiles", LocalDevice)
         Directory.CreateDirectory(LogFolder)
@@ -197,6 +196,7 @@ Public Class InfrastructureTests
 
             Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM logfiles WHERE filename = @p AND archived = 1", Name) = 1, 60), "archived row")
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM logfiles WHERE filename = @p AND md5 = '" & Hash & "'", Name))
+            Assert.Contains(Server.Manager.getAllLogfilesByDeviceByList(INET_ATON(LocalDevice)), Function(l) l.Filename = Name)
             Dim Zip As String = Directory.GetFiles(Path.Combine(Server.Folder, "archive"), Name & ".zip", SearchOption.AllDirectories).Single()
             Using Archive As New ICSharpCode.SharpZipLib.Zip.ZipFile(Zip)
                 Assert.NotNull(Archive.GetEntry(Name))

@@ -106,6 +106,9 @@ Public Class NetworkTests
         Using Web As New WebServers()
             Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = MonitorDevice, .HostName = "obtatests-monitors", .DeviceType = "STDSYSLOG"}).State)
             Try
+                ' The stand-in's certificate is self-signed: a PIX action (here one refused for its empty
+                ' password) makes the process accept every certificate, as the server does from then on.
+                Server.Manager.getPIXConfiguration("", "", "127.0.0.1")
                 Dim Url As String = "127.0.0.1:" & Web.HttpPort
                 Dim Monitors As New Dictionary(Of String, SNMPMonitorConfiguration) From {
                     {"web", Monitor(MonitorType.WebPage, Url & "/index.html", "")},
@@ -138,9 +141,7 @@ Public Class NetworkTests
                 Assert.Equal("404", Stored("missing", "d.avgval"))
                 Assert.Equal("42", Stored("json", "m.lastvalue"))
                 Assert.Equal("17.5", Stored("decimal", "d.avgval"))
-                ' The self-signed certificate fails the check until the process accepts every
-                ' certificate, which the PIX actions (J10) set for the whole process.
-                Assert.Matches("TrustFailure|200 OK", Stored("secure", "m.statustext"))
+                Assert.StartsWith("200 OK", Stored("secure", "m.statustext"))
                 Assert.InRange(CInt(Stored("certificate", "m.lastvalue")), 29, 30)
                 Assert.StartsWith("Expire in", Stored("certificate", "m.lasttextvalue"))
                 Assert.Equal("Up", Stored("tcp", "m.statustext"))

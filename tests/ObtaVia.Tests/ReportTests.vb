@@ -126,26 +126,13 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub LogFileArchive_ZipsIntoArchive_AndUserProfileIsSavedAndRead()
-        Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings("127.0.0.1")
-        Dim LogName As String = Marker & "-" & Guid.NewGuid.ToString("N") & ".log"
-        Directory.CreateDirectory(Settings.LogFileFolder)
-        File.WriteAllText(Path.Combine(Settings.LogFileFolder, LogName), "obtatests archived line" & vbLf)
-        Server.Sql("DELETE FROM logfiles WHERE filename LIKE 'obtatests-jrep-%'")
-
-        Dim Result As RemoteFileReturnEvent = Server.Manager.PutLogFileToArchive("127.0.0.1", LogName)
-
-        Assert.True(Result.Status, Result.StatusText)
-        Dim Zip As String = Path.Combine(Settings.Archivefolder, LogName & ".zip")
-        Assert.True(ServerFixture.WaitFor(Function() File.Exists(Zip) AndAlso Not File.Exists(Path.Combine(Settings.LogFileFolder, LogName)), 30), Zip)
-        Assert.Contains(Server.Manager.getAllLogfilesByDeviceByList(2130706433L), Function(l) l.Filename = LogName)
-        File.Delete(Zip)
-
-        Dim Profile As UserProfile = Server.Manager.loadRemoteUserProfile(Marker)
-        Assert.Equal(Marker, Profile.Username)
-        Assert.True(Server.Manager.saveRemoteUserProfile(Marker, Profile))
-        Assert.True(File.Exists(Path.Combine(Server.Manager.getServerConfiguration().UserProfilePath, Marker & ".xml")))
+    Public Sub UserProfile_UnknownGetsItsName_SavedIsReadBackFromItsFile()
+        Dim ProfileFile As String = Path.Combine(Server.Manager.getServerConfiguration().UserProfilePath, Marker & ".xml")
+        File.Delete(ProfileFile)
         Assert.Equal(Marker, Server.Manager.loadRemoteUserProfile(Marker).Username)
+        Assert.True(Server.Manager.saveRemoteUserProfile(Marker, New UserProfile With {.Username = Marker & "-saved"}))
+        Assert.True(File.Exists(ProfileFile))
+        Assert.Equal(Marker & "-saved", Server.Manager.loadRemoteUserProfile(Marker).Username)
     End Sub
 
     ''' <summary>A schedule due in a day, added through the API; its ID as getSchedules lists it.</summary>

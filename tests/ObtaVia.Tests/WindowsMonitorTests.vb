@@ -1,6 +1,6 @@
 ''' <summary>
-''' J25: the WMI and PowerShell monitors need a Windows host (none here). The command-line
-''' monitor of that batch runs its program on the server itself, through CommandLineMonitorClass.
+''' The command-line monitor runs its program on the server itself, through CommandLineMonitorClass,
+''' and reports the program's exit and output (the WMI and PowerShell monitors need a Windows host).
 ''' </summary>
 Public Class WindowsMonitorTests
 
