@@ -563,7 +563,7 @@ CREATE TABLE IF NOT EXISTS `tags_networkinterfaces` (
 
 CREATE TABLE IF NOT EXISTS `updatepaths` (
   `path` TEXT NULL DEFAULT '',
-  `id` BIGINT NULL DEFAULT 0,
+  `id` VARCHAR(64) NULL DEFAULT NULL,
   `pathtype` BIGINT NULL DEFAULT 0,
   `description` TEXT NULL DEFAULT ''
 );
