@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Xml.Serialization
 
 ''' <summary>
@@ -222,15 +220,8 @@ Public Class InfrastructureTests
         Private ReadOnly Proc As Process
 
         Public Sub New(Script As String, Arguments As String)
-            Dim Root As String = AppDomain.CurrentDomain.BaseDirectory
-            Do Until Directory.Exists(Path.Combine(Root, "stubs"))
-                Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
-            Loop
-            Dim Listener As New TcpListener(IPAddress.Loopback, 0)
-            Listener.Start()
-            Port = CType(Listener.LocalEndpoint, IPEndPoint).Port
-            Listener.Stop()
-            Dim Info As New ProcessStartInfo("python3", """" & Path.Combine(Root, "stubs", Script) & """ " & Port & " " & Arguments) With {
+            Port = ServerFixture.FreePort()
+            Dim Info As New ProcessStartInfo("python3", """" & ServerFixture.RepoFile("stubs", Script) & """ " & Port & " " & Arguments) With {
                 .UseShellExecute = False, .RedirectStandardOutput = True}
             Proc = Process.Start(Info)
             Proc.StandardOutput.ReadLine()

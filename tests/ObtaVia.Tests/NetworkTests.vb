@@ -1,6 +1,4 @@
 Imports System.Globalization
-Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' Notifications, live device tools and service monitors through the running server, against
@@ -78,7 +76,7 @@ Public Class NetworkTests
             Assert.Equal(404, CInt(Server.Manager.getHTTPStatus(DeviceID, "127.0.0.1:" & Web.HttpPort & "/missing").Value))
             Assert.Equal(42, CInt(Server.Manager.getHTTPJSONStatus(DeviceID, "HTTP", "127.0.0.1:" & Web.HttpPort & "/data.json", "sensor.value").Value))
             Assert.Equal("Up", Server.Manager.getTCPConnectStatus(DeviceID, "127.0.0.1", Web.HttpPort, 2000).Value)
-            Assert.Equal("Down", Server.Manager.getTCPConnectStatus(DeviceID, "127.0.0.1", StandInPort(), 2000).Value)
+            Assert.Equal("Down", Server.Manager.getTCPConnectStatus(DeviceID, "127.0.0.1", ServerFixture.FreePort(), 2000).Value)
             Assert.True(Server.Manager.getFTPStatus(DeviceID, "127.0.0.1", "obtatests", "obtatests", True, "/").Status)
             Assert.Contains("127.0.0.1", Server.Manager.GetIPAddressFromHostName("localhost"))
         End Using
@@ -118,7 +116,7 @@ Public Class NetworkTests
                     {"secure", Monitor(MonitorType.SecureWebPage, "127.0.0.1:" & Web.HttpsPort & "/index.html", "")},
                     {"certificate", Monitor(MonitorType.HTTPS_Certificate_Expiry_Date, "127.0.0.1", ",,," & Web.HttpsPort)},
                     {"tcp", Monitor(MonitorType.TCPPORT, CStr(Web.HttpPort), "127.0.0.1")},
-                    {"closed", Monitor(MonitorType.TCPPORT, CStr(StandInPort()), "127.0.0.1")},
+                    {"closed", Monitor(MonitorType.TCPPORT, CStr(ServerFixture.FreePort()), "127.0.0.1")},
                     {"icmp", Monitor(MonitorType.WebPage_ICMP, "127.0.0.1", "")},
                     {"ftp", Monitor(MonitorType.FTP, "127.0.0.1", "obtatests,obtatests,FALSE,/")}}
                 For Each Item In Monitors
@@ -175,47 +173,11 @@ Public Class NetworkTests
         End Using
     End Function
 
-    Private Shared Function StandInPort() As Integer
-        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
-        Listener.Start()
-        Dim FoundPort As Integer = CType(Listener.LocalEndpoint, IPEndPoint).Port
-        Listener.Stop()
-        Return FoundPort
-    End Function
-
-    Private Shared Function RepoFile(ParamArray Parts As String()) As String
-        Dim Root As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(Root, "stubs"))
-            Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Return Path.Combine({Root}.Concat(Parts).ToArray())
-    End Function
-
-    ''' <summary>A Python server on 127.0.0.1 until disposed; Arguments after the script.</summary>
-    Private Class PythonServer
-        Implements IDisposable
-        Private ReadOnly Proc As Process
-
-        Public Sub New(Script As String, Arguments As String)
-            Dim Info As New ProcessStartInfo("/usr/bin/python3", """" & Script & """ " & Arguments)
-            Info.UseShellExecute = False
-            Info.RedirectStandardOutput = True
-            Proc = Process.Start(Info)
-            Assert.Equal("ready", Proc.StandardOutput.ReadLine())
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If Not Proc.HasExited Then Proc.Kill()
-            Proc.WaitForExit()
-            Proc.Dispose()
-        End Sub
-    End Class
-
     ''' <summary>HTTP, HTTPS and FTP over a folder holding index.html and data.json.</summary>
     Private Class WebServers
         Implements IDisposable
-        Public ReadOnly HttpPort As Integer = StandInPort()
-        Public ReadOnly HttpsPort As Integer = StandInPort()
+        Public ReadOnly HttpPort As Integer = ServerFixture.FreePort()
+        Public ReadOnly HttpsPort As Integer = ServerFixture.FreePort()
         ' The FTP monitor and test connect to port 21, the only port they know.
         Public ReadOnly FtpPort As Integer = 21
         Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "obtatests-web-" & Guid.NewGuid.ToString("N"))
@@ -225,7 +187,7 @@ Public Class NetworkTests
             Directory.CreateDirectory(Folder)
             File.WriteAllText(Path.Combine(Folder, "index.html"), "<html>obtatests</html>")
             File.WriteAllText(Path.Combine(Folder, "data.json"), "{""sensor"": {""value"": 42, ""ratio"": 17.5}}")
-            Servers = New PythonServer(RepoFile("tests", "ObtaVia.Tests", "netservers.py"), """" & Folder & """ " & HttpPort & " " & HttpsPort & " " & FtpPort)
+            Servers = New PythonServer(ServerFixture.RepoFile("tests", "ObtaVia.Tests", "netservers.py"), """" & Folder & """ " & HttpPort & " " & HttpsPort & " " & FtpPort)
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -243,7 +205,7 @@ Public Class NetworkTests
         Private ReadOnly Server As ServerFixture
         Private ReadOnly MailFolder As String = Path.Combine(Path.GetTempPath(), "obtatests-mail-" & Guid.NewGuid.ToString("N"))
         Private ReadOnly HookFile As String = Path.Combine(Path.GetTempPath(), "obtatests-hooks-" & Guid.NewGuid.ToString("N"))
-        Private ReadOnly HookPort As Integer = StandInPort()
+        Private ReadOnly HookPort As Integer = ServerFixture.FreePort()
         Private ReadOnly Smtp, Hooks As PythonServer
         Private ReadOnly OldSmtp, OldSmsType, OldSmsIP As String
         Private ReadOnly OldSmsPort As Integer
@@ -251,9 +213,9 @@ Public Class NetworkTests
 
         Public Sub New(Fixture As ServerFixture, SmsType As String)
             Server = Fixture
-            Dim SmtpPort As Integer = StandInPort()
-            Smtp = New PythonServer(RepoFile("stubs", "smtpreceiver", "smtpreceiver.py"), SmtpPort & " """ & MailFolder & """")
-            Hooks = New PythonServer(RepoFile("stubs", "webhookreceiver", "receiver.py"), HookPort & " """ & HookFile & """")
+            Dim SmtpPort As Integer = ServerFixture.FreePort()
+            Smtp = New PythonServer(ServerFixture.RepoFile("stubs", "smtpreceiver", "smtpreceiver.py"), SmtpPort & " """ & MailFolder & """")
+            Hooks = New PythonServer(ServerFixture.RepoFile("stubs", "webhookreceiver", "receiver.py"), HookPort & " """ & HookFile & """")
             Dim Config As ServerConfigurationClass = Server.Manager.getServerConfiguration()
             OldSmtp = Config.SMTPServer : OldSmsType = Config.SMSServerType : OldSmsIP = Config.SMSServerIP : OldSmsPort = Config.SMSServerPort
             Config.SMTPServer = "127.0.0.1:" & SmtpPort

@@ -1,7 +1,4 @@
-Imports System.Diagnostics
 Imports System.Globalization
-Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' One test a job for reports, schedules, statistics, the chart cache and the file calls, through
@@ -50,12 +47,12 @@ Public Class ReportTests
     <Fact>
     Public Sub ReportSchedule_RunNow_MailsReportToUser_AndWritesReportFiles()
         Dim MailFolder As String = Path.Combine(Path.GetTempPath(), Marker & "-mail-" & Guid.NewGuid.ToString("N"))
-        Dim SmtpPort As Integer = FreePort()
+        Dim SmtpPort As Integer = ServerFixture.FreePort()
         Dim Configuration As ServerConfigurationClass = Server.Manager.getServerConfiguration()
         Dim OldSmtp As String = Configuration.SMTPServer
         Dim User As String = Marker & "-user"
         Server.Sql("DELETE FROM users WHERE username = @p", User)
-        Using Smtp As Process = StartStandIn("smtpreceiver/smtpreceiver.py", SmtpPort & " """ & MailFolder & """")
+        Using Smtp As New PythonServer(ServerFixture.RepoFile("stubs", "smtpreceiver", "smtpreceiver.py"), SmtpPort & " """ & MailFolder & """")
             Configuration.SMTPServer = "127.0.0.1:" & SmtpPort
             Server.Manager.SaveServerConfiguration(Configuration)
             Dim Id As String = Nothing
@@ -82,7 +79,6 @@ Public Class ReportTests
                 Configuration.SMTPServer = OldSmtp
                 Server.Manager.SaveServerConfiguration(Configuration)
                 Server.Sql("DELETE FROM users WHERE username = @p", User)
-                Smtp.Kill()
                 If Directory.Exists(MailFolder) Then Directory.Delete(MailFolder, True)
             End Try
         End Using
@@ -143,24 +139,5 @@ Public Class ReportTests
         If Data IsNot Nothing Then Settings.ScheduleData.Add(Data)
         Assert.True(Server.Manager.AddSchedule(Settings).Status)
         Return Server.Manager.getSchedules().Cast(Of ScheduleSettings).Single(Function(s) s.Description = Description).ScheduleSettingsID
-    End Function
-
-    Private Shared Function StartStandIn(Script As String, Arguments As String) As Process
-        Dim Root As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(Root, "stubs"))
-            Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Dim Info As New ProcessStartInfo("python3", """" & Path.Combine(Root, "stubs", Script) & """ " & Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Dim Started As Process = Process.Start(Info)
-        Assert.Equal("ready", Started.StandardOutput.ReadLine())
-        Return Started
-    End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
-        Listener.Start()
-        Dim Port As Integer = CType(Listener.LocalEndpoint, IPEndPoint).Port
-        Listener.Stop()
-        Return Port
     End Function
 End Class

@@ -81,6 +81,44 @@ Public Class ServerFixture
         Loop While DateTime.Now < Until
         Return Check()
     End Function
+
+    ''' <summary>A free TCP port on 127.0.0.1 for a stand-in.</summary>
+    Public Shared Function FreePort() As Integer
+        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+        Listener.Start()
+        Dim FoundPort As Integer = CType(Listener.LocalEndpoint, IPEndPoint).Port
+        Listener.Stop()
+        Return FoundPort
+    End Function
+
+    ''' <summary>A file of the repository (the folder holding stubs/), by its path parts.</summary>
+    Public Shared Function RepoFile(ParamArray Parts As String()) As String
+        Dim Root As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(Root, "stubs"))
+            Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine({Root}.Concat(Parts).ToArray())
+    End Function
+End Class
+
+''' <summary>A Python server on 127.0.0.1 until disposed; Arguments after the script.</summary>
+Public Class PythonServer
+    Implements IDisposable
+    Private ReadOnly Proc As Process
+
+    Public Sub New(Script As String, Arguments As String)
+        Dim Info As New ProcessStartInfo("/usr/bin/python3", """" & Script & """ " & Arguments)
+        Info.UseShellExecute = False
+        Info.RedirectStandardOutput = True
+        Proc = Process.Start(Info)
+        Assert.Equal("ready", Proc.StandardOutput.ReadLine())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Proc.HasExited Then Proc.Kill()
+        Proc.WaitForExit()
+        Proc.Dispose()
+    End Sub
 End Class
 
 <CollectionDefinition("Server")>
