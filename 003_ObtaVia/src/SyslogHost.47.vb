@@ -13,12 +13,14 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_SNMP()
         Try
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                snmpTime.SNMPUptimeWithResponse(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, DeviceConfiguration.AvailabilityRetryCount, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                Dim Uptime As SNMP_Data = snmpTime.SNMPUptimeWithResponse(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, DeviceConfiguration.AvailabilityRetryCount, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                If Uptime.Status Then QueueAvailability(1, Uptime.ResponseTime) Else QueueAvailability(1)
             Else
                 Dim snmpres As SNMP_Data = Nothing
                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, mIPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, DeviceConfiguration.AvailabilityTimeout)
                 End If
+                If Not IsNothing(snmpres) AndAlso snmpres.Status Then QueueAvailability(1, snmpres.ResponseTime) Else QueueAvailability(1)
                 If Not IsNothing(snmpres) AndAlso snmpres.Status Then
                     SNMPUptime_Success(CLng(snmpres.Value))
                 Else
@@ -40,10 +42,12 @@ Partial Public Class SyslogHost
             For i As Integer = 1 To DeviceConfiguration.AvailabilityRetryCount
                 PingResult = PingModule.PingReachability(mIPAddress, DeviceConfiguration.AvailabilityTimeout, 128)
                 If PingResult.Status Then
+                    QueueAvailability(i, PingResult.ResponseTime)
                     Reachability_Success()
                     Exit Sub
                 End If
             Next
+            QueueAvailability(DeviceConfiguration.AvailabilityRetryCount)
             PingUptime_Error(PingResult.StatusText)
         Catch ex As Exception
             RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_PING " & IPAddress, ex.Message)
@@ -57,6 +61,7 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_PING_NetworkAgent(NetworkAgentID As String)
         Try
             Dim PingResult As SNMP_Data = NetworkAgentService.NetworkAgent_AvailabilityPing(NetworkAgentID, mIPAddress, CStr(DeviceConfiguration.AvailabilityTimeout), CStr(DeviceConfiguration.AvailabilityRetryCount))
+            If Not IsNothing(PingResult) AndAlso PingResult.Status Then QueueAvailability(1, PingResult.ResponseTime) Else QueueAvailability(1)
             If IsNothing(PingResult) Then
                 PingUptime_Error("Network agent " & NetworkAgentID & " did not answer")
             ElseIf PingResult.Status Then
@@ -77,6 +82,7 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_Agent()
         Try
             Dim AgentPing As PingReplyStatus = AgentService.AgentServicePing(DeviceConfiguration.DeviceID, mIPAddress)
+            If Not IsNothing(AgentPing) AndAlso AgentPing.Status Then QueueAvailability(1, CInt(AgentPing.RTT)) Else QueueAvailability(1)
             If Not IsNothing(AgentPing) AndAlso AgentPing.Status Then
                 SNMPUptime_Success(SystemUptime * 100)
             Else
@@ -98,7 +104,9 @@ Partial Public Class SyslogHost
                 RaiseEvent WriteToErrorLog("AvailabilityMonitor_VMware " & IPAddress, "No virtual machine is mapped to device " & DeviceID)
                 Exit Sub
             End If
+            Dim Watch As Stopwatch = Stopwatch.StartNew
             Dim vmState As vmGuestInfoState = VirtualInfrastructureConnections.vmInfrastructure_getvmGuestInfoStateByInstanceUUID(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
+            If Not IsNothing(vmState) AndAlso vmState.PowerState = "poweredOn" Then QueueAvailability(1, CInt(Watch.ElapsedMilliseconds)) Else QueueAvailability(1)
             If IsNothing(vmState) Then
                 PingUptime_Error("VMware guest " & vminfra.vmInstanceUUID & " not found")
             ElseIf vmState.PowerState = "poweredOn" Then
@@ -123,6 +131,7 @@ Partial Public Class SyslogHost
                 Exit Sub
             End If
             Dim vmStatus As SNMP_Data = VirtualInfrastructureConnections.vmInfrastructure_getvmHostAvailabilityState(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
+            If Not IsNothing(vmStatus) AndAlso vmStatus.Status Then QueueAvailability(1, vmStatus.ResponseTime) Else QueueAvailability(1)
             If IsNothing(vmStatus) Then
                 PingUptime_Error("No connection to virtual infrastructure " & vminfra.vmInfrastructureID)
             ElseIf vmStatus.Status Then
@@ -133,6 +142,28 @@ Partial Public Class SyslogHost
         Catch ex As Exception
             RaiseEvent WriteToErrorLog("Error in AvailabilityMonitor_VMwareHost " & IPAddress, ex.Message)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Queues one row of the device's availability history for a check: ResponseTimes are the
+    ''' milliseconds of the attempts that answered, out of Attempts. When none answered the row
+    ''' has availability 0, packet loss 100 and DevState Unresponsive.
+    ''' </summary>
+    Private Sub QueueAvailability(Attempts As Integer, ParamArray ResponseTimes() As Integer)
+        Dim DbQueueData As New DbQueueData
+        DbQueueData.CreateAvailability = True
+        DbQueueData.Device = mIPAddress
+        DbQueueData.UTCTime = DateToUTC(Month(Date.Now), Microsoft.VisualBasic.Day(Date.Now), Date.Now.ToLongTimeString, Date.Today.Year)
+        DbQueueData.AvailPacketLoss = (Attempts - ResponseTimes.Length) * 100 \ Attempts
+        If ResponseTimes.Length > 0 Then
+            DbQueueData.AvailMin = ResponseTimes.Min
+            DbQueueData.AvailAvg = CInt(ResponseTimes.Average)
+            DbQueueData.AvailMax = ResponseTimes.Max
+            DbQueueData.AvailabilityPercent = 100
+        Else
+            DbQueueData.DevState = DeviceState.Unresponsive
+        End If
+        ServerDBlog.PutToDBQueue(DbQueueData)
     End Sub
 
 #End Region

@@ -49,6 +49,7 @@ Public Class MonitorTests
         If Existing IsNot Nothing Then Server.Manager.DeleteDevice(Existing.DeviceID, SilentDevice)
         Server.Sql("DELETE FROM events WHERE device = " & Silent)
         Server.Sql("DELETE FROM alerts WHERE alertsource = " & Silent)
+        Server.Sql("DELETE FROM availability WHERE device IN (" & Silent & ", " & DeviceNumber & ")")
         Try
             Dim Settings As New DeviceSettings With {.IPAddress = SilentDevice, .HostName = "jmon-silent", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled,
                 .CredentialSNMP_ID = CredentialID, .AvailabilityMonitorEnable = True, .AvailabilityType = AvailabilityMonitor.SNMP, .AvailabilityMonitorInterval = 1}
@@ -62,6 +63,7 @@ Public Class MonitorTests
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & Silent & " AND logmessage = 'TIMEOUT_DOWN'"))
             Assert.Equal(DeviceStatus.Down, Server.Manager.getDeviceSettings(SilentDevice).Status)
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = " & Silent & " AND status = 0"))
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM availability WHERE device = " & Silent & " AND availability = 0 AND packetloss = 100") > 0, 15), "availability row of the failed check")
 
             ' Checked by ping instead: 127.x answers ICMP. The timer is restarted by switching it off and on.
             Settings = Server.Manager.getDeviceSettings(SilentDevice)
@@ -72,6 +74,20 @@ Public Class MonitorTests
             Server.Manager.SaveDeviceSettings(SilentDevice, Settings)
             Assert.True(ServerFixture.WaitFor(Function() Server.Manager.getDeviceSettings(SilentDevice).Status = DeviceStatus.Up, 30), "up by ping")
             Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & Silent & " AND logmessage = 'TIMEOUT_UP'") = 1, 15), "TIMEOUT_UP event")
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM availability WHERE device = " & Silent & " AND availability = 100 AND packetloss = 0") > 0, 15), "availability row of the answered ping")
+
+            ' The availability history through the API answers from the rows of the checks.
+            Dim History As ReportData = Server.Manager.getDeviceAvailability(SilentDevice, PredefinedReportTime.Today)
+            Assert.True(History.Data.Status, History.Data.StatusText)
+            Dim Rows = History.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow)
+            Assert.Contains(Rows, Function(r) CInt(r("availability")) = 0 AndAlso CInt(r("packetloss")) = 100)
+            Assert.Contains(Rows, Function(r) CInt(r("availability")) = 100 AndAlso CInt(r("packetloss")) = 0)
+            Dim ByPercent As AvailabilityByDevice = Server.Manager.getDeviceAvailabilityByPercent(SilentDevice, PredefinedReportTime.Today)
+            Assert.True(ByPercent.AvailabilityFailed >= 1 AndAlso ByPercent.AvailabilitySuccess >= 1 AndAlso ByPercent.AvailabilityPercent > 0 AndAlso ByPercent.AvailabilityPercent < 100,
+                ByPercent.AvailabilityPercent & " % of " & ByPercent.TotalAvailability)
+            Dim Up As AvailabilityByDevice = Server.Manager.getDeviceAvailabilityStatus(Device, PredefinedReportTime.Today)
+            Assert.True(Up.TotalAvailability >= 1, "checks of the SNMP device")
+            Assert.Equal(100.0, Up.AvailabilityPercent)
         Finally
             Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(SilentDevice)
             If Settings IsNot Nothing Then
