@@ -128,10 +128,16 @@ Public Class InfrastructureTests
 
             ' An asset row as the SNMP asset collection stores it, its vendor type an OID.
             Dim Stored As ActionResult = Server.Manager.Add_Asset_HW_EntityPhysical(New SNMP_CiscoEntityPhysical With {.DeviceID = Device.DeviceID, .Index = 1001,
-                .entPhysicalIndex = 1001, .entPhysicalVendorType = "1.3.6.1.4.1.9.12.3.1.3.1005", .entPhysicalSerialNum = "obtatests-sn", .entPhysicalClass = 3})
+                .entPhysicalIndex = 1001, .entPhysicalVendorType = "1.3.6.1.4.1.9.12.3.1.3.1005", .entPhysicalSerialNum = "obtatests-sn", .entPhysicalClass = 3,
+                .entPhysicalDescr = "obtatests chassis", .entPhysicalName = "Chassis", .entPhysicalModelName = "WS-C2960", .entPhysicalFRU = 2})
             Assert.True(Stored.Status, Stored.StatusText)
             Assert.Equal("TRUE", Server.Manager.CheckIfExist_Asset_HW_EntityPhysical(Device.DeviceID, 1001).StatusText)
             Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM asset_hw_entityphysical WHERE vendortype = '1.3.6.1.4.1.9.12.3.1.3.1005' AND deviceid = @p", Device.DeviceID))
+            Dim Asset As SNMP_CiscoEntityPhysical = Server.Manager.get_Asset_HW_EntityPhysicalByDeviceID(Device.DeviceID).Single()
+            Assert.Equal({"1001", "1.3.6.1.4.1.9.12.3.1.3.1005", "obtatests-sn", "3", "obtatests chassis", "Chassis", "WS-C2960", "2"},
+                {CStr(Asset.entPhysicalIndex), Asset.entPhysicalVendorType, Asset.entPhysicalSerialNum, CStr(Asset.entPhysicalClass), Asset.entPhysicalDescr, Asset.entPhysicalName, Asset.entPhysicalModelName, CStr(Asset.entPhysicalFRU)})
+            Assert.Equal(Device.DeviceID, Server.Manager.get_Asset_HW_EntityPhysicalBySerialNumber("obtatests-sn").Single().DeviceID)
+            Assert.Equal("WS-C2960", Server.Manager.get_Asset_HW_EntityPhysicalBySerialNumber("obtatests-sn", 3).Single().entPhysicalModelName)
         Finally
             Server.Manager.Delete_Asset_HW_EntityPhysicalByDeviceID(Device.DeviceID)
             Directory.Delete(DeviceFolder, True)
