@@ -171,6 +171,7 @@ Public Class MonitorTests
             Assert.Equal("NSSnmpInfo test agent", Found.SNMP_SysDescr)
             Assert.StartsWith("1.3.6.1.4.1.8072.", Found.SNMP_SysObjectID)
             Assert.Equal(Environment.MachineName, Found.SNMP_SysName, ignoreCase:=True)
+            Assert.Equal("net-snmp", Found.DeviceVendor)
             Assert.Contains("NSSnmpInfo test agent", File.ReadAllText(Path.Combine(Server.Folder, "profiles", Device & "_devconf.xml")))
             Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & DeviceNumber &
                 " AND logmessage = 'DISC_CHANGED' AND event LIKE @p", "%" & OldName & "%") = 1, 15), "DISC_CHANGED event")

@@ -111,6 +111,8 @@ Public Class ServerTests
 
         ' The shipped MacOUI.db: a registered prefix gives its vendor.
         Assert.Equal("Dell Inc.", Server.Manager.MAC_findMacVendorByMACPrefix("98:e7:43:12:34:56").Single().MacVendor)
+        Assert.Equal("ciscoSystems", Server.Manager.OID_FindEnterprisesByOID(9).Single().Company)
+        Assert.Empty(Server.Manager.OID_FindEnterprisesByOID(99999999))
     End Sub
 
     <Fact>
