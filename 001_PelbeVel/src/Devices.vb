@@ -14,7 +14,8 @@ Public Enum RemoteManagementProtocol
 End Enum
 
 ''' <summary>
-''' Values are implicit, 0 to 3; the comments name the collecting agent.
+''' The first four values are implicit, 0 to 3; the comments name the collecting agent.
+''' [Interface], VLANinterface and Tunnel share 0, 1 and 2, the numbers the interface history calls compare with.
 ''' </summary>
 Public Enum SNMP_InterfaceType
   ' SNMP
@@ -35,12 +36,12 @@ Public Enum SNMP_InterfaceType
   cWMIInterface = WMIInterface
 
   Ethernet = 4
-  [Interface]
-  Physical_Interface
+  [Interface] = 0
+  Physical_Interface = 6
   vFirewall_Interface
-  VLANinterface
-  Tunnel
-  PORT_Unclassified
+  VLANinterface = 1
+  Tunnel = 2
+  PORT_Unclassified = 10
   PORT_Uplink
   PORT_Trunk
   cAgentInterface

@@ -116,9 +116,12 @@ Public Class MonitorTests
             Assert.True(MonitorHistory.Data.Status, MonitorHistory.Data.StatusText)
             Assert.Contains(MonitorHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = Polled AndAlso CDbl(r("avgval")) > 0)
             Dim PolledTraffic As Long = Server.Sql("SELECT MAX(timecollected) FROM snmpinterfacetraffic WHERE device = " & DeviceNumber & " AND interfaceid = " & Loopback.IfIndex)
-            Dim TrafficHistory As ReportData = Server.Manager.getInterfaceBPS(Device, Loopback.IfIndex, SNMP_InterfaceType.Interface, PredefinedReportTime.Today)
+            ' Called with the type the interface is stored and listed with.
+            Dim TrafficHistory As ReportData = Server.Manager.getInterfaceBPS(Device, Loopback.IfIndex, Loopback.InterfaceType, PredefinedReportTime.Today)
             Assert.True(TrafficHistory.Data.Status, TrafficHistory.Data.StatusText)
             Assert.Contains(TrafficHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic)
+            Dim UnicastHistory As ReportData = Server.Manager.getInterfaceUnicast(Device, Loopback.IfIndex, Loopback.InterfaceType, PredefinedReportTime.Today)
+            Assert.Contains(UnicastHistory.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic AndAlso Not IsDBNull(r("ifinucastpkts")))
             Dim InterfaceAvailability As ReportData = Server.Manager.getInterfaceAvailability(Device, Loopback.IfIndex, SNMP_InterfaceType.Interface, PredefinedReportTime.Today)
             Assert.True(InterfaceAvailability.Data.Status, InterfaceAvailability.Data.StatusText)
             Assert.Contains(InterfaceAvailability.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = PolledTraffic AndAlso CInt(r("availability")) = 100)
