@@ -20,10 +20,11 @@ Partial Public Class SyslogHost
                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, mIPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, DeviceConfiguration.AvailabilityTimeout)
                 End If
-                If Not IsNothing(snmpres) AndAlso snmpres.Status Then QueueAvailability(1, snmpres.ResponseTime) Else QueueAvailability(1)
                 If Not IsNothing(snmpres) AndAlso snmpres.Status Then
+                    QueueAvailability(1, snmpres.ResponseTime)
                     SNMPUptime_Success(CLng(snmpres.Value))
                 Else
+                    QueueAvailability(1)
                     SNMPUptime_Error()
                 End If
             End If
@@ -61,12 +62,14 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_PING_NetworkAgent(NetworkAgentID As String)
         Try
             Dim PingResult As SNMP_Data = NetworkAgentService.NetworkAgent_AvailabilityPing(NetworkAgentID, mIPAddress, CStr(DeviceConfiguration.AvailabilityTimeout), CStr(DeviceConfiguration.AvailabilityRetryCount))
-            If Not IsNothing(PingResult) AndAlso PingResult.Status Then QueueAvailability(1, PingResult.ResponseTime) Else QueueAvailability(1)
             If IsNothing(PingResult) Then
+                QueueAvailability(1)
                 PingUptime_Error("Network agent " & NetworkAgentID & " did not answer")
             ElseIf PingResult.Status Then
+                QueueAvailability(1, PingResult.ResponseTime)
                 Reachability_Success()
             Else
+                QueueAvailability(1)
                 PingUptime_Error(PingResult.StatusText)
             End If
         Catch ex As Exception
@@ -82,10 +85,11 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_Agent()
         Try
             Dim AgentPing As PingReplyStatus = AgentService.AgentServicePing(DeviceConfiguration.DeviceID, mIPAddress)
-            If Not IsNothing(AgentPing) AndAlso AgentPing.Status Then QueueAvailability(1, CInt(AgentPing.RTT)) Else QueueAvailability(1)
             If Not IsNothing(AgentPing) AndAlso AgentPing.Status Then
+                QueueAvailability(1, CInt(AgentPing.RTT))
                 SNMPUptime_Success(SystemUptime * 100)
             Else
+                QueueAvailability(1)
                 PingUptime_Error("Agent " & DeviceConfiguration.DeviceID & " is not connected or did not answer")
             End If
         Catch ex As Exception
@@ -106,12 +110,14 @@ Partial Public Class SyslogHost
             End If
             Dim Watch As Stopwatch = Stopwatch.StartNew
             Dim vmState As vmGuestInfoState = VirtualInfrastructureConnections.vmInfrastructure_getvmGuestInfoStateByInstanceUUID(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
-            If Not IsNothing(vmState) AndAlso vmState.PowerState = "poweredOn" Then QueueAvailability(1, CInt(Watch.ElapsedMilliseconds)) Else QueueAvailability(1)
             If IsNothing(vmState) Then
+                QueueAvailability(1)
                 PingUptime_Error("VMware guest " & vminfra.vmInstanceUUID & " not found")
             ElseIf vmState.PowerState = "poweredOn" Then
+                QueueAvailability(1, CInt(Watch.ElapsedMilliseconds))
                 Reachability_Success()
             Else
+                QueueAvailability(1)
                 PingUptime_Error("VMware guest " & vmState.PowerState)
             End If
         Catch ex As Exception
@@ -131,12 +137,14 @@ Partial Public Class SyslogHost
                 Exit Sub
             End If
             Dim vmStatus As SNMP_Data = VirtualInfrastructureConnections.vmInfrastructure_getvmHostAvailabilityState(vminfra.vmInfrastructureID, vminfra.vmInstanceUUID)
-            If Not IsNothing(vmStatus) AndAlso vmStatus.Status Then QueueAvailability(1, vmStatus.ResponseTime) Else QueueAvailability(1)
             If IsNothing(vmStatus) Then
+                QueueAvailability(1)
                 PingUptime_Error("No connection to virtual infrastructure " & vminfra.vmInfrastructureID)
             ElseIf vmStatus.Status Then
+                QueueAvailability(1, vmStatus.ResponseTime)
                 SNMPUptime_Success(MonitorVMware_Host_SysUptime() * 100)
             Else
+                QueueAvailability(1)
                 PingUptime_Error(vmStatus.StatusText)
             End If
         Catch ex As Exception
