@@ -416,9 +416,9 @@ namespace NSSnmpInfo
                     // The reply looks like "12.5 %". The unit suffix is stripped, including its
                     // leading space, before parsing.
                     s_total = s_total.Replace(" %", "");
-                    // The decimal point is swapped for a comma before conversion, so the parse
-                    // depends on the current culture's separators.
-                    s_total = s_total.Replace(".", ","); // Specific Inputation Sign 
+                    // The decimal point is swapped for the current culture's decimal separator
+                    // before conversion, so the culture-dependent parse reads it as a fraction.
+                    s_total = s_total.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator); // Specific Inputation Sign 
                     // The session is disposed and cleared before conversion. If the conversion
                     // throws, the catch sees a null reference and does not dispose a second time.
                     snmp.Dispose();
@@ -490,7 +490,7 @@ namespace NSSnmpInfo
                     // The reply looks like "512 MB". The suffix is removed and the remaining
                     // number is taken as mebibytes.
                     s_total = s_total.Replace(" MB", "");
-                    s_total = s_total.Replace(".", ","); // Specific Inputation Sign 
+                    s_total = s_total.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator); // Specific Inputation Sign 
                     // Conversion to bytes happens in two steps: × 1024 in checked int, then × 1024
                     // as double. For example, 512 MB gives 512 × 1024 × 1024 = 536,870,912 bytes.
                     // A reading above 2,097,151 MB overflows the int step, and the method then
@@ -562,7 +562,7 @@ namespace NSSnmpInfo
                     // The same "MB" text format and byte scaling apply as for total memory, so
                     // free and total are comparable.
                     s_total = s_total.Replace(" MB", "");
-                    s_total = s_total.Replace(".", ","); // Specific Inputation Sign 
+                    s_total = s_total.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator); // Specific Inputation Sign 
                     double returnTEMP = checked(Conversions.ToInteger(s_total) * 1024) * 1024d;
                     snmp.Dispose();
                     snmp = null;
