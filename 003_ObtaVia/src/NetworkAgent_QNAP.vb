@@ -23,12 +23,11 @@ Module NetworkAgent_QNAP
                 If Not IsNothing(SNMP_RES) Then
                     If SNMP_RES.Status = True Then
                         Dim value As String = SNMP_RES.Value.ToString()
-                        ' The reading arrives with a " %" suffix. "." becomes "," because CInt
-                        ' parses with the current culture, so a culture with a comma decimal
-                        ' separator is expected. In that culture "12.5 %" becomes "12,5", which
-                        ' CInt rounds to even, giving 12.
+                        ' The reading arrives with a " %" suffix. "." becomes the current culture's
+                        ' decimal separator because CInt parses with the current culture, so
+                        ' "12.5 %" is read as 12.5, which CInt rounds to even, giving 12.
                         value = value.Replace(" %", "")
-                        value = value.Replace(".", ",")
+                        value = value.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
 
                         result = CInt(value)
 
@@ -62,10 +61,10 @@ Module NetworkAgent_QNAP
                 If Not IsNothing(SNMP_RES) Then
                     If SNMP_RES.Status = True Then
                         Dim value As String = SNMP_RES.Value.ToString()
-                        ' The reading arrives as "<n> MB". The decimal point is swapped for a
-                        ' comma, as in the processor query.
+                        ' The reading arrives as "<n> MB". The decimal point is swapped for the
+                        ' culture's decimal separator, as in the processor query.
                         value = value.Replace(" MB", "")
-                        value = value.Replace(".", ",")
+                        value = value.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
 
                         ' The 1024.0 makes the product a Double, which is stored in the Long
                         ' result. Example: "3952 MB" gives 3952 * 1,048,576 = 4,143,972,352 bytes.
@@ -104,7 +103,7 @@ Module NetworkAgent_QNAP
                     If SNMP_RES.Status = True Then
                         Dim value As String = SNMP_RES.Value.ToString()
                         value = value.Replace(" MB", "")
-                        value = value.Replace(".", ",")
+                        value = value.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                         Dim bytes = CInt(value) * 1024 * 1024.0
                         result = bytes
                     Else
@@ -208,9 +207,8 @@ Module NetworkAgent_QNAP
         Dim result As Long = 0
 
         Try
-            ' Same comma-decimal culture expectation as the processor query, here for the Decimal
-            ' conversion.
-            StorageVal = StorageVal.Replace(".", ",")
+            ' Same decimal separator swap as the processor query, here for the Decimal conversion.
+            StorageVal = StorageVal.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
 
             Dim framel As String() = Split(StorageVal, " ")
 
