@@ -93,6 +93,15 @@ Public Class SnmpInfoTests
     End Sub
 
     <Fact>
+    Public Sub ReadsQnapFractionalProcessorAndMemoryText()
+        ' snmpd.conf answers "12.7 %", "3952.4 MB" and "1024.2 MB"; the fraction is rounded, whatever the culture
+        Dim snmp As New SNMP_Info
+        Assert.Equal(13, snmp.getSNMPQNAPCPUUsage(Agent, ReadCommunity, "", ""))
+        Assert.Equal(3952L * 1024 * 1024, snmp.getSNMPQNAPMemTotal(Agent, ReadCommunity, "", ""))
+        Assert.Equal(1024L * 1024 * 1024, snmp.getSNMPQNAPMemFree(Agent, ReadCommunity, "", ""))
+    End Sub
+
+    <Fact>
     Public Sub TimeoutOnClosedPortRaisesReturnError()
         Dim snmp As New SNMP_Info
         Dim errors As New List(Of String)
