@@ -100,7 +100,6 @@ Public Class LogFile
     Default Public ReadOnly Property getLogFileProperties(ByVal Device As String) As FileLogProperties
         Get
             If LogFileCollection.ContainsKey(Device) Then
-                Dim dummyValue As New FileLogProperties
                 Return DirectCast(LogFileCollection(Device), FileLogProperties)
             End If
             Return Nothing
@@ -720,7 +719,6 @@ Public Class LogFile
 
                 BA = md5.ComputeHash(FStream)
 
-                Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
                 MD5Hash = BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
 
             End Using
@@ -757,9 +755,7 @@ Public Class LogFile
             sha256.ComputeHash(FS)
             FS.Close()
 
-            Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
-            Dim SHA256Hash As String = Convert.ToBase64String(sha256.Hash)
-            Return SHA256Hash
+            Return Convert.ToBase64String(sha256.Hash)
         Catch ex As Exception
             Console.WriteLine("Error in ComputeMD5 " & ex.Message)
             Return ""
