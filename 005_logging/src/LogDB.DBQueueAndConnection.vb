@@ -143,7 +143,6 @@ Partial Public Class LogDB
                 Try
 
 
-                    Dim blah As Boolean = String.IsNullOrEmpty(inData.Category)
                     If CreateSrcDstStatistics(inData, dbConnection) Then
                         Return True
                     Else
