@@ -710,18 +710,18 @@ Partial Public Class LogDB
         Try
 
 
-            Dim blah As Boolean
-            blah = InitDB(mDBUsername, mDBPassword, mDBServername, mDBDatabaseName, mDBDatabaseType, mServerID)
+            Dim reconnected As Boolean
+            reconnected = InitDB(mDBUsername, mDBPassword, mDBServername, mDBDatabaseName, mDBDatabaseType, mServerID)
 
 
-            If blah Then
+            If reconnected Then
                 mDBLogQueueErrorConnectionattempts += 1
                 Try
                     DebugEventlog.WriteEntry("RetryDatabaseConnect Returned True", EventLogEntryType.Error)
                 Catch ex As Exception
                 End Try
 
-                Return blah
+                Return reconnected
 
             End If
 
