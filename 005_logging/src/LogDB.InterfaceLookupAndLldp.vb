@@ -116,17 +116,17 @@ Partial Public Class LogDB
 
         Dim SQLString As String = ""
         Dim SNMP_Interface As SNMP_Interface = Nothing
-        Dim IntRaceType As Integer
+        Dim storedInterfaceType As Integer
         ' Maps the enum to the numbers stored in the InterfaceType column: PORT_Unclassified is 0,
         ' PORT_Trunk is 2, PORT_Uplink is 3, and every other value is 1.
         If InterfaceType = SNMP_InterfaceType.PORT_Unclassified Then
-            IntRaceType = 0
+            storedInterfaceType = 0
         ElseIf InterfaceType = SNMP_InterfaceType.PORT_Trunk Then
-            IntRaceType = 2
+            storedInterfaceType = 2
         ElseIf InterfaceType = SNMP_InterfaceType.PORT_Uplink Then
-            IntRaceType = 3
+            storedInterfaceType = 3
         Else
-            IntRaceType = 1
+            storedInterfaceType = 1
         End If
         Dim DS = New DataSet
         Dim DSD As DataSetData = New DataSetData
@@ -134,7 +134,7 @@ Partial Public Class LogDB
             If mDBDatabaseType = DatabaseType.MSSQL Then
                 SQLString = "Select nodeid, ifdescr as 'Description',ifname as 'Name', ifalias as 'Alias', nodeid as 'Interface ID', iftype as 'Interface Type', ifmtu as 'MTU Size'," &
                     "ifspeed as 'Speed (bps)', ifphysaddress as 'Physical Address', ifadminstatus as 'Administrative Status', ifoperstatus as 'Operational Status'," &
-                    "iflastchange as 'Last Change', StatusSeverity, StatusText, InterfaceType, CollectStats from snmpinterfaces where device = " & Device & " and InterfaceType = " & IntRaceType & " and nodeid = " & InterfaceID
+                    "iflastchange as 'Last Change', StatusSeverity, StatusText, InterfaceType, CollectStats from snmpinterfaces where device = " & Device & " and InterfaceType = " & storedInterfaceType & " and nodeid = " & InterfaceID
                 Try
                     Using SQLConnect As New SqlConnection(mConnectionsString)
                         SQLConnect.Open()
