@@ -156,7 +156,7 @@ Partial Public Class LogDB
 
                                     ' A null WQL becomes an empty string here, because
                                     ' DBNull.Value.ToString returns String.Empty.
-                                    Res.WQL = CType(row.Item(25), Object).ToString 'WQL
+                                    Res.WQL = row.Item(25).ToString 'WQL
 
                                     If Not IsDBNull(row.Item(26)) Then
                                         Res.EnableNotification = CType(row.Item(26), Integer) 'EnableNotification
@@ -166,7 +166,7 @@ Partial Public Class LogDB
                                     If Not IsDBNull(row.Item(27)) Then
                                         ' A null list ID becomes an empty string in both ways:
                                         ' through the Else branch, and through DBNull.ToString.
-                                        Res.NotificationListID = CType(row.Item(27), Object).ToString 'Notification ID
+                                        Res.NotificationListID = row.Item(27).ToString 'Notification ID
                                     Else : Res.NotificationListID = ""
                                     End If
 
@@ -291,7 +291,7 @@ Partial Public Class LogDB
                                     ' Unlike the SQL Server branch, columns 23 and 24 are not
                                     ' copied here. LastValue and LastTextValue therefore keep the
                                     ' values of the newly created object.
-                                    Res.WQL = CType(row.Item(25), Object).ToString 'WQL
+                                    Res.WQL = row.Item(25).ToString 'WQL
 
                                     If Not IsDBNull(row.Item(26)) Then
                                         Res.EnableNotification = CType(row.Item(26), Integer) 'EnableNotification
@@ -299,7 +299,7 @@ Partial Public Class LogDB
                                     End If
 
                                     If Not IsDBNull(row.Item(27)) Then
-                                        Res.NotificationListID = CType(row.Item(27), Object).ToString 'Notification ID
+                                        Res.NotificationListID = row.Item(27).ToString 'Notification ID
                                     Else : Res.NotificationListID = ""
                                     End If
 
