@@ -280,21 +280,21 @@ Partial Public Class LogDB
             End If
 
             If indata.DeviceType.Equals("PIX") Then
-                indata.DeviceType = CInt(0)
+                indata.DeviceType = Devicetype.PIX
             ElseIf indata.DeviceType.Equals("CISCOVPN") Then
-                indata.DeviceType = CInt(1)
+                indata.DeviceType = Devicetype.CISCOVPN
             ElseIf indata.DeviceType.Equals("CISCOACS") Then
-                indata.DeviceType = CInt(2)
+                indata.DeviceType = Devicetype.CISCOACS
 
             ElseIf indata.DeviceType.Equals("MERAKIFW") Then
-                indata.DeviceType = CInt(20)
+                indata.DeviceType = Devicetype.MERAKIFW
             ElseIf indata.DeviceType.Equals("MERAKIWIFI") Then
-                indata.DeviceType = CInt(21)
+                indata.DeviceType = Devicetype.MERAKIWIFI
             ElseIf indata.DeviceType.Equals("MERAKISW") Then
-                indata.DeviceType = CInt(22)
+                indata.DeviceType = Devicetype.MERAKISW
 
             ElseIf indata.DeviceType.Equals("CISCOFTD") Then
-                indata.DeviceType = CInt(25)
+                indata.DeviceType = Devicetype.CISCOFTD
             End If
 
 
