@@ -31,43 +31,43 @@ Partial Public Class LogDB
             Dim intDeviceType As Integer = 0
             Select Case devicesettings.DeviceType
                 Case "PIX"
-                    intDeviceType = 0
+                    intDeviceType = Devicetype.PIX
                 Case "CISCOVPN"
-                    intDeviceType = 1
+                    intDeviceType = Devicetype.CISCOVPN
                 Case "CISCOACS"
-                    intDeviceType = 2
+                    intDeviceType = Devicetype.CISCOACS
                 Case "IOSSWITCH"
-                    intDeviceType = 3
+                    intDeviceType = Devicetype.IOSSWITCH
                 Case "IOSROUTER"
-                    intDeviceType = 4
+                    intDeviceType = Devicetype.IOSROUTER
                 Case "SNORT"
-                    intDeviceType = 5
+                    intDeviceType = Devicetype.SNORT
                 Case "STDSYSLOG"
-                    intDeviceType = 6
+                    intDeviceType = Devicetype.SYSLOG
                 Case "NEOSEC"
-                    intDeviceType = 255
+                    intDeviceType = Devicetype.NEOSEC
                 Case "EVTLOG"
-                    intDeviceType = 7
+                    intDeviceType = Devicetype.EVTLOG
                 Case "VMHOST"
-                    intDeviceType = 8
+                    intDeviceType = Devicetype.VMHOST
                 Case "PRINTER"
-                    intDeviceType = 15
+                    intDeviceType = Devicetype.PRINTER
                 Case "MERAKIFW"
-                    intDeviceType = 20
+                    intDeviceType = Devicetype.MERAKIFW
                 Case "MERAKIWIFI"
-                    intDeviceType = 21
+                    intDeviceType = Devicetype.MERAKIWIFI
                 Case "MERAKISW"
-                    intDeviceType = 22
+                    intDeviceType = Devicetype.MERAKISW
                 Case "CISCOFTD"
-                    intDeviceType = 25
+                    intDeviceType = Devicetype.CISCOFTD
                 Case "QNAPNAS"
-                    intDeviceType = 30
+                    intDeviceType = Devicetype.QNAPNAS
                 Case "SYNOLOGYNAS"
-                    intDeviceType = 35
+                    intDeviceType = Devicetype.SYNOLOGYNAS
                 Case "EQUALLOGICSAN"
-                    intDeviceType = 40
+                    intDeviceType = Devicetype.EQUALLOGIC
                 Case "WINDOWSAGENT"
-                    intDeviceType = 254
+                    intDeviceType = Devicetype.WINDOWSAGENT
             End Select
 
             ' If SelectedDatabaseType matches neither backend, no branch runs and the function
