@@ -6,7 +6,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Reads sysUpTime with the availability timeout and retries. Directly, SNMPUptimeWithResponse
-    ''' raises ReturnSNMPUptime or ReturnSNMPUptimeError, which SyslogHost.2 wires to
+    ''' raises ReturnSNMPUptime or ReturnSNMPUptimeError, which the constructor wires to
     ''' SNMPUptime_Success and SNMPUptime_Error. Through a network agent the reply is handed to the
     ''' same two handlers here.
     ''' </summary>
