@@ -388,11 +388,9 @@ Partial Public Class SyslogHost
     Public Function getSNMPAllFibreInterfaces() As ArrayList
         Dim SNMP As New NSSnmpInfo.SNMP_Info
         Try
-            Dim NewInterfaces As ArrayList
             ' This always queries the device directly, using DeviceConfiguration.IPAddress, even
             ' when a NetworkAgentID is set.
-            NewInterfaces = SNMP.DiscoverFibreChanelPorts(Me.DeviceConfiguration.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Return NewInterfaces
+            Return SNMP.DiscoverFibreChanelPorts(Me.DeviceConfiguration.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
         Catch ex As Exception
             Return Nothing
         Finally

@@ -593,8 +593,7 @@ Partial Public Class SyslogHost
                     Return Nothing
                 End If
             Else
-                Dim lst As List(Of ProcessInfo) = NetworkAgent_Linux.NetworkAgent_getProcessList(DeviceConfiguration.NetworkAgentID, mIPAddress, DeviceConfiguration.CredentialSNMP)
-                Return lst
+                Return NetworkAgent_Linux.NetworkAgent_getProcessList(DeviceConfiguration.NetworkAgentID, mIPAddress, DeviceConfiguration.CredentialSNMP)
             End If
 
 
