@@ -314,14 +314,12 @@ Public Class syslogInputQueueClass
         End Try
     End Sub
     Public Function Getsyslogdata() As syslogQueueData
-        Dim th As New syslogQueueData
         Try
             ' Dequeue on an empty queue throws InvalidOperationException, which is caught below,
             ' so a Nothing return means the queue was empty or the call failed. Callers should
             ' test for Nothing rather than check the size first, because another thread can take
             ' the last item between the two calls.
-            th = SyslogQueue.Dequeue
-            Return th
+            Return SyslogQueue.Dequeue
         Catch ex As Exception
             Return Nothing
         End Try
