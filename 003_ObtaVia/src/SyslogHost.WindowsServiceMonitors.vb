@@ -189,16 +189,12 @@ Partial Public Class SyslogHost
 
     Public Function VMwaregetStorageInformation(Drive As String) As StorageData
         Try
-            Dim HDDData As StorageData = New StorageData()
             If IsNothing(VMAgent) Then
                 InitVMAgent()
             End If
             If Not IsNothing(VMAgent) Then
                 If VMAgent.isConnected Then
-                    ' The StorageData created above is replaced by whatever getDatastoreData
-                    ' returns.
-                    HDDData = VMAgent.getDatastoreData(Drive)
-                    Return HDDData
+                    Return VMAgent.getDatastoreData(Drive)
                 Else
                     Return Nothing
                 End If
