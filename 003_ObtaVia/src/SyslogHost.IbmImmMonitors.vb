@@ -50,7 +50,7 @@ Partial Public Class SyslogHost
                     Exit Sub
                 Else
                     If Not IsNothing(snmpdata.Value) Then
-                        Value = CStr(snmpdata.Value.ToString)
+                        Value = snmpdata.Value.ToString
                     Else
                         Value = ""
                         mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
@@ -199,7 +199,7 @@ Partial Public Class SyslogHost
                     ' read.
                     If snmpdata.Status = True Then
                         If Not IsNothing(snmpdata.Value) Then
-                            Value = CStr(snmpdata.Value.ToString)
+                            Value = snmpdata.Value.ToString
                         Else
                             mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
                             'no snmpdata so everything is down
@@ -324,7 +324,7 @@ Partial Public Class SyslogHost
                 If Not IsNothing(snmpdata) Then
                     If Not IsNothing(snmpdata.Value) Then
 
-                        Value = CStr(snmpdata.Value.ToString)
+                        Value = snmpdata.Value.ToString
                         Select Case Value
                             Case "nonRecoverable"
                                 ValueInt = 0
@@ -467,7 +467,7 @@ Partial Public Class SyslogHost
                     ' The failure text in the Else combines a fixed prefix with the reply's
                     ' StatusText.
                     If Not String.IsNullOrEmpty(snmpdata.Value) Then
-                        Value = CStr(snmpdata.Value.ToString)
+                        Value = snmpdata.Value.ToString
                         Select Case Value
                             Case "nonRecoverable"
                                 ValueInt = 0
@@ -591,7 +591,7 @@ Partial Public Class SyslogHost
                     ' A null Value becomes an empty string. It falls through the Select with
                     ' ValueInt 0 and is still marked OK with empty text.
                     If Not IsNothing(snmpdata.Value) Then
-                        Value = CStr(snmpdata.Value.ToString)
+                        Value = snmpdata.Value.ToString
                     Else
                         Value = ""
                     End If

@@ -71,7 +71,7 @@ Partial Public Class SyslogHost
                     ' not read but derived, e.g. 40 used + 210 free = 250 total.
                     UsedAddresses = CType(resp.Value(0), Long)
                     FreeAddresses = CType(resp.Value(1), Long)
-                    AvailAddresses = CType(FreeAddresses + UsedAddresses, Long)
+                    AvailAddresses = FreeAddresses + UsedAddresses
 
                     ServerDBlog.SNMP_AddMonitorData(mdDefaults.INET_ATON(DeviceConfiguration.IPAddress), GetDateTime, snmpconf.MonitorID, FreeAddresses, FreeAddresses, 0, resp.ResponseTime)
                     ' Each bucket is upserted in its own Try so a failure on one key does not stop
