@@ -30,7 +30,7 @@ Partial Public Class SyslogHost
 
             ' A disabled device is marked status 3 and skipped before any request is sent.
             If DeviceConfiguration.State = DeviceState.SNMPDisable Then
-                DeviceConfiguration.Status = 3
+                DeviceConfiguration.Status = DeviceStatus.NotManaged
                 Exit Sub
             End If
 
@@ -49,7 +49,7 @@ Partial Public Class SyslogHost
             End If
 
             ' Only devices with status 1 are polled. Status 0 and 3 fall through and do nothing.
-            If DeviceConfiguration.Status = 1 Then
+            If DeviceConfiguration.Status = DeviceStatus.Up Then
                 If DeviceConfiguration.StatisticsEnableSNMP Then
                     If Not String.IsNullOrEmpty(DeviceConfiguration.CredentialSNMP_ID) Then
                         If Not IsNothing(DeviceConfiguration.CredentialSNMP) Then
@@ -298,9 +298,9 @@ Partial Public Class SyslogHost
                         End If
                 End If
             Else
-                If DeviceConfiguration.Status = 0 Then
+                If DeviceConfiguration.Status = DeviceStatus.Down Then
 
-                ElseIf DeviceConfiguration.Status = 3 Then
+                ElseIf DeviceConfiguration.Status = DeviceStatus.NotManaged Then
 
                 End If
             End If

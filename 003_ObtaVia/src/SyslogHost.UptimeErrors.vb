@@ -43,7 +43,7 @@ Partial Public Class SyslogHost
 
             ' The device is marked down before any event handling. If a later step fails, the
             ' in-memory status is already 0.
-            DeviceConfiguration.Status = 0
+            DeviceConfiguration.Status = DeviceStatus.Down
             DeviceConfiguration.AvailabilityLastMonitorDateTime = Date.Now
             Dim ts As New TimeSpan
             ts = DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastMonitorDateTime)
@@ -281,7 +281,7 @@ Partial Public Class SyslogHost
             Dim dTimeReceived As Date
 
 
-            DeviceConfiguration.Status = 0
+            DeviceConfiguration.Status = DeviceStatus.Down
             DeviceConfiguration.AvailabilityLastMonitorDateTime = Date.Now
             Dim ts As New TimeSpan
             ts = DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastMonitorDateTime)

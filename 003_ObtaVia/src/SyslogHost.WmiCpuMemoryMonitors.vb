@@ -44,7 +44,7 @@ Partial Public Class SyslogHost
         Try
             ServerDBlog.SendErrorMessage("ExitManagement", "ExitManagement Called for Device : " & DeviceConfiguration.IPAddress)
             DeviceConfiguration.State = DeviceState.Added
-            DeviceConfiguration.Status = 3
+            DeviceConfiguration.Status = DeviceStatus.NotManaged
             DeviceConfiguration.AvailabilityMonitorEnable = True
             DeviceConfiguration.AvailabilityToday = 0
             DeviceConfiguration.AvailabilityYesterday = 0
