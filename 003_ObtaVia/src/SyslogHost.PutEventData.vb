@@ -34,7 +34,7 @@ Partial Public Class SyslogHost
    ''' <param name="inEvent"></param>
    ''' <remarks></remarks>
    Public Sub PutEventData(ByVal UtcTime As Long, ByVal inDate As DateTime, ByVal inSource As String, ByVal inEvent As String,
-                           Optional ByVal inEventQueueData As PelbeVel.DbQueueData = Nothing, Optional EvtProtocol As PelbeVel.EventProtocol = 0)
+                           Optional ByVal inEventQueueData As PelbeVel.DbQueueData = Nothing, Optional EvtProtocol As PelbeVel.EventProtocol = PelbeVel.EventProtocol.Syslog)
       ' Handles one received message. It cleans and normalises the text, writes it to the daily
       ' file, and counts it by severity and tag. It then matches configured events for
       ' notifications and alerts, and for firewall and VPN types queues forensic, connection and
