@@ -232,8 +232,7 @@ Partial Friend Class CustomerManager
     ''' </summary>
     Public Function getAgentPing(DeviceID As String, IPAddress As String) As PelbeVel.PingReplyStatus Implements PelbeVel.ISyslogServerManager.getAgentPing
         Try
-            Dim myReturn As PelbeVel.PingReplyStatus = AgentService.AgentServicePing(DeviceID, IPAddress)
-            Return myReturn
+            Return AgentService.AgentServicePing(DeviceID, IPAddress)
         Catch ex As Exception
             mdDefaults.ServerDBlog.SendErrorMessage("Error in getAgentPing ", ex.Message)
         End Try

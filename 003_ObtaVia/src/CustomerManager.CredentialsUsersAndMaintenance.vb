@@ -253,8 +253,7 @@ Partial Friend Class CustomerManager
     Public Function UsrMgmtDeleteUser(ByVal UserID As Integer) As Boolean Implements ISyslogServerManager.UsrMgmtDeleteUser
         Try
             If Not IsNothing(UserID) Then
-                Dim rtn As Boolean = mdDefaults.ServerDBlog.UsrMgmt_DeleteUser(UserID)
-                Return rtn
+                Return mdDefaults.ServerDBlog.UsrMgmt_DeleteUser(UserID)
             Else
                 Return False
             End If

@@ -392,8 +392,7 @@ Partial Friend Class CustomerManager
                 LogMessageevAct.TimeFirstAlert = Nothing
             Next
             RemoteFileSystem = New NSSWRemoteFileGenerel.RemoteFileClass
-            Dim RemoteFileRet = RemoteFileSystem.SaveAsPolicyCollection(Filename, FilePath, PolCol)
-            Return RemoteFileRet
+            Return RemoteFileSystem.SaveAsPolicyCollection(Filename, FilePath, PolCol)
         Catch ex As Exception
             Return Nothing
         End Try

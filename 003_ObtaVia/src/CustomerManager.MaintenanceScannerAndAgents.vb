@@ -200,8 +200,7 @@ Partial Friend Class CustomerManager
     End Function
     Public Function Netscanner_getDiscoverySettings(ByVal NetworkScanID As String) As DiscoverySettings Implements ISyslogServerManager.Netscanner_getDiscoverySettings
         Try
-            Dim tmpsettings As DiscoverySettings = NetworkScannerModule.loadDiscoverySettingsFromdiskByNetworkScanID(NetworkScanID)
-            Return tmpsettings
+            Return NetworkScannerModule.loadDiscoverySettingsFromdiskByNetworkScanID(NetworkScanID)
         Catch ex As Exception
             Return Nothing
         End Try
