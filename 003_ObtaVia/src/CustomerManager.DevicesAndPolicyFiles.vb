@@ -212,43 +212,43 @@ Partial Friend Class CustomerManager
                     ' as PIX.
                     Select Case inDeviceSettings.DeviceType
                         Case "PIX"
-                            DeviceNum = 0
+                            DeviceNum = PelbeVel.Devicetype.PIX
                         Case "CISCOVPN"
-                            DeviceNum = 1
+                            DeviceNum = PelbeVel.Devicetype.CISCOVPN
                         Case "CISCOACS"
-                            DeviceNum = 2
+                            DeviceNum = PelbeVel.Devicetype.CISCOACS
                         Case "IOSSWITCH"
-                            DeviceNum = 3
+                            DeviceNum = PelbeVel.Devicetype.IOSSWITCH
                         Case "IOSROUTER"
-                            DeviceNum = 4
+                            DeviceNum = PelbeVel.Devicetype.IOSROUTER
                         Case "SNORT"
-                            DeviceNum = 5
+                            DeviceNum = PelbeVel.Devicetype.SNORT
                         Case "STDSYSLOG"
-                            DeviceNum = 6
+                            DeviceNum = PelbeVel.Devicetype.SYSLOG
                         Case "EVTLOG"
-                            DeviceNum = 7
+                            DeviceNum = PelbeVel.Devicetype.EVTLOG
                         Case "VMHOST"
-                            DeviceNum = 8
+                            DeviceNum = PelbeVel.Devicetype.VMHOST
                         Case "PRINTER"
-                            DeviceNum = 15
+                            DeviceNum = PelbeVel.Devicetype.PRINTER
                         Case "MERAKIFW"
-                            DeviceNum = 20
+                            DeviceNum = PelbeVel.Devicetype.MERAKIFW
                         Case "MERAKIWIFI"
-                            DeviceNum = 21
+                            DeviceNum = PelbeVel.Devicetype.MERAKIWIFI
                         Case "MERAKISW"
-                            DeviceNum = 22
+                            DeviceNum = PelbeVel.Devicetype.MERAKISW
                         Case "CISCOFTD"
-                            DeviceNum = 25
+                            DeviceNum = PelbeVel.Devicetype.CISCOFTD
                         Case "QNAPNAS"
-                            DeviceNum = 30
+                            DeviceNum = PelbeVel.Devicetype.QNAPNAS
                         Case "SYNOLOGYNAS"
-                            DeviceNum = 35
+                            DeviceNum = PelbeVel.Devicetype.SYNOLOGYNAS
                         Case "EQUALLOGIC"
-                            DeviceNum = 40
+                            DeviceNum = PelbeVel.Devicetype.EQUALLOGIC
                         Case "WINDOWSAGENT"
-                            DeviceNum = 254
+                            DeviceNum = PelbeVel.Devicetype.WINDOWSAGENT
                         Case "EVTELIN"
-                            DeviceNum = 255
+                            DeviceNum = PelbeVel.Devicetype.NEOSEC
                     End Select
                     ' Both a missing and an empty DeviceID get a fresh GUID, so the database key
                     ' is never empty.

@@ -43,11 +43,11 @@ Partial Friend Class CustomerManager
                 ' All three interface types look up the same report definition, and the type is
                 ' applied later as a SQL filter. A type other than 0, 1 or 2 leaves iface at its
                 ' default of 0, so the first definition in the collection is used.
-                If InterfaceType = 0 Then
+                If InterfaceType = PelbeVel.SNMP_InterfaceType.Interface Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
-                ElseIf InterfaceType = 1 Then
+                ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.VLANinterface Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
-                ElseIf InterfaceType = 2 Then
+                ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.Tunnel Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
                 End If
                 ' When the definition is missing, the function ends without a Return and the
@@ -110,11 +110,11 @@ Partial Friend Class CustomerManager
                 ' All three interface types share the NUNICAST definition, and the type is applied
                 ' later as a SQL filter. A type other than 0, 1 or 2 leaves iface at 0, so the
                 ' first definition in the collection is used.
-                If InterfaceType = 0 Then
+                If InterfaceType = PelbeVel.SNMP_InterfaceType.Interface Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
-                ElseIf InterfaceType = 1 Then
+                ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.VLANinterface Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
-                ElseIf InterfaceType = 2 Then
+                ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.Tunnel Then
                     iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
                 End If
                 If Not iface = -1 Then
