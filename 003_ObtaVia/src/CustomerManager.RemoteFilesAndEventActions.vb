@@ -76,7 +76,7 @@ Partial Class CustomerManager
                 ReturnData.RemoteDataPresent = False
                 Return ReturnData
             End If
-            Logfile.FileSize = CLng(f0fileinfo.Length)
+            Logfile.FileSize = f0fileinfo.Length
             'Check if the logfile exist in the database
             If ServerDBlog.checkLogfileExist(Device, Filename) = False Then
                 ' Create the file in the database

@@ -89,7 +89,7 @@ Partial Friend Class CustomerManager
                 Return Nothing
             End If
             InitSchReport(recentreportdata)
-            Return getRemoteDatasetReport(recentreportdata.SQLQuery, CInt(recentreportdata.SQLPage), CInt(recentreportdata.SQLPageSize), recentreportdata.SQLCountQuery, "", recentreportdata.SQLCreateQuery, recentreportdata)
+            Return getRemoteDatasetReport(recentreportdata.SQLQuery, recentreportdata.SQLPage, recentreportdata.SQLPageSize, recentreportdata.SQLCountQuery, "", recentreportdata.SQLCreateQuery, recentreportdata)
         Catch ex As Exception
             Return Nothing
         End Try
