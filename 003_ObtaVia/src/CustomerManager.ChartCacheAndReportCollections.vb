@@ -501,10 +501,10 @@ Partial Friend Class CustomerManager
             AsyncSyslogServer.TotalSyslogCounts = 0
             AsyncSyslogServer.TotalByteCounts = 0
 
-            Dim test2 As IDictionaryEnumerator = mHostObject.GetEnumerator
-            While test2.MoveNext
+            Dim hostEnumerator As IDictionaryEnumerator = mHostObject.GetEnumerator
+            While hostEnumerator.MoveNext
 
-                devObj = test2.Current
+                devObj = hostEnumerator.Current
                 If devObj Is Nothing Then
                     de = New DictionaryEntry
                 Else
@@ -557,14 +557,14 @@ Partial Friend Class CustomerManager
     ''' </summary>
     Public Function SNMPGetAllInterfacesByDeviceAsList(ByVal Device As String) As List(Of PelbeVel.SNMP_Interface) Implements ISyslogServerManager.SNMPGetAllInterfacesByDeviceAsList
         Dim returnobject As New List(Of PelbeVel.SNMP_Interface)
-        Dim test As PelbeVel.DataSetData
+        Dim interfaceData As PelbeVel.DataSetData
         Dim ds As DataSet
         Try
 
-            test = SNMPGetAllInterfaces(Device)
-            If Not IsNothing(test) Then
-                If Not IsNothing(test.Data) Then
-                    ds = test.Data
+            interfaceData = SNMPGetAllInterfaces(Device)
+            If Not IsNothing(interfaceData) Then
+                If Not IsNothing(interfaceData.Data) Then
+                    ds = interfaceData.Data
                     ' Only the first table is read, and one SNMP_Interface is added per row.
                     For Each r As DataRow In ds.Tables(0).Rows
 
@@ -655,7 +655,7 @@ Partial Friend Class CustomerManager
             Return returnobject
         Finally
             ds = Nothing
-            test = Nothing
+            interfaceData = Nothing
 
         End Try
 

@@ -333,11 +333,11 @@ Partial Friend Class CustomerManager
                 Dim SNMPwalkSer As New XmlSerializer(GetType(SNMPWalkCollection))
 
                 Using str As New System.IO.FileStream(WalkFile, IO.FileMode.Open)
-                    Dim SNMML As SNMPWalkCollection
-                    SNMML = SNMPwalkSer.Deserialize(str)
+                    Dim WalkCollection As SNMPWalkCollection
+                    WalkCollection = SNMPwalkSer.Deserialize(str)
                     Res.Status = True
                     Res.RemoteDataPresent = True
-                    Res.RemoteData = SNMML
+                    Res.RemoteData = WalkCollection
                     Return Res
                 End Using
             Else
@@ -519,14 +519,14 @@ Partial Friend Class CustomerManager
             End Select
 
             If System.IO.File.Exists(AppPath & "\" & FileName) Then
-                Dim SNMML As SNMPMonitorCollection
+                Dim MonitorCollection As SNMPMonitorCollection
                 Dim SNMPMonSer As New XmlSerializer(GetType(SNMPMonitorCollection))
                 Using str As New System.IO.FileStream(AppPath & "\" & FileName, IO.FileMode.Open)
-                    SNMML = SNMPMonSer.Deserialize(str)
+                    MonitorCollection = SNMPMonSer.Deserialize(str)
                     SNMPMonSer = Nothing
                     Res.Status = True
                     Res.RemoteDataPresent = True
-                    Res.RemoteData = SNMML
+                    Res.RemoteData = MonitorCollection
                     Return Res
                 End Using
             Else

@@ -59,9 +59,9 @@ Partial Friend Class CustomerManager
     ''' returns a fresh read of the stored list, or Nothing on any unhandled exception.
     ''' </summary>
     Public Function SNMPReDiscoverAllInterfacesReturnList(ByVal Device As String) As List(Of SNMP_Interface) Implements ISyslogServerManager.SNMPReDiscoverAllInterfacesReturnList
-        Dim CustomerSNMPInn As New List(Of SNMP_IfIndexOperationalStatus)
-        Dim CustomerWMIInn As New List(Of SNMP_IfIndexOperationalStatus)
-        Dim CustomerSNMPFibreInn As ArrayList = Nothing
+        Dim FoundInterfaces As New List(Of SNMP_IfIndexOperationalStatus)
+        Dim WMIInterfaces As New List(Of SNMP_IfIndexOperationalStatus)
+        Dim FibreInterfaces As ArrayList = Nothing
 
         Dim ExistingInterfaces As List(Of SNMP_Interface)
         Dim DeviceConfig As DeviceSettings
@@ -74,10 +74,10 @@ Partial Friend Class CustomerManager
                 If String.IsNullOrEmpty(DeviceConfig.CredentialSNMP_ID) = False Then
                     ' Without an SNMP credential the list stays the empty one created above, so
                     ' WMI, agent, fibre and VM results can still be appended to it.
-                    CustomerSNMPInn = mHostObject(Device).getSNMPAllinterfaces
+                    FoundInterfaces = mHostObject(Device).getSNMPAllinterfaces
                 End If
-                If IsNothing(CustomerSNMPInn) = False Then
-                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & CustomerSNMPInn.Count & " Interfaces ")
+                If IsNothing(FoundInterfaces) = False Then
+                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & FoundInterfaces.Count & " Interfaces ")
                 Else
                     ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " No Interfaces found")
                 End If
@@ -86,25 +86,25 @@ Partial Friend Class CustomerManager
             ' both are enabled, neither branch runs and only SNMP, fibre and VM results remain.
             If DeviceConfig.WMIEnable = True And DeviceConfig.AgentEnabled = False Then
 
-                CustomerWMIInn = mHostObject(Device).WMIgetAllInterfacesFromDevice
-                If IsNothing(CustomerWMIInn) = False Then
-                    For Each sinn In CustomerWMIInn
-                        CustomerSNMPInn.Add(sinn)
+                WMIInterfaces = mHostObject(Device).WMIgetAllInterfacesFromDevice
+                If IsNothing(WMIInterfaces) = False Then
+                    For Each sinn In WMIInterfaces
+                        FoundInterfaces.Add(sinn)
                     Next
                 End If
             ElseIf DeviceConfig.WMIEnable = False And DeviceConfig.AgentEnabled = True Then
-                CustomerWMIInn = AgentService.AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
-                If IsNothing(CustomerWMIInn) = False Then
-                    For Each sinn In CustomerWMIInn
-                        CustomerSNMPInn.Add(sinn)
+                WMIInterfaces = AgentService.AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
+                If IsNothing(WMIInterfaces) = False Then
+                    For Each sinn In WMIInterfaces
+                        FoundInterfaces.Add(sinn)
 
                     Next
                 End If
             End If
-            If IsNothing(CustomerWMIInn) = False Then
+            If IsNothing(WMIInterfaces) = False Then
                 ' The count logged is the whole merged list, including SNMP entries, not only the
                 ' WMI ones.
-                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & CustomerSNMPInn.Count & " WMI Interfaces ")
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & FoundInterfaces.Count & " WMI Interfaces ")
             Else
                 ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " No WMI Interfaces found")
             End If
@@ -119,12 +119,12 @@ Partial Friend Class CustomerManager
                     ' short sysObjectID just fails the comparison. Only IDs starting with this
                     ' prefix are queried for fibre interfaces.
                     s = Left(s, 16)
-                    If s.Equals("1.3.6.1.4.1.1588") Then CustomerSNMPFibreInn = mHostObject(Device).getSNMPAllFibreInterfaces
+                    If s.Equals("1.3.6.1.4.1.1588") Then FibreInterfaces = mHostObject(Device).getSNMPAllFibreInterfaces
 
                 End If
-                If IsNothing(CustomerSNMPFibreInn) = False Then
-                    For Each sinn As SNMP_IfIndexOperationalStatus In CustomerSNMPFibreInn
-                        CustomerSNMPInn.Add(sinn)
+                If IsNothing(FibreInterfaces) = False Then
+                    For Each sinn As SNMP_IfIndexOperationalStatus In FibreInterfaces
+                        FoundInterfaces.Add(sinn)
                     Next
                 End If
             Catch ex As Exception
@@ -142,7 +142,7 @@ Partial Friend Class CustomerManager
                         Dim h = vm_getInfrastructureHostByDeviceID(DeviceConfig.DeviceID)
 
                         If IsNothing(h) = False Then
-                            CustomerSNMPInn.AddRange(VirtualInfrastructureConnections.vmInfrastructure_DiscoverHostNicsFromConnection(h.vmInfrastructureID, h.vmInstanceUUID))
+                            FoundInterfaces.AddRange(VirtualInfrastructureConnections.vmInfrastructure_DiscoverHostNicsFromConnection(h.vmInfrastructureID, h.vmInstanceUUID))
                         End If
 
                     End If
@@ -174,7 +174,7 @@ Partial Friend Class CustomerManager
                             IfIndechs = snms.IfIndex
                             InterfaceType = snms.InterfaceType
 
-                            For Each SNMPInn In CustomerSNMPInn
+                            For Each SNMPInn In FoundInterfaces
 
                                 If SNMPInn.NodeIfName = IfIndechsNames Then
                                     If SNMPInn.InterfaceType = InterfaceType Then
@@ -199,7 +199,7 @@ Partial Friend Class CustomerManager
                             IfIndechs = snms.IfIndex
                             InterfaceType = snms.InterfaceType
 
-                            For Each SNMPInn In CustomerSNMPInn
+                            For Each SNMPInn In FoundInterfaces
                                 If SNMPInn.NodeIndex = IfIndechs Then
                                     If SNMPInn.InterfaceType = InterfaceType Then
                                         ifindexfound = True
@@ -226,12 +226,12 @@ Partial Friend Class CustomerManager
 
 
             'Add/update any new rules
-            If IsNothing(CustomerSNMPInn) = False Then
+            If IsNothing(FoundInterfaces) = False Then
 
                 ' Matching here uses only the key: name for agent interfaces, NodeIndex for the
                 ' rest. InterfaceType is not compared, unlike the removal pass above. A match is
                 ' updated in place; otherwise the entry is added. A failed add is not logged.
-                For Each SNMPInn In CustomerSNMPInn
+                For Each SNMPInn In FoundInterfaces
                     Select Case SNMPInn.InterfaceType
 
                         Case SNMP_InterfaceType.cAgentInterface
@@ -280,9 +280,9 @@ Partial Friend Class CustomerManager
         Finally
             ' Runs on every return path, including the exception path.
             DeviceConfig = Nothing
-            CustomerWMIInn = Nothing
-            CustomerSNMPInn = Nothing
-            CustomerSNMPFibreInn = Nothing
+            WMIInterfaces = Nothing
+            FoundInterfaces = Nothing
+            FibreInterfaces = Nothing
             ExistingInterfaces = Nothing
         End Try
 

@@ -150,10 +150,10 @@ Partial Friend Class CustomerManager
     Public Function deviceIDExist(ByVal DeviceID As String) As Boolean Implements ISyslogServerManager.deviceIDExist
         Try
             Dim tmpHost As DeviceSettings
-            Dim mHuse As IDictionaryEnumerator
-            mHuse = mHostObject.GetEnumerator
-            Do While mHuse.MoveNext
-                tmpHost = mHuse.Current
+            Dim hostEnumerator As IDictionaryEnumerator
+            hostEnumerator = mHostObject.GetEnumerator
+            Do While hostEnumerator.MoveNext
+                tmpHost = hostEnumerator.Current
                 If tmpHost.DeviceID = DeviceID Then
                     Return True
                 End If

@@ -189,10 +189,10 @@ Partial Class CustomerManager
                     Dim monitordefinitionheader = mdChartCache.LoadMonitorDefinitionCollectionHeaderFromDisk(monitordefinitionfilename)
 
                     If IsNothing(monitordefinitionheader) = False Then
-                        Dim CustomerReportdesigner As New PelbeVel.MonitorDefinitionCollectionHeaderFile
-                        CustomerReportdesigner.Description = monitordefinitionheader.Description
-                        CustomerReportdesigner.Filename = monitordefinitionfilename
-                        MonitorDefinitionCollection.Add(CustomerReportdesigner)
+                        Dim HeaderFile As New PelbeVel.MonitorDefinitionCollectionHeaderFile
+                        HeaderFile.Description = monitordefinitionheader.Description
+                        HeaderFile.Filename = monitordefinitionfilename
+                        MonitorDefinitionCollection.Add(HeaderFile)
 
                     End If
 
@@ -223,10 +223,10 @@ Partial Class CustomerManager
                     Dim monitordefinitionheader = mdChartCache.LoadReportsDataCollectionHeader(monitordefinitionfilename)
 
                     If IsNothing(monitordefinitionheader) = False Then
-                        Dim CustomerReportdesigner As New PelbeVel.ReportDataCollectionHeaderFile
-                        CustomerReportdesigner.Description = monitordefinitionheader.ReportCollectionName
-                        CustomerReportdesigner.Filename = monitordefinitionheader.ReportToken
-                        ReportDefinitionCollection.Add(CustomerReportdesigner)
+                        Dim HeaderFile As New PelbeVel.ReportDataCollectionHeaderFile
+                        HeaderFile.Description = monitordefinitionheader.ReportCollectionName
+                        HeaderFile.Filename = monitordefinitionheader.ReportToken
+                        ReportDefinitionCollection.Add(HeaderFile)
 
                     End If
 
