@@ -7,8 +7,7 @@ Public Module mdSyslogFunctions
 
     Public Function getAlertGuid() As Guid
         Try
-            Dim g As Guid = Guid.NewGuid
-            Return g
+            Return Guid.NewGuid
         Catch ex As Exception
 
         End Try
@@ -1624,8 +1623,7 @@ Public Module mdSyslogFunctions
 
     Public Function UTCtoDateTime(ByVal EvtSeconds As Long) As DateTime
         Try
-            Dim tmpDate As DateTime = DateAdd("s", EvtSeconds, #1/1/1970#)
-            Return tmpDate
+            Return DateAdd("s", EvtSeconds, #1/1/1970#)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1646,8 +1644,7 @@ Public Module mdSyslogFunctions
                 Dim Hour As Integer = Zulutime.Substring(8, 2)
                 Dim Minute As Integer = Zulutime.Substring(10, 2)
                 Dim Second As Integer = Zulutime.Substring(12, 2)
-                Dim Datet As DateTime = New DateTime(Year, Month, Day, Hour, Minute, Second)
-                Return Datet
+                Return New DateTime(Year, Month, Day, Hour, Minute, Second)
             Else
                 Return Nothing
             End If

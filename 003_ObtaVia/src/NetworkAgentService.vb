@@ -386,8 +386,7 @@ Public Class NetworkAgentService
                     For Each iDevice As NetworkAgentDevice In NetworkAgentList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
-                                Dim CallBack As SNMP_Data = iDevice._Callback.NetworkAgentSNMPset(IPAddress, Values, SNMPCredential, Timeout)
-                                Return CallBack
+                                Return iDevice._Callback.NetworkAgentSNMPset(IPAddress, Values, SNMPCredential, Timeout)
                             End If
                         End If
                     Next
@@ -490,8 +489,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As SNMP_Data = iDevice._Callback.NetworkAgentAvailabilityPing(IPAddress, Timeout, Retries)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentAvailabilityPing(IPAddress, Timeout, Retries)
                     End If
                 End If
             Next
@@ -510,8 +508,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As String = iDevice._Callback.NetworkAgentGetDNSName(IPAddress)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentGetDNSName(IPAddress)
                     End If
                 End If
             Next
@@ -526,8 +523,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As String = iDevice._Callback.NetworkAgentGetIPaddressFromDNS(DNSName)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentGetIPaddressFromDNS(DNSName)
                     End If
                 End If
             Next
@@ -542,8 +538,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As PelbeVel.PingReplyStatus = iDevice._Callback.NetworkAgentPingArp(IPAddress)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentPingArp(IPAddress)
                     End If
                 End If
             Next
@@ -558,8 +553,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As PelbeVel.PingReplyStatus = iDevice._Callback.NetworkAgentPing(IPAddress, Timeout)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentPing(IPAddress, Timeout)
                     End If
                 End If
             Next
@@ -633,8 +627,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As PelbeVel.PingReplyStatus = iDevice._Callback.NetworkAgentPingWithOptions(IPAddress, Timeout, TTL, DontFragment, MTUSize)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentPingWithOptions(IPAddress, Timeout, TTL, DontFragment, MTUSize)
                     End If
                 End If
             Next

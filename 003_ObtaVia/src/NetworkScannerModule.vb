@@ -152,8 +152,7 @@ Module NetworkScannerModule
         Try
             ' A duplicate GUID makes SingleOrDefault throw, which returns Nothing, the same as no
             ' match.
-            Dim SettingNet = NetworkScannerList.Where(Function(d) d.ScanGUID = NetworkScanGUID).Select(Function(d) d.ScanSettings).SingleOrDefault
-            Return SettingNet
+            Return NetworkScannerList.Where(Function(d) d.ScanGUID = NetworkScanGUID).Select(Function(d) d.ScanSettings).SingleOrDefault
         Catch ex As Exception
             Return Nothing
         End Try
@@ -188,8 +187,7 @@ Module NetworkScannerModule
                 ' result is Nothing.
                 Dim LastestFile = FileList.OrderByDescending(Function(x) System.IO.File.GetLastAccessTime(x)).FirstOrDefault
                 If String.IsNullOrEmpty(LastestFile) = False Then
-                    Dim deviceCollect = loadDiscoveryDevicesCollectionFromdiskByPath(LastestFile)
-                    Return deviceCollect
+                    Return loadDiscoveryDevicesCollectionFromdiskByPath(LastestFile)
                 End If
             End If
         Catch ex As Exception
@@ -243,8 +241,7 @@ Module NetworkScannerModule
             ' folder returns Nothing without being opened.
             Dim strFile As String = ServerConfiguration.DefNetworkScanFolder & "\" & NetworkScanFile
             If IsInNetworkScanFolder(strFile) AndAlso File.Exists(strFile) Then
-                Dim Collection = loadDiscoveryDevicesCollectionFromdiskByPath(strFile)
-                Return Collection
+                Return loadDiscoveryDevicesCollectionFromdiskByPath(strFile)
             Else
                 Return Nothing
             End If
@@ -289,8 +286,7 @@ Module NetworkScannerModule
                 ' it open for writing.
                 Using myStream As FileStream = New FileStream(DiscoveryDevicesCollectionPath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                     Using myReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(myStream, Settings)
-                        Dim myList As DiscoveredDevicesCollection = CType(x.Deserialize(myReader), DiscoveredDevicesCollection)
-                        Return myList
+                        Return CType(x.Deserialize(myReader), DiscoveredDevicesCollection)
                     End Using
                 End Using
             End If
@@ -324,8 +320,7 @@ Module NetworkScannerModule
             x = New XmlSerializer(GetType(DiscoverySettings))
             If File.Exists(DiscoverySettingsPath) Then
                 Using myStream As FileStream = New FileStream(DiscoverySettingsPath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-                    Dim myList As DiscoverySettings = CType(x.Deserialize(myStream), DiscoverySettings)
-                    Return myList
+                    Return CType(x.Deserialize(myStream), DiscoverySettings)
                 End Using
 
 
@@ -346,8 +341,7 @@ Module NetworkScannerModule
             ' before opening.
             If IsInNetworkScanFolder(strPath) AndAlso File.Exists(strPath) Then
                 Using myStream As FileStream = New FileStream(strPath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-                    Dim myList As DiscoverySettings = CType(x.Deserialize(myStream), DiscoverySettings)
-                    Return myList
+                    Return CType(x.Deserialize(myStream), DiscoverySettings)
                 End Using
 
 

@@ -535,8 +535,7 @@ Module WindowsServicesBaselineModule
         Dim mySerializer As XmlSerializer = New XmlSerializer(GetType(WindowsServicesBaseline))
         Try
             Using myStream As New FileStream(Filename, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-                Dim mybaseline As WindowsServicesBaseline = mySerializer.Deserialize(myStream)
-                Return mybaseline
+                Return mySerializer.Deserialize(myStream)
             End Using
         Catch ex As Exception
             Console.WriteLine("Error in LoadWindowsServicesBaselineFromDisk - " & ex.Message.ToString)

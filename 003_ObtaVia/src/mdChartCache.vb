@@ -35,8 +35,7 @@ Module mdChartCache
     ''' </summary>
     Public Function getCacheGuid() As Guid
         Try
-            Dim MyReportGuid As Guid = Guid.NewGuid()
-            Return MyReportGuid
+            Return Guid.NewGuid()
         Catch ex As Exception
 
         End Try
@@ -293,8 +292,7 @@ Module mdChartCache
             ' Callers cannot tell these apart from a stored value of 0.
             If Not String.IsNullOrEmpty(chartToken) Then
                 If ChartCacheList.Contains(chartToken) Then
-                    Dim LastQueryTime As Long = CLng(ChartCacheList(chartToken).LastQuerytime)
-                    Return LastQueryTime
+                    Return CLng(ChartCacheList(chartToken).LastQuerytime)
                 End If
             Else
                 RaiseEvent DebugError("ChartCache - GetChartLastQueryTimeFromCache ", "ChartToken is Nothing")

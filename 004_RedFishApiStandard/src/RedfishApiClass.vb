@@ -512,8 +512,7 @@ Public Class RedfishApiClass
             ' On a failed fetch JsonData is not a body. The parse then gives Nothing or throws,
             ' and the error is only written to the console.
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim therm As Thermal = JsonConvert.DeserializeObject(Of Thermal)(tmpjson, jsonSetting)
-            Return therm
+            Return JsonConvert.DeserializeObject(Of Thermal)(tmpjson, jsonSetting)
         Catch ex As Exception
             Console.WriteLine("Error in DiscoverThermal " & ex.Message.ToString)
             Return Nothing
@@ -532,8 +531,7 @@ Public Class RedfishApiClass
             ' /redfish/v1/Chassis/1/Sensors.
             uri = ref + "/Sensors"
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim sen As Sensors = JsonConvert.DeserializeObject(Of Sensors)(tmpjson, jsonSetting)
-            Return sen
+            Return JsonConvert.DeserializeObject(Of Sensors)(tmpjson, jsonSetting)
         Catch ex As Exception
             Console.WriteLine("Error in DiscoverSensors " & ex.Message.ToString)
             Return Nothing
