@@ -398,7 +398,7 @@ Module mdThresholdHandler
                             End If
 
 
-                        Case CType(7, ThresholdCheckType)
+                        Case ThresholdCheckType.CheckHigher
                             ' Converted to Double rather than Long, so fractional samples compare
                             ' without rounding. For example, 90.4 is greater than a threshold of
                             ' 90.

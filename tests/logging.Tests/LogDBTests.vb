@@ -8,7 +8,7 @@ Public Class LogDBTests
         Dim Db = NewLogDB()
         Dim Address As String = "10.78." & New Random().Next(0, 255) & "." & New Random().Next(1, 254)
         Assert.False(Db.checkIfDeviceExist(Address))
-        Assert.True(Db.CreateDevice(Guid.NewGuid.ToString, Address, "testhost", 6, CType(1, DeviceState), 0, "test device"))
+        Assert.True(Db.CreateDevice(Guid.NewGuid.ToString, Address, "testhost", 6, DeviceState.Enabled, 0, "test device"))
         Assert.True(Db.checkIfDeviceExist(Address))
     End Sub
 
