@@ -124,29 +124,21 @@ Public Module mdSyslogFunctions
 
     Public Function CalcBytesToMBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim TMP As Double
-            TMP = MaxDbl / 1024 / 1024
-            Return TMP
+            Return MaxDbl / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try
     End Function
     Public Function CalcBytesToGBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim Tmp As String = ""
-            Dim TMP1 As Double
-            TMP1 = MaxDbl / 1024 / 1024 / 1024
-            Return TMP1
+            Return MaxDbl / 1024 / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try
     End Function
     Public Function CalcBytesToTBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim Tmp As String = ""
-            Dim TMP1 As Double
-            TMP1 = MaxDbl / 1024 / 1024 / 1024 / 1024
-            Return TMP1
+            Return MaxDbl / 1024 / 1024 / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try

@@ -18,9 +18,7 @@ Module ServerDBLogErrorHandler
     ''' </summary>
     Public Function getServerDBLogErrorCounts() As Integer
         Try
-            Dim myCountEntries As Integer
-            myCountEntries = ServerDBLogErrorQueue.Count
-            Return myCountEntries
+            Return ServerDBLogErrorQueue.Count
         Catch ex As Exception
             Return 0
         End Try

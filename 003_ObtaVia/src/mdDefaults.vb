@@ -380,18 +380,14 @@ Module mdDefaults
 
     Public Function getAlertGuid() As Guid
         Try
-            Dim newGuid As Guid
-            newGuid = Guid.NewGuid()
-            Return newGuid
+            Return Guid.NewGuid()
         Catch ex As Exception
             RaiseEvent ServerError("getAlertGuid", ex.Message)
         End Try
     End Function
     Public Function getGuid() As Guid
         Try
-            Dim newGuid As Guid
-            newGuid = Guid.NewGuid()
-            Return newGuid
+            Return Guid.NewGuid()
         Catch ex As Exception
         End Try
     End Function
@@ -728,9 +724,7 @@ Module mdDefaults
     End Function
     Public Function getDriveAsString(ByVal Folder As String) As String
         Try
-            Dim rootpath As String
-            rootpath = Path.GetPathRoot(Folder)
-            Return rootpath
+            Return Path.GetPathRoot(Folder)
         Catch ex As Exception
             Return Nothing
         End Try

@@ -24,8 +24,7 @@ namespace VMware.Vim.StandIn
         {
             var windows = guestPath.Contains(":") || guestPath.Contains("\\");
             var parts = guestPath.Replace(":", "").Split(new[] { '\\', '/' }, StringSplitOptions.RemoveEmptyEntries);
-            var path = Path.Combine(new[] { Disk }.Concat(parts.Select(p => windows ? p.ToLowerInvariant() : p)).ToArray());
-            return path;
+            return Path.Combine(new[] { Disk }.Concat(parts.Select(p => windows ? p.ToLowerInvariant() : p)).ToArray());
         }
     }
 
