@@ -23,7 +23,7 @@ Module DiscoverHostRessourcesCiscoFTD
                     ' #3".
                     OIDValue = Split(Wd.OID, ".")(Split(Wd.OID, ".").Length - 1)
                     SNMPMonitorConfiguration = New SNMPMonitorConfiguration
-                    SNMPMonitorConfiguration.MonType = 0
+                    SNMPMonitorConfiguration.MonType = MonitorType.CPU
                     SNMPMonitorConfiguration.MonAgentType = MonitorAgentType.None
                     SNMPMonitorConfiguration.OID = Wd.OID
                     SNMPMonitorConfiguration.Description = "CPU #" & OIDValue

@@ -230,7 +230,7 @@ Module mdConfig
             End If
 
             ' A stored value of 0 counts as unset and is replaced with SQL.
-            If ServerConfiguration.DSN_DatabaseType = 0 Then
+            If ServerConfiguration.DSN_DatabaseType = PelbeVel.DatabaseType.Local Then
                 ServerConfiguration.DSN_DatabaseType = PelbeVel.DatabaseType.SQL
                 Call GlobalServerConfiguration.SaveServerConfigurationToDisk(AppPath & "\serverconfiguration.cfg", ServerConfiguration)
             End If
