@@ -49,7 +49,7 @@ Module PIXCode
             If NocallBack = False Then
                 Dim ret As String = New StreamReader(Response.GetResponseStream()).ReadToEnd
                 Response.Close()
-                Return CObj(ret)
+                Return ret
             End If
             If NocallBack = True Then
                 Response.Close()
@@ -108,7 +108,7 @@ Module PIXCode
             Return exp2.Message
         End Try
 
-        Return CObj(New StreamReader(Response.GetResponseStream()).ReadToEnd)
+        Return New StreamReader(Response.GetResponseStream()).ReadToEnd
     End Function
     Public Function CiscoPIX_HTTPS_Push_CLI_Action(url As String, Username As String, Password As String, Commands As System.Collections.ArrayList) As String
         Try
@@ -160,7 +160,7 @@ Module PIXCode
 
             Dim ret As String = New StreamReader(Response.GetResponseStream()).ReadToEnd
             Response.Close()
-            Return CObj(ret)
+            Return ret
         Catch exc As Exception
             Return Nothing
         End Try
