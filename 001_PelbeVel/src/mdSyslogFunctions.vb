@@ -7,8 +7,7 @@ Public Module mdSyslogFunctions
 
     Public Function getAlertGuid() As Guid
         Try
-            Dim g As Guid = Guid.NewGuid
-            Return g
+            Return Guid.NewGuid
         Catch ex As Exception
 
         End Try
@@ -125,29 +124,21 @@ Public Module mdSyslogFunctions
 
     Public Function CalcBytesToMBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim TMP As Double
-            TMP = MaxDbl / 1024 / 1024
-            Return TMP
+            Return MaxDbl / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try
     End Function
     Public Function CalcBytesToGBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim Tmp As String = ""
-            Dim TMP1 As Double
-            TMP1 = MaxDbl / 1024 / 1024 / 1024
-            Return TMP1
+            Return MaxDbl / 1024 / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try
     End Function
     Public Function CalcBytesToTBytes(ByVal MaxDbl As Double) As Double
         Try
-            Dim Tmp As String = ""
-            Dim TMP1 As Double
-            TMP1 = MaxDbl / 1024 / 1024 / 1024 / 1024
-            Return TMP1
+            Return MaxDbl / 1024 / 1024 / 1024 / 1024
         Catch ex As Exception
             Return 0
         End Try
@@ -1624,8 +1615,7 @@ Public Module mdSyslogFunctions
 
     Public Function UTCtoDateTime(ByVal EvtSeconds As Long) As DateTime
         Try
-            Dim tmpDate As DateTime = DateAdd("s", EvtSeconds, #1/1/1970#)
-            Return tmpDate
+            Return DateAdd("s", EvtSeconds, #1/1/1970#)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1646,8 +1636,7 @@ Public Module mdSyslogFunctions
                 Dim Hour As Integer = Zulutime.Substring(8, 2)
                 Dim Minute As Integer = Zulutime.Substring(10, 2)
                 Dim Second As Integer = Zulutime.Substring(12, 2)
-                Dim Datet As DateTime = New DateTime(Year, Month, Day, Hour, Minute, Second)
-                Return Datet
+                Return New DateTime(Year, Month, Day, Hour, Minute, Second)
             Else
                 Return Nothing
             End If
