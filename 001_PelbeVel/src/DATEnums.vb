@@ -259,10 +259,6 @@ Public Enum DatabaseType
     SQL = MSSQL
     MSSQL_SERVER = MSSQL
     MYSQL_SERVER = MYSQL
-    ''' <summary>
-    ''' The database whose times are converted to UTC, as DateTimeToUtc does for MYSQL.
-    ''' </summary>
-    Pcsql = MYSQL
 End Enum
 Public Enum EventProtocol
     Syslog

@@ -53,7 +53,7 @@ Module datimeFunctions
 
     ''' <summary>
     ''' Returns seconds since 1970-01-01. inTime must parse with CDate. The value is converted to
-    ''' UTC only for Pcsql; otherwise local time is counted as is. With On Error Resume Next, a
+    ''' UTC only for MYSQL; otherwise local time is counted as is. With On Error Resume Next, a
     ''' failed step leaves a string Nothing, which CLng turns into 0.
     ''' </summary>
     Function DateToUtc(ByVal inMonth As Integer, ByVal inDay As Integer, ByVal inTime As String, ByVal inYear As Integer) As Long
@@ -63,7 +63,7 @@ Module datimeFunctions
         Dim inPcDate = New DateTime(inYear, inMonth, inDay, Hour(CDate(inTime)), Minute(CDate(inTime)), Second(CDate(inTime)))
 
 
-        If ServerConfiguration.DSN_DatabaseType = DatabaseType.Pcsql Then
+        If ServerConfiguration.DSN_DatabaseType = DatabaseType.MYSQL Then
             inPcDate = inPcDate.ToUniversalTime
         End If
 
@@ -89,7 +89,7 @@ Module datimeFunctions
         Dim myTempTimeSeconds As String
         Dim inPcDate = DateTimeNow
 
-        If ServerConfiguration.DSN_DatabaseType = DatabaseType.Pcsql Then
+        If ServerConfiguration.DSN_DatabaseType = DatabaseType.MYSQL Then
             inPcDate = inPcDate.ToUniversalTime
         End If
 
