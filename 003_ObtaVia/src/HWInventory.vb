@@ -10,11 +10,11 @@ Partial Module HWInventory
     ''' </summary>
     Public Function HWInventoryDevice(device As DeviceSettings) As HWInventoryClass
         Try
-            Dim sTempNumber As String = ""
+            Dim sDeviceVendor As String = ""
+            Dim sDeviceModel As String = ""
             Dim sSerialNumber As String = ""
-            Dim sPartNumber As String = ""
             Dim sVendor As String = ""
-            Dim sModelName As String = ""
+            Dim sSoftwareVersion As String = ""
             ' A new SNMP_Info is created on every call, so no SNMP state carries over between
             ' devices.
             Dim objSNMPLocal As New NSSnmpInfo.SNMP_Info
@@ -24,16 +24,16 @@ Partial Module HWInventory
                 If device.Status = 1 Then 'online
                     Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
                     'Entity Physical Serial Number
-                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.2.16.0")
+                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.2.16.0")
                     ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.9.5.1.2.16.0", 1)
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sSerialNumber = CType(ResultData.Value, String)
+                            sDeviceModel = CType(ResultData.Value, String)
                         Else
-                            sSerialNumber = ""
+                            sDeviceModel = ""
                         End If
                     Else
-                        sSerialNumber = ""
+                        sDeviceModel = ""
                     End If
 
                     Dim pSearchOid As New ArrayList
@@ -49,6 +49,18 @@ Partial Module HWInventory
                             Next
                         End If
                         If ResultData.Status = True Then
+                            sDeviceModel = CType(ResultData.Value, String)
+                        Else
+                            sDeviceModel = ""
+                        End If
+                    Else
+                        sDeviceModel = ""
+                    End If
+
+                    'entPhysicalModelName.17
+                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.9.5.1.2.19.0", 1)
+                    If Not IsNothing(ResultData) Then
+                        If ResultData.Status = True Then
                             sSerialNumber = CType(ResultData.Value, String)
                         Else
                             sSerialNumber = ""
@@ -57,48 +69,36 @@ Partial Module HWInventory
                         sSerialNumber = ""
                     End If
 
-                    'entPhysicalModelName.17
-                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.9.5.1.2.19.0", 1)
-                    If Not IsNothing(ResultData) Then
-                        If ResultData.Status = True Then
-                            sPartNumber = CType(ResultData.Value, String)
-                        Else
-                            sPartNumber = ""
-                        End If
-                    Else
-                        sPartNumber = ""
-                    End If
-
                     'entPhysicalSoftwareRev
                     ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.9.5.1.3.1.1.20.3", 1)
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sModelName = CType(ResultData.Value, String)
+                            sSoftwareVersion = CType(ResultData.Value, String)
                         Else
-                            sModelName = ""
+                            sSoftwareVersion = ""
                         End If
                         ' This fallback chain for the software version runs only when the first
-                        ' query returned an object. A Nothing result leaves sModelName empty
+                        ' query returned an object. A Nothing result leaves sSoftwareVersion empty
                         ' without trying the other OIDs. Order: Cisco OID ending 20.3, then the
                         ' one ending 19.1, then ENTITY-MIB entPhysicalFirmwareRev at index 1.
-                        If sModelName = "" Then
+                        If sSoftwareVersion = "" Then
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.9.5.1.3.1.1.19.1", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sModelName = CType(ResultData.Value, String)
+                                    sSoftwareVersion = CType(ResultData.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
-                                If sModelName = "" Then
+                                If sSoftwareVersion = "" Then
                                     ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.9.1", 1)
                                     If Not IsNothing(ResultData) Then
                                         If ResultData.Status = True Then
-                                            sModelName = CType(ResultData.Value, String)
+                                            sSoftwareVersion = CType(ResultData.Value, String)
                                         Else
-                                            sModelName = ""
+                                            sSoftwareVersion = ""
                                         End If
                                     Else
-                                        sModelName = ""
+                                        sSoftwareVersion = ""
                                     End If
                                 End If
                             End If
@@ -115,6 +115,17 @@ Partial Module HWInventory
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.13.1001", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
+                                    sDeviceModel = CType(ResultData.Value, String)
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            Else
+                                sDeviceModel = ""
+                            End If
+
+                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.11.1001", 1)
+                            If Not IsNothing(ResultData) Then
+                                If ResultData.Status = True Then
                                     sSerialNumber = CType(ResultData.Value, String)
                                 Else
                                     sSerialNumber = ""
@@ -123,26 +134,15 @@ Partial Module HWInventory
                                 sSerialNumber = ""
                             End If
 
-                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.11.1001", 1)
-                            If Not IsNothing(ResultData) Then
-                                If ResultData.Status = True Then
-                                    sPartNumber = CType(ResultData.Value, String)
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            Else
-                                sPartNumber = ""
-                            End If
-
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.9.1001", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sModelName = CType(ResultData.Value, String)
+                                    sSoftwareVersion = CType(ResultData.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
                     End Select
 
@@ -151,12 +151,12 @@ Partial Module HWInventory
                     ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.12.1", 1)
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sTempNumber = CType(ResultData.Value, String)
+                            sDeviceVendor = CType(ResultData.Value, String)
                         Else
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     Else
-                        sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                        sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                     End If
                 End If
             ElseIf device.DeviceType = "PIX" Then
@@ -186,12 +186,12 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sSerialNumber = CType(ResultData.Value, String)
+                            sDeviceModel = CType(ResultData.Value, String)
                         Else
-                            sSerialNumber = ""
+                            sDeviceModel = ""
                         End If
                     Else
-                        sSerialNumber = ""
+                        sDeviceModel = ""
                     End If
                     'Main serial number
                     If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -204,12 +204,12 @@ Partial Module HWInventory
 
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sPartNumber = CType(ResultData.Value, String)
+                            sSerialNumber = CType(ResultData.Value, String)
                         Else
-                            sPartNumber = ""
+                            sSerialNumber = ""
                         End If
                     Else
-                        sPartNumber = ""
+                        sSerialNumber = ""
                     End If
 
                     'Main part number
@@ -222,12 +222,12 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sModelName = CType(ResultData.Value, String)
+                            sSoftwareVersion = CType(ResultData.Value, String)
                         Else
-                            sModelName = ""
+                            sSoftwareVersion = ""
                         End If
                     Else
-                        sModelName = ""
+                        sSoftwareVersion = ""
                     End If
 
                     'Main Description
@@ -240,12 +240,12 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sTempNumber = CType(ResultData.Value, String)
+                            sDeviceVendor = CType(ResultData.Value, String)
                         Else
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     Else
-                        sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                        sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                     End If
                 End If
             ElseIf device.DeviceType = "SYNOLOGYNAS" Then
@@ -261,12 +261,12 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sSerialNumber = CType(ResultData.Value, String)
+                            sDeviceModel = CType(ResultData.Value, String)
                         Else
-                            sSerialNumber = ""
+                            sDeviceModel = ""
                         End If
                     Else
-                        sSerialNumber = ""
+                        sDeviceModel = ""
                     End If
                     'Serial Number
                     If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -278,12 +278,12 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sPartNumber = CType(ResultData.Value, String)
+                            sSerialNumber = CType(ResultData.Value, String)
                         Else
-                            sPartNumber = ""
+                            sSerialNumber = ""
                         End If
                     Else
-                        sPartNumber = ""
+                        sSerialNumber = ""
                     End If
 
                     'DSM
@@ -296,17 +296,17 @@ Partial Module HWInventory
                     End If
                     If Not IsNothing(ResultData) Then
                         If ResultData.Status = True Then
-                            sModelName = CType(ResultData.Value, String)
+                            sSoftwareVersion = CType(ResultData.Value, String)
                         Else
-                            sModelName = ""
+                            sSoftwareVersion = ""
                         End If
                     Else
-                        sModelName = ""
+                        sSoftwareVersion = ""
                     End If
 
                     ' The vendor is a fixed literal for this type, so getEnterpriseOIDName is not
                     ' consulted even when a sysObjectID is set.
-                    sTempNumber = "Synology Inc."
+                    sDeviceVendor = "Synology Inc."
                 End If
             Else 'other devices
                 ' The IsNothing guard keeps Contains from throwing. A device without a sysObjectID
@@ -323,6 +323,17 @@ Partial Module HWInventory
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.11.2.36.1.1.2.5.0", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
+                                    sDeviceModel = CType(ResultData.Value, String)
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            Else
+                                sDeviceModel = ""
+                            End If
+                            'serial number
+                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.11.2.36.1.1.2.9.0", 1)
+                            If Not IsNothing(ResultData) Then
+                                If ResultData.Status = True Then
                                     sSerialNumber = CType(ResultData.Value, String)
                                 Else
                                     sSerialNumber = ""
@@ -330,29 +341,18 @@ Partial Module HWInventory
                             Else
                                 sSerialNumber = ""
                             End If
-                            'serial number
-                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.11.2.36.1.1.2.9.0", 1)
-                            If Not IsNothing(ResultData) Then
-                                If ResultData.Status = True Then
-                                    sPartNumber = CType(ResultData.Value, String)
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            Else
-                                sPartNumber = ""
-                            End If
                             'firmware ver
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.11.2.36.1.1.2.6.0", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sModelName = CType(ResultData.Value, String)
+                                    sSoftwareVersion = CType(ResultData.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.9") Then 'Cisco
                         If device.Status = 1 Then
@@ -362,43 +362,43 @@ Partial Module HWInventory
                                 ' reads leave empty.
                                 Case "1.3.6.1.4.1.9.12.3.1.3.1812", "1.3.6.1.4.1.9.12.3.1.3.1824", "1.3.6.1.4.1.9.12.3.1.3.1843", "1.3.6.1.4.1.9.12.3.1.3.798"
                                     ' Cisco Firepower
-                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.2.149")
-                                    sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.11.22")
-                                    sModelName = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.9.22")
-                                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.2.149")
+                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.11.22")
+                                    sSoftwareVersion = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.9.22")
+                                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                                 Case "1.3.6.1.4.1.9.1.1069", "1.3.6.1.4.1.9.1.1279", "1.3.6.1.4.1.9.1.1631"
                                     ' Cisco ASA
-                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.3.0")
-                                    sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.4.0")
-                                    sModelName = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.14.0")
-                                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.3.0")
+                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.4.0")
+                                    sSoftwareVersion = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.14.0")
+                                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                                     sVendor = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.14179.1.1.1.10.0")
                                 Case "1.3.6.1.4.1.9.6.1.83.28.2"
                                     ' Cisco ESA
-                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.11.1")
-                                    sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.5.1")
-                                    sModelName = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.2.1")
-                                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.11.1")
+                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.5.1")
+                                    sSoftwareVersion = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.2.1")
+                                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                                     sVendor = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.6.1.101.53.14.1.3.1")
                                 Case "1.3.6.1.4.1.9.1.1317", "1.3.6.1.4.1.9.1.1226", "1.3.6.1.4.1.9.1.793"
                                     ' Cisco WAAS
-                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.17.1")
-                                    sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.26.1")
-                                    sModelName = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.19.1")
-                                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.17.1")
+                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.26.1")
+                                    sSoftwareVersion = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.19.1")
+                                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                                     sVendor = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.3.1.1.18.1")
                                 Case "1.3.6.1.4.1.9.1.2593", "1.3.6.1.4.1.9.1.2494"
                                     ' Cisco WLC
-                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.13.1")
-                                    sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.11.1")
-                                    sModelName = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.16.19.2")
-                                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
-                                    sModelName = SNMPgetIOSVersionFromSystemDescription(device.SNMP_SysDescr) '1.3.6.1.2.1.16.19.2 object instance missing on some versions
+                                    sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.13.1")
+                                    sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.47.1.1.1.1.11.1")
+                                    sSoftwareVersion = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.2.1.16.19.2")
+                                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                                    sSoftwareVersion = SNMPgetIOSVersionFromSystemDescription(device.SNMP_SysDescr) '1.3.6.1.2.1.16.19.2 object instance missing on some versions
                             End Select
 
                             Dim ResultData As New PelbeVel.SNMP_Data
                             'serial number
-                            If sSerialNumber = "" Then
+                            If sDeviceModel = "" Then
                                 If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
                                     If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
                                         ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, "1.3.6.1.2.1.47.1.1.1.1.13.1", device.CredentialSNMP, 10000)
@@ -411,6 +411,45 @@ Partial Module HWInventory
                                 End If
                                 If Not IsNothing(ResultData) Then
                                     If ResultData.Status = True Then
+                                        sDeviceModel = CType(ResultData.Value, String)
+                                    Else
+                                        sDeviceModel = ""
+                                    End If
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            End If
+
+                            If sDeviceModel = "" Then
+                                If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
+                                    If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
+                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, ".1.3.6.1.4.1.9.5.1.3.1.1.17.1", device.CredentialSNMP, 10000)
+                                    End If
+                                Else
+                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", ".1.3.6.1.4.1.9.5.1.3.1.1.17.1", 1)
+                                End If
+                                If Not IsNothing(ResultData) Then
+                                    If ResultData.Status = True Then
+                                        sDeviceModel = CType(ResultData.Value, String)
+                                    Else
+                                        sDeviceModel = ""
+                                    End If
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            End If
+
+                            'part number
+                            If sSerialNumber = "" Then
+                                If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
+                                    If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
+                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, "1.3.6.1.2.1.47.1.1.1.1.11.1", device.CredentialSNMP, 10000)
+                                    End If
+                                Else
+                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.11.1", 1)
+                                End If
+                                If Not IsNothing(ResultData) Then
+                                    If ResultData.Status = True Then
                                         sSerialNumber = CType(ResultData.Value, String)
                                     Else
                                         sSerialNumber = ""
@@ -423,10 +462,10 @@ Partial Module HWInventory
                             If sSerialNumber = "" Then
                                 If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
                                     If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
-                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, ".1.3.6.1.4.1.9.5.1.3.1.1.17.1", device.CredentialSNMP, 10000)
+                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, ".1.3.6.1.4.1.9.3.6.3.0", device.CredentialSNMP, 10000)
                                     End If
                                 Else
-                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", ".1.3.6.1.4.1.9.5.1.3.1.1.17.1", 1)
+                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", ".1.3.6.1.4.1.9.3.6.3.0", 1)
                                 End If
                                 If Not IsNothing(ResultData) Then
                                     If ResultData.Status = True Then
@@ -439,47 +478,8 @@ Partial Module HWInventory
                                 End If
                             End If
 
-                            'part number
-                            If sPartNumber = "" Then
-                                If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
-                                    If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
-                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, "1.3.6.1.2.1.47.1.1.1.1.11.1", device.CredentialSNMP, 10000)
-                                    End If
-                                Else
-                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.2.1.47.1.1.1.1.11.1", 1)
-                                End If
-                                If Not IsNothing(ResultData) Then
-                                    If ResultData.Status = True Then
-                                        sPartNumber = CType(ResultData.Value, String)
-                                    Else
-                                        sPartNumber = ""
-                                    End If
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            End If
-
-                            If sPartNumber = "" Then
-                                If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
-                                    If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
-                                        ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, ".1.3.6.1.4.1.9.3.6.3.0", device.CredentialSNMP, 10000)
-                                    End If
-                                Else
-                                    ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", ".1.3.6.1.4.1.9.3.6.3.0", 1)
-                                End If
-                                If Not IsNothing(ResultData) Then
-                                    If ResultData.Status = True Then
-                                        sPartNumber = CType(ResultData.Value, String)
-                                    Else
-                                        sPartNumber = ""
-                                    End If
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            End If
-
                             'Software version
-                            If sModelName = "" Then
+                            If sSoftwareVersion = "" Then
                                 If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
                                     If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
                                         ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, "1.3.6.1.2.1.47.1.1.1.1.10.1", device.CredentialSNMP, 10000)
@@ -489,16 +489,16 @@ Partial Module HWInventory
                                 End If
                                 If Not IsNothing(ResultData) Then
                                     If ResultData.Status = True Then
-                                        sModelName = CType(ResultData.Value, String)
+                                        sSoftwareVersion = CType(ResultData.Value, String)
                                     Else
-                                        sModelName = ""
+                                        sSoftwareVersion = ""
                                     End If
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             End If
 
-                            If sModelName = "" Then
+                            If sSoftwareVersion = "" Then
                                 If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
                                     If NetworkAgentService.NetworkAgentExist(device.NetworkAgentID) = True Then
                                         ResultData = NetworkAgentService.NetworkAgent_SNMPGet(device.NetworkAgentID, device.IPAddress, ".1.3.6.1.4.1.9.5.1.3.1.1.20.1", device.CredentialSNMP, 10000)
@@ -508,16 +508,16 @@ Partial Module HWInventory
                                 End If
                                 If Not IsNothing(ResultData) Then
                                     If ResultData.Status = True Then
-                                        sModelName = CType(ResultData.Value, String)
+                                        sSoftwareVersion = CType(ResultData.Value, String)
                                     Else
-                                        sModelName = ""
+                                        sSoftwareVersion = ""
                                     End If
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             End If
 
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.1981") Then 'Alteon
                         If device.Status = 1 Then
@@ -527,6 +527,17 @@ Partial Module HWInventory
                             ResultData = objSNMPLocal.getNextSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.94.1.6.1.7", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
+                                    sDeviceModel = CType(ResultData.Value, String)
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            Else
+                                sDeviceModel = ""
+                            End If
+
+                            ResultData = objSNMPLocal.getNextSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.94.1.6.1.7", 1)
+                            If Not IsNothing(ResultData) Then
+                                If ResultData.Status = True Then
                                     sSerialNumber = CType(ResultData.Value, String)
                                 Else
                                     sSerialNumber = ""
@@ -534,18 +545,7 @@ Partial Module HWInventory
                             Else
                                 sSerialNumber = ""
                             End If
-
-                            ResultData = objSNMPLocal.getNextSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.94.1.6.1.7", 1)
-                            If Not IsNothing(ResultData) Then
-                                If ResultData.Status = True Then
-                                    sPartNumber = CType(ResultData.Value, String)
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            Else
-                                sPartNumber = ""
-                            End If
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.3417") Then 'Juniper
                         If device.Status = 1 Then
@@ -553,27 +553,27 @@ Partial Module HWInventory
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.25.17.2.2.0", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sSerialNumber = CType(ResultData.Value, String)
+                                    sDeviceModel = CType(ResultData.Value, String)
                                 Else
-                                    sSerialNumber = ""
+                                    sDeviceModel = ""
                                 End If
                             Else
-                                sSerialNumber = ""
+                                sDeviceModel = ""
                             End If
 
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.25.17.2.3.0", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sModelName = CType(ResultData.Value, String)
+                                    sSoftwareVersion = CType(ResultData.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         ElseIf device.SNMP_SysObjectID.Length > 0 Then
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.789.2.3") Then 'NETAPP
                         If device.Status = 1 Then
@@ -583,6 +583,17 @@ Partial Module HWInventory
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.789.1.1.5.0", 2)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
+                                    sDeviceModel = CType(ResultData.Value, String)
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            Else
+                                sDeviceModel = ""
+                            End If
+
+                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.789.1.1.9.0", 2)
+                            If Not IsNothing(ResultData) Then
+                                If ResultData.Status = True Then
                                     sSerialNumber = CType(ResultData.Value, String)
                                 Else
                                     sSerialNumber = ""
@@ -591,28 +602,17 @@ Partial Module HWInventory
                                 sSerialNumber = ""
                             End If
 
-                            ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.789.1.1.9.0", 2)
-                            If Not IsNothing(ResultData) Then
-                                If ResultData.Status = True Then
-                                    sPartNumber = CType(ResultData.Value, String)
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            Else
-                                sPartNumber = ""
-                            End If
-
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.789.1.1.6.0", 2)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sModelName = CType(ResultData.Value, String)
+                                    sSoftwareVersion = CType(ResultData.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.12740.17.1") Then 'COHESITY
                         If device.Status = 1 Then
@@ -624,7 +624,18 @@ Partial Module HWInventory
                                 If ResultData2.Status = True Then
                                     ' The model is the two values joined by one space. For
                                     ' example, values "A" and "B" give "A B".
-                                    sSerialNumber = CType(ResultData.Value, String) + " " + CType(ResultData2.Value, String)
+                                    sDeviceModel = CType(ResultData.Value, String) + " " + CType(ResultData2.Value, String)
+                                Else
+                                    sDeviceModel = ""
+                                End If
+                            Else
+                                sDeviceModel = ""
+                            End If
+
+                            ResultData2 = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.12740.2.1.11.1.2.1", 2)
+                            If Not IsNothing(ResultData2) Then
+                                If ResultData2.Status = True Then
+                                    sSerialNumber = CType(ResultData2.Value, String)
                                 Else
                                     sSerialNumber = ""
                                 End If
@@ -632,18 +643,7 @@ Partial Module HWInventory
                                 sSerialNumber = ""
                             End If
 
-                            ResultData2 = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.12740.2.1.11.1.2.1", 2)
-                            If Not IsNothing(ResultData2) Then
-                                If ResultData2.Status = True Then
-                                    sPartNumber = CType(ResultData2.Value, String)
-                                Else
-                                    sPartNumber = ""
-                                End If
-                            Else
-                                sPartNumber = ""
-                            End If
-
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.5951") Then 'Ruckus (Brocade)
                         If device.Status = 1 Then
@@ -663,12 +663,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sSerialNumber = CType(ResultData.Value, String)
+                                    sDeviceModel = CType(ResultData.Value, String)
                                 Else
-                                    sSerialNumber = ""
+                                    sDeviceModel = ""
                                 End If
                             Else
-                                sSerialNumber = ""
+                                sDeviceModel = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -680,12 +680,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData2) Then
                                 If ResultData2.Status = True Then
-                                    sPartNumber = CType(ResultData2.Value, String)
+                                    sSerialNumber = CType(ResultData2.Value, String)
                                 Else
-                                    sPartNumber = ""
+                                    sSerialNumber = ""
                                 End If
                             Else
-                                sPartNumber = ""
+                                sSerialNumber = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -697,15 +697,15 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData3) Then
                                 If ResultData3.Status = True Then
-                                    sModelName = CType(ResultData3.Value, String)
+                                    sSoftwareVersion = CType(ResultData3.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
 
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.24681") Then 'Qnap
                         If device.Status = 1 Then
@@ -723,12 +723,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sSerialNumber = CType(ResultData.Value, String)
+                                    sDeviceModel = CType(ResultData.Value, String)
                                 Else
-                                    sSerialNumber = ""
+                                    sDeviceModel = ""
                                 End If
                             Else
-                                sSerialNumber = ""
+                                sDeviceModel = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -740,12 +740,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData2) Then
                                 If ResultData2.Status = True Then
-                                    sPartNumber = CType(ResultData2.Value, String)
+                                    sSerialNumber = CType(ResultData2.Value, String)
                                 Else
-                                    sPartNumber = ""
+                                    sSerialNumber = ""
                                 End If
                             Else
-                                sPartNumber = ""
+                                sSerialNumber = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -757,12 +757,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData3) Then
                                 If ResultData3.Status = True Then
-                                    sModelName = CType(ResultData3.Value, String)
+                                    sSoftwareVersion = CType(ResultData3.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -789,17 +789,17 @@ Partial Module HWInventory
                             Else
                                 ResultData5 = objSNMPLocal.getSNMP_Data(device.IPAddress, device.CredentialSNMP.CommunityRead, "", "1.3.6.1.2.1.47.1.1.1.1.12.1", 2)
                             End If
-                            ' If the manufacturer name is unreadable, sTempNumber is set empty so
+                            ' If the manufacturer name is unreadable, sDeviceVendor is set empty so
                             ' that the check after the branches fills the vendor from the
                             ' sysObjectID.
                             If Not IsNothing(ResultData5) Then
                                 If ResultData5.Status = True Then
-                                    sTempNumber = CType(ResultData5.Value, String)
+                                    sDeviceVendor = CType(ResultData5.Value, String)
                                 Else
-                                    sTempNumber = ""
+                                    sDeviceVendor = ""
                                 End If
                             Else
-                                sTempNumber = ""
+                                sDeviceVendor = ""
                             End If
 
                         End If
@@ -817,12 +817,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
-                                    sSerialNumber = CType(ResultData.Value, String)
+                                    sDeviceModel = CType(ResultData.Value, String)
                                 Else
-                                    sSerialNumber = ""
+                                    sDeviceModel = ""
                                 End If
                             Else
-                                sSerialNumber = ""
+                                sDeviceModel = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -834,12 +834,12 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData2) Then
                                 If ResultData2.Status = True Then
-                                    sPartNumber = CType(ResultData2.Value, String)
+                                    sSerialNumber = CType(ResultData2.Value, String)
                                 Else
-                                    sPartNumber = ""
+                                    sSerialNumber = ""
                                 End If
                             Else
-                                sPartNumber = ""
+                                sSerialNumber = ""
                             End If
 
                             If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -851,24 +851,24 @@ Partial Module HWInventory
                             End If
                             If Not IsNothing(ResultData3) Then
                                 If ResultData3.Status = True Then
-                                    sModelName = CType(ResultData3.Value, String)
+                                    sSoftwareVersion = CType(ResultData3.Value, String)
                                 Else
-                                    sModelName = ""
+                                    sSoftwareVersion = ""
                                 End If
                             Else
-                                sModelName = ""
+                                sSoftwareVersion = ""
                             End If
 
-                            sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                            sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID = "1.3.6.1.4.1.674.11000.5000.100.2.1.7" Then 'DELL IDRAC 
-                        sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.674.11000.5000.100.4.1.1.4.1.3.1.1")
-                        sPartNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.674.11000.5000.100.4.1.1.3.1.5.1")
-                        sModelName = ""
-                        sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                        sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.674.11000.5000.100.4.1.1.4.1.3.1.1")
+                        sSerialNumber = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.674.11000.5000.100.4.1.1.3.1.5.1")
+                        sSoftwareVersion = ""
+                        sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         sVendor = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.674.11000.5000.100.4.1.1.3.1.6.1")
                     Else
-                        sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                        sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                     End If
                 End If
             End If
@@ -876,26 +876,22 @@ Partial Module HWInventory
             ' are serial number, model, software version and vendor, following the mapping below.
             ' This runs before the vendor fallback, so the printed vendor can be empty even when
             ' the returned record has one.
-            Console.WriteLine(device.HostName & ", " & device.IPAddress & ", " & device.SNMP_Location & ", " & sPartNumber & ", " & sSerialNumber & ", " & sModelName & ", " & sTempNumber)
+            Console.WriteLine(device.HostName & ", " & device.IPAddress & ", " & device.SNMP_Location & ", " & sSerialNumber & ", " & sDeviceModel & ", " & sSoftwareVersion & ", " & sDeviceVendor)
 
             ' Last fallback for the vendor. Any branch that left it empty or Nothing gets the name
             ' derived from the sysObjectID. A device with no sysObjectID keeps an empty
             ' DeviceVendor.
-            If String.IsNullOrEmpty(sTempNumber) Then
+            If String.IsNullOrEmpty(sDeviceVendor) Then
                 If Not String.IsNullOrEmpty(device.SNMP_SysObjectID) Then
-                    sTempNumber = getEnterpriseOIDName(device.SNMP_SysObjectID)
+                    sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                 End If
             End If
 
-            ' The local names do not match what they hold. sSerialNumber carries the model,
-            ' sPartNumber the serial number, sModelName the software version and sTempNumber the
-            ' vendor. This block is the only place that fixes their meaning, so a new branch must
-            ' fill the variables by this mapping, not by their names.
             Dim _HWInventoryClass As New HWInventoryClass
-            _HWInventoryClass.SoftwareVersion = sModelName
-            _HWInventoryClass.DeviceModel = sSerialNumber
-            _HWInventoryClass.SerialNumber = sPartNumber
-            _HWInventoryClass.DeviceVendor = sTempNumber
+            _HWInventoryClass.SoftwareVersion = sSoftwareVersion
+            _HWInventoryClass.DeviceModel = sDeviceModel
+            _HWInventoryClass.SerialNumber = sSerialNumber
+            _HWInventoryClass.DeviceVendor = sDeviceVendor
 
             HWInventoryDevice = _HWInventoryClass
 
