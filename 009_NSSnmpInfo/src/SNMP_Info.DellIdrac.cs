@@ -18,7 +18,7 @@ namespace NSSnmpInfo
 			// Stays default (null) unless a return inside the try runs, so any exception yields
 			// null to the caller.
 			List<FG.Asset_HW_PowerSupply> walkTo_HW_DelliDrac_PSU = default;
-			List<FG.Asset_HW_PowerSupply> HWDelliDractemp = new List<FG.Asset_HW_PowerSupply>();
+			List<FG.Asset_HW_PowerSupply> entries = new List<FG.Asset_HW_PowerSupply>();
 			try
 			{
 				if (!Information.IsNothing(WalkData))
@@ -36,9 +36,9 @@ namespace NSSnmpInfo
 						// ascending OID order, so column .2 arrives before .5, .6, .14 and .15.
 						if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.2.1."))
 						{
-							FG.Asset_HW_PowerSupply dellThing = new FG.Asset_HW_PowerSupply();
-							dellThing.Index = Conversions.ToInteger(SNMPData.Value);
-							HWDelliDractemp.Add(dellThing);
+							FG.Asset_HW_PowerSupply entry = new FG.Asset_HW_PowerSupply();
+							entry.Index = Conversions.ToInteger(SNMPData.Value);
+							entries.Add(entry);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.15.1."))
 						{
@@ -49,36 +49,36 @@ namespace NSSnmpInfo
 							// Find returns null when no index row created this entry. The next
 							// line then throws, and the catch makes the whole method return null
 							// instead of a partial list.
-							FG.Asset_HW_PowerSupply dellThing = HWDelliDractemp.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
-							dellThing.Name = SNMPData.Value.ToString();
+							FG.Asset_HW_PowerSupply entry = entries.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
+							entry.Name = SNMPData.Value.ToString();
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.14.1."))
 						{
 							long psu_Index = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_PowerSupply dellThing = HWDelliDractemp.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
-							dellThing.InputWatts = Conversions.ToLong(SNMPData.Value);
+							FG.Asset_HW_PowerSupply entry = entries.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
+							entry.InputWatts = Conversions.ToLong(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.6.1."))
 						{
 							long psuIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_PowerSupply dthing = HWDelliDractemp.Find((FG.Asset_HW_PowerSupply c) => c.Index == psuIndex);
-							dthing.OutputWatts = Conversions.ToLong(SNMPData.Value);
+							FG.Asset_HW_PowerSupply entry = entries.Find((FG.Asset_HW_PowerSupply c) => c.Index == psuIndex);
+							entry.OutputWatts = Conversions.ToLong(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.5.1."))
 						{
 							long psu_Index = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_PowerSupply dellThing = HWDelliDractemp.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
-							dellThing.Status = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_PowerSupply entry = entries.Find((FG.Asset_HW_PowerSupply c) => c.Index == psu_Index);
+							entry.Status = Conversions.ToInteger(SNMPData.Value);
 						}
 					} // foreach
 
 
 					// Both the null-input path and the normal path return the working list. Only
 					// the catch path falls through to the null result.
-					walkTo_HW_DelliDrac_PSU = HWDelliDractemp;
+					walkTo_HW_DelliDrac_PSU = entries;
 					return walkTo_HW_DelliDrac_PSU;
 				}
-				walkTo_HW_DelliDrac_PSU = HWDelliDractemp;
+				walkTo_HW_DelliDrac_PSU = entries;
 				return walkTo_HW_DelliDrac_PSU;
 			}
 			catch (Exception ex)
@@ -142,7 +142,7 @@ namespace NSSnmpInfo
 			long TempIndex = default;
 
 			List<FG.Asset_HW_Temp> walkTo_HW_Dell_iDrac_Temp = default;
-			List<FG.Asset_HW_Temp> HWDelliDractemp = new List<FG.Asset_HW_Temp>();
+			List<FG.Asset_HW_Temp> entries = new List<FG.Asset_HW_Temp>();
 			try
 			{
 				if (!Information.IsNothing(WalkData))
@@ -156,45 +156,45 @@ namespace NSSnmpInfo
 
 						if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.2.1."))
 						{
-							FG.Asset_HW_Temp dellThing = new FG.Asset_HW_Temp();
-							dellThing.Index = Conversions.ToInteger(SNMPData.Value);
-							HWDelliDractemp.Add(dellThing);
+							FG.Asset_HW_Temp entry = new FG.Asset_HW_Temp();
+							entry.Index = Conversions.ToInteger(SNMPData.Value);
+							entries.Add(entry);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.8.1."))
 						{
 							// Last OID segment is the probe index. For example, "…700.20.1.6.1.2"
 							// gives 2.
 							TempIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Temp dellThing = HWDelliDractemp.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
-							dellThing.Name = SNMPData.Value.ToString();
+							FG.Asset_HW_Temp entry = entries.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
+							entry.Name = SNMPData.Value.ToString();
 
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.4.1."))
 						{
 							TempIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Temp dellThing = HWDelliDractemp.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
-							dellThing.Settings = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_Temp entry = entries.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
+							entry.Settings = Conversions.ToInteger(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.6.1."))
 						{
 							TempIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Temp dthing = HWDelliDractemp.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
-							dthing.Value = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_Temp entry = entries.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
+							entry.Value = Conversions.ToInteger(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.5.1."))
 						{
 							TempIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Temp dellThing = HWDelliDractemp.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
-							dellThing.Status = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_Temp entry = entries.Find((FG.Asset_HW_Temp c) => c.Index == TempIndex);
+							entry.Status = Conversions.ToInteger(SNMPData.Value);
 						}
 
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Temp = HWDelliDractemp;
+					walkTo_HW_Dell_iDrac_Temp = entries;
 					return walkTo_HW_Dell_iDrac_Temp;
 				}
-				walkTo_HW_Dell_iDrac_Temp = HWDelliDractemp;
+				walkTo_HW_Dell_iDrac_Temp = entries;
 				return walkTo_HW_Dell_iDrac_Temp;
 			}
 			catch (Exception ex)
@@ -250,7 +250,7 @@ namespace NSSnmpInfo
 			long fanIndex = default;
 
 			List<FG.Asset_HW_FAN> walkTo_HW_Dell_iDrac_FAN = default;
-			List<FG.Asset_HW_FAN> HWDelliDractemp = new List<FG.Asset_HW_FAN>();
+			List<FG.Asset_HW_FAN> entries = new List<FG.Asset_HW_FAN>();
 			try
 			{
 				if (!Information.IsNothing(WalkData))
@@ -264,38 +264,38 @@ namespace NSSnmpInfo
 
 						if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.2.1."))
 						{
-							FG.Asset_HW_FAN dellThing = new FG.Asset_HW_FAN();
-							dellThing.Index = Conversions.ToInteger(SNMPData.Value);
-							HWDelliDractemp.Add(dellThing);
+							FG.Asset_HW_FAN entry = new FG.Asset_HW_FAN();
+							entry.Index = Conversions.ToInteger(SNMPData.Value);
+							entries.Add(entry);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.19.1."))
 						{
 							fanIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_FAN dellThing = HWDelliDractemp.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
-							dellThing.Name = SNMPData.Value.ToString();
+							FG.Asset_HW_FAN entry = entries.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
+							entry.Name = SNMPData.Value.ToString();
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.6.1."))
 						{
 							fanIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_FAN dellThing = HWDelliDractemp.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
+							FG.Asset_HW_FAN entry = entries.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
 							// The fan reading is stored as a long, while temperature readings
 							// above are stored as int.
-							dellThing.Value = Conversions.ToLong(SNMPData.Value);
+							entry.Value = Conversions.ToLong(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.5.1."))
 						{
 							fanIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_FAN dellThing = HWDelliDractemp.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
-							dellThing.Status = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_FAN entry = entries.Find((FG.Asset_HW_FAN c) => c.Index == fanIndex);
+							entry.Status = Conversions.ToInteger(SNMPData.Value);
 						}
 
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_FAN = HWDelliDractemp;
+					walkTo_HW_Dell_iDrac_FAN = entries;
 					return walkTo_HW_Dell_iDrac_FAN;
 				}
-				walkTo_HW_Dell_iDrac_FAN = HWDelliDractemp;
+				walkTo_HW_Dell_iDrac_FAN = entries;
 				return walkTo_HW_Dell_iDrac_FAN;
 			}
 			catch (Exception ex)
@@ -352,7 +352,7 @@ namespace NSSnmpInfo
 			long voltIndex = default;
 
 			List<FG.Asset_HW_Voltage> walkTo_HW_Dell_iDrac_Voltage = default;
-			List<FG.Asset_HW_Voltage> HWDelliDractemp = new List<FG.Asset_HW_Voltage>();
+			List<FG.Asset_HW_Voltage> entries = new List<FG.Asset_HW_Voltage>();
 			try
 			{
 				if (!Information.IsNothing(WalkData))
@@ -366,41 +366,41 @@ namespace NSSnmpInfo
 
 						if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.2.1"))
 						{
-							FG.Asset_HW_Voltage dellThing = new FG.Asset_HW_Voltage();
-							dellThing.Index = Conversions.ToInteger(SNMPData.Value);
-							HWDelliDractemp.Add(dellThing);
+							FG.Asset_HW_Voltage entry = new FG.Asset_HW_Voltage();
+							entry.Index = Conversions.ToInteger(SNMPData.Value);
+							entries.Add(entry);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.8.1."))
 						{
 							voltIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Voltage dellThing = HWDelliDractemp.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
-							dellThing.Name = SNMPData.Value.ToString();
+							FG.Asset_HW_Voltage entry = entries.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
+							entry.Name = SNMPData.Value.ToString();
 
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.6.1."))
 						{
 							voltIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Voltage dellThing = HWDelliDractemp.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
-							dellThing.Value = Conversions.ToLong(SNMPData.Value);
+							FG.Asset_HW_Voltage entry = entries.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
+							entry.Value = Conversions.ToLong(SNMPData.Value);
 						}
 						else if (SNMPData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.5.1."))
 						{
 							voltIndex = Conversions.ToLong(SNMPOIDPieces[checked(checked(SNMPOIDPieces.Length) - 1)]);
-							FG.Asset_HW_Voltage dellThing = HWDelliDractemp.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
-							dellThing.Status = Conversions.ToInteger(SNMPData.Value);
+							FG.Asset_HW_Voltage entry = entries.Find((FG.Asset_HW_Voltage c) => c.Index == voltIndex);
+							entry.Status = Conversions.ToInteger(SNMPData.Value);
 						}
 
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Voltage = HWDelliDractemp;
+					walkTo_HW_Dell_iDrac_Voltage = entries;
 					return walkTo_HW_Dell_iDrac_Voltage;
 				} else
                 {
 					// A null walk still returns an empty list, not null, after logging.
 					Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage");
 
-					walkTo_HW_Dell_iDrac_Voltage = HWDelliDractemp;
+					walkTo_HW_Dell_iDrac_Voltage = entries;
 					return walkTo_HW_Dell_iDrac_Voltage;
 				}
 			}
