@@ -41,11 +41,11 @@ namespace NSSnmpInfo
                             // For example, "...12.2.1.1." does not match an OID beginning
                             // "...12.2.1.10.", so each column prefix picks out exactly one column
                             // of the table.
-                            bool argexp = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.1.");
+                            bool isIndexColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.1.");
                             // Only index-column rows create list entries. A walk returns a table
                             // column by column in OID order, so every index row arrives before the
                             // name and status rows that look those entries up.
-                            if (ip == argexp)
+                            if (ip == isIndexColumn)
                             {
                                 var hwPhysicalDisk = new Asset_HW_PhysicalDisk();
                                 // Index comes from the value of the index column, not from the
@@ -56,28 +56,28 @@ namespace NSSnmpInfo
                             }
                             else
                             {
-                                bool argexp1 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.2.");
-                                if (ip == argexp1)
+                                bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.2.");
+                                if (ip == isNameColumn)
                                 {
                                     // The row index is the last arc of the OID. For example,
                                     // "1.3.6.1.4.1.19046.11.1.1.12.2.1.2.3" gives 3, which is then
                                     // matched against the Index values read from column 1.
                                     hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var argtag = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
+                                    var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
                                     // If no entry with this index was added earlier, Find returns
                                     // null and the assignment below throws. The catch then makes
                                     // the method return null rather than the partly filled list.
-                                    var hwPhysicalDisk1 = OS.Find(argtag);
+                                    var hwPhysicalDisk1 = OS.Find(matchesRow);
                                     hwPhysicalDisk1.Name = Data.Value.ToString();
                                 }
                                 else
                                 {
-                                    bool argexp2 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.3.");
-                                    if (ip == argexp2)
+                                    bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.3.");
+                                    if (ip == isStatusColumn)
                                     {
                                         hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var argtag1 = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
-                                        var hwPhysicalDisk2 = OS.Find(argtag1);
+                                        var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
+                                        var hwPhysicalDisk2 = OS.Find(matchesRow);
                                         hwPhysicalDisk2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -129,8 +129,8 @@ namespace NSSnmpInfo
                             // The trailing dot keeps column 1 from matching column 10, which this
                             // method reads for status. For example, "...3.2.1.1." does not match
                             // "...3.2.1.10.5".
-                            bool argexp = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.1.");
-                            if (ip == argexp)
+                            bool isIndexColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.1.");
+                            if (ip == isIndexColumn)
                             {
                                 var hwFAN = new Asset_HW_FAN();
                                 hwFAN.Index = Conversions.ToInteger(Data.Value);
@@ -138,27 +138,27 @@ namespace NSSnmpInfo
                             }
                             else
                             {
-                                bool argexp1 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.2.");
-                                if (ip == argexp1)
+                                bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.2.");
+                                if (ip == isNameColumn)
                                 {
                                     // The last OID arc is the row index. For example,
                                     // "...3.2.1.10.4" updates the fan whose Index is 4.
                                     hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var argtag = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
+                                    var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
                                     // A status or name row whose index was never added makes Find
                                     // return null. The resulting exception makes the whole method
                                     // return null.
-                                    var hwFAN1 = OS.Find(argtag);
+                                    var hwFAN1 = OS.Find(matchesRow);
                                     hwFAN1.Name = Data.Value.ToString();
                                 }
                                 else
                                 {
-                                    bool argexp2 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.10.");
-                                    if (ip == argexp2)
+                                    bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.10.");
+                                    if (ip == isStatusColumn)
                                     {
                                         hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var argtag1 = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
-                                        var hwFAN2 = OS.Find(argtag1);
+                                        var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
+                                        var hwFAN2 = OS.Find(matchesRow);
                                         hwFAN2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -206,8 +206,8 @@ namespace NSSnmpInfo
                             }
                             string[] TmpOid = Strings.Split(Data.OID, ".");
                             bool ip = true;
-                            bool argexp = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.1.");
-                            if (ip == argexp)
+                            bool isIndexColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.1.");
+                            if (ip == isIndexColumn)
                             {
                                 var hwVoltage = new Asset_HW_Voltage();
                                 hwVoltage.Index = Conversions.ToInteger(Data.Value);
@@ -215,22 +215,22 @@ namespace NSSnmpInfo
                             }
                             else
                             {
-                                bool argexp1 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.2.");
-                                if (ip == argexp1)
+                                bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.2.");
+                                if (ip == isNameColumn)
                                 {
                                     ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var argtag = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                    var hwVoltage1 = OS.Find(argtag);
+                                    var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                    var hwVoltage1 = OS.Find(matchesRow);
                                     hwVoltage1.Name = Data.Value.ToString();
                                 }
                                 else
                                 {
-                                    bool argexp2 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.3.");
-                                    if (ip == argexp2)
+                                    bool isValueColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.3.");
+                                    if (ip == isValueColumn)
                                     {
                                         ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var argtag1 = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                        var hwVoltage2 = OS.Find(argtag1);
+                                        var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                        var hwVoltage2 = OS.Find(matchesRow);
                                         // The reading is converted to a long. A non-numeric value
                                         // throws, and the whole method then returns null.
                                         hwVoltage2.Value = Conversions.ToLong(Data.Value);
@@ -240,12 +240,12 @@ namespace NSSnmpInfo
                                         // Column 11 is tested only after columns 1, 2 and 3 have
                                         // failed to match. Its prefix "...2.2.1.11." cannot be
                                         // caught by the column 1 test because of the trailing dot.
-                                        bool argexp3 = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.11.");
-                                        if (ip == argexp3)
+                                        bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.11.");
+                                        if (ip == isStatusColumn)
                                         {
                                             ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                            var argtag2 = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                            var hwVoltage3 = OS.Find(argtag2);
+                                            var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                            var hwVoltage3 = OS.Find(matchesRow);
                                             hwVoltage3.StatusString = Data.Value.ToString();
                                         }
                                     }
