@@ -341,7 +341,7 @@ namespace NSSnmpInfo
         /// </summary>
         private string getStorageID_EQUALLOGIC(string Oid)
         {
-            string str3;
+            string storageID;
             try
             {
                 string str = Strings.Replace(Oid, "1.3.6.1.4.1.12740.5.1.7.1.1.4", "", 1, -1, CompareMethod.Binary);
@@ -349,15 +349,15 @@ namespace NSSnmpInfo
                 // empty string the length becomes -1, Strings.Right throws, and the catch returns
                 // "".
                 str = Strings.Right(str, str.Length - 1);
-                str3 = str;
+                storageID = str;
             }
             catch (Exception exception1)
             {
                 ProjectData.SetProjectError(exception1);
-                str3 = "";
+                storageID = "";
                 ProjectData.ClearProjectError();
             }
-            return str3;
+            return storageID;
         }
 
         /// <summary>
