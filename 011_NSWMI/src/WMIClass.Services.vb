@@ -270,10 +270,9 @@ Partial Public Class WMIClass
             ' Installs are added to the result before uninstalls, and both go into the same list.
             If NewInstalledList.Count > 0 Then
                 For Each sName As String In NewInstalledList
-                    Dim uu1 As String = sName
                     ' First cannot fail here, because every name in NewInstalledList was taken
                     ' from ServiceList.
-                    Dim sServiceInfo = (From A As WindowsServiceInfo In ServiceList Where A.Name = uu1).First
+                    Dim sServiceInfo = (From A As WindowsServiceInfo In ServiceList Where A.Name = sName).First
                     Dim newInstalledService As New WindowsServiceInstallInfo
                     newInstalledService.Description = sServiceInfo.Description
                     newInstalledService.Name = sServiceInfo.Name
@@ -286,10 +285,9 @@ Partial Public Class WMIClass
             End If
             If NewUninstalledList.Count > 0 Then
                 For Each sName As String In NewUninstalledList
-                    Dim uu1 As String = sName
                     ' Every name in NewUninstalledList came from OldServiceList, so First always
                     ' finds a match.
-                    Dim sServiceInfo = (From A As WindowsServiceInfo In OldServiceList Where A.Name = uu1).First
+                    Dim sServiceInfo = (From A As WindowsServiceInfo In OldServiceList Where A.Name = sName).First
                     Dim newInstalledService As New WindowsServiceInstallInfo
                     newInstalledService.Description = sServiceInfo.Description
                     newInstalledService.Name = sServiceInfo.Name
@@ -385,7 +383,6 @@ Partial Public Class WMIClass
     Public Function WMIStopWindowsService(ByVal ServiceName As String) As Integer
         Dim wmisObjectQuery As ObjectQuery
         Dim wmiSearcher As ManagementObjectSearcher
-        Dim wmiReturnCode As Integer
 
         Try
 
@@ -396,8 +393,7 @@ Partial Public Class WMIClass
             For Each wmiService As ManagementObject In wmiSearcher.Get()
                 ' InvokeMethod returns the method's ReturnValue as an Object, which CInt turns
                 ' into an Integer.
-                wmiReturnCode = CInt(wmiService.InvokeMethod("StopService", Nothing))
-                Return wmiReturnCode
+                Return CInt(wmiService.InvokeMethod("StopService", Nothing))
             Next
             Return 0
         Catch ex As Exception
@@ -413,7 +409,6 @@ Partial Public Class WMIClass
     Public Function WMIStartWindowsService(ByVal ServiceName As String) As Integer
         Dim wmisObjectQuery As ObjectQuery
         Dim wmiSearcher As ManagementObjectSearcher
-        Dim wmiReturnCode As Integer
 
         Try
 
@@ -422,8 +417,7 @@ Partial Public Class WMIClass
             wmiSearcher = New ManagementObjectSearcher(mgmtScope, wmisObjectQuery)
 
             For Each wmiService As ManagementObject In wmiSearcher.Get()
-                wmiReturnCode = CInt(wmiService.InvokeMethod("StartService", Nothing))
-                Return wmiReturnCode
+                Return CInt(wmiService.InvokeMethod("StartService", Nothing))
             Next
             Return 0
         Catch ex As Exception
