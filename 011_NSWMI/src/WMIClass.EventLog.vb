@@ -134,32 +134,32 @@ Partial Public Class WMIClass
                         ' the earlier EventUser and the entry is still raised.
                         If lLogging.LogSource = "Security" Then
 
-                            Dim llist4624 As List(Of String) = New List(Of String)
-                            llist4624.AddRange(CType(mob.Properties("InsertionStrings").Value, IEnumerable(Of String)))
-                            If Not IsNothing(llist4624) Then
+                            Dim lInsertionStrings As List(Of String) = New List(Of String)
+                            lInsertionStrings.AddRange(CType(mob.Properties("InsertionStrings").Value, IEnumerable(Of String)))
+                            If Not IsNothing(lInsertionStrings) Then
                                 ' Select Case in VB does not fall through. The empty cases (676,
                                 ' 672, 4768, 642, 624) change nothing, so EventUser keeps the User
                                 ' property value. Only 4738 runs the block below it.
                                 Select Case lLogging.EventCode
                                     Case 675
-                                        lLogging.EventUser = llist4624(0).ToString()
+                                        lLogging.EventUser = lInsertionStrings(0).ToString()
                                     Case 4740
-                                        lLogging.EventUser = llist4624(0).ToString()
+                                        lLogging.EventUser = lInsertionStrings(0).ToString()
                                     Case 4767 'user unlocked
-                                        lLogging.EventUser = llist4624(1).ToString & "\" & llist4624(0).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString & "\" & lInsertionStrings(0).ToString
                                     Case 4771
-                                        lLogging.EventUser = llist4624(1).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString
                                     Case 4776
-                                        lLogging.EventUser = llist4624(1).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString
                                     Case 4777
-                                        lLogging.EventUser = llist4624(1).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString
                                     Case 4624 'successful logon
-                                        lLogging.EventUser = llist4624(6).ToString() & "\" & llist4624(5).ToString()
-                                        If llist4624(11) <> "-" Then
+                                        lLogging.EventUser = lInsertionStrings(6).ToString() & "\" & lInsertionStrings(5).ToString()
+                                        If lInsertionStrings(11) <> "-" Then
 
                                         End If
                                     Case 4625
-                                        lLogging.EventUser = llist4624(6).ToString() & "\" & llist4624(5).ToString()
+                                        lLogging.EventUser = lInsertionStrings(6).ToString() & "\" & lInsertionStrings(5).ToString()
                                     Case 676 'Successful performance of a certificate or ticket granting service
                                     Case 672 'Successful performance of certificate or ticket granting services
                                     Case 4768 'kerberos ticket, certificate issued
@@ -167,20 +167,20 @@ Partial Public Class WMIClass
                                     Case 4738 'user account changed
                                         ' When index 2 is empty, the account is written without a
                                         ' domain prefix.
-                                        If String.IsNullOrEmpty(llist4624(2).ToString()) Then
-                                            lLogging.EventUser = llist4624(1).ToString()
+                                        If String.IsNullOrEmpty(lInsertionStrings(2).ToString()) Then
+                                            lLogging.EventUser = lInsertionStrings(1).ToString()
                                         Else
 
-                                            lLogging.EventUser = llist4624(2).ToString() & "\" & llist4624(1).ToString
+                                            lLogging.EventUser = lInsertionStrings(2).ToString() & "\" & lInsertionStrings(1).ToString
                                         End If
 
 
                                     Case 4726 'user account deleted
-                                        lLogging.EventUser = llist4624(1).ToString() & "\" & llist4624(0).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString() & "\" & lInsertionStrings(0).ToString
                                     Case 4720 'user account created
-                                        lLogging.EventUser = llist4624(1).ToString() & "\" & llist4624(0).ToString
+                                        lLogging.EventUser = lInsertionStrings(1).ToString() & "\" & lInsertionStrings(0).ToString
                                     Case 4739
-                                        lLogging.EventUser = llist4624(5).ToString() & "\" & llist4624(4).ToString
+                                        lLogging.EventUser = lInsertionStrings(5).ToString() & "\" & lInsertionStrings(4).ToString
                                     Case 624 'user account created
 
 
