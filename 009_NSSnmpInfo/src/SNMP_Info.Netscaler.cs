@@ -66,9 +66,9 @@ namespace NSSnmpInfo
 				if (Cred.Timeout == 0)
 					Cred.Timeout = 5000;;
 				//-->> get Netscaler Memory Size
-				var MemorySizeOID = new PelbeVel.SNMP_Data_Value("1.3.6.1.4.1.5951.4.1.1.41.4.0", 0, (object) null);
+				var MemorySizeOID = new PelbeVel.SNMP_Data_Value("1.3.6.1.4.1.5951.4.1.1.41.4.0", PelbeVel.SNMP_DataType.SNMPOctetString, null);
 				TempsOID.Add(MemorySizeOID); //-->> get Netscaler Memory Usage
-				var MemoryUsageOID = new PelbeVel.SNMP_Data_Value("1.3.6.1.4.1.5951.4.1.1.41.2.0", 0, (object) null);
+				var MemoryUsageOID = new PelbeVel.SNMP_Data_Value("1.3.6.1.4.1.5951.4.1.1.41.2.0", PelbeVel.SNMP_DataType.SNMPOctetString, null);
 				TempsOID.Add(MemoryUsageOID);
 
 				// 161 is the standard SNMP agent port. Both values are sent in a single request.
