@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Threading
 
 ''' <summary>
-''' The MariaDB database that .ci/run creates from 005_logging/src/schema/mariadb.sql, and the
+''' The MariaDB database that .ci/run creates from logging/schema/mariadb.sql, and the
 ''' performance-counter category the server creates at start (mdDefaults.CreatePerformanceCounterCategories).
 ''' </summary>
 Public Module TestDatabase

@@ -1,5 +1,5 @@
 -- MariaDB schema of the logging database, made from the tables and columns that the MYSQL branch
--- of LogDB (005_logging) reads and writes. Load it with: mysql < mariadb.sql
+-- of LogDB (logging) reads and writes. Load it with: mysql < mariadb.sql
 -- Addresses (device, srcip, dstip) are INET_ATON numbers; times are Unix epoch seconds.
 -- MariaDB needs lower_case_table_names = 1: the code names tables in mixed case.
 -- Columns default to 0 or an empty string, because the readers convert column values without NULL checks.
