@@ -456,9 +456,9 @@ End Class
     End Function
 
     ''' <summary>
-    ''' RemoveAt throws for an index below zero or at or past Count. The empty Catch swallows
-    ''' that, and the function then falls through and returns the default 0. So a return of 0
-    ''' can mean the last item was removed or that nothing was removed at all.
+    ''' RemoveAt throws for an index below zero or at or past Count. The Catch swallows that
+    ''' and returns -1. So a return of 0 means the last item was removed, and -1 means that
+    ''' nothing was removed at all.
     ''' </summary>
     Public Function Remove(ByVal Index As Integer) As Integer
         Try
@@ -468,6 +468,7 @@ End Class
             Return SNMPWalkArray.Count
 
         Catch
+            Return -1
         End Try
 
     End Function
