@@ -159,7 +159,7 @@ Public Module mdSyslogFunctions
             ElseIf MaxDbl <= 999999999 Then
                 dblTmp = MaxDbl / 1024 / 1024
                 Tmp = "Gbytes"
-            ElseIf MaxDbl <= 999999999 Then
+            Else
                 dblTmp = MaxDbl / 1024 / 1024 / 1024
                 Tmp = "Tbytes"
             End If
@@ -542,7 +542,7 @@ Public Module mdSyslogFunctions
     Public Function getPrettyTimeFromMilliSeconds(ByVal datetimeMS As Int64) As String
 
         Try
-            Dim tmptime As New TimeSpan(0, 0, 0, 0, datetimeMS)
+            Dim tmptime As TimeSpan = TimeSpan.FromMilliseconds(datetimeMS)
             Dim Hor, Min, Sek, Mill, Dage As Integer
 
 
@@ -665,7 +665,7 @@ Public Module mdSyslogFunctions
             Dim Months1 As Integer
             Dim Days1 As Integer
             tmpDate = [date]
-            tmpDate = [date].AddDays(-8)
+            tmpDate = [date].AddDays(-7)
             Years1 = tmpDate.Year()
             Months1 = tmpDate.Month()
             Days1 = tmpDate.Day()
@@ -693,7 +693,6 @@ Public Module mdSyslogFunctions
             Dim Months1 As Integer
             Dim Days1 As Integer
             tmpDate = [date]
-            days = days + 1
             tmpDate = [date].AddDays(-days)
             Years1 = tmpDate.Year()
             Months1 = tmpDate.Month()
@@ -1015,7 +1014,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateT.ToString
                 NewReportTime.TimeToText = DateT2.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateT.Month), CStr(DateT.Day()), DateT.ToShortTimeString, CStr(DateT.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2.Month), CStr(DateT2.Day()), DateT2.ToShortTimeString, CStr(DateT2.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2.Month), CStr(DateT2.Day()), DateT2.ToLongTimeString, CStr(DateT2.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Yesterday Then
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), 0, 0, 0)
@@ -1029,7 +1028,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last2Days Then
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), 0, 0, 0)
@@ -1041,7 +1040,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2.Month), CStr(DateT2.Day()), DateT2.ToShortTimeString, CStr(DateT2.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2.Month), CStr(DateT2.Day()), DateT2.ToLongTimeString, CStr(DateT2.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last7Days Then
 
@@ -1054,8 +1053,8 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last7DaysSliding Then
 
 
@@ -1094,7 +1093,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT22t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT22t.Month), CStr(DateT22t.Day()), DateT22t.ToShortTimeString, CStr(DateT22t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT22t.Month), CStr(DateT22t.Day()), DateT22t.ToLongTimeString, CStr(DateT22t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last14Days Then
 
@@ -1109,7 +1108,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.LastMonth Then
 
@@ -1121,7 +1120,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Past2Month Then
 
@@ -1135,7 +1134,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Past3Month Then
 
 
@@ -1148,7 +1147,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Past4Month Then
 
                 Dim DateT As DateTime = DateTime.Now
@@ -1160,7 +1159,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Past5Month Then
 
                 Dim DateT As DateTime = DateTime.Now
@@ -1172,7 +1171,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Past6Month Then
                 Dim DateT As DateTime = DateTime.Now
                 DateT = DateT.AddMonths(-6)
@@ -1183,7 +1182,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last30Days Then
@@ -1198,7 +1197,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
 
             ElseIf DefinedReportTime = PredefinedReportTime.LastHour Then
@@ -1213,7 +1212,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last2Hours Then
@@ -1228,7 +1227,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last3Hours Then
 
@@ -1242,7 +1241,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last6Hours Then
 
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), DateTime.Now.Hour, DateTime.Now.Minute, 0)
@@ -1255,7 +1254,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last12Hours Then
 
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), DateTime.Now.Hour, DateTime.Now.Minute, 0)
@@ -1268,7 +1267,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last18Hours Then
 
@@ -1283,7 +1282,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last24Hours Then
 
@@ -1298,7 +1297,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Past48Hours Then
 
@@ -1313,7 +1312,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last5Minutes Then
 
 
@@ -1327,7 +1326,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last10Minutes Then
 
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), DateTime.Now.Hour, DateTime.Now.Minute, 0)
@@ -1340,7 +1339,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
             ElseIf DefinedReportTime = PredefinedReportTime.Last15Minutes Then
 
 
@@ -1354,7 +1353,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last30Minutes Then
 
@@ -1369,7 +1368,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
 
             ElseIf DefinedReportTime = PredefinedReportTime.Last45Minutes Then
@@ -1385,7 +1384,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateTt.ToString
                 NewReportTime.TimeToText = DateT2t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateTt.Month), CStr(DateTt.Day()), DateTt.ToShortTimeString, CStr(DateTt.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToLongTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
 
             ElseIf DefinedReportTime = PredefinedReportTime.ByDateTime_Day Then
                 Dim DateT As DateTime = Time
@@ -1394,7 +1393,7 @@ Public Module mdSyslogFunctions
                 NewReportTime.TimeFromText = DateT2t.ToString
                 NewReportTime.TimeToText = DateT3t.ToString
                 NewReportTime.TimeFrom = DateToUtc(CStr(DateT2t.Month), CStr(DateT2t.Day()), DateT2t.ToShortTimeString, CStr(DateT2t.Year()), DatabaseType.MSSQL)
-                NewReportTime.TimeTo = DateToUtc(CStr(DateT3t.Month), CStr(DateT3t.Day()), DateT3t.ToShortTimeString, CStr(DateT3t.Year()), DatabaseType.MSSQL)
+                NewReportTime.TimeTo = DateToUtc(CStr(DateT3t.Month), CStr(DateT3t.Day()), DateT3t.ToLongTimeString, CStr(DateT3t.Year()), DatabaseType.MSSQL)
 
             End If
             Return NewReportTime
@@ -1475,6 +1474,34 @@ Public Module mdSyslogFunctions
                 Time = New TimeSpan(24, 0, 0)
             ElseIf DefinedReportTime = PredefinedReportTime.Last30Days Then
                 Time = New TimeSpan(30, 0, 0, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last5Minutes Then
+                Time = New TimeSpan(0, 5, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last15Minutes Then
+                Time = New TimeSpan(0, 15, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last30Minutes Then
+                Time = New TimeSpan(0, 30, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last45Minutes Then
+                Time = New TimeSpan(0, 45, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.LastHour Then
+                Time = New TimeSpan(1, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last2Hours Then
+                Time = New TimeSpan(2, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last3Hours Then
+                Time = New TimeSpan(3, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last6Hours Then
+                Time = New TimeSpan(6, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last18Hours Then
+                Time = New TimeSpan(18, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Past48Hours Then
+                Time = New TimeSpan(48, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Today Then
+                Time = DateTime.Now.TimeOfDay
+            ElseIf DefinedReportTime = PredefinedReportTime.Last2Days Then
+                Time = New TimeSpan(2, 0, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last7Days OrElse DefinedReportTime = PredefinedReportTime.Last7DaysSliding Then
+                Time = New TimeSpan(7, 0, 0, 0)
+            ElseIf DefinedReportTime = PredefinedReportTime.Last14Days Then
+                Time = New TimeSpan(14, 0, 0, 0)
             End If
             Return CLng(Time.TotalSeconds)
         Catch
@@ -1506,19 +1533,9 @@ Public Module mdSyslogFunctions
     ''' <remarks></remarks>
     Public Function setPredefinedReportTimeAsMilliSeconds(ByVal DefinedReportTime As PredefinedReportTime) As Long
         Try
+            Dim V As Long = setPredefinedReportTimeAsSeconds(DefinedReportTime)
 
-            Dim Time As TimeSpan
-
-            If DefinedReportTime = PredefinedReportTime.Last10Minutes Then
-                Time = New TimeSpan(0, 10, 0)
-            ElseIf DefinedReportTime = PredefinedReportTime.Last12Hours Then
-                Time = New TimeSpan(12, 0, 0)
-            ElseIf DefinedReportTime = PredefinedReportTime.Last24Hours Then
-                Time = New TimeSpan(24, 0, 0)
-            ElseIf DefinedReportTime = PredefinedReportTime.Last30Days Then
-                Time = New TimeSpan(30, 0, 0, 0, 0)
-            End If
-            Return CLng(Time.TotalMilliseconds)
+            Return V * 1000
         Catch
         End Try
     End Function
@@ -1901,7 +1918,7 @@ Public Module mdSyslogFunctions
             AES.Key = hash
             AES.Mode = Security.Cryptography.CipherMode.ECB
             Dim DESEncrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateEncryptor
-            Dim Buffer As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(input)
+            Dim Buffer As Byte() = System.Text.Encoding.UTF8.GetBytes(input)
             encrypted = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return encrypted
         Catch ex As Exception
@@ -1923,7 +1940,7 @@ Public Module mdSyslogFunctions
             AES.Mode = Security.Cryptography.CipherMode.ECB
             Dim DESDecrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(input)
-            decrypted = System.Text.ASCIIEncoding.ASCII.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            decrypted = System.Text.Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return decrypted
         Catch ex As Exception
             Return Nothing
@@ -1991,10 +2008,14 @@ Public Module mdSyslogFunctions
 
     End Function
 
+    Private ReadOnly RandomGen As New Random
+
     Public Function getRandomInt(ByVal Low As Integer, ByVal High As Integer) As Integer
         Try
-            Dim R As New Random
-            Return R.Next(Low, High)
+            Dim R As Random = RandomGen
+            SyncLock R
+                Return R.Next(Low, High)
+            End SyncLock
         Catch ex As Exception
             Return 0
         End Try
@@ -2170,7 +2191,7 @@ Public Module mdSyslogFunctions
                 Case MonitorType.POP3Mon
                     Return "POP3MONITOR"
                 Case MonitorType.SMTPMon
-                    Return "SNMPMONITOR"
+                    Return "SMTPMONITOR"
                 Case MonitorType.UDPMon
                     Return "UDPMONITOR"
                 Case MonitorType.PagefileMemory
