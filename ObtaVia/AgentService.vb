@@ -77,12 +77,14 @@ Public Class AgentService
 
     Shared Function removeAgentFromAgentList(DeviceID As String) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Dim icomm As System.ServiceModel.ICommunicationObject = Agent._Callback
                     If icomm.State = CommunicationState.Opened Then icomm.Close()
                     Agent._Callback = Nothing
-                    AgentList.Remove(Agent)
+                    SyncLock AgentList
+                        AgentList.Remove(Agent)
+                    End SyncLock
                     Return True
                 End If
             Next
@@ -202,10 +204,10 @@ Public Class AgentService
                 AgentDevice._Callback = AgentCallBack
                 AgentDevice.State = PelbeVel.AgentState.Connected
                 AgentList.Add(AgentDevice)
-                RaiseEvent AgentConnected(AgentDevice.DeviceID)
                 CreateEvtelinAgentAuditEvent(AgentIP, deviceid, "AgentService.AgentLogon : Added Device to Agentlist  " & AgentDevice.DeviceID & " " & AgentDevice.AgentIP, PelbeVel.SeverityTypes.Informational)
                 ServerDBlog.SendErrorMessage("AgentService.AgentLogon ", "Added device to Agentlist " & AgentDevice.DeviceID & " " & AgentDevice.AgentIP)
             End SyncLock
+            Threading.Tasks.Task.Run(Sub() RaiseEvent AgentConnected(deviceid))
             Return True
         Catch ex As Exception
             ServerDBlog.SendErrorMessage("AgentService.AgentLogon", "Error in AgentLogon " & ex.Message.ToString)
@@ -216,7 +218,7 @@ Public Class AgentService
     Public Sub AgentConnect(ByVal DeviceID As String) Implements IEvtelinAgent.AgentConnect
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.AgentConnect", " DeviceID : " & DeviceID)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Dim AgentVersionFromAgent As String = AgentServiceGetAgentVersion(Agent.DeviceID, Agent.AgentIP)
                     Dim DevAgentVersion As String = getAgentVersionFromLoadedDevice(DeviceID)
@@ -231,7 +233,7 @@ Public Class AgentService
                         ServerDBlog.SendErrorMessage("AgentService.Agentconnect", " AgentVer : " & AgentVersionFromAgent)
                         ServerDBlog.SendErrorMessage("AgentService.Agentconnect", " DevAgentVersion : " & DevAgentVersion)
                     End If
-                    If Not String.IsNullOrEmpty(AgentVersionFromAgent) Then
+                    If Not String.IsNullOrEmpty(AgentVersionFromAgent) AndAlso AgentVersionFromAgent <> "No Information" Then
                         If Not String.IsNullOrEmpty(DevAgentVersion) Then
                             If AgentVersionFromAgent <> DevAgentVersion Then
                                 If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.Agentconnect", " Agent Updated to " & AgentVersionFromAgent)
@@ -286,12 +288,12 @@ Public Class AgentService
                 AgentDevice.State = PelbeVel.AgentState.WaitingForID
                 AgentList.Add(AgentDevice)
 
-                RaiseEvent AgentConnected(AgentDevice.DeviceID)
+                Threading.Tasks.Task.Run(Sub() RaiseEvent AgentConnected(AgentDevice.DeviceID))
 
                 ServerDBlog.SendErrorMessage("AgentService.AgentConnectFirstTime ", "Added device to Agentlist status WaitingForID " & AgentDevice.Name & " " & AgentDevice.AgentIP)
             End SyncLock
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("AgentService.AgentConnectFirstTime", "Error in AgentConnectFirstTime : Hostname " & Hostname & " " & AgentIP & " - " & ex.Message.ToString)
         End Try
     End Sub
 
@@ -538,6 +540,7 @@ Public Class AgentService
                 End Select
             End If
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("AgentService.WriteDataDeviceAddNetworkMonitorDataToDB ", "Error " & INET_NTOA(Device) & " : " & ex.Message)
         End Try
     End Sub
 
@@ -792,7 +795,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetAllWindowsServicesFromDevice(DeviceID As String, IPAddress As String) As List(Of PelbeVel.WindowsServiceInfo)
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIgetAllWindowsServicesFromDevice ", IPAddress & " DeviceID : " & DeviceID)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -811,7 +814,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetWindowsServiceStatusFromDevice(DeviceID As String, IPAddress As String, ServiceName As String) As PelbeVel.WindowsServiceInfo
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIgetWindowsServiceStatusFromDevice ", IPAddress & " DeviceID : " & DeviceID & " Service Name " & ServiceName)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -830,7 +833,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetWindowsServiceStatusDetailFromDevice(ByVal DeviceID As String, ByVal IPAddress As String, ByVal ServiceName As String) As PelbeVel.WindowsServiceInfo
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.AgentServiceWMIgetWindowsServiceStatusDetailFromDevice ", IPAddress & " DeviceID : " & DeviceID & " Service Name " & ServiceName)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -849,7 +852,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIStartWindowsServiceOnDevice(ByVal DeviceID As String, ByVal IPAddress As String, ByVal ServiceName As String) As Integer
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIStartWindowsServiceOnDevice ", IPAddress & " DeviceID : " & DeviceID & " Service Name " & ServiceName)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -867,7 +870,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIStopWindowsServiceOnDevice(ByVal DeviceID As String, ByVal IPAddress As String, ByVal ServiceName As String) As Integer
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIStopWindowsServiceOnDevice ", IPAddress & " DeviceID : " & DeviceID & " Service Name " & ServiceName)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -885,7 +888,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetAllWindowsProcessesWithExeFromDevice(ByVal DeviceID As String, ByVal IPAddress As String) As List(Of PelbeVel.ProcessInfo)
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIgetAllWindowsProcessesWithExeFromDevice ", IPAddress & " DeviceID : " & DeviceID)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -904,7 +907,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetAllWindowsProcessInformationFromDevice(ByVal DeviceID As String, ByVal IPAddress As String) As List(Of PelbeVel.ProcessInfo)
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIgetAllWindowsProcessInformationFromDevice ", IPAddress & " DeviceID : " & DeviceID)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -923,7 +926,7 @@ Public Class AgentService
     Public Shared Function AgentServiceWMIgetAllWindowsProcessFromDevice(ByVal DeviceID As String, ByVal IPAddress As String) As List(Of PelbeVel.ProcessInfo)
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.WMIgetAllWindowsProcessFromDevice ", IPAddress & " DeviceID : " & DeviceID)
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -941,7 +944,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIEndProcessTaskOnDevice(ByVal DeviceID As String, ByVal IPAddress As String, ByVal ProcessID As String) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -959,7 +962,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIEndAllProcessTaskOnDevice(ByVal DeviceID As String, ByVal IPAddress As String, ByVal ProcessName As String) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -977,7 +980,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetAllInstalledSoftware(ByVal DeviceID As String, ByVal IPAddress As String) As List(Of PelbeVel.InstalledSoftwareInfo)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -995,7 +998,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetAllInstalledHotFixes(ByVal DeviceID As String, ByVal IPAddress As String) As List(Of PelbeVel.InstalledHotfixInfo)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1013,7 +1016,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIGetStorageInformation(ByVal DeviceID As String, Device As String, StorageDevice As String) As PelbeVel.StorageData
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1031,7 +1034,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIGetMemoryInformation(ByVal DeviceID As String, Device As String) As PelbeVel.MemoryData
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1048,7 +1051,7 @@ Public Class AgentService
     End Function
     Public Shared Function AgentServiceWMIgetPerformanceClasses(ByVal Deviceid As String, Device As String) As List(Of String)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = Deviceid Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1066,7 +1069,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetPerformanceClassesAsWMIClassInformation(ByVal Deviceid As String, Device As String) As List(Of PelbeVel.WMIClassInformation)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = Deviceid Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1084,7 +1087,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetPerformanceCountersFromClass(ByVal DeviceID As String, Device As String, ByVal WMIClass As String) As List(Of String)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.WMIgetPerformanceCountersFromClass(WMIClass)
@@ -1100,7 +1103,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetPerformanceCountersFromClassAsWMICounterInformation(ByVal DeviceID As String, Device As String, ByVal WMIClass As String) As List(Of PelbeVel.WMICounterInformation)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.WMIgetPerformanceCountersFromClassAsWMICounterInformation(WMIClass)
@@ -1116,7 +1119,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIgetAllInstancesFromClass(ByVal DeviceID As String, Device As String, ByVal WMIClass As String) As List(Of String)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.WMIgetAllInstancesFromClass(WMIClass)
@@ -1133,7 +1136,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIGetVirtualMemoryInformation(ByVal DeviceID As String, Device As String) As PelbeVel.MemoryData
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1151,7 +1154,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIGetWindowsVersionInformation(ByVal DeviceID As String, Device As String) As String
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1169,7 +1172,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIGetAllNetworkInterfaces(ByVal DeviceID As String, Device As String) As List(Of PelbeVel.SNMP_IfIndexOperationalStatus)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.WMIgetAllInterfaces()
@@ -1185,7 +1188,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceHostDiscovery(ByVal DeviceID As String, Device As String) As List(Of PelbeVel.SNMPMonitorConfiguration)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.AgentHostDiscovery()
@@ -1201,7 +1204,7 @@ Public Class AgentService
 
     Public Shared Function AgentHWInventory(DeviceID As String, Device As String) As PelbeVel.HWInventoryClass
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.AgentHWInventory()
@@ -1224,7 +1227,7 @@ Public Class AgentService
         If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.AgentServicePing ", Device & " DeviceID : " & DeviceID)
         Try
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Stopwatch.Reset()
@@ -1290,7 +1293,7 @@ Public Class AgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.GetAgentVersion ", Device & " DeviceID : " & DeviceID)
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
 
@@ -1310,7 +1313,7 @@ Public Class AgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.GetAgentVersion ", "DeviceID : " & DeviceID)
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.getAgentConfiguration()
@@ -1330,7 +1333,7 @@ Public Class AgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.UpdateAgentConfiguration ", "DeviceID : " & DeviceID)
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         If Agent._Callback.UpdateAgentConfiguration(Configuration) = True Then
@@ -1362,7 +1365,7 @@ Public Class AgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.UpdateAgentConnectionTimeout ", "DeviceID : " & DeviceID)
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         If Agent._Callback.UpdateConnectionTimeout(ConnectTimeout, ReconnectTimer) Then
@@ -1391,7 +1394,7 @@ Public Class AgentService
     Public Shared Function AgentServiceGetAgentInformation(ByVal DeviceID As String, Device As String) As PelbeVel.AgentLocalDevice
         Try
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Dim RetService As New PelbeVel.AgentLocalDevice
                     RetService.AgentIP = Agent.AgentIP
@@ -1442,7 +1445,7 @@ Public Class AgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentServiceAgentUpdate ", IPAddress & " DeviceID : " & DeviceID)
 
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Agent.LastStatus = "Updating Agent"
@@ -1464,7 +1467,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceGetAgentLastAccess(ByVal DeviceID As String, Device As String) As DateTime
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Return Agent.LastAccess
                 End If
@@ -1494,7 +1497,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIRebootDevice(ByVal DeviceId As String, ByVal Device As String, ByVal Enhanced As Boolean, ByVal Comment As String, ByVal Time As Integer) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceId Then
                     Return Agent._Callback.WMIRebootDevice(Enhanced, Comment, Time)
                 End If
@@ -1508,7 +1511,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIShutdownDevice(ByVal DeviceId As String, ByVal Device As String, ByVal Enhanced As Boolean, ByVal Comment As String, ByVal Time As Integer) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceId Then
                     Return Agent._Callback.WMIShutdownDevice(Enhanced, Comment, Time)
                 End If
@@ -1522,7 +1525,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIStartProcess(ByVal DeviceID As String, ByVal Device As String, ByVal ProcessName As String, ByVal ProcessPath As String) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Return Agent._Callback.WMIStartProcess(ProcessName, ProcessPath)
                 End If
@@ -1536,7 +1539,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceWMIQuery(ByVal DeviceID As String, ByVal Device As String, ByVal WMIQueryString As String) As DataSet
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Return Agent._Callback.WMIQuery(WMIQueryString)
                 End If
@@ -1550,7 +1553,7 @@ Public Class AgentService
 
     Public Shared Function AgentServicePowerShellQuery(ByVal DeviceID As String, ByVal Device As String, Host As String, Cred As PelbeVel.DeviceCredential, ByVal QueryString As String, SnapIns As System.Collections.ArrayList, AuthenticationType As String) As PelbeVel.DataSetData
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Return Agent._Callback.PowershellQuery(Host, Cred, QueryString, SnapIns, AuthenticationType)
                 End If
@@ -1564,7 +1567,7 @@ Public Class AgentService
 
     Public Shared Function AgentDiscoverHostResoucesPowerShellWindowsDHCP(ByVal DeviceID As String) As List(Of PelbeVel.SNMPMonitorConfiguration)
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     Return Agent._Callback.DiscoverHostResoucesPowerShellWindowsDHCP()
                 End If
@@ -1609,7 +1612,7 @@ Public Class AgentService
 
     Public Shared Function SetDeviceIDOnAgent(ByVal DeviceID As String, ByVal SessionID As String) As Boolean
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.SessionID = SessionID Then
 
                     Return Agent._Callback.SetDeviceID(DeviceID)
@@ -1644,7 +1647,7 @@ Public Class AgentService
 
     Private Sub getTime()
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Not IsNothing(Agent._Callback) Then
                     Dim Stopwatch As New Stopwatch
                     Stopwatch.Start()
@@ -1664,7 +1667,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceGetHTTPTest(ByVal DeviceID As String, ByVal URL As String, ByVal Username As String, ByVal Password As String, ByVal Domain As String) As PelbeVel.SNMP_Data
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.getHTTPStatus(URL, Username, Password, Domain)
@@ -1683,7 +1686,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceGetHTTPSTest(ByVal DeviceID As String, ByVal URL As String, ByVal Username As String, ByVal Password As String, ByVal Domain As String) As PelbeVel.SNMP_Data
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.getHTTPSStatus(URL, Username, Password, Domain)
@@ -1702,7 +1705,7 @@ Public Class AgentService
 
     Public Shared Function AgentServiceGetFTPTest(ByVal DeviceID As String, ByVal Server As String, ByVal Username As String, ByVal Password As String, PASV As Boolean, Folder As String) As PelbeVel.SNMP_Data
         Try
-            For Each Agent As AgentDevice In AgentList
+            For Each Agent As AgentDevice In AgentList.ToList
                 If Agent.DeviceID = DeviceID Then
                     If Not IsNothing(Agent._Callback) Then
                         Return Agent._Callback.getFTPStatus(Server, Username, Password, PASV, Folder)
