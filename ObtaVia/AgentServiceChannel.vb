@@ -72,7 +72,9 @@ Public Module AgentServiceChannel
                 ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("AgentService.StartAgentServiceChannel " & ex.Message, "Error in StartAgentServiceChannel : Comm Fault")
                 ServerDBlog.SendErrorMessage("AgentService.StartAgentServiceChannel ", "Error in StartAgentServiceChannel : Comm Fault : " & ex.Message)
             Catch ex As Exception
-
+                Host.Abort()
+                ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("AgentService.StartAgentServiceChannel " & ex.Message, "Error in StartAgentServiceChannel")
+                ServerDBlog.SendErrorMessage("AgentService.StartAgentServiceChannel ", "Error in StartAgentServiceChannel : " & ex.Message)
             End Try
         Catch ex As Exception
             ServerDBlog.SendErrorMessage("AgentService.StartAgentServiceChannel ", "Error in StartAgentServiceChannel : " & ex.Message)
