@@ -389,11 +389,11 @@ Module Asset_Windows
                                 Else
                                     _asset_hw_logicaldisk.Description = RowItm("volumename").ToString
                                 End If
-                                ' UsedSpace is set only when both size and free space are
-                                ' positive. For example, size 500000 and free 200000 give 300000.
-                                ' A full disk, free 0, or a disk with no size such as an empty
-                                ' drive keeps the default UsedSpace.
-                                If _asset_hw_logicaldisk.Totalsize > 0 And _asset_hw_logicaldisk.FreeSpace > 0 Then
+                                ' UsedSpace is set only when size is positive and free space is
+                                ' not negative. For example, size 500000 and free 200000 give 300000.
+                                ' A full disk, free 0, gets UsedSpace equal to its size. A disk
+                                ' with no size such as an empty drive keeps the default UsedSpace.
+                                If _asset_hw_logicaldisk.Totalsize > 0 And _asset_hw_logicaldisk.FreeSpace >= 0 Then
                                     _asset_hw_logicaldisk.UsedSpace = _asset_hw_logicaldisk.Totalsize - _asset_hw_logicaldisk.FreeSpace
                                 End If
                                 _list.Add(_asset_hw_logicaldisk)
@@ -530,10 +530,11 @@ Module Asset_Windows
                                 ' the database function.
                                 _asset_hw_processor.Name = _row("deviceid").ToString
                                 _asset_hw_processor.Description = _row("name").ToString
-                                ' These three columns have no DBNull check. A null in any of them
-                                ' throws, and the catch discards the whole list.
-                                _asset_hw_processor.DataWidth = _row("datawidth")
-                                _asset_hw_processor.Cores = _row("numberofcores")
+                                ' A null data width or core count becomes 0. The clock speed
+                                ' column has no DBNull check. A null there throws, and the catch
+                                ' discards the whole list.
+                                _asset_hw_processor.DataWidth = If(IsDBNull(_row("datawidth")), 0, _row("datawidth"))
+                                _asset_hw_processor.Cores = If(IsDBNull(_row("numberofcores")), 0, _row("numberofcores"))
                                 _asset_hw_processor.ClockSpeed = _row("maxclockspeed")
                                 _list.Add(_asset_hw_processor)
                             Next
