@@ -123,7 +123,7 @@ Public Class AsyncServer
             Dim Data As String
 
             ' Read data from the client socket.
-            Data = System.Text.Encoding.ASCII.GetString(_Buffer)
+            Data = System.Text.Encoding.ASCII.GetString(_Buffer, 0, bytesRead)
             TotalSyslogCounts += 1
             TotalByteCounts += bytesRead
             RaiseEvent Datareceived(Date.Now, _RemoteEndpoint.Address.ToString, Data)
