@@ -111,7 +111,7 @@ Public Class AsyncServerTest
             _Buffer = New Byte(1024) {}
             ' Only one receive is pending at a time and each callback posts the next one, so
             ' datagrams are handled one after another.
-            _ServerSocket.BeginReceive(_Buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
+            _ServerSocket.BeginReceiveFrom(_Buffer, 0, 1024, SocketFlags.None, _RemoteEndpoint, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
         Catch ex As Exception
             RaiseEvent AsyncServerError("AsyncServer SetupServerSocket", ex.Message)
         End Try
@@ -128,27 +128,26 @@ Public Class AsyncServerTest
             Dim sender As EndPoint = _RemoteEndpoint
             Dim read As Integer = _ServerSocket.EndReceiveFrom(Result, _RemoteEndpoint)
 
-            ' The whole buffer is decoded, not just the bytes read. A 40-byte message yields 40
-            ' characters followed by zero characters. ASCII turns bytes above 127 into "?".
-            Dim streamdata As String = System.Text.Encoding.ASCII.GetString(_Buffer)
+            ' Only the bytes read are decoded. ASCII turns bytes above 127 into "?".
+            Dim streamdata As String = System.Text.Encoding.ASCII.GetString(_Buffer, 0, read)
 
             ' Handlers run on the callback thread before the next receive is posted, so a slow
             ' handler delays every later datagram.
             RaiseEvent Datareceived(DateTime.Now, _RemoteEndpoint.Address.ToString(), streamdata)
 
-            ' Clearing has to come before the next receive, because the next message is decoded
-            ' from the whole buffer and would otherwise show the tail of a longer earlier one.
+            ' Clearing comes before the next receive, so no bytes of an earlier message remain
+            ' in the buffer.
             System.Array.Clear(_Buffer, 0, _Buffer.Length)
             ' The counters are updated without locking; this relies on only one callback running
             ' at a time.
             mTotalSyslogCounts = mTotalSyslogCounts + 1
             mTotalByteCounts = mTotalByteCounts + read
-            _ServerSocket.BeginReceive(_Buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
+            _ServerSocket.BeginReceiveFrom(_Buffer, 0, 1024, SocketFlags.None, _RemoteEndpoint, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
 
         Catch ex As Exception
             RaiseEvent AsyncServerError("AsyncServer AcceptCallBack", ex.Message)
             ' Posts a new receive after an error so that one bad datagram does not stop listening.
-            _ServerSocket.BeginReceive(_Buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
+            _ServerSocket.BeginReceiveFrom(_Buffer, 0, 1024, SocketFlags.None, _RemoteEndpoint, New AsyncCallback(AddressOf AcceptCallBack), _ServerSocket)
         End Try
     End Sub
 
