@@ -53,7 +53,7 @@ Public Class ChartCacheTimerClass
 				Case DashboardReportQueryInterval._2hours
 					timeinsec = 120
 				Case DashboardReportQueryInterval._1day
-					timeinsec = 3600
+					timeinsec = 1440
 			End Select
 
 			' Example: _15min gives TimeSpan(0, 15, 0), which is 900000 ms.
