@@ -140,9 +140,9 @@ Partial Friend Class CustomerManager
             Dim _SNMPInfo As New SNMP_Info
             Dim outdata As New PelbeVel.SNMP_Data
             outdata = _SNMPInfo.getSNMP_Data(Device, Readcommunity, WriteCommunity, OID, Version)
-            ' The read value is logged before it is returned. If the result or its Value is
-            ' Nothing, this throws and the caller gets Nothing instead of the data.
-            ServerDBlog.SendErrorMessage("SNMPMonitorTest", "Value " & outdata.Value.ToString)
+            ' The read value is logged before it is returned. If the result is Nothing, this
+            ' throws and the caller gets Nothing instead of the data.
+            ServerDBlog.SendErrorMessage("SNMPMonitorTest", "Value " & Convert.ToString(outdata.Value))
             Return outdata
         Catch ex As Exception
             Return Nothing
@@ -216,7 +216,7 @@ Partial Friend Class CustomerManager
         Try
             Dim _SNMPInfo As New SNMP_Info
             ServerDBlog.SendErrorMessage("SNMPWalk", "Stating SNMP WalkWithDeviceCredentials on " & IPAddress & " with Community " & SNMPCredentials.CommunityRead & " SNMP Version " & SNMPCredentials.ProtocolVersion & " Port " & SNMPCredentials.Port)
-            Return _SNMPInfo.Walk2(IPAddress, SNMPCredentials.CommunityRead, OID, SNMPCredentials.ProtocolVersion, SNMPCredentials.Timeout, SNMPCredentials.Port)
+            Return _SNMPInfo.Walk2(IPAddress, SNMPCredentials.CommunityRead, OID, SNMPCredentials.ProtocolVersion, Timeout, SNMPCredentials.Port)
         Catch ex As Exception
             Return Nothing
         End Try
