@@ -57,9 +57,9 @@ Partial Friend Class CustomerManager
                 End If
                 SysInfo.SysObjectID = result.Value
                 ' The contact, description, location, name and uptime queries only run when the
-                ' sysObjectID value passes IsNumeric. Otherwise this is logged and Nothing is
-                ' returned, so callers get no partial data.
-                If IsNumeric(SysInfo.SysObjectID) Then
+                ' sysObjectID value is numeric once its dots are removed. Otherwise this is logged
+                ' and Nothing is returned, so callers get no partial data.
+                If IsNumeric(Replace(CStr(SysInfo.SysObjectID), ".", "")) Then
 
                     Dim resultData As New PelbeVel.SNMP_Data
                     If String.IsNullOrEmpty(DS.NetworkAgentID) Then
