@@ -342,12 +342,12 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getServiceStatusByDevice(ByVal Device As String, ByVal StatusSeverity As Integer) As Integer Implements ISyslogServerManager.getServiceStatusByDevice
         Try
-            ' The return type is Integer, so Return Nothing in the Catch yields 0. A failure
-            ' therefore cannot be told apart from a status of 0.
+            ' The return type is Integer, so a failure is passed on to the caller rather than
+            ' returned as a value that could not be told apart from a status of 0.
             Return ServerDBlog.getServicesStatusByDevice(Device, StatusSeverity)
 
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
 
     End Function
