@@ -504,7 +504,10 @@ Partial Friend Class CustomerManager
                     Catch ex As Exception
 
                     End Try
-                    If Not String.IsNullOrEmpty(NetworkAgent.NetworkAgentID) Then NewNetworkAgentDevice.Description = mdDefaults.ServerDBlog.getNetworkAgent(NewNetworkAgentDevice.NetworkAgentID).Description
+                    If Not String.IsNullOrEmpty(NetworkAgent.NetworkAgentID) Then
+                        Dim RespNA As PelbeVel.NetworkAgentLocalDevice = mdDefaults.ServerDBlog.getNetworkAgent(NewNetworkAgentDevice.NetworkAgentID)
+                        If Not IsNothing(RespNA) Then NewNetworkAgentDevice.Description = RespNA.Description
+                    End If
                     Return NewNetworkAgentDevice
                 End If
             Next
