@@ -304,7 +304,7 @@ Partial Friend Class CustomerManager
 
     Public Function getDeviceType() As List(Of mDeviceTypes)
         Try
-            ServerDBlog.GetAllDeviceTypes()
+            Return ServerDBlog.GetAllDeviceTypes()
         Catch ex As Exception
 
         End Try
