@@ -37,7 +37,7 @@ Partial Friend Class CustomerManager
         Try
             Return NetworkAgentService.NetworkAgent_SNMPgetArray(SiteID, IPAddress, SNMPValues, SNMPCredentials, Timeout)
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("NetworkAgent_SNMPgetArray ", "Error in NetworkAgent_SNMPgetArray " & ex.Message)
         End Try
         Return Nothing
     End Function
@@ -131,6 +131,7 @@ Partial Friend Class CustomerManager
             End If
         Catch ex As Exception
             ' Any exception drops the whole result rather than returning the fields read so far.
+            ServerDBlog.SendErrorMessage("NetworkAgent_SNMPGetSystemInfo ", "Error in NetworkAgent_SNMPGetSystemInfo " & ex.Message)
             Return Nothing
         Finally
             netSNMP = Nothing
@@ -227,7 +228,7 @@ Partial Friend Class CustomerManager
         Try
             Return NetworkAgentService.NetworkAgent_GetSyslogServerBindingsAsList(NetworkAgentID)
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("NetworkAgent_getSyslogserverBindingsAsList ", "Error in NetworkAgent_getSyslogserverBindingsAsList " & ex.Message)
         End Try
         Return Nothing
     End Function
@@ -364,14 +365,15 @@ Partial Friend Class CustomerManager
     End Function
 
     ''' <summary>
-    ''' An exception while checking is reported as "does not exist". A caller that adds a path on
-    ''' False may therefore try to add a duplicate when the check failed.
+    ''' An exception while checking is logged and reported as "exists", so a caller that adds a
+    ''' path on False does not add a duplicate when the check failed.
     ''' </summary>
     Function checkUpdatePathExist(UpdatePathData As UpdatePath) As Boolean Implements ISyslogServerManager.checkUpdatePathExist
         Try
             Return ServerDBlog.checkUpdatePathExist(UpdatePathData)
         Catch ex As Exception
-            Return False
+            ServerDBlog.SendErrorMessage("checkUpdatePathExist ", "Error in checkUpdatePathExist " & ex.Message)
+            Return True
         End Try
 
     End Function
