@@ -151,7 +151,7 @@ Partial Friend Class CustomerManager
                     End If
                 Else
                     ar.Status = False
-                    ar.StatusText = "Failed to check for Tag Name " & TagName & " : " & ar2.StatusText
+                    ar.StatusText = "Failed to check for Tag Name " & TagName
                     Return ar
                 End If
             End If
@@ -259,7 +259,7 @@ Partial Friend Class CustomerManager
                     End If
                 Else
                     ar.Status = False
-                    ar.StatusText = "Failed to Update Tag " & Tag.TagName & " : " & ar1.StatusText
+                    ar.StatusText = "Failed to Update Tag " & Tag.TagName
                     Return ar
                 End If
             Else
@@ -267,6 +267,9 @@ Partial Friend Class CustomerManager
                 ar.StatusText = "Failed to Update Tag, no Tag submitted"
                 Return ar
             End If
+            ar.Status = False
+            ar.StatusText = "Failed to Update Tag " & Tag.TagName
+            Return ar
         Catch ex As Exception
             ar.Status = False
             ar.StatusText = "Error in Tags_Edit_Tag " & ex.Message.ToString
