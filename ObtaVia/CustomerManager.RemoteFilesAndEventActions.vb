@@ -56,7 +56,10 @@ Partial Class CustomerManager
             End If
             Return ReturnData
         Catch ex As Exception
-            Return Nothing
+            ReturnData.Status = False
+            ReturnData.StatusText = ex.Message
+            ReturnData.RemoteDataPresent = False
+            Return ReturnData
         End Try
     End Function
 
@@ -381,7 +384,7 @@ Partial Class CustomerManager
         Try
             mHostObject(device).addeventaction(mEventAction)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Function RemoveAllEventActions(device As String, MessageType As String) As Boolean Implements ISyslogServerManager.RemoveAllEventActions
@@ -411,8 +414,9 @@ Partial Class CustomerManager
         Try
             mHostObject(Device).SaveEventaction(EventAction)
             mHostObject(Device).saveeventconfiguration()
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
     Function getEventAction(device As String, logmessage As String) As PelbeVel.mLogMessageEventAction Implements ISyslogServerManager.getEventAction
