@@ -21,7 +21,7 @@ Partial Friend Class CustomerManager
             mdConfig.mHostObject(device).saveeventconfiguration()
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Public Sub RemoveEventAction(Device As String, LogMessage As String) Implements ISyslogServerManager.RemoveEventAction
@@ -32,7 +32,7 @@ Partial Friend Class CustomerManager
             mdConfig.mHostObject(Device).saveeventconfiguration()
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -59,8 +59,7 @@ Partial Friend Class CustomerManager
     End Function
     Public Function PutReportToSchedule(SchSettings As PelbeVel.ScheduleSettings) As Boolean Implements ISyslogServerManager.PutReportToSchedule
         Try
-            AddScheduleToServer(SchSettings)
-            Return True
+            Return AddScheduleToServer(SchSettings)
         Catch ex As Exception
             ServerDBlog.SendErrorMessage("PutReportDataToSchedule ", ex.Message)
         End Try
@@ -187,7 +186,7 @@ Partial Friend Class CustomerManager
                 sr = New IO.StreamReader(basepath & "\" & datestr & "\" & Guidstr & ".html")
                 reportstr = sr.ReadToEnd
                 sr.Close()
-                If Not IsNothing(recentReportDataCollection.MailRecepienst) Then
+                If Not IsNothing(recentReportDataCollection.MailRecepienst) AndAlso recentReportDataCollection.MailRecepienst.Count > 0 Then
                     Dim attch(0) As String
                     If FilesToSend.Count > 0 Then
                         attch = New String(FilesToSend.Count - 1) {}
@@ -337,6 +336,8 @@ Partial Friend Class CustomerManager
                     DelAlertEventMapping(AlertIDStr)
                     If ServerDBlog.DeleteEventsByAlertID(AlertIDStr) Then
                         If ServerDBlog.DeleteAlert(AlertIDStr) Then
+                        Else
+                            Return False
                         End If
                     Else
                         Return False
