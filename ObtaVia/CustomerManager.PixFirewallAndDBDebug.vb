@@ -417,12 +417,14 @@ Partial Friend Class CustomerManager
                     obj.Port = Port
                 End If
                 Result = obj.PIX_Show_Version()
-                ' Any failure in this block, including the host lookup, only skips the file write.
+                ' A failure in this block only skips the file write and is logged.
                 ' The version text read above is still returned.
                 Try
                     If filename <> "" Then
 
-                        MyDevice = mHostObject.Item(Host).getdevicesettings
+                        If Not IsNothing(mHostObject.Item(Host)) Then
+                            MyDevice = mHostObject.Item(Host).getdevicesettings
+                        End If
 
                         Dim tftpFolder As String = System.IO.Path.GetFullPath("C:\Program Files\Cisco TFTP Server\")
                         Dim targetPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(tftpFolder, filename))
@@ -437,7 +439,7 @@ Partial Friend Class CustomerManager
                         End If
                     End If
                 Catch ex As Exception
-
+                    ServerDBlog.SendErrorMessage("getPIXShowVersion - Failed to write file", ex.Message.ToString)
                 End Try
 
                 Return Result
