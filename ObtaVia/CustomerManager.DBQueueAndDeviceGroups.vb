@@ -526,6 +526,10 @@ Partial Friend Class CustomerManager
 
             If Not IsNothing(Monitors) Then
 
+                For Each Monitor As String In Monitors
+                    If Split(Monitor, "/").Length < 3 Then Return False
+                Next
+
                 If mdDefaults.ServerDBlog.RemoveAllMonitorsFromMonitorList(MonitorListID) Then
                     For Each Monitor As String In Monitors
 
@@ -770,9 +774,10 @@ Partial Friend Class CustomerManager
 
     Function RemoteManagement_UploadFileToServer(Server As String, Username As String, Password As String, Filename As String) As Boolean Implements PelbeVel.ISyslogServerManager.RemoteManagement_UploadFileToServer
 
+        Dim aFtpClient As New NeoSecTransfer.FtpClient
+
         Try
 
-            Dim aFtpClient As New NeoSecTransfer.FtpClient
 
 
             aFtpClient.Server = Server
@@ -782,9 +787,14 @@ Partial Friend Class CustomerManager
             aFtpClient.Login()
             aFtpClient.Upload(Filename)
             aFtpClient.Close()
+            Return True
 
         Catch ex As Exception
-
+            Try
+                aFtpClient.Close()
+            Catch
+            End Try
+            Return False
 
         End Try
 
