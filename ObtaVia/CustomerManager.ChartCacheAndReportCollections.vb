@@ -72,6 +72,7 @@ Partial Friend Class CustomerManager
                 SaveChartCacheSettingsToDisk(AppPath & "\cachelist.xml", ChartCacheConfList)
                 Return DashboardObject.ChartCacheID
             Else
+                ChartCacheConfList.Remove(DashboardObject.ChartCacheID)
                 Return Nothing
             End If
 
@@ -650,9 +651,9 @@ Partial Friend Class CustomerManager
             Return returnobject
 
         Catch ex As Exception
-            ' On an exception, the interfaces already converted are returned, so the list can be
-            ' partial.
-            Return returnobject
+            ' A bad value in any row raises the error to the caller instead of returning the
+            ' interfaces converted so far.
+            Throw
         Finally
             ds = Nothing
             interfaceData = Nothing
