@@ -62,9 +62,9 @@ Partial Friend Class CustomerManager
             End If
             Return List
         Catch ex As Exception
-            ' Rows added before a failure stay in the list, so a bad value in a later row returns
-            ' a partial list. Callers cannot tell this apart from a complete result.
-            Return List
+            ' A bad value in any row raises the error to the caller instead of returning the rows
+            ' read so far.
+            Throw
         Finally
             ' Clearing the locals does not affect the list already chosen as the return value.
             dsdata = Nothing
@@ -153,7 +153,7 @@ Partial Friend Class CustomerManager
             End If
             Return List
         Catch ex As Exception
-            Return List
+            Throw
         Finally
             dsdata = Nothing
             ds = Nothing
@@ -202,7 +202,7 @@ Partial Friend Class CustomerManager
             End If
             Return List
         Catch ex As Exception
-            Return List
+            Throw
         Finally
             dsdata = Nothing
             ds = Nothing
@@ -210,8 +210,8 @@ Partial Friend Class CustomerManager
     End Function
 
     ''' <summary>
-    ''' Failures return Nothing here, while the list methods return an empty list. Callers must
-    ''' handle both.
+    ''' Failures return Nothing here, while the list methods return an empty list or raise the
+    ''' error. Callers must handle each.
     ''' </summary>
     Public Function SNMPGetAllInterfaces(device As String) As DataSetData Implements ISyslogServerManager.SNMPGetAllInterfaces
         Try
@@ -245,8 +245,8 @@ Partial Friend Class CustomerManager
             ' Down means administratively up but operationally down. Interfaces shut down by an
             ' administrator are not counted.
             Dim list As List(Of SNMP_Interface_status) = SNMPGetAllInterfacesMonitoredByStatusAsList(Interface_AdminStatus.UP, Interface_OperStatus.DOWN)
-            ' The helper always returns a list, empty on failure. A failed query therefore shows
-            ' as a count of 0, not an error.
+            ' The helper raises an error on failure, which the Catch below turns into 0. A failed
+            ' query therefore shows as a count of 0, not an error.
             If Not IsNothing(list) Then
                 Return list.LongCount
             Else
