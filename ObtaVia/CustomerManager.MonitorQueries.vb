@@ -197,6 +197,7 @@ Partial Friend Class CustomerManager
             If Not IsNothing(myDSD) Then
                 Dim SNMPMon As New SNMPMonitorConfiguration
                 For Each myRow As DataRow In myDSD.Data.Tables(0).Rows
+                    If CStr(myRow(2)) <> OID Then Continue For
                     SNMPMon.MonitorID = CLng(myRow(0))
                     SNMPMon.Device = CLng(myRow(1))
                     SNMPMon.OID = CStr(myRow(2))
@@ -254,11 +255,12 @@ Partial Friend Class CustomerManager
         Try
             myData = mdDefaults.ServerDBlog.SNMP_ExistMonitor(Device, OID, MonagentType, MonType, Description)
             ' Only the exact pair of Status False and the text "Monitor Not Found" counts as
-            ' absent. Every other result from the lookup is reported as found.
+            ' absent. A result with Status True is reported as found; any other result is
+            ' returned as the lookup gave it.
             If myData.Status = False And myData.StatusText = "Monitor Not Found" Then
                 myData.Status = False
                 myData.StatusText = "Monitor Not Found"
-            Else
+            ElseIf myData.Status = True Then
                 myData.Status = True
                 myData.StatusText = "Monitor Found"
             End If
