@@ -53,17 +53,17 @@ Partial Friend Class CustomerManager
                                 If tmpds.Data.Tables(0).Rows.Count = 1 Then
                                     Dim dr As DataRow = tmpds.Data.Tables(0).Rows(0)
                                     If Not IsNothing(dr) Then
-                                        If Not IsNothing(dr.Item(1)) Then
+                                        If Not IsDBNull(dr.Item(1)) Then
                                             tblUsername = dr.Item(1)
                                             tblUserId = dr.Item(0)
                                         End If
-                                        If Not IsNothing(dr.Item(6)) Then
+                                        If Not IsDBNull(dr.Item(6)) Then
                                             tblPassword = dr.Item(6)
                                         End If
-                                        If Not IsNothing(dr.Item(4)) Then
+                                        If Not IsDBNull(dr.Item(4)) Then
                                             tblRole = dr.Item(4)
                                         End If
-                                        If Not IsNothing(dr.Item(8)) Then
+                                        If Not IsDBNull(dr.Item(8)) Then
                                             tblChangePwd = dr.Item(8)
                                         End If
                                         If tblUsername.Equals(Username) Then
@@ -162,9 +162,9 @@ Partial Friend Class CustomerManager
 
     Public Function SaveServerConfiguration(Configuration As PelbeVel.ServerConfigurationClass) As PelbeVel.SettingsStatus Implements PelbeVel.ISyslogServerManager.SaveServerConfiguration
         Try
-            ServerConfiguration = Configuration
             Dim tmpresult As PelbeVel.SettingsStatus
-            tmpresult = GlobalServerConfiguration.SaveServerConfigurationToDisk(AppPath & "\serverconfiguration.cfg", ServerConfiguration)
+            tmpresult = GlobalServerConfiguration.SaveServerConfigurationToDisk(AppPath & "\serverconfiguration.cfg", Configuration)
+            ServerConfiguration = Configuration
             With ServerConfiguration
                 ServerDBlog.refreshDBConnectionCredentials(.DSN_Username,
                                                            .DSN_Password,
@@ -180,6 +180,7 @@ Partial Friend Class CustomerManager
             ServerDBlog.QueueTimerInterval = ServerConfiguration.DatabaseTimerInterval
             Return tmpresult
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("Error in SaveServerConfiguration " & ex.Message.ToString, "SaveServerConfiguration Error")
             Return Nothing
         End Try
     End Function
@@ -193,10 +194,7 @@ Partial Friend Class CustomerManager
 
             If mHostObject.Count > 0 Then
                 For Each ele In mHostObject
-                    tmpdevices.Add(
-                        ele.Value.hostname,
-                        ele.Value.hostname
-                    )
+                    tmpdevices(ele.Value.hostname) = ele.Value.hostname
                 Next
             Else
                 tmpdevices.Add("No devices Loaded", "No Devices Loaded")
@@ -215,13 +213,18 @@ Partial Friend Class CustomerManager
         Try
             If mHostObject.Count > 0 Then
                 For Each ele As DictionaryEntry In mHostObject
-                    Dim tmpSettings As PelbeVel.DeviceSettings = mHostObject(ele.Value.ipaddress).getDeviceSettings
-                    DeviceSettingsColl.Add(tmpSettings)
+                    Try
+                        Dim tmpSettings As PelbeVel.DeviceSettings = mHostObject(ele.Value.ipaddress).getDeviceSettings
+                        DeviceSettingsColl.Add(tmpSettings)
+                    Catch exDevice As Exception
+                        ServerDBlog.SendErrorMessage("Error in getDeviceSettingsCollection " & exDevice.Message.ToString, "getDeviceSettingsCollection Error")
+                    End Try
                 Next
             Else
             End If
             Return DeviceSettingsColl
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("Error in getDeviceSettingsCollection " & ex.Message.ToString, "getDeviceSettingsCollection Error")
             Return Nothing
         Finally
             DeviceSettingsColl = Nothing
@@ -382,6 +385,8 @@ Partial Friend Class CustomerManager
         Try
             Return AddNotificationInNotificationcollection(Notificaiton)
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("Error in CreateNotification " & ex.Message.ToString, "CreateNotification Error")
+            Return Nothing
 
         End Try
     End Function
@@ -398,6 +403,8 @@ Partial Friend Class CustomerManager
         Try
             Return AddEmailNotification(Enabled, Description, MailFrom, MailTo, Subject, EMailBody)
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("Error in CreateEmailNotification " & ex.Message.ToString, "CreateEmailNotification Error")
+            Return False
 
         End Try
     End Function
