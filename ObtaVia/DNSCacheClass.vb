@@ -76,7 +76,7 @@ Public Class DNSCacheClass
     ''' <summary>
     ''' Returns Nothing when the address is not cached or the lookup fails.
     ''' </summary>
-    Public Function GetFromCache(ByVal IPAddress As Integer) As ArrayList
+    Public Function GetFromCache(ByVal IPAddress As Long) As ArrayList
         Try
             If DNSCacheTable.Contains(IPAddress) Then
                 Dim DNSCacheEntry As New DNSCacheEntry
@@ -139,7 +139,7 @@ Public Class DNSCacheClass
             DNSCacheEntry = DNSCacheTable(IPAddress)
             hostname = getDNSName(INET_NTOA(IPAddress))
             DNSNames.Add(hostname)
-            DNSCacheEntry.DNSNames = DNSNames
+            DNSCacheEntry.DNSNames = New ArrayList(DNSNames)
             DNSCacheEntry.IPAddress = IPAddress
             DNSCacheEntry.Time = initTime
             macaddress = getMacAddress(INET_NTOA(IPAddress))
