@@ -63,12 +63,12 @@ Imports System.Collections
     End Function
 
     ''' <summary>
-    ''' Replaces the entry whose Hostname matches; the device is expected to be in the list already.
+    ''' Replaces the entry whose Hostname matches; a device with an unknown host name is not added.
     ''' </summary>
     Public Sub Save(ByVal GrantedDevice As GrantedDeviceClass)
         Dim Hostname As String = GrantedDevice.Hostname
         Dim Index As Integer = Find(Hostname)
-        GrantedArray.Item(Index) = GrantedDevice
+        If Index >= 0 Then GrantedArray.Item(Index) = GrantedDevice
     End Sub
     ''' <summary>
     ''' Returns a 2 by n array: row 0 holds host names and row 1 holds device types. Example: 3
@@ -91,7 +91,7 @@ Imports System.Collections
     Public Function Find(ByVal Hostname As String) As Integer
         Dim SingleGrantedDevice As New GrantedDeviceClass
         Try
-            For i As Long = 0 To GrantedArray.Count
+            For i As Long = 0 To GrantedArray.Count - 1
                 SingleGrantedDevice = CType(GrantedArray(CInt(i)), GrantedDeviceClass)
                 If SingleGrantedDevice.Hostname = Hostname Then
                     Return CInt(i)
@@ -101,6 +101,7 @@ Imports System.Collections
         Catch
             ' nothing yet
         End Try
+        Return -1
     End Function
     ''' <summary>
     ''' Matches on IPAddress and returns -1 when no device matches or on error.
