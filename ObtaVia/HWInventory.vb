@@ -48,7 +48,7 @@ Partial Module HWInventory
                             For i As Integer = 0 To sDevice.Count - 1
                             Next
                         End If
-                        If ResultData.Status = True Then
+                        If Not IsNothing(ResultData) AndAlso ResultData.Status = True Then
                             sDeviceModel = CType(ResultData.Value, String)
                         Else
                             sDeviceModel = ""
@@ -312,11 +312,12 @@ Partial Module HWInventory
                 ' The IsNothing guard keeps Contains from throwing. A device without a sysObjectID
                 ' gets no vendor-specific queries in this branch.
                 If Not IsNothing(device.SNMP_SysObjectID) Then
-                    ' Contains matches a substring, not a whole enterprise number, so an ID such
-                    ' as 1.3.6.1.4.1.112.5 also enters this HP branch. The order of these ElseIf
+                    ' Contains matches a substring, not a whole enterprise number. The HP and
+                    ' Cisco tests append a dot so that only the whole number matches, but the
+                    ' other tests can still match a longer number. The order of these ElseIf
                     ' tests therefore decides which vendor wins. A narrower prefix must come
                     ' before a broader one that is a substring of it.
-                    If device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.11") Then 'HP
+                    If (device.SNMP_SysObjectID & ".").Contains("1.3.6.1.4.1.11.") Then 'HP
                         If device.Status = 1 Then
                             Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
                             'Sysmodel name
@@ -354,7 +355,7 @@ Partial Module HWInventory
                             End If
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
-                    ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.9") Then 'Cisco
+                    ElseIf (device.SNMP_SysObjectID & ".").Contains("1.3.6.1.4.1.9.") Then 'Cisco
                         If device.Status = 1 Then
                             Select Case device.SNMP_SysObjectID
                                 ' Firepower reads use entity indexes 149 and 22 rather than 1, so
@@ -535,7 +536,7 @@ Partial Module HWInventory
                                 sDeviceModel = ""
                             End If
 
-                            ResultData = objSNMPLocal.getNextSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.94.1.6.1.7", 1)
+                            ResultData = objSNMPLocal.getNextSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.94.1.6.1.8", 1)
                             If Not IsNothing(ResultData) Then
                                 If ResultData.Status = True Then
                                     sSerialNumber = CType(ResultData.Value, String)
@@ -621,7 +622,7 @@ Partial Module HWInventory
                             Dim ResultData2 As New PelbeVel.SNMP_Data
                             ResultData2 = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.12740.2.1.11.1.9.1", 2)
                             If Not IsNothing(ResultData2) Then
-                                If ResultData2.Status = True Then
+                                If ResultData2.Status = True AndAlso Not IsNothing(ResultData) Then
                                     ' The model is the two values joined by one space. For
                                     ' example, values "A" and "B" give "A B".
                                     sDeviceModel = CType(ResultData.Value, String) + " " + CType(ResultData2.Value, String)
