@@ -45,13 +45,19 @@ Module HWInventory_Cisco
                                     CiscoEntityPhysical.DeviceID = deviceID
                                     ' A row is identified by DeviceID and entity Index.
                                     Dim CheckResult As PelbeVel.ActionResult = mdDefaults.ServerDBlog.CheckIfExist_Asset_EntityPhysical(CiscoEntityPhysical.DeviceID, CiscoEntityPhysical.Index)
+                                    If CheckResult.Status = False Then
+                                        mdDefaults.ServerDBlog.SendErrorMessage("Collect_Cisco_Entity_Physical", "Existence check failed for index " & CiscoEntityPhysical.Index & " : " & CheckResult.StatusText)
+                                    End If
                                     If CheckResult.Status = True Then
                                         ' The existence answer is carried in StatusText, and
                                         ' Status True only means the check itself ran. If the
-                                        ' check fails, the row is skipped without a log entry, and
-                                        ' the add result is not inspected.
+                                        ' check fails, the row is skipped and the failure is
+                                        ' logged; a failed add is logged as well.
                                         If CheckResult.StatusText = "FALSE" Then
                                             Dim mAddResult As PelbeVel.ActionResult = mdDefaults.ServerDBlog.Add_Asset_HW_EntityPhysical(CiscoEntityPhysical)
+                                            If mAddResult.Status = False Then
+                                                mdDefaults.ServerDBlog.SendErrorMessage("Collect_Cisco_Entity_Physical", "Insert failed for index " & CiscoEntityPhysical.Index & " : " & mAddResult.StatusText)
+                                            End If
                                         Else
 
                                         End If
