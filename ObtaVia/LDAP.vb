@@ -57,11 +57,10 @@ Module LDAP
             ' Timeout is in seconds, e.g. 30 gives a 30 second limit on each request.
             myConnection.Timeout = New TimeSpan(0, 0, Timeout)
 
-            ' For LDAPS the server certificate is accepted only when VerifiyCertificate returns
-            ' True.
+            ' For LDAPS the library's own verification checks the server certificate's chain and
+            ' that it was issued for the host connected to.
             If Cred.CredentialType = DeviceCredentialType.LDAPS Then
                 myConnection.SessionOptions.SecureSocketLayer = True
-                myConnection.SessionOptions.VerifyServerCertificate = New VerifyServerCertificateCallback(AddressOf VerifiyCertificate)
             End If
             myConnection.AuthType = AuthType.Basic
 
@@ -74,7 +73,12 @@ Module LDAP
             Dim s As New SearchRequest(BaseDN, QueryString, SearchScope.Subtree, PropertiesToLoad.ToArray)
             ' SizeLimit caps the number of entries the server returns; it defaults to 500.
             s.SizeLimit = Limit
-            Dim response As SearchResponse = CType(myConnection.SendRequest(s), SearchResponse)
+            Dim response As SearchResponse
+            Try
+                response = CType(myConnection.SendRequest(s), SearchResponse)
+            Catch sizeEx As DirectoryOperationException When TypeOf sizeEx.Response Is SearchResponse AndAlso sizeEx.Response.ResultCode = ResultCode.SizeLimitExceeded
+                response = CType(sizeEx.Response, SearchResponse)
+            End Try
             Dim entriesColl As SearchResultEntryCollection = response.Entries
 
             For Each entry As SearchResultEntry In entriesColl
@@ -124,22 +128,6 @@ Module LDAP
             returnData = Nothing
         End Try
 
-    End Function
-
-    ''' <summary>
-    ''' Returns True only when a chain can be built for the certificate; any exception returns False
-    ''' and the connection is refused.
-    ''' </summary>
-    Public Function VerifiyCertificate(ByVal Connection As LdapConnection, ByVal certificate As X509Certificate) As Boolean
-        Try
-
-            Using chain As New X509Chain
-                Return chain.Build(New X509Certificate2(certificate))
-            End Using
-
-        Catch ex As Exception
-            Return False
-        End Try
     End Function
 
 End Module
