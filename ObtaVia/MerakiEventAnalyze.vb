@@ -33,7 +33,7 @@ Module MerakiEventAnalyze
                     'PRI
                     Dim pri() As String
                     pri = getPriSplit(Message)
-                    If pri.Length = 2 Then
+                    If pri IsNot Nothing AndAlso pri.Length = 2 Then
                         res.Facility = pri(0)
                         res.Severity = pri(1)
                     End If
@@ -85,7 +85,7 @@ Module MerakiEventAnalyze
                     'PRI
                     Dim pri() As String
                     pri = getPriSplit(Message)
-                    If pri.Length = 2 Then
+                    If pri IsNot Nothing AndAlso pri.Length = 2 Then
                         res.Facility = pri(0)
                         res.Severity = pri(1)
                     End If
