@@ -34,7 +34,7 @@ Public Class NetworkAgentService
     Public Shared Function NetworkAgentSetNetworkAgentID(ByVal SessionID As String, ByVal AgentID As String) As Boolean
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentSetNetworkAgentID", "AgentID : " & AgentID)
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.SessionID = SessionID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentSetNetworkAgentID(AgentID)
@@ -49,7 +49,7 @@ Public Class NetworkAgentService
 
     Public Shared Function removeNetworkAgentFromAgentList(ByVal NetworkAgentID As String) As Boolean
         Try
-            For Each iDev As NetworkAgentDevice In NetworkAgentList
+            For Each iDev As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDev.NetworkAgentID = NetworkAgentID Then
                     Dim workingAgent = iDev._Callback
                     Dim wcfAgent As ICommunicationObject = DirectCast(workingAgent, ICommunicationObject)
@@ -63,7 +63,9 @@ Public Class NetworkAgentService
                         End Try
                     End If
                     iDev._Callback = Nothing
-                    NetworkAgentList.Remove(iDev)
+                    SyncLock NetworkAgentList
+                        NetworkAgentList.Remove(iDev)
+                    End SyncLock
                     Return True
                 End If
             Next
@@ -140,7 +142,7 @@ Public Class NetworkAgentService
             End If
 
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("NetworkAgentService.UpdateNetworkAgentToNetworkAgentLocalDeviceStatus", "Error " & ex.Message.ToString)
         End Try
 
     End Sub
@@ -148,7 +150,11 @@ Public Class NetworkAgentService
     Public Sub NetworkAgentConnect(ByVal NetworkAgentID As String) Implements IEvtelinNetworkAgent.NetworkAgentConnect
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnect", " DeviceID : " & NetworkAgentID)
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            Dim Devices As List(Of NetworkAgentDevice)
+            SyncLock NetworkAgentList
+                Devices = NetworkAgentList.ToList
+            End SyncLock
+            For Each iDevice As NetworkAgentDevice In Devices
                 If iDevice.NetworkAgentID = NetworkAgentID Then
                     Dim AgentVer As String = NetworkAgentServiceGetAgentVersion(iDevice.NetworkAgentID, iDevice.AgentIP)
                     Dim DevAgentVersion As String = getNetworkAgentVersionFromLoadedDevice(NetworkAgentID)
@@ -157,7 +163,7 @@ Public Class NetworkAgentService
                         ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnect", " DevAgentVersion : " & DevAgentVersion)
                     End If
 
-                    If Not String.IsNullOrEmpty(AgentVer) Then
+                    If Not String.IsNullOrEmpty(AgentVer) AndAlso AgentVer <> "No Information" Then
                         If Not String.IsNullOrEmpty(DevAgentVersion) Then
                             If AgentVer <> DevAgentVersion Then
                                 If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnect", " Agent Updated to " & AgentVer)
@@ -185,6 +191,7 @@ Public Class NetworkAgentService
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnectFirstTime", "Session ID " & Global.System.ServiceModel.OperationContext.Current.SessionId & " - Hostname [" & Hostname & "]  from " & OperationContext.Current.Channel.RemoteAddress.Uri.ToString)
             mdAudit.CreateEvtelinAgentAuditEvent(AgentIP, Hostname, "NetworkAgentService.NetworkAgentConnectFirstTime : Session ID " & Global.System.ServiceModel.OperationContext.Current.SessionId & " - Hostname [" & Hostname & "]  from " & OperationContext.Current.Channel.RemoteAddress.Uri.ToString, SeverityTypes.Audit_Success)
+            Dim AgentVersion As String = OperationContext.Current.GetCallbackChannel(Of ICallBackEvtelinNetworkAgent)().NetworkAgentGetNetworkAgentVersion()
             SyncLock NetworkAgentList
                 Dim iSD As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.UniqeID = UniqeID)
                 If iSD.Count > 0 Then
@@ -208,7 +215,7 @@ Public Class NetworkAgentService
                 MA.LoginTime = DateTime.Now()
                 MA.SessionID = OperationContext.Current.SessionId
                 MA._Callback = NetworkAgentCallBack
-                MA.AgentVersion = MA._Callback.NetworkAgentGetNetworkAgentVersion()
+                MA.AgentVersion = AgentVersion
                 MA.State = AgentState.WaitingForID
                 NetworkAgentList.Add(MA)
                 RaiseEvent NetworkAgentConnected(MA.NetworkAgentID)
@@ -217,7 +224,7 @@ Public Class NetworkAgentService
 
 
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnectFirstTime", "Error in NetworkAgentConnectFirstTime " & ex.Message.ToString)
         End Try
     End Sub
 
@@ -247,7 +254,7 @@ Public Class NetworkAgentService
                 End If
             Next
         Catch ex As Exception
-
+            ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentSendSyslog", "Error NetworkAgentID : " & NetworkAgentID & " - " & ex.Message.ToString)
         End Try
     End Sub
 
@@ -304,7 +311,7 @@ Public Class NetworkAgentService
     Public Shared Function NetworkAgentServiceGetAgentVersion(ByVal SiteID As String, ByVal Device As String) As String
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.GetAgentVersion ", Device & " SiteID : " & SiteID)
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentGetNetworkAgentVersion()
@@ -321,7 +328,7 @@ Public Class NetworkAgentService
     Public Shared Function NetworkAgentGetDotNetVersions(ByVal SiteID As String, ByVal Device As String) As List(Of String)
         Try
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.GetDotNetVersions ", Device & " SiteID : " & SiteID)
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentgetDotNetVersions()
@@ -339,7 +346,7 @@ Public Class NetworkAgentService
         Try
             If Not IsNothing(SNMPCredential) Then
                 If SNMPCredential.CredentialType = DeviceCredentialType.SNMP Then
-                    For Each iDevice As NetworkAgentDevice In NetworkAgentList
+                    For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
                                 CallBack = iDevice._Callback.NetworkAgentSNMPget(IPAddress, OID, SNMPCredential, Timeout)
@@ -383,7 +390,7 @@ Public Class NetworkAgentService
         Try
             If Not IsNothing(SNMPCredential) Then
                 If SNMPCredential.CredentialType = DeviceCredentialType.SNMP Then
-                    For Each iDevice As NetworkAgentDevice In NetworkAgentList
+                    For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
                                 Return iDevice._Callback.NetworkAgentSNMPset(IPAddress, Values, SNMPCredential, Timeout)
@@ -404,7 +411,7 @@ Public Class NetworkAgentService
         Try
             If Not IsNothing(SNMPCredential) Then
                 If SNMPCredential.CredentialType = DeviceCredentialType.SNMP Then
-                    For Each iDevice As NetworkAgentDevice In NetworkAgentList
+                    For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
                                 Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPgetArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
@@ -426,7 +433,7 @@ Public Class NetworkAgentService
         Try
             If Not IsNothing(SNMPCredential) Then
                 If SNMPCredential.CredentialType = DeviceCredentialType.SNMP Then
-                    For Each iDevice As NetworkAgentDevice In NetworkAgentList
+                    For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
                                 Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPgetnextArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
@@ -446,7 +453,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_SNMPWalk(ByVal SiteID As String, ByVal IPAddress As String, ByVal OID As String, ByVal SNMPCredential As DeviceCredential, ByVal Timeout As Integer, ByVal Method As SNMPWalkMethod) As List(Of SNMP_Walk_Data)
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPWalk(IPAddress, OID, SNMPCredential, Timeout, Method)
@@ -465,7 +472,7 @@ Public Class NetworkAgentService
         Try
             If Not IsNothing(SNMPCredential) Then
                 If SNMPCredential.CredentialType = DeviceCredentialType.SNMP Then
-                    For Each iDevice As NetworkAgentDevice In NetworkAgentList
+                    For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = NetworkAgentID Then
                             If Not IsNothing(iDevice._Callback) Then
                                 Return iDevice._Callback.NetworkAgentSNMPGetNext(IPAddress, OID, SNMPCredential)
@@ -486,7 +493,7 @@ Public Class NetworkAgentService
     End Function
     Public Shared Function NetworkAgent_AvailabilityPing(ByVal SiteID As String, ByVal IPAddress As String, ByVal Timeout As String, ByVal Retries As String) As SNMP_Data
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentAvailabilityPing(IPAddress, Timeout, Retries)
@@ -497,6 +504,8 @@ Public Class NetworkAgentService
         Catch exTo As TimeoutException
             Return Nothing
         Catch exFa As Global.System.ServiceModel.FaultException
+            ServerDBlog.SendErrorMessage("NetworkAgent_AvailabilityPing", "AgentID " & SiteID & " IP " & IPAddress & " fault " & exFa.Message.ToString)
+            Return Nothing
         Catch ex As Exception
             ServerDBlog.SendErrorMessage("NetworkAgent_AvailabilityPing", "AgentID " & SiteID & " IP " & IPAddress & " error " & ex.Message.ToString)
             Return Nothing
@@ -505,7 +514,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_GetDNSName(ByVal SiteID As String, ByVal IPAddress As String) As String
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentGetDNSName(IPAddress)
@@ -520,7 +529,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_GetIPAddressFromDNSName(ByVal SiteID As String, ByVal DNSName As String) As String
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentGetIPaddressFromDNS(DNSName)
@@ -535,7 +544,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_PingArp(ByVal SiteID As String, ByVal IPAddress As String) As PelbeVel.PingReplyStatus
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentPingArp(IPAddress)
@@ -550,7 +559,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_Ping(ByVal SiteID As String, ByVal IPAddress As String, ByVal Timeout As Integer) As PelbeVel.PingReplyStatus
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentPing(IPAddress, Timeout)
@@ -567,7 +576,7 @@ Public Class NetworkAgentService
     Public Shared Function NetworkAgent_LdapQuery(ByVal SiteID As String, ByVal Hostname As String, ByVal Timeout As Integer, ByVal Cred As DeviceCredential, Optional ByVal Query As String = "", Optional ByVal BaseDN As String = "", Optional ByVal PropertiesToLoad As List(Of String) = Nothing) As LDAPResults
         Dim Result As New LDAPResults
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Result = iDevice._Callback.NetworkAgentLdapQuery(Hostname, Timeout, Cred, Query, BaseDN, PropertiesToLoad)
@@ -580,6 +589,7 @@ Public Class NetworkAgentService
                             End If
                             Return Result
                         Else
+                            Result = New LDAPResults
                             Result.Status = True
                             Result.StatusText = "No Results"
                             Return Result
@@ -603,7 +613,7 @@ Public Class NetworkAgentService
     Public Shared Function NetworkAgent_WMIQuery(ByVal SiteID As String, ByVal IPAddress As String, ByVal Credential As PelbeVel.DeviceCredential, ByVal WMIQuery As String) As System.Data.DataSet
         Dim Results As System.Data.DataSet
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Results = iDevice._Callback.NetworkAgentWMIQuery(IPAddress, Credential, WMIQuery)
@@ -624,7 +634,7 @@ Public Class NetworkAgentService
     'Agent Ping
     Public Shared Function NetworkAgent_PingWithOptions(ByVal SiteID As String, ByVal IPAddress As String, ByVal Timeout As Integer, Optional ByVal TTL As Integer = 128, Optional ByVal DontFragment As Boolean = False, Optional ByVal MTUSize As Integer = 0) As PelbeVel.PingReplyStatus
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentPingWithOptions(IPAddress, Timeout, TTL, DontFragment, MTUSize)
@@ -640,7 +650,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_AddSyslogLogConfiguration(ByVal SiteID As String, ByVal Logconf As PelbeVel.SyslogLogConfiguration) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentAddSyslogLogConfiguration(Logconf)
@@ -655,7 +665,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_RemoveSyslogLogConfiguration(ByVal SiteID As String, ByVal Logconf As PelbeVel.SyslogLogConfiguration) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentRemoveSyslogLogConfiguration(Logconf)
@@ -670,7 +680,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_GetSyslogLogConfigurationsAsList(ByVal SiteID As String) As List(Of PelbeVel.SyslogLogConfiguration)
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentGetSyslogLogConfigurationsAsList()
@@ -685,7 +695,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_AddSyslogServerBinding(ByVal SiteID As String, ByVal Binding As PelbeVel.SyslogBinding) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentAddSyslogServerBinding(Binding)
@@ -700,7 +710,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_RemoveSyslogServerBinding(ByVal SiteID As String, ByVal BindingUUID As String) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentRemoveSyslogServerBinding(BindingUUID)
@@ -715,7 +725,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_GetSyslogServerBindingsAsList(ByVal SiteID As String) As List(Of PelbeVel.SyslogBindingInfo)
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentGetSyslogServerBindingsAsList()
@@ -730,7 +740,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_StartSyslogServerBinding(ByVal SiteID As String, ByVal BindingUUID As String) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentStartSyslogServerBinding(BindingUUID)
@@ -745,7 +755,7 @@ Public Class NetworkAgentService
 
     Public Shared Function NetworkAgent_StopSyslogServerBinding(ByVal SiteID As String, ByVal BindingUUID As String) As Boolean
         Try
-            For Each iDevice As NetworkAgentDevice In NetworkAgentList
+            For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
                         Return iDevice._Callback.NetworkAgentStopSyslogServerBinding(BindingUUID)
