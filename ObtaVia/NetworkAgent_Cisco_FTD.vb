@@ -52,7 +52,7 @@ Module NetworkAgent_Cisco_FTD
 
                 MySNMPWalkReturn = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.9.9.109.1.1.1.1.8", Cred, Cred.Timeout, PelbeVel.SNMPWalkMethod.BulkWalk)
 
-                If MySNMPWalkReturn IsNot Nothing Then
+                If MySNMPWalkReturn IsNot Nothing AndAlso MySNMPWalkReturn.Count > 0 Then
                     Dim AverageCPUUsage As Double
 
                     Dim TotalCPUUsage As Double
@@ -62,9 +62,8 @@ Module NetworkAgent_Cisco_FTD
                         TotalCPUUsage += CDbl(SnmpItem.Value)
                     Next
 
-                    ' Example: rows 10, 20 and 30 give 60 / 3 = 20. An empty walk gives 0 / 0,
-                    ' which is NaN in Double arithmetic, and is still returned with Status
-                    ' True.
+                    ' Example: rows 10, 20 and 30 give 60 / 3 = 20. An empty walk does not
+                    ' reach this line, so the count here is never 0.
                     AverageCPUUsage = CDbl(TotalCPUUsage / MySNMPWalkReturn.Count)
 
                     MyreturnSNMPData.Status = True
