@@ -282,7 +282,8 @@ Module NetworkAgent_Linux
                     Else
                         nfo.ProcessID = 0
                     End If
-                    ' A row with no value throws here, and the catch then discards the whole list.
+                    ' A row with no value is skipped and does not enter the list.
+                    If item.Value Is Nothing Then Continue For
                     nfo.ProcessName = item.Value.ToString
                     lst.Add(nfo)
                 Next
