@@ -102,7 +102,7 @@ Module NetworkAgent_Netscaler
                 Next
 
                 'Utilisation
-                Dim OnePercent As Integer = CInt(Total / 100)
+                Dim OnePercent As Long = CLng(Total / 100)
                 ' Example: 2048 MB becomes 2,048,000,000 bytes and one percent is 20,480,000. At
                 ' 35% that is 716,800,000 used and 1,331,200,000 free. Used is rounded to whole
                 ' percent steps.
