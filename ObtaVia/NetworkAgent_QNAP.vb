@@ -120,7 +120,7 @@ Module NetworkAgent_QNAP
 
     ''' <summary>
     ''' Returns total, free and used bytes for one storage index, with the index echoed in OID. Any
-    ''' ProtocolVersion other than 2 is refused before a query is sent.
+    ''' ProtocolVersion other than 2 or 3 is refused before a query is sent.
     ''' </summary>
     Public Function NetworkAgent_getQNAPHostRessourcesStorageUsed(ByVal NetworkAgentID As String, ByVal ipaddress As String, ByVal Cred As DeviceCredential, ByVal StorageIndexStr As String) As SNMP_Data
         Dim SNMP_RES As New SNMP_Data
@@ -128,7 +128,7 @@ Module NetworkAgent_QNAP
         Dim snmp_usedunit As Long
 
         Try
-            If Cred.ProtocolVersion <> 2 Then
+            If Cred.ProtocolVersion <> 2 AndAlso Cred.ProtocolVersion <> 3 Then
                 SNMP_RES.OID = StorageIndexStr
                 SNMP_RES.StatusText = "QNAP Storage : SNMP Version 2 or 3 Should be used instead of SNMP Version 1"
                 SNMP_RES.Status = False
