@@ -37,8 +37,9 @@ Module NetworkAgent_Synology
 
 
     ''' <summary>
-    ''' Returns total, free and used in that order. Unlike the storage lists, the figures are stored
-    ''' as strings, not Longs. No unit scaling is applied to the raw readings.
+    ''' Returns total, used and free in that order, as the direct query does. Unlike the storage
+    ''' lists, the figures are stored as strings, not Longs. No unit scaling is applied to the raw
+    ''' readings.
     ''' </summary>
     Public Function NetworkAgent_getSNMPSynologyMemoryUsed(ByVal NetworkAgentID As String, ByVal ipaddress As String, ByVal Cred As DeviceCredential) As SNMP_Data
         Dim SNMP_RES As New SNMP_Data
@@ -46,8 +47,8 @@ Module NetworkAgent_Synology
         Dim snmp_realUsed As Long
 
         Try
-            ' Any ProtocolVersion other than 2 is refused before a query is sent.
-            If Cred.ProtocolVersion <> 2 Then
+            ' Any ProtocolVersion other than 2 or 3 is refused before a query is sent.
+            If Cred.ProtocolVersion <> 2 AndAlso Cred.ProtocolVersion <> 3 Then
                 SNMP_RES.OID = "Synology Memory Used"
                 SNMP_RES.StatusText = "Synology Memory Used : SNMP Version 2 or 3 Should be used instead of SNMP Version 1"
                 SNMP_RES.Status = False
@@ -92,7 +93,9 @@ Module NetworkAgent_Synology
                         End Select
                     Next
 
-                    ' Example: total 8,000,000 and used 3,000,000 give 5,000,000 free. A reply
+                    ' The second OID is memAvailReal (UCD-SNMP-MIB), the memory not in use, so
+                    ' total minus it is the memory in use. Example: total 8,000,000 and 5,000,000
+                    ' available give 3,000,000 used, listed before the 5,000,000 free. A reply
                     ' whose OID matches neither case leaves its figure at 0.
                     Dim LibreReal As Long = RealTotal - RealUsed
 
@@ -140,8 +143,8 @@ Module NetworkAgent_Synology
         Dim snmp_usedunit As Long
 
         Try
-            ' Any ProtocolVersion other than 2 is refused, with a status text that names QNAP.
-            If Cred.ProtocolVersion <> 2 Then
+            ' Any ProtocolVersion other than 2 or 3 is refused, with a status text that names QNAP.
+            If Cred.ProtocolVersion <> 2 AndAlso Cred.ProtocolVersion <> 3 Then
                 SNMP_RES.OID = StorageIndexStr
                 SNMP_RES.StatusText = "QNAP Storage : SNMP Version 2 or 3 Should be used instead of SNMP Version 1"
                 SNMP_RES.Status = False
