@@ -72,7 +72,7 @@ Imports System.Collections
     Public Sub Save(ByVal NotGrantedDevice As notGrantedDeviceClass)
         Dim Hostname As String = NotGrantedDevice.HostName
         Dim Index As Integer = Find(Hostname)
-        NotGrantedArray.Item(Index) = NotGrantedDevice
+        If Index >= 0 Then NotGrantedArray.Item(Index) = NotGrantedDevice
     End Sub
     ''' <summary>
     ''' Returns a 2 by n array: row 0 holds host names and row 1 holds log counts. An empty list
@@ -96,7 +96,7 @@ Imports System.Collections
     Public Function Find(ByVal Hostname As String) As Integer
         Dim SingleGrantedDevice As New notGrantedDeviceClass
         Try
-            For i As Long = 0 To NotGrantedArray.Count
+            For i As Long = 0 To NotGrantedArray.Count - 1
                 SingleGrantedDevice = CType(NotGrantedArray(CInt(i)), notGrantedDeviceClass)
                 If SingleGrantedDevice.HostName = Hostname Then
                     Return CInt(i)
@@ -106,6 +106,7 @@ Imports System.Collections
         Catch
             ' nothing yet
         End Try
+        Return -1
     End Function
 
     ''' <summary>
@@ -133,7 +134,7 @@ Imports System.Collections
     Public Sub DeleteSource(ByVal Source As String)
         Try
             Dim Index As Integer = Find(Source)
-            If Index <> 0 Then
+            If Index >= 0 Then
                 Remove(Index)
             End If
         Catch
