@@ -16,7 +16,7 @@ Module PingModule
     ''' </summary>
     Public Function Traceroute(Host As String, Timeout As Integer, ttl As Integer) As String
         Try
-            Dim pingSender As New Ping()
+            Using pingSender As New Ping()
             Dim traceSB As New Text.StringBuilder
             Dim data As String = "abcdefghijklmopqrstuvwabcdefghi"
             Dim buffer As Byte() = Text.Encoding.ASCII.GetBytes(data)
@@ -33,10 +33,12 @@ Module PingModule
                     traceSB.Append(ControlChars.NewLine)
                     traceSB.Append("RoundTrip time: " & reply.RoundtripTime)
                     traceSB.Append(ControlChars.NewLine)
-                    traceSB.Append("Time to live: " & reply.Options.Ttl)
-                    traceSB.Append(ControlChars.NewLine)
-                    traceSB.Append("Don't fragment: " & reply.Options.DontFragment)
-                    traceSB.Append(ControlChars.NewLine)
+                    If Not IsNothing(reply.Options) Then
+                        traceSB.Append("Time to live: " & reply.Options.Ttl)
+                        traceSB.Append(ControlChars.NewLine)
+                        traceSB.Append("Don't fragment: " & reply.Options.DontFragment)
+                        traceSB.Append(ControlChars.NewLine)
+                    End If
                     traceSB.Append("Buffer size: " & reply.Buffer.Length)
                     traceSB.Append(ControlChars.NewLine)
                     Traceroute = traceSB.ToString
@@ -53,13 +55,18 @@ Module PingModule
                     ' The hop's reply is not a Success, so its RoundtripTime is reported as 0. A
                     ' plain echo to the hop's address, with default options, gets a real time.
                     Dim reply2 As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
-                    traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                    If IsNothing(reply2.Address) Then
+                        traceSB.Append(reply.Address.ToString & " " & reply2.Status.ToString)
+                    Else
+                        traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                    End If
                     traceSB.Append(ControlChars.NewLine)
                 End If
             Next
 
             ' Reached only when no TTL up to ttl got through to Host.
             Traceroute = traceSB.ToString
+            End Using
         Catch ex As Exception
             Return Nothing
         End Try
@@ -72,7 +79,7 @@ Module PingModule
     ''' </summary>
     Public Function Ping(Host As String, Timeout As Integer, ttl As Integer) As String
         Try
-            Dim pingSender As New Ping()
+            Using pingSender As New Ping()
             Dim traceSB As New Text.StringBuilder
             Dim data As String = "abcdefghijklmopqrstuvwabcdefghi"
             Dim buffer As Byte() = Text.Encoding.ASCII.GetBytes(data)
@@ -80,7 +87,7 @@ Module PingModule
             Dim reply As PingReply = pingSender.Send(Host, Timeout, buffer, options)
             If reply.Status = IPStatus.Success Then
                 Console.WriteLine(ControlChars.NewLine)
-                traceSB.Append(reply.Status.ToString & " Address : " & reply.Address.ToString & " Rtt : " & reply.RoundtripTime & " Ttl : " & reply.Options.Ttl)
+                traceSB.Append(reply.Status.ToString & " Address : " & reply.Address.ToString & " Rtt : " & reply.RoundtripTime & If(IsNothing(reply.Options), "", " Ttl : " & reply.Options.Ttl))
                 traceSB.Append(ControlChars.NewLine)
                 Ping = traceSB.ToString
                 Exit Function
@@ -98,10 +105,15 @@ Module PingModule
             Else
                 Console.WriteLine("Address: {0}", reply.Address.ToString)
                 Dim reply2 As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
-                traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                If IsNothing(reply2.Address) Then
+                    traceSB.Append(reply.Address.ToString & " " & reply2.Status.ToString)
+                Else
+                    traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                End If
                 traceSB.Append(ControlChars.NewLine)
             End If
             Ping = traceSB.ToString
+            End Using
         Catch ex As Exception
             Return Nothing
         End Try
@@ -125,7 +137,7 @@ Module PingModule
             options = New PingOptions(ttl, False)
             reply = pingSender.Send(Host, Timeout, buffer, options)
             If reply.Status = IPStatus.Success Then
-                traceSB.Append(reply.Status.ToString & " Address : " & reply.Address.ToString & " Rtt : " & reply.RoundtripTime & " Ttl : " & reply.Options.Ttl)
+                traceSB.Append(reply.Status.ToString & " Address : " & reply.Address.ToString & " Rtt : " & reply.RoundtripTime & If(IsNothing(reply.Options), "", " Ttl : " & reply.Options.Ttl))
                 ret.Status = True
                 ret.StatusText = traceSB.ToString
                 ret.ResponseTime = CInt(reply.RoundtripTime)
