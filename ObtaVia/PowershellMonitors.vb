@@ -183,8 +183,8 @@ Module PowerShellMonitors
     End Function
     ''' <summary>
     ''' Same shape as getDHCPUsage_PowerShell, with Value as {state, partnerserver}. SNMPMon.OID is
-    ''' copied into the result but does not select the relationship, so with several partners only
-    ''' the first one returned is reported.
+    ''' copied into the result but does not select the relationship. The partner named in
+    ''' SNMPMon.Description at discovery selects it, and without that name the first one is reported.
     ''' </summary>
     Public Function getDHCPUServerFailoverStatus_PowerShell(IPAddress As String, Cred As DeviceCredential, SNMPMon As SNMPMonitorConfiguration) As SNMP_Data
         Dim ret As New SNMP_Data
@@ -210,7 +210,15 @@ Module PowerShellMonitors
                         Return ret
                     End Try
                     If Not IsNothing(Result) Then
+                        Dim PartnerPrefix As String = "DHCP Failover Status Partner - "
+                        Dim Partner As String = ""
+                        If Not IsNothing(SNMPMon.Description) AndAlso SNMPMon.Description.StartsWith(PartnerPrefix) Then
+                            Partner = SNMPMon.Description.Substring(PartnerPrefix.Length)
+                        End If
                         For Each m As PSObject In Result
+                            If Partner <> "" AndAlso Not String.Equals(m.Properties("partnerserver").Value.ToString, Partner, StringComparison.OrdinalIgnoreCase) Then
+                                Continue For
+                            End If
                             Values.Add(m.Properties("state").Value.ToString)
                             Values.Add(m.Properties("partnerserver").Value.ToString)
                             ret.OID = SNMPMon.OID
