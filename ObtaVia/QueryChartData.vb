@@ -82,6 +82,9 @@ Public Class QueryChartData
 
     Public Sub RealtimeSendReportSettingsToServer(ByVal Report As ReportData)
         Try
+            If IsNothing(Realtimeupdatethread) = False AndAlso Realtimeupdatethread IsNot System.Threading.Thread.CurrentThread AndAlso Realtimeupdatethread.IsAlive = True Then
+                Realtimeupdatethread.Join()
+            End If
             RealtimeReportData = Report
             RealtimeCreateReport()
         Catch ex As Exception
@@ -127,11 +130,14 @@ Public Class QueryChartData
                     If NetRanges.IPnetRanges.Count = 1 Then
                         If InStr(sql, "<NOTSRCIPINTERNALIPNET>") > 0 Then
                             NotSrcIP = "and srcip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
-                        ElseIf InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
+                        End If
+                        If InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
                             SrcIP = "and srcip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
-                        ElseIf InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
+                        End If
+                        If InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
                             NotDstIP = "and dstip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
-                        ElseIf InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
+                        End If
+                        If InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
                             DstIP = "and dstip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
                         End If
                     ElseIf NetRanges.IPnetRanges.Count > 1 Then
@@ -268,8 +274,8 @@ Public Class QueryChartData
                 Else
                     RaiseEvent ErrorMessage("RealTimeQuertReport", "No data returned " & RealtimeReportData.ReportToken & " " & Date.Now.ToString)
                 End If
-            Catch
-                'to nothing
+            Catch ex As Exception
+                RaiseEvent ErrorMessage("RealtimeQueryReport", ex.Message)
             Finally
                 getdata = Nothing
             End Try
