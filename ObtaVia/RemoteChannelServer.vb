@@ -11,7 +11,7 @@ Module RemoteChannelServer
             Dim mycha As New TcpChannel(RemoteMgtPort)
             ChannelServices.RegisterChannel(mycha, False)
             RemotingConfiguration.RegisterWellKnownServiceType(GetType(CustomerManager), "ObtaVia.soap", WellKnownObjectMode.Singleton)
-            RemotingConfiguration.CustomErrorsMode = CustomErrorsModes.Off
+            RemotingConfiguration.CustomErrorsMode = CustomErrorsModes.RemoteOnly
 
             ServerDBLog_ErrorHandler("Startet RemoteChannel in  Port : " & RemoteMgtPort, "Success")
         Catch ex As Exception
