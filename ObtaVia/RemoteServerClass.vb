@@ -40,14 +40,16 @@ Public Class RemoteServerClass
                     MsgBox("Wrong Username or Password, Please try again", MsgBoxStyle.Exclamation)
                 End If
             Catch ex As RemotingException
-                MsgBox("Error when connecting to the Server at " & host & "With Username " & UserName & " And Password " & Password, MsgBoxStyle.Information, "Login Error")
+                MsgBox("Error when connecting to the Server at " & host & " With Username " & UserName, MsgBoxStyle.Information, "Login Error")
                 mgr = Nothing
                 ChannelServices.UnregisterChannel(m_channel)
             End Try
 
         Catch ex As Exception
             MsgBox("Error when connectiong to the Server ", MsgBoxStyle.Information, "Login Error")
-            ChannelServices.UnregisterChannel(m_channel)
+            If Array.IndexOf(ChannelServices.RegisteredChannels, m_channel) >= 0 Then
+                ChannelServices.UnregisterChannel(m_channel)
+            End If
         End Try
 
     End Sub
