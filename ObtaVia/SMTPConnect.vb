@@ -79,27 +79,30 @@ Public Class SMTPConnect
 
     Public Function Connect() As PelbeVel.SNMP_Data
         Dim SNMP_Data As New PelbeVel.SNMP_Data
-        Dim TCP As System.Net.Sockets.TcpClient
+        Dim TCP As System.Net.Sockets.TcpClient = Nothing
         Dim SocketMessage As String = ""
         Dim sw As New Stopwatch
         Dim ts As TimeSpan = New TimeSpan
 
         Try
-            ' This check does not return, and unlike the TCP monitor it leaves Value and DataType
+            _Connected = False
+            ' This check returns early, and unlike the TCP monitor it leaves Value and DataType
             ' unset.
             If String.IsNullOrEmpty(_Hostname) = True Then
                 SNMP_Data.DataLoss = 100
                 SNMP_Data.Status = False
                 SNMP_Data.MonitorStatus = False
                 SNMP_Data.StatusText = "No Hostname supplied for the monitor configuration"
+                Return SNMP_Data
             End If
 
-            ' This is True only for ports above 65535.
-            If _Port >= 0 And _Port > 65535 Then
+            ' This is True for ports outside 1 to 65535.
+            If _Port <= 0 Or _Port > 65535 Then
                 SNMP_Data.DataLoss = 100
                 SNMP_Data.Status = False
                 SNMP_Data.MonitorStatus = False
                 SNMP_Data.StatusText = "No Port value is defined. Please define a port between 1 and 65535."
+                Return SNMP_Data
             End If
 
             If VerifiyIPAddress(_Hostname) = True Then
@@ -131,7 +134,10 @@ Public Class SMTPConnect
             ' Only the connect is timed, so for example a host on port 25 gives "Connected to
             ' service : host:25".
             sw = Stopwatch.StartNew()
-            TCP.Connect(_Hostname, _Port)
+            Dim ar As IAsyncResult = TCP.BeginConnect(_Hostname, _Port, Nothing, Nothing)
+            If ar.AsyncWaitHandle.WaitOne(If(_Timeout > 0, _Timeout, Threading.Timeout.Infinite)) Then
+                TCP.EndConnect(ar)
+            End If
             If TCP.Connected = True Then
                 _Connected = True
                 sw.Stop()
@@ -172,6 +178,7 @@ Public Class SMTPConnect
             ' Return has already captured the result, so clearing locals here does not change what
             ' the caller gets.
             SNMP_Data = Nothing
+            If TCP IsNot Nothing Then TCP.Close()
             TCP = Nothing
             sw = Nothing
             SocketMessage = Nothing
