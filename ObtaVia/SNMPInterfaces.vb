@@ -163,6 +163,7 @@ Module SNMPInterfaces
 
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.6") 'ifHCInOctets counter64
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.7") 'HCInUcastPkts
+                oidArray.Add("1.3.6.1.2.1.31.1.1.1.8")
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.9")
 
                 oidArray.Add("1.3.6.1.2.1.2.2.1.13") 'HCInDiscards
@@ -170,6 +171,7 @@ Module SNMPInterfaces
 
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.10") 'HCOutOctets
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.11") 'HCOutUCastPkts
+                oidArray.Add("1.3.6.1.2.1.31.1.1.1.12")
                 oidArray.Add("1.3.6.1.2.1.31.1.1.1.13")
 
                 oidArray.Add("1.3.6.1.2.1.2.2.1.19") 'outdiscards
@@ -181,7 +183,7 @@ Module SNMPInterfaces
                 Dim myInterface As New SNMP_IfIndexOperationalStatus
                 Dim ass = Ifinterface
                 ' One agent get per OID, each with a 3000 timeout, so an unresponsive device can
-                ' cost up to 15 × 3000 = 45000 in the agent's timeout unit.
+                ' cost up to 17 × 3000 = 51000 in the agent's timeout unit.
                 For u As Integer = 0 To oidArray.Count - 1
                     ' The instance OID is the column OID plus the interface index, e.g.
                     ' "1.3.6.1.2.1.2.2.1.8" with index 3 gives "1.3.6.1.2.1.2.2.1.8.3".
@@ -316,7 +318,7 @@ Module SNMPInterfaces
                             myInterface.NodeIfHCInNUcastPkts = tempdata
 
                         Case "1.3.6.1.2.1.31.1.1.1.9"
-                            myInterface.NodeIfHCInNUcastPkts = tempdata
+                            myInterface.NodeIfHCInNUcastPkts = myInterface.NodeIfHCInNUcastPkts + tempdata
 
                         Case "1.3.6.1.2.1.31.1.1.1.10"
                             myInterface.NodeIfHCOutOctets = tempdata
@@ -328,7 +330,7 @@ Module SNMPInterfaces
                             myInterface.NodeIfHCOutNUcastPkts = tempdata
 
                         Case "1.3.6.1.2.1.31.1.1.1.13"
-                            myInterface.NodeIfHCOutNUcastPkts = tempdata
+                            myInterface.NodeIfHCOutNUcastPkts = myInterface.NodeIfHCOutNUcastPkts + tempdata
 
                     End Select
 
