@@ -1,4 +1,5 @@
 Imports PelbeVel
+Imports System.Text.RegularExpressions
 
 Module SQLModule
     Public SyslogSQLConnectionState As Boolean
@@ -42,13 +43,14 @@ Module SQLModule
     End Function
     Public Function DBConnectODBCSQL() As Boolean
         Try
-
-        Catch ex As Exception
             Dim ODBCString As String = "DRIVER={MySQL ODBC 3.51 Driver}; SERVER=localhost; DATABASE=logging2004; UID=root; PASSWORD=; OPTION=3;"
 
             SyslogODBCConnection = New System.Data.Odbc.OdbcConnection(ODBCString)
             SyslogODBCConnection.Open()
 
+            Return True
+        Catch ex As Exception
+            Return False
         End Try
 
 
@@ -96,10 +98,10 @@ Module SQLModule
                         ' ". Cutting at GROUP means a grouped query counts the underlying rows,
                         ' not the groups.
                         If SQLCountString = "" Then
-                            If InStr(UCase(SqlString), "FROM") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "FROM")
+                            If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
+                                Dim InStrPos As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
                                 If InStrPos > 0 Then
-                                    ' InStr is 1-based, so Right keeps the text from FROM onward.
+                                    ' The position is 1-based, so Right keeps the text from FROM on.
                                     ' With FROM at position 11 in a 40-character string, the last
                                     ' 30 characters are kept.
                                     SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Len(SqlString) - (InStrPos - 1))
@@ -166,6 +168,10 @@ Module SQLModule
                     DataSet.Status = False
                     DataSet.StatusText = ex.Message
                     Return DataSet
+                Finally
+                    If SyslogSQLConnection IsNot Nothing Then
+                        SyslogSQLConnection.Close()
+                    End If
                 End Try
             End If
             Return Nothing
@@ -192,10 +198,8 @@ Module SQLModule
 
 
                         If SQLCountString = "" Then
-                            ' Unlike the SQL Server path, this one needs a space after FROM to
-                            ' match.
-                            If InStr(UCase(SqlString), "FROM ") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "FROM ")
+                            If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
+                                Dim InStrPos As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
                                 If InStrPos > 0 Then
                                     SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Len(SqlString) - (InStrPos - 1))
                                 End If
@@ -269,6 +273,10 @@ Module SQLModule
                     DataSet.Status = False
                     DataSet.StatusText = ex.Message
                     Return DataSet
+                Finally
+                    If SyslogMySQLConnection IsNot Nothing Then
+                        SyslogMySQLConnection.Close()
+                    End If
                 End Try
             End If
             Return Nothing
