@@ -15,6 +15,7 @@ Imports PelbeVel.clsMail
 ''' </summary>
 Public Class ServerBase
     Private DeQueing As Boolean
+    Private ReadOnly DeQueueLock As New Object
     Public getHostnames As New dnsClass
     Public DeQueueThread As Thread
     Public ThreadDequeue As System.Threading.ThreadStart = New System.Threading.ThreadStart(AddressOf StartDeQueuing)
@@ -99,13 +100,14 @@ Public Class ServerBase
 
             End Try
 
-            ' Errors here are discarded without logging.
+            ' Errors here are written to the debug event log.
             Try
                 ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("Init AgentService", "!!!")
                 StartAgentServiceRemoteChannel()
                 ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("Init NetworkAgentService", "!!!")
                 StartNetworkAgentServiceRemoteChannel()
-            Catch
+            Catch ex As Exception
+                DebugEventlog.WriteEntry("Error when StartAgentServiceRemoteChannel " & ex.Message, EventLogEntryType.Error)
             End Try
             Try
                 InitChartCache()
@@ -176,15 +178,17 @@ Public Class ServerBase
         Try
             ' AsyncSyslogServer stays Nothing if its construction fails during startup.
             If Not IsNothing(AsyncSyslogServer) Then
-                mStatistics.ServerStats(AsyncSyslogServer.TotalByteCounts, AsyncSyslogServer.OldTotalByteCounts, _
-                                        AsyncSyslogServer.TotalSyslogCounts, AsyncSyslogServer.OldTotalSyslogCounts, 0)
+                Dim currentByteCounts = AsyncSyslogServer.TotalByteCounts
+                Dim currentSyslogCounts = AsyncSyslogServer.TotalSyslogCounts
+                mStatistics.ServerStats(currentByteCounts, AsyncSyslogServer.OldTotalByteCounts, _
+                                        currentSyslogCounts, AsyncSyslogServer.OldTotalSyslogCounts, 0)
 
 
                 ' After reporting, the current totals become the baseline. For example, totals of
                 ' 1500 against an old value of 1000 are reported, and the next check starts from
                 ' 1500.
-                AsyncSyslogServer.OldTotalSyslogCounts = AsyncSyslogServer.TotalSyslogCounts
-                AsyncSyslogServer.OldTotalByteCounts = AsyncSyslogServer.TotalByteCounts
+                AsyncSyslogServer.OldTotalSyslogCounts = currentSyslogCounts
+                AsyncSyslogServer.OldTotalByteCounts = currentByteCounts
             End If
 
         Catch ex As Exception
@@ -222,13 +226,9 @@ Public Class ServerBase
         Try
 
             ' The drain runs on the thread that raised the event. While a drain is running, new
-            ' events return here and their items are picked up by the running drain's re-check.
-            If DeQueing = False Then
-
-                StartDeQueuing()
-            Else
-                Exit Sub
-            End If
+            ' events return at once in StartDeQueuing and their items are picked up by the running
+            ' drain's re-check.
+            StartDeQueuing()
         Catch ex As Exception
         End Try
     End Sub
@@ -242,11 +242,17 @@ Public Class ServerBase
 
             ' The flag is set before the first pass so that queue events raised during the drain
             ' return at once.
-            DeQueing = True
+            SyncLock DeQueueLock
+                If DeQueing = True Then
+                    Exit Sub
+                End If
+                DeQueing = True
+            End SyncLock
 
             ' The count is read once when the loop starts, and each iteration takes one item from
             ' the queue. Items that arrive during the pass are left for the check below. If the
             ' queue is empty there are no iterations.
+            Do
             System.Threading.Tasks.Parallel.For(0, SyslogInputQueue.GetSyslogQueueSize, Sub(thread)
                                                                                             Dim item As syslogQueueData = SyslogInputQueue.Getsyslogdata
                                                                                             DataReceived(item.datetime, item.SourceAddresse, item.data, item.EventQueueData, item.EvtProtocol)
@@ -257,17 +263,18 @@ Public Class ServerBase
 
             ' Another pass runs while items remain. DeQueing is cleared only after a pass ends
             ' with an empty queue, so no queued item is left waiting for a new event.
-            If SyslogInputQueue.GetSyslogQueueSize >= 1 Then
-                StartDeQueuing()
-
-            Else
-                DeQueing = False
-            End If
+            SyncLock DeQueueLock
+                DeQueing = SyslogInputQueue.GetSyslogQueueSize >= 1
+            End SyncLock
+            Loop While DeQueing
 
 
         Catch ex As Exception
 
             ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("ServerBase.StartDeQueuing", ex.Message.ToString)
+            SyncLock DeQueueLock
+                DeQueing = False
+            End SyncLock
         End Try
 
     End Sub
