@@ -42,7 +42,7 @@ Module ServerDBLogErrorHandler
                 myTempLogData = ServerDBLogErrorQueue.ToArray
                 Entries = ServerDBLogErrorQueue.Count
             End If
-            For myIndex = 1 To Entries - 1
+            For myIndex = 0 To Entries - 1
 
                 myTempLogData = ServerDBLogErrorQueue.ToArray
                 ' Fields are resolved late-bound at run time; an item without logdatetime,
