@@ -125,13 +125,13 @@ Public Class Statistics
     Private Sub PutMessagesTime(messages As Integer)
         Try
 
-            If messages > 0 Then
+            If messages >= 0 Then
 
                 Dim seconds As Short = DateAndTime.DatePart(DateInterval.Second, Now)
                 Dim minutes As Short = DateAndTime.DatePart(DateInterval.Minute, Now)
                 Dim SysTime As Short
-                ' Example: 12:05:30 gives 5*60+30 = 330. A second with no messages keeps
-                ' whatever that slot held an hour earlier.
+                ' Example: 12:05:30 gives 5*60+30 = 330. A second with no messages stores
+                ' zero, replacing whatever that slot held an hour earlier.
                 SysTime = seconds + (minutes * 60)
 
                 SyncLock mdDefaults.SysTimeStorageMessages
