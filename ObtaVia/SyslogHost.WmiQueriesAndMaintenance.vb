@@ -389,12 +389,16 @@ Partial Public Class SyslogHost
             ' 240000 ms, so it fires at 10:04:30.
             Dim Minutes_Until As Long = DateDiff(DateInterval.Minute, DateTime.Now, ScheduledDate)
             Dim tspan_Until As Long = Minutes_Until * 60000
+            ' The timer cannot wait longer than this. A later end is re-armed by the callback.
+            If tspan_Until > CLng(UInteger.MaxValue) - 1 Then tspan_Until = CLng(UInteger.MaxValue) - 1
             Dim cb_Until As New TimerCallback(AddressOf ExitScheduledMaintenanceMode)
             ' A period of 0 makes the timer fire once. A date a full minute or more in the past
             ' gives a due time below -1, which the Timer constructor rejects. The Catch then
             ' returns False and no maintenance state is set. Holding the timer in a field keeps it
             ' referenced until it fires.
-            MaintenanceTimer = New System.Threading.Timer(cb_Until, VariantType.Null, tspan_Until, 0)
+            Dim NewMaintenanceTimer As New System.Threading.Timer(cb_Until, VariantType.Null, tspan_Until, 0)
+            If Not IsNothing(MaintenanceTimer) Then MaintenanceTimer.Dispose()
+            MaintenanceTimer = NewMaintenanceTimer
             Return True
         Catch ex As Exception
             ServerDBlog.SendErrorMessage("StartMaintenanceSchedule", "StartMaintenanceSchedule Called for Device : " & DeviceConfiguration.IPAddress & " " & ex.Message.ToString)
@@ -426,7 +430,7 @@ Partial Public Class SyslogHost
             Else
                 DeviceConfiguration.State = DeviceState.Maintenance
                 DeviceConfiguration.MaintenanceScheduled = False
-                DeviceConfiguration.MaintenanceStartDateTime = Nothing
+                DeviceConfiguration.MaintenanceStartDateTime = DateTime.Now
                 If Not String.IsNullOrEmpty(Description) Then
                     DeviceConfiguration.MaintenanceDescription = Description
                 Else
@@ -486,6 +490,10 @@ Partial Public Class SyslogHost
     ''' </summary>
     Public Sub ExitScheduledMaintenanceMode()
         Try
+            If DeviceConfiguration.MaintenanceScheduled AndAlso DateDiff(DateInterval.Minute, DateTime.Now, DeviceConfiguration.MaintenanceScheduledDate) > 0 Then
+                StartMaintenanceSchedule(DeviceConfiguration.MaintenanceScheduledDate)
+                Return
+            End If
             ' This name is recorded as the user in the exit audit event.
             ExitMaintenanceMode("EVTELIN_SCHEDULER")
         Catch ex As Exception
@@ -503,6 +511,10 @@ Partial Public Class SyslogHost
             ' A device being deleted stays in Deleting. This also covers a scheduled timer that
             ' fires during deletion.
             If DeviceConfiguration.State = DeviceState.Deleting Then Return False
+            If Not IsNothing(MaintenanceTimer) Then
+                MaintenanceTimer.Dispose()
+                MaintenanceTimer = Nothing
+            End If
             DeviceConfiguration.State = DeviceState.Managed
             ' Schedule fields are cleared only for scheduled maintenance. After manual
             ' maintenance, MaintenanceStartDateTime keeps its value.
