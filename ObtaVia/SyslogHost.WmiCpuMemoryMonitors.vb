@@ -66,10 +66,12 @@ Partial Public Class SyslogHost
                 If WMIAgent.IsConnected Then
                     ' For this exact class|property|instance path, the sample time is set and the
                     ' reading is handed to the generic class reader. The CPU statistics row, the
-                    ' bucket and LastCPUUsedVal below are not updated for it.
+                    ' bucket and LastCPUUsedVal below are not updated for it; the threshold check
+                    ' uses the value the reader left in LastValue.
                     If snmpconf.OID = "Win32_PerfRawData_PerfOS_Processor|PercentProcessorTime|_Total" Then
                         snmpconf.MonitorUTCTime = StatTime
                         Call WMIAgent.WMIgetDataFromClassAndInstance(snmpconf)
+                        CPULoad = snmpconf.LastValue
                     Else
                         CPULoad = WMIAgent.WMIgetCPUUsage()
                         ' Negative readings are clamped to 0, so stored statistics and thresholds
@@ -355,11 +357,11 @@ Partial Public Class SyslogHost
             End If
             DeviceConfiguration.LastmemUsedVal = memoryUsed
             Try
-                ' The unit is chosen by used memory, not free memory, so once more than 999 MB
-                ' (1,047,527,424 bytes) is used, free memory is shown in GB even when small.
+                ' The unit is chosen by free memory, the figure shown: above 999 MB
+                ' (1,047,527,424 bytes) free memory is shown in GB.
                 ' Example: used 6,442,450,944 and free 2,147,483,648 give "Used 75% - Free 2.00 GB
                 ' of ...". The "0.00" format uses the current culture's decimal separator.
-                If (memoryUsed / 1024 / 1024) > 999 Then
+                If (memoryFree / 1024 / 1024) > 999 Then
                     snmpconf.LastTextValue = "Used " & memoryUsedPercent & "%" & " - Free " & (memoryFree / 1024 / 1024 / 1024).ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(CDbl(memoryTotal))
                     snmpconf.LastValue = memoryFree
                 Else
@@ -516,9 +518,9 @@ Partial Public Class SyslogHost
             End If
             DeviceConfiguration.LastmemUsedVal = memoryUsed
             Try
-                ' Unit choice and formatting follow the same rule as the remote memory path: used
-                ' above 999 MB switches the free figure to GB.
-                If (memoryUsed / 1024 / 1024) > 999 Then
+                ' Unit choice and formatting follow the same rule as the remote memory path: free
+                ' above 999 MB is shown in GB.
+                If (memoryFree / 1024 / 1024) > 999 Then
                     snmpconf.LastTextValue = "Used " & memoryUsedPercent & "%" & " - Free " & (memoryFree / 1024 / 1024 / 1024).ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(CDbl(memoryTotal))
                     snmpconf.LastValue = memoryFree
                 Else
