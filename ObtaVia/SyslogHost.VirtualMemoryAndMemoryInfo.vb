@@ -182,10 +182,9 @@ Partial Public Class SyslogHost
             End If
             DeviceConfiguration.LastmemUsedVal = memcachedvalue
             Try
-                ' The unit is chosen by the used size, but the figure printed is the free size.
-                ' Example: used 6442450944 bytes is 6144 MB, which is over 999, so free 2147483648
-                ' is shown as "2.00 GB".
-                If (memcachedvalue / 1024) / 1024 > 999 Then
+                ' The unit is chosen by the free size, the figure printed. Example: free
+                ' 2147483648 bytes is 2048 MB, which is over 999, so it is shown as "2.00 GB".
+                If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
@@ -367,9 +366,8 @@ Partial Public Class SyslogHost
             End If
             DeviceConfiguration.LastmemUsedVal = memcachedvalue
             Try
-                ' The unit is chosen by the used size in MB, while the printed figure is the free
-                ' size in that unit.
-                If (memcachedvalue / 1024) / 1024 > 999 Then
+                ' The unit is chosen by the free size in MB, the printed figure.
+                If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
@@ -479,13 +477,13 @@ Partial Public Class SyslogHost
             End If
             DeviceConfiguration.LastmemUsedVal = memoryUsedVal
             ' CPU is stored as an Integer percentage; CInt throws if the value exceeds the Integer
-            ' range, which ends up in the silent Catch.
+            ' range, which ends up in the Catch and is logged there.
             DeviceConfiguration.LastCPUUsedVal = CInt(CPUValue)
             ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(statdate, mdDefaults.INET_ATON(IPAddress), CInt(CPUValue))
             ' The memory row holds used bytes, then free bytes computed as total minus used.
             ServerDBlog.WriteDataDeviceMemUsageStatisticsToDB(statdate, mdDefaults.INET_ATON(IPAddress), memoryUsedVal, memoryTotalVal - memoryUsedVal, 0)
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorWMI_CPU_MEM " & IPAddress & " ", ex.Message)
         End Try
     End Sub
     ''' <summary>
