@@ -54,9 +54,10 @@ Partial Public Class SyslogHost
             ' These are separate If blocks, not ElseIf; a later match overwrites the fields set by
             ' an earlier one.
             If Not IsNothing(DeviceConfiguration.SNMP_SysObjectID) Then
-                ' 13 characters is the length of the literal compared below.
-                Dim OIDstart As String = Left(DeviceConfiguration.SNMP_SysObjectID, 13)
-                If OIDstart.Equals("1.3.6.1.4.1.9") Then 'cisco
+                ' With a dot appended, 14 characters hold enterprise 9 and its dot, so 94 or 9148
+                ' does not match.
+                Dim OIDstart As String = Left(DeviceConfiguration.SNMP_SysObjectID & ".", 14)
+                If OIDstart.Equals("1.3.6.1.4.1.9.") Then 'cisco
                     Select Case DeviceConfiguration.SNMP_SysObjectID
                         ' For these exact SysObjectIDs total and free are read and used is
                         ' derived; every other match reads used and free and derives total.
@@ -118,7 +119,8 @@ Partial Public Class SyslogHost
                 Return Nothing
             End If
         Catch ex As Exception
-            ' Failures here return Nothing without raising WriteToErrorLog.
+            ' Failures here return Nothing after raising WriteToErrorLog.
+            RaiseEvent WriteToErrorLog("Error in WMIgetStorageInformation", ex.Message)
             Return Nothing
         End Try
     End Function
@@ -183,6 +185,7 @@ Partial Public Class SyslogHost
                 End If
             End If
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in InitVMAgent", ex.Message)
 
         End Try
     End Sub
@@ -271,11 +274,11 @@ Partial Public Class SyslogHost
                                             RawStr = "Service [" & Change.DisplayName & "] " & Change.InstallState.ToString
                                             Try
                                                 ' One SERVICESSTATE bucket per monitor; an existing
-                                                ' bucket keeps the TextVal it was created with, and
-                                                ' only Val and time change.
+                                                ' bucket gets the new Val, TextVal and time.
                                                 Dim TempDatabucket As DataBucket = mdSyslogFunctions.DataBucketKeyExist(snmpConf.DataBuckets, "SERVICESSTATE")
                                                 If Not IsNothing(TempDatabucket) Then
                                                     TempDatabucket.Val = 1
+                                                    TempDatabucket.TextVal = RawStr
                                                     TempDatabucket.DateTimeUTC = StatTime
                                                 Else
                                                     Dim TempDatabucketNew As New DataBucket
@@ -322,6 +325,7 @@ Partial Public Class SyslogHost
                                             Dim TempDatabucket As DataBucket = mdSyslogFunctions.DataBucketKeyExist(snmpConf.DataBuckets, "SERVICESSTATE")
                                             If Not IsNothing(TempDatabucket) Then
                                                 TempDatabucket.Val = 0
+                                                TempDatabucket.TextVal = "No Services Changed"
                                                 TempDatabucket.DateTimeUTC = StatTime
                                             Else
                                                 Dim TempDatabucketNew As New DataBucket
@@ -410,7 +414,7 @@ Partial Public Class SyslogHost
                     snmpconf.Status = 1
                     snmpconf.StatusText = "OK"
                     snmpconf.LastValue = 1
-                    snmpconf.LastTextValue = ServiceData.State
+                    If Not IsNothing(ServiceData) Then snmpconf.LastTextValue = ServiceData.State
                 Else
                     snmpconf.Status = 0
                     ' A disconnected agent only updates the status, and no data row is stored; a
