@@ -59,9 +59,12 @@ Partial Public Class SyslogHost
                         ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
                     End If
                 Catch ex As Exception
-                    ' Exceptions here are logged only. The outer handler never sees them, so the
-                    ' monitor status keeps its previous value.
+                    ' Exceptions here are logged and also mark the monitor as failed.
                     RaiseEvent WriteToErrorLog("SnmpStatistics - Monitor Type = Custom - Monagent = WMI IP : " & DeviceConfiguration.IPAddress, ex.Message)
+                    snmpconf.Status = 0
+                    snmpconf.StatusText = ex.Message
+                    snmpconf.LastTextValue = ""
+                    ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
                 End Try
 
@@ -123,7 +126,7 @@ Partial Public Class SyslogHost
                         End If
                     Catch ex As Exception
                         RaiseEvent WriteToErrorLog("SnmpStatistics - Monitor Type = Process - Monagent = WMI IP : " & DeviceConfiguration.IPAddress, ex.Message)
-                        ' Unlike the custom monitor, a failure here also marks the monitor as
+                        ' As in the custom monitor, a failure here also marks the monitor as
                         ' failed.
                         snmpconf.Status = 0
                         snmpconf.StatusText = ex.Message
@@ -259,7 +262,7 @@ Partial Public Class SyslogHost
         Dim shutdownDateTime As Long = datimeFunctions.DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, Date.Now.Year)
 
 
-        ' Any exception below is swallowed without being logged and without a status update.
+        ' Any exception below is logged and marks the monitor as failed.
         Try
             ' Without credentials no PowerShell query is attempted. An error row and a failed
             ' status are written, and the method returns.
@@ -415,7 +418,11 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorPowershell_WindowsDHCP ", ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
     End Sub
 
@@ -425,7 +432,7 @@ Partial Public Class SyslogHost
         Dim shutdownDateTime As Long = datimeFunctions.DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, Date.Now.Year)
 
 
-        ' Any exception below is swallowed without being logged and without a status update.
+        ' Any exception below is logged and marks the monitor as failed.
         Try
             ' Without credentials no PowerShell query is attempted. An error row and a failed
             ' status are written, and the method returns.
@@ -535,7 +542,11 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorPowershell_WindowsDHCPFailoverStatus ", ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
 
     End Sub
