@@ -52,7 +52,11 @@ Partial Public Class SyslogHost
 
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorPowershell_WindowsDHCP_Agent", ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            Call mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
 
     End Sub
@@ -101,7 +105,11 @@ Partial Public Class SyslogHost
 
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorPowershell_WindowsDHCPFailoverStatus_Agent", ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            Call mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
 
     End Sub
@@ -125,7 +133,11 @@ Partial Public Class SyslogHost
                 End If
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorWMI_Commandline", ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            Call mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
     End Sub
 
@@ -216,7 +228,11 @@ Partial Public Class SyslogHost
 
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in CommandLineMonitorOutputHandler", ex.Message)
+            SnmpConf.Status = 0
+            SnmpConf.StatusText = ex.Message
+            SnmpConf.LastTextValue = ""
+            Call mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(SnmpConf)
         End Try
 
     End Sub
@@ -311,7 +327,12 @@ Partial Public Class SyslogHost
 
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in CommandLineMonitorOutputHandler_Agent", ex.Message)
+            SnmpConf.Status = 0
+            SnmpConf.StatusText = ex.Message
+            SnmpConf.LastTextValue = ""
+            Call UpdateSNMPMonitor(SnmpConf)
+            Call mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(SnmpConf)
         End Try
 
     End Sub
@@ -524,8 +545,8 @@ Partial Public Class SyslogHost
 
         Catch ex As Exception
 
-            ' Unlike the DHCP and command-line methods, errors here are logged and the monitor is
-            ' marked down.
+            ' As in the DHCP and command-line methods, errors here are logged and mark the
+            ' monitor down.
             RaiseEvent WriteToErrorLog("Error in MonitorWMI_Storage on " & mdDefaults.INET_NTOA(snmpconf.Device), ex.Message)
 
             snmpconf.Status = 0
