@@ -173,7 +173,7 @@ Partial Public Class SyslogHost
                                 ' 29-10-2015
                                 ' Free Memory and memory total size
                                 ' Adjust Memory value to change Unit from GB to MB if < 1024MB
-                                If (MemoryActive / 1024) / 1024 > 999 Then
+                                If (FreeMemory / 1024) / 1024 > 999 Then
                                     Dim FreeMemGB = (FreeMemory / 1024) / 1024 / 1024
                                     snmpconf.LastTextValue = "Used " & UsedMEMORYPercent & "% - Free " & FreeMemGB.ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(MemoryTotal)
                                     snmpconf.LastValue = FreeMemory
