@@ -359,7 +359,7 @@ Partial Public Class SyslogHost
                 Return WMIAgent.WMIgetAllClasses
             Else
                 ' Uses And, not AndAlso, so both Length calls always run. A Nothing field throws,
-                ' and the empty Catch turns that into a Nothing result.
+                ' and the Catch logs it and returns Nothing.
                 If DeviceConfiguration.WMIUsername.Length > 0 And DeviceConfiguration.WMIPassword.Length > 0 Then
                     WMIAgent = New NSWMI.WMIClass(DeviceConfiguration.CredentialWMI, IPAddress, DeviceConfiguration.WMIAgentLessEventLog)
                     AddHandler WMIAgent.UpdateMonitor, AddressOf UpdateMonitorStatus
@@ -378,7 +378,8 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("WMIgetPerformanceClasses", ex.Message.ToString)
+            Return Nothing
         End Try
 
     End Function
@@ -426,7 +427,7 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("WMIgetPerformanceClassesAsWMIClassInformation", ex.Message.ToString)
         End Try
 
     End Function
@@ -474,7 +475,8 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("WMIgetPerformanceCountersFromClass", ex.Message.ToString)
+            Return Nothing
         End Try
 
     End Function
@@ -517,7 +519,7 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("WMIgetPerformanceCountersFromClassAsWMICounterInformation", ex.Message.ToString)
         End Try
 
     End Function
