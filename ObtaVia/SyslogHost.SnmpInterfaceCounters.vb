@@ -91,18 +91,18 @@ Partial Public Class SyslogHost
                         Dim maxCounter As UInt64
 
                         ' Physical interface octet readings are scaled by 4, and so is their wrap
-                        ' ceiling: 4294967295 × 4 = 17179869180. The first-time branch applies the
-                        ' same scaling, so baselines and new readings are in the same units. For
-                        ' any other interface type, maxCounter stays 0.
+                        ' ceiling: 4294967296 × 4 = 17179869184. The first-time branch applies the
+                        ' same scaling, so baselines and new readings are in the same units. Any
+                        ' other interface type uses the unscaled 32-bit ceiling, 2^32.
                         If iface.InterfaceType = SNMP_InterfaceType.Physical_Interface Then
                             IfInOctets *= 4
                             IfOutOctets *= 4
-                            maxCounter = 17179869180UL
-                        ElseIf iface.InterfaceType = SNMP_InterfaceType.vFirewall_Interface Then
-                            maxCounter = 4294967295UL
+                            maxCounter = 17179869184UL
+                        Else
+                            maxCounter = 4294967296UL
                         End If
 
-                        ' Only the octet counters and the unicast and in-non-unicast packet
+                        ' Only the octet counters and the unicast and non-unicast packet
                         ' counters switch between 32-bit and HC by version. Discards, errors,
                         ' unknown protos and OutQLen always use the 32-bit arguments.
                         If SNMPversion = 1 Then
@@ -125,8 +125,8 @@ Partial Public Class SyslogHost
                                 ElseIf IfInOctets < iface.oldIfInOctets Then
 
                                     ' The counter wrapped, so the delta is new + (ceiling − old).
-                                    ' With old 4294967000, new 200 and ceiling 4294967295, this
-                                    ' gives 200 + 295 = 495.
+                                    ' With old 4294967000, new 200 and ceiling 4294967296, this
+                                    ' gives 200 + 296 = 496.
                                     InOctetsDelta = IfInOctets + (maxCounter - iface.oldIfInOctets)
                                     InBytesDelta = CLng(((InOctetsDelta * 8) / DeltaTime))
                                     iface.oldIfInOctets = IfInOctets
@@ -163,9 +163,9 @@ Partial Public Class SyslogHost
                                     InBytesDelta = CLng(((InBytesDelta_64 * 8) / DeltaTime))
                                     iface.oldIfHCInOctets = ifHCInOctets
                                 ElseIf ifHCInOctets < iface.oldIfHCInOctets Then
-                                    ' The same wrap rule as the 32-bit case, but with
-                                    ' UInt64.MaxValue as the ceiling.
-                                    InBytesDelta_64 = ifHCInOctets + (UInt64.MaxValue - iface.oldIfHCInOctets)
+                                    ' The same wrap rule as the 32-bit case, but with 2^64
+                                    ' (UInt64.MaxValue + 1) as the ceiling.
+                                    InBytesDelta_64 = ifHCInOctets + (UInt64.MaxValue - iface.oldIfHCInOctets) + 1UL
                                     InBytesDelta = CLng(((InBytesDelta_64 * 8) / DeltaTime))
                                     iface.oldIfHCInOctets = ifHCInOctets
 
@@ -181,7 +181,7 @@ Partial Public Class SyslogHost
                                     OutBytesDelta = CLng(((OutBytesDelta_64 * 8) / DeltaTime))
                                     iface.oldIfHCOutOctets = ifHCOutOctets
                                 ElseIf ifHCOutOctets < iface.oldIfHCOutOctets Then
-                                    OutBytesDelta_64 = ifHCOutOctets + (UInt64.MaxValue - iface.oldIfHCOutOctets)
+                                    OutBytesDelta_64 = ifHCOutOctets + (UInt64.MaxValue - iface.oldIfHCOutOctets) + 1UL
                                     OutBytesDelta = CLng(((OutBytesDelta_64 * 8) / DeltaTime))
                                     iface.oldIfHCOutOctets = ifHCOutOctets
                                 End If
@@ -299,8 +299,18 @@ Partial Public Class SyslogHost
                             End If
                         End If
 
-                        ' Computed for both versions from the HC argument. Its baseline is
-                        ' separate from oldIfOutNUcastPkts, which the first-time branch seeds.
+                        If SNMPversion = 1 Then
+                            If iface.oldIfOutNUcastPkts > 0 Then
+                                OutNUcastPacketsDelta = CalcCounter(iface.oldIfOutNUcastPkts, IfOutNUcastPkts)
+                                iface.oldIfOutNUcastPkts = IfOutNUcastPkts
+                            Else
+                                iface.oldIfOutNUcastPkts = IfOutNUcastPkts
+                            End If
+                        End If
+
+                        ' Computed for both versions from the HC argument, and stored for
+                        ' version 2. Its baseline is separate from oldIfOutNUcastPkts, which the
+                        ' first-time branch seeds.
                         If iface.oldIfHCOutNUcastPkts > 0 Then
                             OutNUcastPacketsDelta_64 = CalcHCCounter(iface.oldIfHCOutNUcastPkts, ifHCOutNucastPkts)
                             iface.oldIfHCOutNUcastPkts = ifHCOutNucastPkts
@@ -401,8 +411,8 @@ Partial Public Class SyslogHost
                                 qddt.SNMPIfInDiscards = InDiscardsDelta
                                 qddt.SNMPIfInErrors = InErrosDelta
                                 qddt.SNMPIfInUnknownProtos = InUnknownProtosDelta
-                                qddt.SNMPIfOutUcastPkts = OutUcastPacketsDelta
-                                qddt.SNMPIfOutNUcastPkts = OutNUcastPacketsDelta
+                                qddt.SNMPIfOutUcastPkts = CULng(CLng(OutUcastPacketsDelta_64))
+                                qddt.SNMPIfOutNUcastPkts = CULng(CLng(OutNUcastPacketsDelta_64))
                                 qddt.SNMPIfOutDiscards = OutDiscardsDelta
                                 qddt.SNMPIfOutErrors = OutErrorsDelta
                                 qddt.SNMPIfOutQlen = OutQlenDelta
@@ -422,10 +432,16 @@ Partial Public Class SyslogHost
                         iface.RunFirstTime = True
                         ' A lost poll sends the interface back through the first-time branch on
                         ' its next call, so no delta is computed across the gap. The first-time
-                        ' branch reseeds only the 32-bit baselines, while the HC baselines keep
-                        ' their last values.
+                        ' branch reseeds the 32-bit baselines, and the HC baselines are cleared
+                        ' here so they reseed through their zero-baseline branches.
                         iface.oldIfInOctets = 0
                         iface.oldIfOutOctets = 0
+                        iface.oldIfHCInOctets = 0
+                        iface.oldIfHCOutOctets = 0
+                        iface.oldIfHCInUcastPkts = 0
+                        iface.oldIfHCInNUcastPkts = 0
+                        iface.oldIfHCOutUcastPkts = 0
+                        iface.oldIfHCOutNUcastPkts = 0
 
                         ' A lost poll is recorded as all zero counts with SNMPIfLoss 100.
                         qddt = New DbQueueData
@@ -544,6 +560,7 @@ Partial Public Class SyslogHost
                         qddt.SNMPIfOutErrors = 0
                         qddt.SNMPIfOutQlen = 0
                         qddt.SNMPIfLoss = 0
+                        qddt.SNMPInterfaceType = InterfaceType
 
                         ServerDBlog.PutToDBQueue(qddt)
                         ' InBytesDelta and OutBytesDelta are still 0 here, so this resets the
