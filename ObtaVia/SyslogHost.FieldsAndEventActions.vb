@@ -40,11 +40,13 @@ Partial Public Class SyslogHost
             If Interfaces.Count > 0 Then
                 For Each nicInterface As SNMP_InterfaceTraffic In Interfaces
                     ' Entries are matched on InterfaceID plus InterfaceType. An existing runtime
-                    ' entry is kept as is, and only new ones are flagged RunFirstTime and added.
+                    ' entry takes the new collect flag, and only new ones are flagged RunFirstTime and added.
                     Dim snmpIntface = (From i As SNMP_InterfaceTraffic In Me.snmpInterfaces Where i.InterfaceID = nicInterface.InterfaceID And i.InterfaceType = nicInterface.InterfaceType Select i).FirstOrDefault
                     If IsNothing(snmpIntface) Then
                         nicInterface.RunFirstTime = True
                         Me.snmpInterfaces.Add(nicInterface)
+                    Else
+                        snmpIntface.CollectStats = nicInterface.CollectStats
                     End If
                     ' The database collect flag is written for every passed interface, new or
                     ' already known.
@@ -117,8 +119,9 @@ Partial Public Class SyslogHost
                             newSnmpIntface.InterfaceType = NetworkInterface.InterfaceType
                             newSnmpIntface.InterfaceName = NetworkInterface.NodeIfName
                             newSnmpIntface.RunFirstTime = True
+                            newSnmpIntface.CollectStats = NetworkInterface.CollectStats
 
-                            snmpInterfaces.Add(nicInterface)
+                            snmpInterfaces.Add(newSnmpIntface)
                             RaiseEvent WriteToErrorLog("UpdateNetworkInterface-Added", "Interface ID " & NetworkInterface.IfIndex & " Description " & NetworkInterface.IfDescr & " CollectStats " & NetworkInterface.CollectStats.ToString & " InterfaceType " & NetworkInterface.InterfaceType & " " &
                                            "InterfaceName " & NetworkInterface.NodeIfName)
                         Else
@@ -149,7 +152,7 @@ Partial Public Class SyslogHost
             ' holds the new action.
             SaveEventConfiguration()
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("AddEventAction " & Me.IPAddress, ex.Message.ToString)
         End Try
     End Sub
     Public Function RemoveAllEventActions(ByVal MessageType As String) As Boolean
@@ -293,7 +296,7 @@ Partial Public Class SyslogHost
             FoundEvent = LogMessageEventCollection.Find(Logmessage)
             LogMessageEventCollection.Item(FoundEvent).EventEnabled = EnableDisable
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("EnableDisableEventAction - " & Logmessage, ex.Message.ToString)
         End Try
     End Sub
     Public Sub RemoveEventAction(ByVal Logmessage As String)
