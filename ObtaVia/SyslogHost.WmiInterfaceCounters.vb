@@ -231,7 +231,7 @@ Partial Public Class SyslogHost
                         End If
 
 
-                        If dSNMPInterfaceV.oldIfOutDiscards > 0 Then
+                        If dSNMPInterfaceV.oldIfOutNUcastPkts > 0 Then
 
                             valOutNUcastPkts = CLng(((IfOutNUcastPkts - dSNMPInterfaceV.oldIfOutNUcastPkts) / ((Timestamp_PerfTime - dSNMPInterfaceV.timelast) / Frequency_PerfTime))) * ifTimeDiff
                             dSNMPInterfaceV.oldIfOutNUcastPkts = CLng(IfOutNUcastPkts)
@@ -239,6 +239,11 @@ Partial Public Class SyslogHost
                             dSNMPInterfaceV.oldIfOutNUcastPkts = CLng(IfOutNUcastPkts)
                         End If
 
+
+                        valOutDiscards = CLng(IfOutDiscards)
+                        dSNMPInterfaceV.oldIfOutDiscards = CLng(IfOutDiscards)
+                        valOutErrors = CLng(IfOutErrors)
+                        dSNMPInterfaceV.oldIfOutErrors = CLng(IfOutErrors)
 
                         If dSNMPInterfaceV.oldIfOutQlen > 0 Then
 
@@ -387,6 +392,7 @@ Partial Public Class SyslogHost
                         dbdata.SNMPIfOutErrors = 0
                         dbdata.SNMPIfOutQlen = 0
                         dbdata.SNMPIfLoss = 0
+                        dbdata.SNMPInterfaceType = InterfaceType
                         ServerDBlog.PutToDBQueue(dbdata)
                         ServerDBlog.SNMP_UpdateInterface_ifInbps_ifOutbps(INET_ATON(ipaddress), IfInterface, InterfaceType, ifInBytes, ifOutBytes)
                     End If
@@ -416,7 +422,7 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("saveWMIInOutAllCounters " & Me.IPAddress, ex.Message)
         Finally
             LogFileData = Nothing
             dSNMPInterfaceV = Nothing
@@ -452,7 +458,7 @@ Partial Public Class SyslogHost
             If (NewVal > OldVal) Then
                 iVal = (NewVal - OldVal)
             ElseIf (NewVal < OldVal) Then
-                iVal = NewVal + (ULong.MaxValue - OldVal)
+                iVal = NewVal + (ULong.MaxValue - OldVal) + 1UL
             End If
             Return iVal
         Catch ex As Exception
@@ -549,7 +555,7 @@ Partial Public Class SyslogHost
             End If
         Catch ex As Exception
             ' Exceptions are logged with the device IP and the call returns normally. The WMI path
-            ' above swallows its exceptions without logging.
+            ' above logs only its outer exceptions.
             RaiseEvent WriteToErrorLog("SaveSNMPInOut " & Me.IPAddress, ex.Message)
         Finally
             dbdata = Nothing
@@ -636,8 +642,8 @@ Partial Public Class SyslogHost
         End Try
     End Function
     ''' <summary>
-    ''' Sets ifAdminStatus to 2, down, through the network agent. The set uses Cred.Timeout as its
-    ''' timeout.
+    ''' Sets ifAdminStatus to 2, down, through the network agent. The set uses the Timeout argument
+    ''' as its timeout.
     ''' </summary>
     Public Function NetworkAgent_DisableSNMPInterface(NetworkAgnetID As String, IPAddress As String, Cred As DeviceCredential, Timeout As Integer, IfIndex As Integer) As SNMP_Data
 
@@ -647,7 +653,7 @@ Partial Public Class SyslogHost
         Try
             dv = New SNMP_Data_Value("1.3.6.1.2.1.2.2.1.7." & IfIndex, SNMP_DataType.Integer, 2)
             lData.Add(dv)
-            vbValue = NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgnetID, IPAddress, lData, Cred, Cred.Timeout)
+            vbValue = NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgnetID, IPAddress, lData, Cred, Timeout)
             If Not IsNothing(vbValue) Then
                 Return vbValue
             Else
