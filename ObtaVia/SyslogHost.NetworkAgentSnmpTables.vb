@@ -108,7 +108,7 @@ Partial Public Class SyslogHost
 
                         ' Converts Mbit/s to bit/s, for example 1000 becomes 1,000,000,000. Values
                         ' below 100 leave NodeSpeed as it was.
-                        If CLng(iRow.Value) >= 100 Then
+                        If Not IsNothing(locInterface) AndAlso CLng(iRow.Value) >= 100 Then
                             locInterface.NodeSpeed = CLng(iRow.Value) * 1000000
                         Else
 
@@ -171,19 +171,16 @@ Partial Public Class SyslogHost
             ' Source file type 4 is runningConfig in that MIB.
             iSNMPData = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 4)
             iSnmpDataValArry.Add(iSNMPData)
-            NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgentID, device, iSnmpDataValArry, Cred, Cred.Timeout)
 
             ' Destination file type 3 is startupConfig.
             iSNMPData_SR = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 3)
-            iSnmpSetValue.Add(iSNMPData_SR)
-            NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgentID, device, iSnmpSetValue, Cred, Cred.Timeout)
+            iSnmpDataValArry.Add(iSNMPData_SR)
 
-            ' Row status 1 (active) is set last because activating the row starts the copy, and
-            ' source and destination must already be in place. Each set is a separate request and
-            ' its result is not checked.
-            iSNMPData_SC = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 1)
-            iSnmpSetSTatus.Add(iSNMPData_SC)
-            NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgentID, device, iSnmpSetSTatus, Cred, Cred.Timeout)
+            ' Row status 4 (createAndGo) creates the row and starts the copy in the same request
+            ' as source and destination. The result of the set is not checked.
+            iSNMPData_SC = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 4)
+            iSnmpDataValArry.Add(iSNMPData_SC)
+            NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgentID, device, iSnmpDataValArry, Cred, Cred.Timeout)
 
             ' Blocks the calling thread for 3000 ms so the copy has time to run before its state
             ' is read.
@@ -192,9 +189,9 @@ Partial Public Class SyslogHost
             ' Column .10 is ccCopyState for the same row.
             locCopyStatus = NetworkAgentService.NetworkAgent_SNMPGet(NetworkAgentID, device, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." & masterrandom.ToString, Cred, Cred.Timeout)
 
-            ' The result depends only on the Status of the get. The ccCopyState value is written
-            ' to the console and never compared, so True does not report how the copy ended.
-            If locCopyStatus.Status = True Then
+            ' True only when the get succeeds and ccCopyState is 3 (successful). The value is
+            ' written to the console.
+            If locCopyStatus.Status = True AndAlso locCopyStatus.Value.ToString = "3" Then
                 Console.WriteLine("Return Val " & locCopyStatus.Value.ToString)
                 Return True
             Else
@@ -315,7 +312,7 @@ Partial Public Class SyslogHost
             locSNMPDatavals.Add(locSNMPDataVal)
 
             Dim locSNMPData As List(Of PelbeVel.SNMP_Walk_Data)
-            locSNMPData = NetworkAgentService.NetworkAgent_SNMPgetArray(NetworkAgentID, Ipaddress, locSNMPDatavals, Cred, 3000)
+            locSNMPData = NetworkAgentService.NetworkAgent_SNMPgetArray(NetworkAgentID, Ipaddress, locSNMPDatavals, Cred, timeout)
 
             ' Results are read by position, so the get must return the four values in request
             ' order. Fewer than four throws, and the method returns Nothing.
