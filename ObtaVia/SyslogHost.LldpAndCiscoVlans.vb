@@ -37,6 +37,7 @@ Partial Public Class SyslogHost
             oidlist = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, ip, "1.0.8802.1.1.2.1.4.2.1", Cred, Timeout, SNMPWalkMethod.GetBulk)
             If IsNothing(oidlist) = False Then
                 For Each line As SNMP_Walk_Data In oidlist
+                    Try
 
                     If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
                     Dim [Split] As String() = Strings.Split(line.OID, ".")
@@ -112,10 +113,11 @@ Partial Public Class SyslogHost
                             End Select
 
 #End Region
-                            ' This match is on the address text built from column 3. A walk
+                            ' This match is on the address text built from column 3 and the local
+                            ' port number. A walk
                             ' returns rows in OID order, so column 3 entries exist before columns
                             ' 4 and 5 are read. Rows with no matching entry are dropped.
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd)
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrIfId = line.Value
 
@@ -145,10 +147,13 @@ Partial Public Class SyslogHost
                             End Select
 
 #End Region
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd)
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrOID = line.Value.ToString
                     End Select
+                    Catch rowEx As Exception
+                        ' A row that cannot be parsed is skipped.
+                    End Try
 
                 Next
                 ' Clearing the local in Finally does not affect the list already given to Return.
@@ -157,7 +162,7 @@ Partial Public Class SyslogHost
                 Return Nothing
             End If
         Catch ex As Exception
-            ' Callers get Nothing both when the agent returns no data and when parsing throws, so
+            ' Callers get Nothing both when the agent returns no data and when the walk call throws, so
             ' the two cases cannot be told apart.
             Return Nothing
         Finally
@@ -380,7 +385,7 @@ Partial Public Class SyslogHost
         End Try
     End Function
     ''' <summary>
-    ''' Exceptions, including a Nothing interface or trunk list, make this return Nothing.
+    ''' Exceptions, including a Nothing interface list, make this return Nothing.
     ''' </summary>
     Function WalkToInterfaceVLANConfiguration(ByVal NetworkAgentID As String, ByVal InterfaceList As List(Of SNMP_Interface), ByVal intfaccess As List(Of SNMP_InterfaceAccess), ByVal InterfaceTrunks As List(Of SNMP_InterfaceTrunkState)) As List(Of PelbeVel.SNMP_Interface_VLAN_conf)
         Dim bytrunk As Boolean
@@ -397,7 +402,7 @@ Partial Public Class SyslogHost
                     Dim myvlanconf As New SNMP_Interface_VLAN_conf
                     myvlanconf.IfInterface = intf
                     bytrunk = False
-                    For Each line In InterfaceTrunks
+                    For Each line In If(InterfaceTrunks, New List(Of SNMP_InterfaceTrunkState))
                         If line.IfIndex = intf.IfIndex Then
                             ' The first enabled trunk row for the interface ends the search. A
                             ' disabled row leaves the interface as non-trunk.
@@ -407,6 +412,7 @@ Partial Public Class SyslogHost
                                 myvlanconf.InterfaceTrunkState = line
                                 If bytrunk Then
                                     Dim Vlantrunks As SNMP_TrunkVLANS
+                                    Try
                                     If String.IsNullOrEmpty(NetworkAgentID) Then
                                         ' Trunk VLAN lookups use a fixed timeout of 3000, not the
                                         ' credential timeout.
@@ -415,6 +421,8 @@ Partial Public Class SyslogHost
                                         Vlantrunks = NetworkAgent_getSNMP_CiscoTrunkVLANS(DeviceConfiguration.NetworkAgentID, mIPAddress, Me.DeviceConfiguration.CredentialSNMP, intf.IfIndex, 3000)
                                     End If
                                     myvlanconf.VLANS = Vlantrunks
+                                    Catch trunkEx As Exception
+                                    End Try
                                 Else
 
                                 End If
@@ -426,7 +434,7 @@ Partial Public Class SyslogHost
                     Next
                     ' This runs after the trunk search, so a matching access entry overwrites the
                     ' trunk state with VLan. If several entries match, the last one wins.
-                    For Each Access In intfaccess
+                    For Each Access In If(intfaccess, New List(Of SNMP_InterfaceAccess))
                         If Access.IfIndex = intf.IfIndex Then
                             debugtext2 = " > VLAN " & Access.VlaNId
                             Dim mytrunkstate As New SNMP_InterfaceTrunkState
