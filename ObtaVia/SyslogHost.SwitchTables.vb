@@ -80,10 +80,10 @@ Partial Public Class SyslogHost
                 End If
                 ' The interface list is fetched again for every neighbour.
                 Dim tempInterfaces As List(Of SNMP_Interface) = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(mIPAddress)
-                ' When no local port row matched and the interface list is not empty, this lookup
-                ' throws and the whole call returns Nothing, not a partial list. The local IfIndex
-                ' is taken as the interface whose IfIndex equals lldpLocPortNum.
-                Dim SingleInterface As SNMP_Interface = tempInterfaces.Where(Function(i) i.IfIndex = singleLLDPLocal.lldpLocPortNum).FirstOrDefault
+                ' When no local port row matched, no interface is found and LocalIfIndex is left
+                ' unset. The local IfIndex is taken as the interface whose IfIndex equals
+                ' lldpLocPortNum.
+                Dim SingleInterface As SNMP_Interface = tempInterfaces.Where(Function(i) Not IsNothing(singleLLDPLocal) AndAlso i.IfIndex = singleLLDPLocal.lldpLocPortNum).FirstOrDefault
                 If Not IsNothing(SingleInterface) Then
                     Console.WriteLine("LLDP Local IfIndex " & SingleInterface.IfIndex)
                     tempLLDP.LocalIfIndex = SingleInterface.IfIndex
@@ -364,11 +364,11 @@ Partial Public Class SyslogHost
                 NewBaseTable.AddRange(getSNMP_BasePortList(Vlan.VLANIndex))
 
             Next
-            ' Matching uses BasePort alone and ignores VlanID. When several VLANs list the same
-            ' base port, the entry processed last sets IfIndex.
+            ' Matching uses BasePort and VlanID, so each MAC takes the IfIndex from the base
+            ' port table of its own VLAN.
             For Each basePort As SNMP_Base_PortTable In NewBaseTable
                 For Each mac As SNMP_MacAddressTable In NewInterfaces
-                    If basePort.BasePort = mac.BasePort Then
+                    If basePort.BasePort = mac.BasePort AndAlso basePort.VlanID = mac.VlanID Then
                         mac.IfIndex = basePort.BaseIfPortIndex
                     End If
 
