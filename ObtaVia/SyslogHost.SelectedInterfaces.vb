@@ -31,10 +31,10 @@ Partial Public Class SyslogHost
             For Each int As SNMP_InterfaceTraffic In result
                 selected.Add(int)
             Next
-            ' Any exception skips this line, so callers get Nothing rather than an empty list.
+            ' Any exception skips this line, and the handler below returns an empty list instead.
             Return selected
         Catch ex As Exception
-
+            Return New List(Of SNMP_InterfaceTraffic)
         End Try
     End Function
     ''' <summary>
