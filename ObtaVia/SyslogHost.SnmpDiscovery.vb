@@ -90,12 +90,12 @@ Partial Public Class SyslogHost
                                     DeviceConfiguration.DeviceModel = WMIAgent.WMIgetHW_Model
                                     DeviceConfiguration.SerialNumber = WMIAgent.WMIgetHW_IdentifyingNumber
                                     DeviceConfiguration.DeviceVendor = WMIAgent.WMIgetHW_Manufacturer
-                                    ' This runs before the SNMP steps. For a device with both WMI
-                                    ' and an SNMP credential, the description step below therefore
-                                    ' finds a non-empty value and compares the device's sysDescr
-                                    ' against this operating system string, reporting any
-                                    ' difference as a change.
-                                    DeviceConfiguration.SNMP_SysDescr = DeviceConfiguration.SoftwareVersion
+                                    ' Only a device without an SNMP credential takes this
+                                    ' operating system string as its description. A device with
+                                    ' one keeps the sysDescr from the description step below.
+                                    If String.IsNullOrEmpty(DeviceConfiguration.CredentialSNMP_ID) Then
+                                        DeviceConfiguration.SNMP_SysDescr = DeviceConfiguration.SoftwareVersion
+                                    End If
                                 End If
                             End If
                         End If
