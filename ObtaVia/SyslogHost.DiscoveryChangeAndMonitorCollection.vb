@@ -138,8 +138,8 @@ Partial Public Class SyslogHost
     ''' <summary>
     ''' Runs one pass over this device's monitor configurations. Each active one goes to a check
     ''' picked by MonType, MonAgentType, DeviceConfiguration.SNMP_SysObjectID, DeviceType and
-    ''' WMIEnable. The Try wraps the whole loop. An exception from any check therefore ends the pass
-    ''' for the remaining monitors and skips the closing statistics line, and it is not reported.
+    ''' WMIEnable. Each monitor has its own Try, so an exception from one check is reported through
+    ''' WriteToErrorLog and the pass goes on with the remaining monitors.
     ''' </summary>
     Sub MonitorSNMP_MonitorCollection()
         'this sub will process the SNMPMonitor configuration and dispatch the jobs to the snmp work
@@ -155,6 +155,7 @@ Partial Public Class SyslogHost
                 watch.Start()
                 ' Inactive configurations are skipped without any log entry.
                 For Each SMC As SNMPMonitorConfiguration In SNMPMonitorConfigurationCollection
+                  Try
                     If SMC.Active Then
                         Select Case SMC.MonType
                             Case MonitorType.SNMP_Custom
@@ -186,8 +187,8 @@ Partial Public Class SyslogHost
                             ' CPU dispatch is an ordered chain. Each block below that matches
                             ' calls its check and leaves with Exit Select, so the first match
                             ' wins. The MonitorSNMP_Custom fallback at the end only runs when
-                            ' nothing above matched. The first block is the exception: it has no
-                            ' Exit Select, so control always goes on to the next block.
+                            ' nothing above matched. The first block follows the same rule: a
+                            ' Synology or Linux match leaves the Select there.
                             Case MonitorType.CPU
                                 If SMC.MonAgentType = MonitorAgentType.SNMP Then
                                     Dim SysObjectID As String
@@ -201,21 +202,22 @@ Partial Public Class SyslogHost
                                         SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID, 16)
                                         If SysObjectID.Equals("1.3.6.1.4.1.8072") And DeviceConfiguration.DeviceType = "SYNOLOGYNAS" Then
                                             MonitorSNMPSynology_CPU(SMC, UTCTime)
+                                            Exit Select
                                         Else
                                             If SysObjectID.Equals("1.3.6.1.4.1.8072") Or SysObjectID.Equals("1.3.6.1.4.1.2021") Then
                                                 'if ubuntu or centos
                                                 MonitorSNMPLinux_CPU(SMC, UTCTime)
+                                                Exit Select
                                             End If
                                         End If
                                     End If
                                     'do Ubuntu
                                     If Not IsNothing(DeviceConfiguration.SNMP_SysObjectID) Then
-                                        ' This block runs whatever the block above did. For a
-                                        ' 1.3.6.1.4.1.8072 or 1.3.6.1.4.1.2021 prefix it calls
-                                        ' MonitorSNMPLinux_CPU and leaves the Select. No later CPU
+                                        ' This block is reached only when the block above matched
+                                        ' nothing, so a 1.3.6.1.4.1.8072 or 1.3.6.1.4.1.2021 prefix
+                                        ' has already left the Select. No later CPU
                                         ' branch is reached for these devices, including the
-                                        ' custom fallback, even when the block above already ran
-                                        ' MonitorSNMPSynology_CPU for a SYNOLOGYNAS device.
+                                        ' custom fallback.
                                         SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID, 16)
                                         If (SysObjectID.Equals("1.3.6.1.4.1.8072") Or SysObjectID.Equals("1.3.6.1.4.1.2021")) Then
                                             'if ubuntu
@@ -226,10 +228,10 @@ Partial Public Class SyslogHost
 
                                     If Not IsNothing(DeviceConfiguration.SNMP_SysObjectID) Then
                                         'check for cisco do cpu here
-                                        SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID, 13)
-                                        ' With 13 characters, "1.3.6.1.4.1.9.1.1069" becomes
-                                        ' "1.3.6.1.4.1.9", so every OID under this prefix enters.
-                                        If SysObjectID.Equals("1.3.6.1.4.1.9") Then
+                                        SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID & ".", 14)
+                                        ' With a dot appended and 14 characters, "1.3.6.1.4.1.9.1.1069"
+                                        ' becomes "1.3.6.1.4.1.9.", so only enterprise 9 enters, not 94.
+                                        If SysObjectID.Equals("1.3.6.1.4.1.9.") Then
                                             'this is cisco and WLC
                                             If DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1069") Or DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1279") Or DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1631") Then
                                                 MonitorSNMPCiscoWLC_CPU(SMC, UTCTime)
@@ -253,7 +255,7 @@ Partial Public Class SyslogHost
                                                 MonitorSNMPCisco_CPU(SMC, UTCTime)
                                             End If
 
-                                            ' Every OID with the 1.3.6.1.4.1.9 prefix ends the CPU
+                                            ' Every OID under enterprise 1.3.6.1.4.1.9. ends the CPU
                                             ' dispatch here, whichever branch ran.
                                             Exit Select
                                         End If
@@ -396,13 +398,13 @@ Partial Public Class SyslogHost
                                         End If
                                     End If
 
-                                    ' Any OID with the 1.3.6.1.4.1.9 prefix gets a memory check.
+                                    ' Any OID under enterprise 1.3.6.1.4.1.9. gets a memory check.
                                     ' It is the WLC check, the FTD check when DeviceType is
                                     ' CISCOFTD, or MonitorSNMPCisco_MEM.
                                     If Not IsNothing(DeviceConfiguration.SNMP_SysObjectID) Then
                                         'check for cisco do cpu and memory here
-                                        SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID, 13)
-                                        If SysObjectID.Equals("1.3.6.1.4.1.9") Then
+                                        SysObjectID = Left(DeviceConfiguration.SNMP_SysObjectID & ".", 14)
+                                        If SysObjectID.Equals("1.3.6.1.4.1.9.") Then
                                             'this is cisco and WLC
                                             If DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1069") Or DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1279") Or DeviceConfiguration.SNMP_SysObjectID.Equals("1.3.6.1.4.1.9.1.1631") Then
                                                 MonitorSNMPCiscoWLC_Memory(SMC, UTCTime)
@@ -564,7 +566,7 @@ Partial Public Class SyslogHost
                                                 'this is IBM
 
                                                 MonitorSNMPHWH_IBM_IMM_PSU(SMC, UTCTime)
-                                            ElseIf DeviceConfiguration.SNMP_SysObjectID.StartsWith("1.3.6.1.4.1.9") Then
+                                            ElseIf (DeviceConfiguration.SNMP_SysObjectID & ".").StartsWith("1.3.6.1.4.1.9.") Then
                                                 'this is device
                                                 MonitorSNMPHWH_Cisco_PSU(SMC, UTCTime)
 
@@ -616,7 +618,7 @@ Partial Public Class SyslogHost
                                                 'this is IBM
 
                                                 MonitorSNMPHWH_IBM_IMM_FAN(SMC, UTCTime)
-                                            ElseIf DeviceConfiguration.SNMP_SysObjectID.StartsWith("1.3.6.1.4.1.9") Then
+                                            ElseIf (DeviceConfiguration.SNMP_SysObjectID & ".").StartsWith("1.3.6.1.4.1.9.") Then
                                                 'this is device
                                                 MonitorSNMPHWH_Cisco_FAN(SMC, UTCTime)
 
@@ -663,6 +665,9 @@ Partial Public Class SyslogHost
                     End If
 
 
+                  Catch ex As Exception
+                    RaiseEvent WriteToErrorLog("MonitorSNMP_MonitorCollection " + IPAddress, ex.Message)
+                  End Try
                 Next
                 watch.Stop()
                 ' The elapsed time covers every check in the pass. Count includes inactive
@@ -670,6 +675,7 @@ Partial Public Class SyslogHost
                 RaiseEvent WriteToErrorLog("SNMPStatistics - Snmpmonitor ", SNMPMonitorConfigurationCollection.Count.ToString() + " SNMP Monitors " + IPAddress + " " & watch.ElapsedMilliseconds & " ms - Stopped")
             End If
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("MonitorSNMP_MonitorCollection " + IPAddress, ex.Message)
         End Try
 
     End Sub
