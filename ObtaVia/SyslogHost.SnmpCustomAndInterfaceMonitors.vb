@@ -215,6 +215,7 @@ Partial Public Class SyslogHost
 
                                 Case ScaleType.Multiply
                                     snmpdata.Value = CDbl(snmpdata.Value * snmpconf.ValueScale)
+                                    snmpconf.LastValue = snmpdata.Value
                                     If Not String.IsNullOrEmpty(snmpconf.Legend) Then
                                         snmpconf.LastTextValue = (snmpdata.Value).ToString & " " & snmpconf.Legend
                                     Else
@@ -394,6 +395,7 @@ Partial Public Class SyslogHost
 
 
                     For Each myInterface In DeviceConfiguration.SNMPInterfaces
+                        Try
                         If myInterface.InterfaceType = SNMP_InterfaceType.Network Then
                             If myInterface.CollectStats Then
 
@@ -444,6 +446,9 @@ Partial Public Class SyslogHost
                             ' and NetworkAgentID say.
                             snmpTime.getSNMP_IfFibreChannelInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, myInterface.InterfaceID, starttime, 0, myInterface.InterfaceType)
                         End If
+                        Catch ex As Exception
+                            RaiseEvent WriteToErrorLog("SNMPStatistics - snmpinterface ", "Interface " & myInterface.InterfaceID & " on " & Me.IPAddress & " : " & ex.Message)
+                        End Try
                     Next
 
                 Else
@@ -453,8 +458,9 @@ Partial Public Class SyslogHost
                 RaiseEvent WriteToErrorLog("SNMPStatistics - snmpinterface ", "No Credentials choosen for SNMP CredentialSNMP_ID is Empty : " & Me.IPAddress)
             End If
             dsw.Stop()
-            ' Reached only when no exception occurs. The exception handler is empty, so a failed
-            ' pass leaves neither a timing entry nor an error entry.
+            ' Reached only when no exception occurs outside the per-interface handler. The outer
+            ' exception handler is empty, so such a failure leaves neither a timing entry nor an
+            ' error entry.
             RaiseEvent WriteToErrorLog("SNMPStatistics - snmpinterface ", snmpInterfaces.Count.ToString & " SNMP Interfaces " & Me.IPAddress & " " & dsw.ElapsedMilliseconds & " ms")
         Catch ex As Exception
         Finally
@@ -505,7 +511,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Reads Cisco CPU load and memory use and free, then writes them with one shared timestamp.
-    ''' Any exception is swallowed, and no monitor status is set.
+    ''' Any exception is logged, and no monitor status is set.
     ''' </summary>
     Public Sub MonitorSNMPCisco_CPU_MEM()
         'Get CPU & Memory 
@@ -534,6 +540,7 @@ Partial Public Class SyslogHost
 
 
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPCisco_CPU_MEM " & IPAddress & " ", ex.Message)
         End Try
     End Sub
 
