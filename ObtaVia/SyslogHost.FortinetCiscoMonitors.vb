@@ -399,10 +399,9 @@ Partial Public Class SyslogHost
             End If
 
             Try
-                ' The MB/GB choice depends on used memory, but the figure shown is free
-                ' memory. For example, 1536 MB used selects GB, and 2147483648 bytes free
-                ' prints as "2.00 GB".
-                If (MemUsedVal / 1024 / 1024) > 999 Then
+                ' The MB/GB choice depends on free memory, which is the figure shown. For
+                ' example, 2147483648 bytes free selects GB and prints as "2.00 GB".
+                If (MemFreeVal / 1024 / 1024) > 999 Then
                     snmpconf.LastTextValue = "Used " & percentused & "%" & " - Free " & ((MemFreeVal / 1024 / 1024) / 1024).ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(MemTotalVal)
                     snmpconf.LastValue = percentused
                 Else
@@ -440,7 +439,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Reads WLC CPU and memory into the statistics table and DeviceConfiguration only. It
-    ''' touches no monitor status, bucket or threshold, and any exception ends it without a log
+    ''' touches no monitor status, bucket or threshold, and any exception ends it after an error log
     ''' entry.
     ''' </summary>
     Public Sub MonitorSNMPCiscoWLC_CPU_MEM()
@@ -460,7 +459,7 @@ Partial Public Class SyslogHost
             DeviceConfiguration.LastmemUsedVal = MemTotalVal - MemFreeVal
             ServerDBlog.WriteDataDeviceMemUsageStatisticsToDB(StatTime, INET_ATON(IPAddress), (MemTotalVal - MemFreeVal), MemFreeVal, 0)
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPCiscoWLC_CPU_MEM " & IPAddress & " ", ex.Message)
         End Try
     End Sub
 
