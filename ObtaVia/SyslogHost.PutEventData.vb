@@ -206,10 +206,10 @@ Partial Public Class SyslogHost
                ' Save eventdata to db write
                LogFileData.Device = IPAddress
 
-               ' Records from the event-log queue are also counted by their own Severity. When the
-               ' PRI parse above succeeded, the same message is counted twice in
+               ' Records from the event-log queue are counted by their own Severity only when the
+               ' PRI parse above gave no severity, so each message is counted once in
                ' SyslogEventsBySeverity.
-               Statistics.SyslogEventsBySeverity(inEventQueueData.Severity) += 1
+               If IsNothing(Severity) Then Statistics.SyslogEventsBySeverity(inEventQueueData.Severity) += 1
 
                ' A queued Windows event is written as one "%EVTLOG [...]" line. CR and LF are
                ' removed and tabs become spaces, so a multi-line event message takes exactly one
@@ -776,7 +776,7 @@ Partial Public Class SyslogHost
 
             ' Connection build and teardown messages. The outer Try also holds the Exit_Debug
             ' label, so a GoTo from a tag case skips everything after it in this block.
-            Case "302001", 302002, 302006, 302013, 302014, 302015, 302016, 302021, 710002
+            Case "302001", 302002, 302005, 302006, 302013, 302014, 302015, 302016, 302021, 710002
                ' check if events should be saved to Ip Statistics
                'check if events should be saved to per session statistics 
 
@@ -1262,6 +1262,14 @@ Partial Public Class SyslogHost
                                  pos = InStr(str, " duration ")
                                  str = Microsoft.VisualBasic.Left(str, pos)
                                  eventdata = getIPandPort(str)
+                                 DbQueueDataSrcDst.StatSrcIP = CStr(eventdata(0))
+                                 DbQueueDataSrcDst.StatsrcPort = CInt(eventdata(1))
+
+                                 If EventAnalyze(2) = "Probe" Then
+                                    eventdata = getIPandPort(EventAnalyze(7))
+                                 Else
+                                    eventdata = getIPandPort(EventAnalyze(6))
+                                 End If
                                  DbQueueDataSrcDst.StatDstIP = CStr(eventdata(0))
                                  DbQueueDataSrcDst.StatDstPort = CInt(eventdata(1))
 
@@ -1542,21 +1550,21 @@ Partial Public Class SyslogHost
 
                                     pos = InStr(inEvent, " bytes ")
                                     str = Microsoft.VisualBasic.Right(inEvent, Len(inEvent) - pos - 6)
-                                    ' In this fallback, everything after " bytes " must be a bare
-                                    ' number for CLng. Trailing text throws to the Catch below,
-                                    ' which logs it. The record is still queued afterwards with
-                                    ' the fields set so far.
-                                    DbQueueDataSrcDst.StatTotalBytes = CLng(str)
+                                    ' In this fallback, the byte count is the first word after
+                                    ' " bytes ". A value CLng cannot convert throws to the Catch
+                                    ' below, which logs it. The record is still queued afterwards
+                                    ' with the fields set so far.
+                                    DbQueueDataSrcDst.StatTotalBytes = CLng(Split(str, " ")(0))
                                  Else
                                     eventdata = getIPandPort(EventAnalyze(8))
 
                                     DbQueueDataSrcDst.StatTotalBytes = CLng(EventAnalyze(12))
 
-                                    ' The reason and user are read only when the message reaches
-                                    ' token 14.
+                                    ' The reason is read only when the message reaches token 14,
+                                    ' and the user only when it reaches token 15.
                                     If EventAnalyze.GetUpperBound(0) >= 14 Then
                                        DbQueueDataSrcDst.StatReason = EventAnalyze(14)
-                                       DbQueueDataSrcDst.StatUser = getsrcdst.CleanUsername(EventAnalyze(15))
+                                       If EventAnalyze.GetUpperBound(0) >= 15 Then DbQueueDataSrcDst.StatUser = getsrcdst.CleanUsername(EventAnalyze(15))
                                     End If
 
 
@@ -1614,13 +1622,13 @@ Partial Public Class SyslogHost
 
                                     pos = InStr(inEvent, " bytes ")
                                     str = Microsoft.VisualBasic.Right(inEvent, Len(inEvent) - pos - 6)
-                                    DbQueueDataSrcDst.StatTotalBytes = CLng(str)
+                                    DbQueueDataSrcDst.StatTotalBytes = CLng(Split(str, " ")(0))
                                  Else
                                     eventdata = getIPandPort(EventAnalyze(8))
                                     DbQueueDataSrcDst.StatTotalBytes = CLng(EventAnalyze(12))
                                     If EventAnalyze.GetUpperBound(0) >= 14 Then
                                        DbQueueDataSrcDst.StatReason = EventAnalyze(14)
-                                       DbQueueDataSrcDst.StatUser = getsrcdst.CleanUsername(EventAnalyze(15))
+                                       If EventAnalyze.GetUpperBound(0) >= 15 Then DbQueueDataSrcDst.StatUser = getsrcdst.CleanUsername(EventAnalyze(15))
                                     End If
                                  End If
 
