@@ -24,12 +24,17 @@ Partial Public Class SyslogHost
                 If String.IsNullOrEmpty(networkAgentID) Then
                     val = snmpTime.getSNMPQNAPCPUUsage(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
-                    ' If the configured agent is not registered, the reading becomes 0 and the
-                    ' monitor is still reported OK with "Used 0%".
+                    ' If the configured agent is not registered, a zero reading is written as on
+                    ' the path without an SNMP helper, and the monitor is marked Down.
                     If NetworkAgentService.NetworkAgentExist(networkAgentID) Then
                         val = NetworkAgent_QNAP.NetworkAgent_getSNMPQnapCPU(networkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP)
                     Else
-                        val = 0
+                        ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(StatTime, INET_ATON(IPAddress), 0)
+                        snmpconf.Status = PelbeVel.MonitorStatus.Down
+                        snmpconf.StatusText = "Network Agent Not available"
+                        snmpconf.LastTextValue = ""
+                        ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
+                        Return
                     End If
                 End If
 
@@ -265,9 +270,9 @@ Partial Public Class SyslogHost
             End If
 
             Try
-                ' The unit is chosen from used memory, but the figure printed is free memory.
-                ' Example: used 1200 MB and free 512 MB shows "Free 0.50 GB".
-                If (memUsed / 1024 / 1024) > 999 Then
+                ' The unit is chosen from free memory, the figure printed.
+                ' Example: free 512 MB shows "Free 512.00 MB".
+                If (memFree / 1024 / 1024) > 999 Then
                     Dim GBfree As Double = memFree / 1024 / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & usedMemPercent & "% - Free " & GBfree.ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = usedMemPercent
@@ -422,10 +427,9 @@ Partial Public Class SyslogHost
                     memUsed = NetworkAgent_HP_Procurve.NetworkAgent_getHPProcurveMemUsed(networkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP)
                 End If
 
-                ' The percentages are computed only when both used and total are positive;
-                ' otherwise both are 0 and no division happens. Example: used 0 with total 512 MB
-                ' gives 0% used and 0% free.
-                If memUsed > 0 And memTotal > 0 Then
+                ' The percentages are computed only when total is positive; otherwise both are 0
+                ' and no division happens. Example: used 0 with total 512 MB gives 0% used.
+                If memTotal > 0 Then
                     usedMemPercent = Round((memUsed / memTotal) * 100)
                     ' Free percent uses the device's free reading, so free% plus used% can differ
                     ' from 100.
@@ -556,9 +560,8 @@ Partial Public Class SyslogHost
             End If
 
             Try
-                ' The unit is chosen from used memory exceeding 999 MB, while free memory is the
-                ' figure shown.
-                If (memUsed / 1024 / 1024) > 999 Then
+                ' The unit is chosen from free memory exceeding 999 MB, the figure shown.
+                If (memFree / 1024 / 1024) > 999 Then
                     Dim GBfree As Double = memFree / 1024 / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & usedMemPercent & "% - Free " & GBfree.ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = usedMemPercent
