@@ -6,7 +6,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls CPU load and memory in a single pass and records both the device's last values and the
-    ''' statistics rows. Every exception is swallowed by the empty Catch, and no monitor status is
+    ''' statistics rows. Every exception is written to the error log, and no monitor status is
     ''' updated.
     ''' </summary>
     Public Overloads Sub MonitorSNMPLinux_CPU_Mem()
@@ -45,6 +45,7 @@ Partial Public Class SyslogHost
 
 
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPLinux_CPU_Mem ", ex.Message)
 
         End Try
 
@@ -383,11 +384,10 @@ Partial Public Class SyslogHost
             ' Try below. If building the text throws, LastValue stays in bytes.
             snmpconf.LastValue = MemUsed
             Try
-                ' The unit is chosen from used memory, but the text shows free memory. For
-                ' example, used 2,147,483,648 bytes is 2048 MB, which is above 999, so free
-                ' 1,073,741,824 bytes is shown as "1.00 GB". The "0.00" format uses the current
-                ' culture's decimal separator.
-                If MemUsed / 1024 / 1024 > 999 Then
+                ' The unit is chosen from free memory, which the text shows. For example, free
+                ' 2,147,483,648 bytes is 2048 MB, which is above 999, so it is shown as
+                ' "2.00 GB". The "0.00" format uses the current culture's decimal separator.
+                If MemFree / 1024 / 1024 > 999 Then
                     snmpconf.LastTextValue = "Used " & MemUsedPrecent & "%" & " - Free " & ((MemFree / 1024 / 1024) / 1024).ToString("0.00") & " GB of " & PelbeVel.mdSyslogFunctions.CalcBytesShortSizeDescr(MemTotal)
                     snmpconf.LastValue = MemUsedPrecent
                 Else
