@@ -29,7 +29,7 @@ Partial Public Class SyslogHost
     ''' <summary>
     ''' Polls one Windows DHCP scope over SNMP, stores the reading, refreshes the monitor's data
     ''' buckets and status, and runs the alert threshold on the free-address count. Any exception is
-    ''' absorbed by the outer Catch, so the caller never sees a failure.
+    ''' logged by the outer Catch and marks the monitor failed, so the caller never sees a failure.
     ''' </summary>
     Public Sub MonitorSNMP_WindowsDHCP(snmpconf As SNMPMonitorConfiguration, StatTime As Long)
 
@@ -183,7 +183,11 @@ Partial Public Class SyslogHost
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("SNMPStatistics - DHCP", "Error : " & ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
     End Sub
 
@@ -201,7 +205,7 @@ Partial Public Class SyslogHost
 
 
             ' The direct path reads CredentialSNMP with no prior Nothing check. If it is missing,
-            ' the exception lands in the outer Catch before any row or status is written.
+            ' the exception lands in the outer Catch, which logs it and marks the monitor failed.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
                 resp = snmpTime.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
             Else
@@ -231,7 +235,7 @@ Partial Public Class SyslogHost
                     Dim freesize As Long = totsize - usedsize
                     ' The / operator divides as Double, and CType rounds to the nearest Long. For
                     ' example, 300 / 1000 gives 30. A zero total produces NaN, and converting it
-                    ' throws into the outer Catch, so nothing is stored for that round.
+                    ' throws into the outer Catch, which logs it and marks the monitor failed.
                     Dim pctusedsize As Long = CType(usedsize / totsize * 100, Long)
                     Dim FreeSizePercent As Long = CType(freesize / totsize * 100, Long)
 
@@ -389,7 +393,12 @@ Partial Public Class SyslogHost
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("SNMPStatistics - Storage", "Error : " & ex.Message)
+            ServerDBlog.WriteDataDeviceStorageUsageStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToLongTimeString, DateTime.Now.Year), mdDefaults.INET_ATON(DeviceConfiguration.IPAddress), snmpconf.MonitorID, 0, 0, 0, 0, 0, 100)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
 
     End Sub
@@ -430,8 +439,8 @@ Partial Public Class SyslogHost
                     ' Free is taken as reported rather than computed from total minus used, so
                     ' total, used and free need not add up.
                     Dim freesize As Long = resp.Value(2) * fact
-                    ' A zero total makes this conversion throw, and the round is dropped silently
-                    ' in the outer Catch. Otherwise, 250,000 of 1,000,000 rounds to 25.
+                    ' A zero total makes this conversion throw, and the outer Catch logs it and
+                    ' marks the monitor failed. Otherwise, 250,000 of 1,000,000 rounds to 25.
                     Dim pctusedsize As Long = CType(usedsize / totsize * 100, Long)
                     Dim FreeSizePercent As Long = CType(freesize / totsize * 100, Long)
 
@@ -581,7 +590,12 @@ Partial Public Class SyslogHost
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("SNMPStatistics - Storage", "Error : " & ex.Message)
+            ServerDBlog.WriteDataDeviceStorageUsageStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToLongTimeString, DateTime.Now.Year), mdDefaults.INET_ATON(DeviceConfiguration.IPAddress), snmpconf.MonitorID, 0, 0, 0, 0, 0, 100)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         End Try
 
     End Sub
