@@ -28,8 +28,8 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls one storage OID directly over SNMP and ignores NetworkAgentID. Any exception not
-    ''' caught by a bucket block is dropped by the outer Catch, so that poll neither logs nor saves
-    ''' a status. This includes a missing snmpTime, DeviceConfiguration or
+    ''' caught by a bucket block is logged by the outer Catch and saved as status 0 with the
+    ''' exception message. This includes a missing snmpTime, DeviceConfiguration or
     ''' LogMessageEventCollection.
     ''' </summary>
     Public Sub MonitorSNMPNetapp_Storage(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal StatTime As Long)
@@ -198,7 +198,11 @@ Partial Public Class SyslogHost
                 mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("SNMPStatistics - Netapp Storage", "Error : " & ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         Finally
             monSyncTime = 0
             NetappStorageData = Nothing
@@ -209,8 +213,8 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Same flow as MonitorSNMPNetapp_Storage, except the query can go through a network agent and
-    ''' the values are scaled by 1024 * 1024. Exceptions outside the bucket blocks are dropped by
-    ''' the outer Catch without saving a status.
+    ''' the values are scaled by 1024 * 1024. Exceptions outside the bucket blocks are logged by
+    ''' the outer Catch and saved as status 0 with the exception message.
     ''' </summary>
     Public Sub MonitorSNMPEquallogic_Storage(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal StatTime As Long)
 
@@ -381,7 +385,11 @@ Partial Public Class SyslogHost
                 mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("SNMPStatistics - MonitorSNMPEquallogic_Storage", "Error : " & ex.Message)
+            snmpconf.Status = 0
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         Finally
             monSyncTime = 0
             EquallogicStorageData = Nothing
@@ -390,7 +398,7 @@ Partial Public Class SyslogHost
     End Sub
 
     ''' <summary>
-    ''' Reads the Synology 5-minute CPU load. Unlike the storage methods, exceptions here are logged
+    ''' Reads the Synology 5-minute CPU load. As in the storage methods, exceptions here are logged
     ''' and saved as status 0 with the exception message.
     ''' </summary>
     Public Sub MonitorSNMPSynology_CPU(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal stattime As Long)
@@ -407,12 +415,19 @@ Partial Public Class SyslogHost
                 If String.IsNullOrEmpty(NetAgentID) Then
                     cpuusage = snmpTime.getSNMPSynology_CPU_Load5(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
-                    ' An unregistered agent yields cpuusage 0. The flow still reports status "OK"
-                    ' and writes 0 to the statistics.
+                    ' An unregistered agent is logged, a 0% sample is written as without an SNMP
+                    ' helper, and status 0 is saved with "No data retrieved".
                     If NetworkAgentService.NetworkAgentExist(NetAgentID) = True Then
                         cpuusage = NetworkAgent_Synology.NetworkAgent_getSNMPSynologyCPU5Min(NetAgentID, Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP)
                     Else
                         cpuusage = 0
+                        mdDefaults.ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(stattime, mdDefaults.INET_ATON(Me.IPAddress), 0)
+                        RaiseEvent WriteToErrorLog("Error in MonitorSNMPSynology_CPU ", "No data retrieved")
+                        snmpconf.Status = 0
+                        snmpconf.StatusText = "No data retrieved"
+                        snmpconf.LastTextValue = ""
+                        mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
+                        Exit Sub
                     End If
                 End If
 
