@@ -37,8 +37,8 @@ Partial Public Class SyslogHost
         Dim UTCdatetime As Long = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, Date.Now.Year)
         Dim snmpres As SNMP_Data
 
-        ' An exception outside the per-bucket blocks is swallowed here with no log entry. A throw
-        ' before SNMP_UpdateMonitorStatus leaves the stored status unchanged.
+        ' An exception outside the per-bucket blocks is logged here and the monitor status is
+        ' written as a failure.
         Try
             'Go Get the Current Value 
             '--------------------------
@@ -75,7 +75,7 @@ Partial Public Class SyslogHost
                     ' GiB with 3 GiB used gives 37.5, stored as 38; the 5 GiB free gives 62.5,
                     ' stored as 62. The two percentages need not sum to 100. A zero total gives
                     ' NaN or infinity, whose conversion to Long throws, and the outer Catch then
-                    ' ends the call before any status update.
+                    ' logs it and records a failed status.
                     UsedMEMPerc = (UsedMEM / TotalMEM) * 100
                     FreeMEMPerc = (FreeMEM / TotalMEM) * 100
 
@@ -252,6 +252,11 @@ Partial Public Class SyslogHost
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPSynology_Memory ", ex.Message)
+            snmpconf.Status = 0 'Monitor had a failure
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            Call ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
         Finally
             'clear the var for next Loop cycle
@@ -275,8 +280,8 @@ Partial Public Class SyslogHost
         Dim UTCdatetime As Long = DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, Date.Now.Year)
         Dim snmpres As SNMP_Data
 
-        ' An exception outside the per-bucket blocks is swallowed here with no log entry. A throw
-        ' before SNMP_UpdateMonitorStatus leaves the stored status unchanged.
+        ' An exception outside the per-bucket blocks is logged here and the monitor status is
+        ' written as a failure.
         Try
             'Go Get the Current Value 
             '--------------------------
@@ -475,6 +480,11 @@ Partial Public Class SyslogHost
                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
             End If
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPQNAP_Storage ", ex.Message)
+            snmpconf.Status = 0 'Monitor had a failure
+            snmpconf.StatusText = ex.Message
+            snmpconf.LastTextValue = ""
+            Call ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
         Finally
             'clear the var for next Loop cycle
@@ -506,6 +516,7 @@ Partial Public Class SyslogHost
 
                 If (String.IsNullOrEmpty(sNetworkAgentid)) Then
                     snmpres = snmpTime.getSNMPHWH_Dell_iDrac_CPU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    hWHEALTH = snmpres.Value
                 Else
                     hWHEALTH = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_CPU(sNetworkAgentid, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -662,6 +673,7 @@ Partial Public Class SyslogHost
                         Dim ExistingDataBucket As DataBucket = mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
                         If Not IsNothing(ExistingDataBucket) Then
                             ExistingDataBucket.Val = hWHEALTH
+                            ExistingDataBucket.TextVal = sHWHEALTH_TEXT
                             ExistingDataBucket.DateTimeUTC = StatTime
                         Else
                             ' Nothing exists ! Adding
