@@ -93,10 +93,11 @@ Partial Public Class SyslogHost
                         ' successful poll and updated in place afterwards.
                         existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
 
-                        ' Only Val and DateTimeUTC are refreshed on an existing bucket. TextVal,
+                        ' Only Val, TextVal and DateTimeUTC are refreshed on an existing bucket.
                         ' Description and Legend keep the values set when it was created.
                         If Not IsNothing(existingserout) Then
                             existingserout.Val = CDbl(ValueInt)
+                            existingserout.TextVal = Value
                             existingserout.DateTimeUTC = StatTime
                         Else
                             Dim serout As New PelbeVel.DataBucket
@@ -234,6 +235,7 @@ Partial Public Class SyslogHost
 
                             If Not IsNothing(existingserout) Then
                                 existingserout.Val = CDbl(ValueInt)
+                                existingserout.TextVal = Value
                                 existingserout.DateTimeUTC = StatTime
                             Else
                                 Dim serout As New PelbeVel.DataBucket
@@ -377,6 +379,7 @@ Partial Public Class SyslogHost
 
                     If Not IsNothing(existingserout) Then
                         existingserout.Val = CDbl(ValueInt)
+                        existingserout.TextVal = Value
                         existingserout.DateTimeUTC = StatTime
                     Else
                         Dim serout As New PelbeVel.DataBucket
@@ -493,6 +496,7 @@ Partial Public Class SyslogHost
 
                             If Not IsNothing(existingserout) Then
                                 existingserout.Val = CDbl(ValueInt)
+                                existingserout.TextVal = Value
                                 existingserout.DateTimeUTC = StatTime
                             Else
                                 Dim serout As New PelbeVel.DataBucket
@@ -624,6 +628,7 @@ Partial Public Class SyslogHost
 
                         If Not IsNothing(existingserout) Then
                             existingserout.Val = CDbl(ValueInt)
+                            existingserout.TextVal = Value
                             existingserout.DateTimeUTC = StatTime
                         Else
                             Dim serout As New PelbeVel.DataBucket
