@@ -84,6 +84,7 @@ Partial Public Class SyslogHost
                         If IsNothing(mDataBucket) = False Then
                             'we have a value update it
                             mDataBucket.Val = MNumValue
+                            mDataBucket.TextVal = mText
                             mDataBucket.DateTimeUTC = StatTime
                         Else
                             'we need to add it
@@ -220,6 +221,7 @@ Partial Public Class SyslogHost
                             If IsNothing(mDataBucket) = False Then
                                 'we have a value update it
                                 mDataBucket.Val = MNumValue
+                                mDataBucket.TextVal = mText
                                 mDataBucket.DateTimeUTC = StatTime
                             Else
                                 'we need to add it
@@ -353,6 +355,7 @@ Partial Public Class SyslogHost
                             If IsNothing(mDataBucket) = False Then
                                 'we have a value update it
                                 mDataBucket.Val = MNumValue
+                                mDataBucket.TextVal = mText
                                 mDataBucket.DateTimeUTC = StatTime
                             Else
                                 'we need to add it
@@ -478,6 +481,7 @@ Partial Public Class SyslogHost
                         If IsNothing(mDataBucket) = False Then
                             'we have a value update it
                             mDataBucket.Val = MNumValue
+                            mDataBucket.TextVal = mText
                             mDataBucket.DateTimeUTC = StatTime
                         Else
                             'we need to add it
@@ -612,6 +616,7 @@ Partial Public Class SyslogHost
                         If IsNothing(mDataBucket) = False Then
                             'we have a value update it
                             mDataBucket.Val = MNumValue
+                            mDataBucket.TextVal = mText
                             mDataBucket.DateTimeUTC = StatTime
                         Else
                             'we need to add it
