@@ -450,7 +450,7 @@ Partial Public Class SyslogHost
             Else
                 ' Unlike the success branch, this branch looks up no threshold action.
                 ' UpdateMonitorStatus runs on both branches but not on the error path.
-                snmpconf.Status = 1
+                snmpconf.Status = 0
                 snmpconf.StatusText = newData.StatusText
                 snmpconf.LastTextValue = newData.StatusText & " - Response Time : " & mdSyslogFunctions.getPrettyTimeFromMilliSeconds(newData.ResponseTime)
                 'Update Database
@@ -473,15 +473,18 @@ Partial Public Class SyslogHost
     End Sub
 
     ''' <summary>
-    ''' Records an HTTPS certificate result supplied by an agent. On success this method does not
-    ''' set Status or StatusText, so they keep their previous values unless the threshold check
-    ''' changes them.
+    ''' Records an HTTPS certificate result supplied by an agent. On success this method sets
+    ''' Status to 1, StatusText to "OK" and LastTextValue to the agent's text, and the threshold
+    ''' check may then change them.
     ''' </summary>
     Public Sub MonitorHTTPSCertificate_URL_Agent(snmpconf As SNMPMonitorConfiguration, StatTime As Long, newData As SNMP_Data)
         Try
 
 
             If newData.Status Then
+                snmpconf.Status = 1
+                snmpconf.StatusText = "OK"
+                snmpconf.LastTextValue = newData.StatusText
                 'Update Database
                 ServerDBLog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, newData.Value, newData.StatusText, newData.DataLoss, newData.ResponseTime)
 
