@@ -29,6 +29,7 @@ Partial Public Class SyslogHost
             If (IsNothing(dsInterfaces) = False) Then
                 If (dsInterfaces.Data.Tables(0).Rows.Count > 0) Then
                     For Each row As DataRow In dsInterfaces.Data.Tables(0).Rows
+                      Try
                         Dim snmpInterace As SNMP_InterfaceTraffic = New SNMP_InterfaceTraffic
                         Dim interfaceID As Integer = row.Item(0)
                         snmpInterace.InterfaceID = interfaceID
@@ -60,14 +61,17 @@ Partial Public Class SyslogHost
 
                         snmpInterace.InterfaceType = DBInterfaceType
 
-                        ' Column 15 has no DBNull check; a null there ends in the Catch, and the
-                        ' whole list comes back as Nothing.
+                        ' Column 15 has no DBNull check; a null there ends in the row's Catch, and
+                        ' that row is left out of the list.
                         If (row.Item(15) = 0) Then
                             snmpInterace.CollectStats = False
                         Else
                             snmpInterace.CollectStats = True
                         End If
                         result.Add(snmpInterace)
+                      Catch rowEx As Exception
+                        RaiseEvent WriteToErrorLog("Error in getAllSNMPInterfaces " & Me.IPAddress, rowEx.Message)
+                      End Try
                     Next
                 End If
             End If
@@ -76,6 +80,7 @@ Partial Public Class SyslogHost
             Return result
 
         Catch ex As Exception
+            RaiseEvent WriteToErrorLog("Error in getAllSNMPInterfaces " & Me.IPAddress, ex.Message)
             Return Nothing
         Finally
             result = Nothing
