@@ -473,20 +473,22 @@ Module mdScheduler
             Dim NotDestInternalipnet As String = ""
             Dim InternalipportID As String = realtimereportdata.SNMPInterface
             Dim InternalipportTrafficDevice As String = ""
-            ' Only one of the four internal-net placeholders gets a clause, checked in the order
-            ' NOT SRC, SRC, NOT DST, DST; the first one found in SQL wins and the other three are
-            ' later replaced with empty strings. SQLFromTo gets the same clause, but only if SQL
-            ' contains the placeholder.
+            ' Each of the four internal-net placeholders found in SQL gets its clause; those not
+            ' found are later replaced with empty strings. SQLFromTo gets the same clause, but only
+            ' if SQL contains the placeholder.
             If mdChartCache.NetRanges.IPnetRanges.Count > 0 Then
                 If mdChartCache.NetRanges.IPnetRanges.Count = 1 Then
                     'if only one netrange else union more than one netrange
                     If InStr(SQL, "<NOTSRCIPINTERNALIPNET>") > 0 Then
                         NotSrcInternalipnet = "and srcip not between " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetend)
-                    ElseIf InStr(SQL, "<SRCIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<SRCIPINTERNALIPNET>") > 0 Then
                         SrcInternalipnet = "and srcip between " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetend)
-                    ElseIf InStr(SQL, "<NOTDSTIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<NOTDSTIPINTERNALIPNET>") > 0 Then
                         NotDestInternalipnet = "and dstip not between " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetend)
-                    ElseIf InStr(SQL, "<DSTIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<DSTIPINTERNALIPNET>") > 0 Then
                         DestInternalipnet = "and dstip between " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(mdChartCache.NetRanges.IPnetRanges(0).ipnetend)
                     End If
                 ElseIf mdChartCache.NetRanges.IPnetRanges.Count > 1 Then
@@ -505,7 +507,8 @@ Module mdScheduler
                                 NotSrcInternalipnet = NotSrcInternalipnet & " and "
                             End If
                         Next
-                    ElseIf InStr(SQL, "<SRCIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<SRCIPINTERNALIPNET>") > 0 Then
                         SrcInternalipnet = "and ("
                         For invValue = 0 To mdChartCache.NetRanges.IPnetRanges.Count - 1
                             Netrange = mdChartCache.NetRanges.IPnetRanges(invValue)
@@ -517,7 +520,8 @@ Module mdScheduler
                                 SrcInternalipnet = SrcInternalipnet & " or "
                             End If
                         Next
-                    ElseIf InStr(SQL, "<NOTDSTIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<NOTDSTIPINTERNALIPNET>") > 0 Then
                         NotDestInternalipnet = "and ("
                         For invValue = 0 To mdChartCache.NetRanges.IPnetRanges.Count - 1
                             Netrange = mdChartCache.NetRanges.IPnetRanges(invValue)
@@ -529,7 +533,8 @@ Module mdScheduler
                                 NotDestInternalipnet = NotDestInternalipnet & " and "
                             End If
                         Next
-                    ElseIf InStr(SQL, "<DSTIPINTERNALIPNET>") > 0 Then
+                    End If
+                    If InStr(SQL, "<DSTIPINTERNALIPNET>") > 0 Then
                         DestInternalipnet = "and ("
                         For invValue = 0 To mdChartCache.NetRanges.IPnetRanges.Count - 1
                             Netrange = mdChartCache.NetRanges.IPnetRanges(invValue)
