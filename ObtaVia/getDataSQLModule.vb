@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Odbc
 Imports PelbeVel
 Imports MySql.Data.MySqlClient
+Imports System.Text.RegularExpressions
 Public Class getDataSQLModule
     ''' <summary>
     ''' When True, both retrieve methods return Nothing without touching the database.
@@ -110,7 +111,6 @@ Public Class getDataSQLModule
 
     Public Function DBConnectODBCSQL() As Boolean
         Try
-        Catch
             Dim ODBC_ConnectionString As String = "DRIVER={MySQL ODBC 3.51 Driver}; " &
                                         "SERVER=localhost; " &
                                         "DATABASE=logging2004; " &
@@ -120,6 +120,9 @@ Public Class getDataSQLModule
 
             SyslogODBCConnection = New OdbcConnection(ODBC_ConnectionString)
             SyslogODBCConnection.Open()
+            Return True
+        Catch
+            Return False
         End Try
 
     End Function
@@ -191,11 +194,11 @@ Public Class getDataSQLModule
                                         ' Count(*), then the text is cut at the first ORDER and
                                         ' then at the first GROUP. For example, "SELECT id FROM
                                         ' log WHERE x=1 ORDER BY id" becomes "SELECT Count(*) FROM
-                                        ' log WHERE x=1 ". Each match is a case-insensitive
-                                        ' substring, so the first occurrence anywhere in the text
-                                        ' is used.
-                                        If InStr(UCase(SqlString), "FROM") > 0 Then
-                                            Dim fromstring As Integer = InStr(UCase(SqlString), "FROM")
+                                        ' log WHERE x=1 ". FROM is matched as a whole word; ORDER
+                                        ' and GROUP are case-insensitive substrings, so their first
+                                        ' occurrence anywhere in the text is used.
+                                        If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
+                                            Dim fromstring As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
                                             If fromstring > 0 Then
                                                 SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Microsoft.VisualBasic.Len(SqlString) - (fromstring - 1))
                                             End If
@@ -338,10 +341,8 @@ Public Class getDataSQLModule
                             If InStr(UCase(SqlString), "UNION ") > 0 Then
                                 SqlString = "select count(*) from (" & SqlString & ") as x"
                             Else
-                                ' This path searches for "FROM " with a trailing space, while the
-                                ' SQL Server path searches for "FROM".
-                                If InStr(UCase(SqlString), "FROM ") > 0 Then
-                                    Dim fromstring As Integer = InStr(UCase(SqlString), "FROM ")
+                                If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
+                                    Dim fromstring As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
                                     If fromstring > 0 Then
                                         SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Microsoft.VisualBasic.Len(SqlString) - (fromstring - 1))
                                     End If
