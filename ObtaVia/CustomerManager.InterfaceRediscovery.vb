@@ -336,7 +336,7 @@ Partial Friend Class CustomerManager
 
     ''' <summary>
     ''' Reads basic SNMP system details. It returns Nothing if the sysObjectID read fails, if the ID
-    ''' is not numeric, or if an exception occurs.
+    ''' is not numeric once its dots are removed, or if an exception occurs.
     ''' </summary>
     Public Function getSNMPInfo(ByVal Device As String, ByVal ReadCommunity As String, ByVal snmpversion As Integer) As SNMP_SystemInfo Implements ISyslogServerManager.getSNMPInfo
         Try
@@ -349,8 +349,9 @@ Partial Friend Class CustomerManager
             If oResults.Status = True Then
                 Result.SysObjectID = oResults.Value
 
-                ' The remaining queries run only when the returned sysObjectID passes IsNumeric.
-                If IsNumeric(Result.SysObjectID) Then
+                ' The remaining queries run only when the returned sysObjectID is numeric once its
+                ' dots are removed.
+                If IsNumeric(Replace(CStr(Result.SysObjectID), ".", "")) Then
                     Dim snmpResults As New SNMP_Data
                     snmpResults = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
                     ' Each field falls back to an empty string when its read fails, so one missing
