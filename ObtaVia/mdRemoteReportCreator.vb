@@ -239,7 +239,7 @@ Module mdRemoteReportCreator
                 Dim reader As New StreamReader(DefReportPath & "\" & ReportFolder & "\" & CollectionReportGuid & ".html")
                 Dim Message As String = reader.ReadToEnd
 
-                If IsNothing(recentReportDataCollection.MailRecepienst) = False Then
+                If IsNothing(recentReportDataCollection.MailRecepienst) = False AndAlso recentReportDataCollection.MailRecepienst.Count > 0 Then
                     Dim Attachments(0) As String
                     If AttachmentList.Count > 0 Then
                         ReDim Attachments(AttachmentList.Count - 1)
