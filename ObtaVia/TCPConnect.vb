@@ -84,14 +84,12 @@ Public Class TCPConnect
 
     Public Function Connect() As PelbeVel.SNMP_Data
         Dim SNMP_Data As New PelbeVel.SNMP_Data
-        Dim TCP As System.Net.Sockets.TcpClient
+        Dim TCP As System.Net.Sockets.TcpClient = Nothing
         Dim SocketMessage As String = ""
         Dim sw As New Stopwatch
         Dim ts As TimeSpan = New TimeSpan
 
         Try
-            ' This check does not return, so the status set here stands only if later steps do not
-            ' overwrite it.
             If String.IsNullOrEmpty(_Hostname) = True Then
                 SNMP_Data.DataLoss = 100
                 SNMP_Data.Status = False
@@ -99,16 +97,18 @@ Public Class TCPConnect
                 SNMP_Data.Value = "Down"
                 SNMP_Data.DataType = "String"
                 SNMP_Data.StatusText = "No Hostname supplied for the monitor configuration"
+                Return SNMP_Data
             End If
 
-            ' This is True only for ports above 65535.
-            If _Port >= 0 And _Port > 65535 Then
+            ' This is True for ports outside 1 to 65535.
+            If _Port <= 0 Or _Port > 65535 Then
                 SNMP_Data.DataLoss = 100
                 SNMP_Data.Status = False
                 SNMP_Data.MonitorStatus = False
                 SNMP_Data.Value = "Down"
                 SNMP_Data.DataType = "String"
                 SNMP_Data.StatusText = "No Port value is defined. Please define a port between 1 and 65535."
+                Return SNMP_Data
             End If
 
             If VerifiyIPAddress(_Hostname) = True Then
@@ -143,7 +143,10 @@ Public Class TCPConnect
             TCP.ReceiveTimeout = _Timeout  ' give it a timeout
             sw.Reset()
             sw.Start()
-            TCP.Connect(_Hostname, _Port)
+            Dim ar As IAsyncResult = TCP.BeginConnect(_Hostname, _Port, Nothing, Nothing)
+            If ar.AsyncWaitHandle.WaitOne(If(_Timeout > 0, _Timeout, Threading.Timeout.Infinite)) Then
+                TCP.EndConnect(ar)
+            End If
             If TCP.Connected = True Then
                 _Connected = True
                 ' Timing stops after this block, so ResponseTime includes opening and disposing
@@ -201,6 +204,7 @@ Public Class TCPConnect
             ' Return has already captured the result, so clearing locals here does not change what
             ' the caller gets.
             SNMP_Data = Nothing
+            If TCP IsNot Nothing Then TCP.Close()
             TCP = Nothing
             sw = Nothing
             SocketMessage = Nothing
