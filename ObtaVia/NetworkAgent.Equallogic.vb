@@ -11,9 +11,9 @@ Module NetworkAgent_Equllogic
         Dim SNMPDataValue As New List(Of PelbeVel.SNMP_Data_Value)
         Dim dataDataValue As PelbeVel.SNMP_Data_Value
         Try
-            ' Only ProtocolVersion 2 passes. Any other value returns Status False without querying
-            ' the agent.
-            If Cred.ProtocolVersion <> 2 Then
+            ' Only ProtocolVersion 2 or 3 passes. Any other value returns Status False without
+            ' querying the agent.
+            If Cred.ProtocolVersion <> 2 AndAlso Cred.ProtocolVersion <> 3 Then
                 SNMPData.OID = StorageIndexStr
                 SNMPData.StatusText = "Equallogic Storage : SNMP Version 2 or 3 Should be used instead of SNMP Version 1"
                 SNMPData.Status = False
