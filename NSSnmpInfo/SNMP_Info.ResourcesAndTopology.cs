@@ -683,21 +683,19 @@ namespace NSSnmpInfo
 
         /// <summary>
         /// Copies the running configuration to the startup configuration through a
-        /// CISCO-CONFIG-COPY-MIB row and reads the copy state back.
+        /// CISCO-CONFIG-COPY-MIB row made by createAndGo (4) in one set, and reads the copy state
+        /// back: true only when it is successful (3).
         /// </summary>
         public bool CiscoSaveRunningConfig(string IPAddress, string readcommunity, string writecommunity, int version)
         {
             string Row = new Random().Next(1, 254).ToString();
             try
             {
-                if (!SNMPSetValues(IPAddress, writecommunity, version, new[] { new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.3." + Row), new SnmpInt32(4)) }).Status)
-                    return false;
-                if (!SNMPSetValues(IPAddress, writecommunity, version, new[] { new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.4." + Row), new SnmpInt32(3)) }).Status)
-                    return false;
-                if (!SNMPSetValues(IPAddress, writecommunity, version, new[] { new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.14." + Row), new SnmpInt32(1)) }).Status)
+                if (!SNMPSetValues(IPAddress, writecommunity, version, new[] { new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.3." + Row), new SnmpInt32(4)), new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.4." + Row), new SnmpInt32(3)), new Vb(new Oid("1.3.6.1.4.1.9.9.96.1.1.1.1.14." + Row), new SnmpInt32(4)) }).Status)
                     return false;
                 System.Threading.Thread.Sleep(3000);
-                return SNMPGetToData(IPAddress, readcommunity, version, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." + Row, PduType.Get, _GlobalTimeout, _GlobalRetries).Status;
+                SNMP_Data State = SNMPGetToData(IPAddress, readcommunity, version, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." + Row, PduType.Get, _GlobalTimeout, _GlobalRetries);
+                return State.Status && Conversions.ToString(State.Value) == "3";
             }
             catch (Exception ex)
             {
