@@ -282,9 +282,9 @@ Partial Class CustomerManager
                                 mibList = NetworkAgent_DiscoverHostRessources.NetworkAgent_DiscoverHostResouces(settings.NetworkAgentID, ipaddress, settings.CredentialSNMP)
                             End If
 
-                            ' This is a plain text prefix test. It matches any ID whose string
-                            ' begins with these characters, such as "1.3.6.1.4.1.9.1.1".
-                            If settings.SNMP_SysObjectID.StartsWith("1.3.6.1.4.1.9") Then
+                            ' A dot is appended so that only IDs under enterprise 9 (Cisco),
+                            ' such as "1.3.6.1.4.1.9.1.1", match, and not 94 or 9999.
+                            If (settings.SNMP_SysObjectID & ".").StartsWith("1.3.6.1.4.1.9.") Then
                                 Dim CPUMon As New SNMPMonitorConfiguration
                                 CPUMon.MonAgentType = MonitorAgentType.SNMPMon
                                 CPUMon.MonType = MonitorType.SNMPCPUTotal
