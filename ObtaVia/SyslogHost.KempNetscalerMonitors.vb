@@ -358,9 +358,9 @@ Partial Public Class SyslogHost
             Try
                 Dim freeMemMB As Double
                 Dim freeGB As Double
-                ' The unit is picked by used memory, not free: above 999 MiB used, free is shown
-                ' in GiB. Example: used 1536 MiB and free 2147483648 bytes give "Free 2.00 GB".
-                If usedMem / 1024 / 1024 > 999 Then
+                ' The unit is picked by free memory, the figure shown: above 999 MiB free, it is
+                ' shown in GiB. Example: free 2147483648 bytes gives "Free 2.00 GB".
+                If freeMem / 1024 / 1024 > 999 Then
                     freeGB = freeMem / 1024 / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & freeMemPercent & "% - Free " & freeGB.ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(totalMem)
                     snmpconf.LastValue = freeMemPercent
@@ -748,10 +748,10 @@ Partial Public Class SyslogHost
             Try
                 Dim freeMemMB As Double
                 Dim freeGB As Double
-                ' The unit is picked by used memory: above 999 MiB used, free is shown in GiB,
+                ' The unit is picked by free memory: above 999 MiB free, it is shown in GiB,
                 ' otherwise in MiB. Example: free 524288000 bytes in the MiB branch shows "Free
                 ' 500.00 MB".
-                If usedMem / 1024 / 1024 > 999 Then
+                If freeMem / 1024 / 1024 > 999 Then
                     freeGB = freeMem / 1024 / 1024 / 1024
                     snmpconf.LastTextValue = "Used " & freeMemPercent & "% - Free " & freeGB.ToString("0.00") & " GB of " & CalcBytesShortSizeDescr(totalMem)
                     snmpconf.LastValue = freeMemPercent
