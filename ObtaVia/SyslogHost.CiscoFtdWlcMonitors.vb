@@ -321,9 +321,9 @@ Partial Public Class SyslogHost
             End If
 
             Try
-                ' The unit is chosen by used memory (above 999 MiB), but the figure shown is free
-                ' memory. For example, 1.5 GiB used with 512 MiB free shows "Free 0.50 GB".
-                If (devUsedMemory / 1024 / 1024) > 999 Then
+                ' The unit is chosen by free memory (above 999 MiB), the figure shown. For
+                ' example, 512 MiB free shows "Free 512.00 MB".
+                If (devFreeMemory / 1024 / 1024) > 999 Then
                     Dim tmpvalue As Double = (devFreeMemory / 1024 / 1024 / 1024)
                     snmpconf.LastTextValue = "Used " & PercentUsedMemory & "% - Free " & tmpvalue.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(devTotalMemory)
                     snmpconf.LastValue = PercentUsedMemory
@@ -642,9 +642,9 @@ Partial Public Class SyslogHost
             End If
 
             Try
-                ' The unit is chosen by used memory (above 999 MiB), but the figure shown is free
-                ' memory. For example, 1.5 GiB used with 512 MiB free shows "Free 0.50 GB".
-                If (devUsedMemory / 1024 / 1024) > 999 Then
+                ' The unit is chosen by free memory (above 999 MiB), the figure shown. For
+                ' example, 512 MiB free shows "Free 512.00 MB".
+                If (devFreeMemory / 1024 / 1024) > 999 Then
                     Dim tmpvalue As Double = (devFreeMemory / 1024 / 1024 / 1024)
                     snmpconf.LastTextValue = "Used " & PercentUsedMemory & "% - Free " & tmpvalue.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(devTotalMemory)
                     snmpconf.LastValue = PercentUsedMemory
