@@ -525,10 +525,10 @@ Partial Public Class SyslogHost
             snmpconf.StatusText = "OK"
             snmpconf.LastValue = mFreeMem
             Try
-                ' The unit is chosen by used memory over 999 MB, yet the figure shown is free
-                ' memory. Example: 6,144 MB used and 2,147,483,648 bytes free shows "Free 2.00
-                ' GB". ToString("0.00") uses the current culture's decimal separator.
-                If mMemUsed / 1024 / 1024 > 999 Then
+                ' The unit is chosen by free memory over 999 MB, the figure shown. Example:
+                ' 2,147,483,648 bytes free shows "Free 2.00 GB". ToString("0.00") uses the
+                ' current culture's decimal separator.
+                If mFreeMem / 1024 / 1024 > 999 Then
                     snmpconf.LastTextValue = "Used " & CType(mMemPercentUsed, String) & "% - Free " & (mFreeMem / 1024 / 1024 / 1024).ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(mMemTotal)
                     snmpconf.LastValue = mFreeMem
                 Else
