@@ -78,9 +78,10 @@ Partial Public Class SyslogHost
                 Try
                     Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
                     If vb.IsNothing(db) = False Then
-                        ' An existing bucket only gets its value and time refreshed. Its text,
+                        ' An existing bucket gets its value, text and time refreshed. Its
                         ' description and type keep what they were given when it was created.
                         db.Val = tNetState
+                        db.TextVal = tNetLastChangeString
                         db.DateTimeUTC = StatTime
                     Else
                         ' A bucket is created only on the first successful read. Later reads find
@@ -189,6 +190,7 @@ Partial Public Class SyslogHost
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
                         If vb.IsNothing(db) = False Then
                             db.Val = tNetState
+                            db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
                         Else
                             db = New DataBucket
@@ -289,6 +291,7 @@ Partial Public Class SyslogHost
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "TEMPHEALTH")
                         If vb.IsNothing(db) = False Then
                             db.Val = tNetState
+                            db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
                         Else
                             db = New DataBucket
@@ -388,6 +391,7 @@ Partial Public Class SyslogHost
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
                         If vb.IsNothing(db) = False Then
                             db.Val = tNetState
+                            db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
                         Else
                             db = New DataBucket
@@ -487,10 +491,11 @@ Partial Public Class SyslogHost
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
                     Try
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
-                        ' As in the other monitors, only the value and time are refreshed on an
+                        ' As in the other monitors, the value, text and time are refreshed on an
                         ' existing bucket.
                         If vb.IsNothing(db) = False Then
                             db.Val = tNetState
+                            db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
                         Else
                             db = New DataBucket
