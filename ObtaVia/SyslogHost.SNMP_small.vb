@@ -74,11 +74,12 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        ' Each monitor keeps one bucket per key. An existing bucket has only Val
-                        ' and DateTimeUTC refreshed, and its TextVal stays as first stored.
+                        ' Each monitor keeps one bucket per key. An existing bucket has Val,
+                        ' TextVal and DateTimeUTC refreshed.
                         Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
                         If Not IsNothing(a) Then
                             a.Val = aValue
+                            a.TextVal = aTextValue
                             a.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
@@ -198,6 +199,7 @@ Partial Public Class SyslogHost
                         Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
                         If Not IsNothing(a) Then
                             a.Val = aValue
+                            a.TextVal = aTextValue
                             a.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
@@ -321,6 +323,7 @@ Partial Public Class SyslogHost
                         Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
                         If Not IsNothing(a) Then
                             a.Val = aValue
+                            a.TextVal = aTextValue
                             a.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
@@ -444,6 +447,7 @@ Partial Public Class SyslogHost
                     Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
                     If Not IsNothing(a) Then
                         a.Val = aValue
+                        a.TextVal = aTextValue
                         a.DateTimeUTC = StatTime
                     Else
                         Dim DB As New DataBucket
@@ -547,6 +551,7 @@ Partial Public Class SyslogHost
                         Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
                         If Not IsNothing(a) Then
                             a.Val = aValue
+                            a.TextVal = aTextValue
                             a.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
