@@ -163,6 +163,10 @@ Public Class InfrastructureTests
             Assert.True(Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP(LocalDevice, "EVTELIN_SCHEDULER").Status)
             Assert.Equal("FALSE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
             Assert.Equal(DeviceState.Enabled, Server.Manager.getDeviceSettings(LocalDevice).State)
+
+            ' Maintenance set from the console to end two months ahead.
+            Assert.True(Server.Manager.Maint_DeviceEnterMaintenanceMode(LocalDevice, True, Date.Now.AddDays(60), Description, "obtatests"), "60 days")
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
         Finally
             Server.Manager.DeleteSchedule(ScheduleID)
             If Server.Manager.getDeviceSettings(LocalDevice).State <> Device.State Then

@@ -42,6 +42,30 @@ Public Class MonitorTests
     End Sub
 
     <Fact>
+    Public Sub OidMonitors_FoundByTheirOid_LastMinutesRowInLastHourHistory()
+        Dim Marker As String = "jmon-byoid-" & Guid.NewGuid.ToString("N")
+        Dim First As Long = CType(Server.Manager.SNMPAddMonitor(UptimeMonitor(Marker)).Value, SNMPMonitorConfiguration).MonitorID
+        Dim Other As SNMPMonitorConfiguration = UptimeMonitor(Marker)
+        Other.OID = "1.3.6.1.2.1.1.1.0"
+        Dim Second As Long = CType(Server.Manager.SNMPAddMonitor(Other).Value, SNMPMonitorConfiguration).MonitorID
+        Try
+            Assert.Equal(First, Server.Manager.SNMPGetMonitorByDevice(Device, SysUpTime).MonitorID)
+
+            ' A row stamped 30 s before the current minute began lies within the last hour.
+            If Date.Now.Second >= 55 Then Thread.Sleep(6000)
+            Dim Current As Date = Date.Now
+            Dim Stamp As Long = CLng((New Date(Current.Year, Current.Month, Current.Day, Current.Hour, Current.Minute, 0).AddSeconds(-30) - New Date(1970, 1, 1)).TotalSeconds)
+            Server.Sql("INSERT INTO snmpdata (timecollected, id, avgval) VALUES (" & Stamp & ", " & First & ", 42)")
+            Dim History As ReportData = Server.Manager.getMonitorData(Device, CInt(First), PredefinedReportTime.LastHour)
+            Assert.Contains(History.Data.Data.Tables(0).Rows.Cast(Of System.Data.DataRow), Function(r) CLng(r("timecollected")) = Stamp)
+        Finally
+            Server.Sql("DELETE FROM snmpdata WHERE id IN (" & First & ", " & Second & ")")
+            Server.Manager.SNMPDeleteMonitor(DeviceNumber, First)
+            Server.Manager.SNMPDeleteMonitor(DeviceNumber, Second)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Availability_SnmpDeviceUp_SilentDeviceDownThenUpByPing()
         Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
         Dim Silent As Long = INET_ATON(SilentDevice)
@@ -191,6 +215,9 @@ Public Class MonitorTests
             Assert.StartsWith("1.3.6.1.4.1.8072.", Found.SNMP_SysObjectID)
             Assert.Equal(Environment.MachineName, Found.SNMP_SysName, ignoreCase:=True)
             Assert.Equal("net-snmp", Found.DeviceVendor)
+            ' The system group as the console's device view reads it, by device and by address.
+            Assert.Equal("NSSnmpInfo test agent", Server.Manager.getSNMPInfoByDeviceID(Found.DeviceID)?.SysDescription)
+            Assert.Equal("NSSnmpInfo test agent", Server.Manager.getSNMPInfo(Device, "testread", 2)?.SysDescription)
             Assert.Contains("NSSnmpInfo test agent", File.ReadAllText(Path.Combine(Server.Folder, "profiles", Device & "_devconf.xml")))
             Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM events WHERE device = " & DeviceNumber &
                 " AND logmessage = 'DISC_CHANGED' AND event LIKE @p", "%" & OldName & "%") = 1, 15), "DISC_CHANGED event")

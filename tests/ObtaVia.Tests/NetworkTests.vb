@@ -117,6 +117,7 @@ Public Class NetworkTests
                     {"certificate", Monitor(MonitorType.HTTPS_Certificate_Expiry_Date, "127.0.0.1", ",,," & Web.HttpsPort)},
                     {"tcp", Monitor(MonitorType.TCPPORT, CStr(Web.HttpPort), "127.0.0.1")},
                     {"closed", Monitor(MonitorType.TCPPORT, CStr(ServerFixture.FreePort()), "127.0.0.1")},
+                    {"mistyped", Monitor(MonitorType.WebPage, "127.0.0.1:80800/index.html", "")},
                     {"icmp", Monitor(MonitorType.WebPage_ICMP, "127.0.0.1", "")},
                     {"ftp", Monitor(MonitorType.FTP, "127.0.0.1", "obtatests,obtatests,FALSE,/")}}
                 For Each Item In Monitors
@@ -137,6 +138,8 @@ Public Class NetworkTests
                 Assert.Equal("200", Stored("web", "d.avgval"))
                 Assert.Contains("(404)", Stored("missing", "m.statustext"))
                 Assert.Equal("404", Stored("missing", "d.avgval"))
+                ' A URL no request can be made for (port out of range) is a failed check: down.
+                Assert.Equal("0", Stored("mistyped", "m.statusseverity"))
                 Assert.Equal("42", Stored("json", "m.lastvalue"))
                 Assert.Equal("17.5", Stored("decimal", "d.avgval"))
                 Assert.StartsWith("200 OK", Stored("secure", "m.statustext"))

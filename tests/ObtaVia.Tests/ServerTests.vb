@@ -19,7 +19,11 @@ Public Class ServerTests
         ' A STDSYSLOG device keys its event rules on the severity; user.notice (PRI 13) is 5.
         Server.Manager.RemoveEventAction("127.0.0.1", "5")
         Server.Manager.AddEventAction("127.0.0.1", New mLogMessageEventAction With {
-            .LogMessageName = "5", .EventDescription = Marker, .EventEnabled = True, .AlertEnabled = True})
+            .LogMessageName = "5", .EventDescription = "obtatests", .EventEnabled = True, .AlertEnabled = True})
+        ' The rule edited as the console saves it: the alert carries the saved description.
+        Dim Rule As mLogMessageEventAction = Server.Manager.getEventAction("127.0.0.1", "5")
+        Rule.EventDescription = Marker
+        Assert.True(Server.Manager.SaveEventAction("127.0.0.1", Rule), "rule saved")
 
         Server.SendSyslog("127.0.0.1", "<13>" & Date.Now.ToString("MMM dd HH:mm:ss", CultureInfo.InvariantCulture) & " obtatests: " & Marker)
 
@@ -65,9 +69,40 @@ Public Class ServerTests
 
             Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM srcdstforensics WHERE device = INET_ATON('127.0.0.1') AND eventtag = '106023' " &
                 "AND srcip = INET_ATON('10.9.8.7') AND srcport = 4444 AND dstip = INET_ATON('192.168.5.6') AND dstport = 22") = 1, 30))
+
+            ' An outbound connection's teardown with a user after the inside address: the inside host is the source.
+            Server.Sql("DELETE FROM srcdststats WHERE device = INET_ATON('127.0.0.1') AND eventtag = '302014'")
+            Server.SendSyslog("127.0.0.1", "<166>%ASA-6-302013: Built outbound TCP connection 7001 for outside:8.8.8.8/443 (8.8.8.8/443) to inside:10.0.0.5/50000 (203.0.113.5/50000)")
+            ' Queued lines are handled in parallel: the build is registered before its teardown comes.
+            Thread.Sleep(1000)
+            Server.SendSyslog("127.0.0.1", "<166>%ASA-6-302014: Teardown TCP connection 7001 for outside:8.8.8.8/443 to inside:10.0.0.5/50000 (LOCAL\bob) duration 0:00:05 bytes 6120 TCP FINs")
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM srcdststats WHERE device = INET_ATON('127.0.0.1') AND eventtag = '302014' " &
+                "AND srcip = INET_ATON('10.0.0.5') AND srcport = 50000 AND dstip = INET_ATON('8.8.8.8') AND dstport = 443 AND totalbytes = 6120") = 1, 30), "teardown row")
         Finally
             Settings.DeviceType = OldType
             Server.Manager.SaveDeviceSettings("127.0.0.1", Settings)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NotGrantedSender_AdmittedByAutoDiscovery_LeavesNotGrantedList()
+        Server.SendSyslog("127.0.0.7", "<13>obtatests: not granted yet")
+        Assert.True(ServerFixture.WaitFor(Function() NotGrantedHosts().Contains("127.0.0.7"), 30))
+        ' The host listed first is the one admitted.
+        Dim First As String = NotGrantedHosts()(0)
+        Dim Config As ServerConfigurationClass = Server.Manager.getServerConfiguration()
+        Dim OldAutoDiscovery As Boolean = Config.DeviceAutoDiscovery
+        Config.DeviceAutoDiscovery = True
+        Server.Manager.SaveServerConfiguration(Config)
+        Try
+            Server.SendSyslog(First, "<13>obtatests: admitted")
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Manager.getDeviceSettings(First) IsNot Nothing, 30), "device " & First)
+            Assert.DoesNotContain(First, NotGrantedHosts())
+        Finally
+            Config.DeviceAutoDiscovery = OldAutoDiscovery
+            Server.Manager.SaveServerConfiguration(Config)
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(First)?.DeviceID, First)
         End Try
     End Sub
 

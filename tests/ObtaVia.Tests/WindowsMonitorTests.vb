@@ -21,4 +21,23 @@ Public Class WindowsMonitorTests
         Assert.Equal(State, Result.Value)
         Assert.Contains(Output, Text)
     End Sub
+
+    <Fact>
+    Public Sub CommandLineMonitorStopsAProgramPastItsTimeout()
+        Dim Script As String = Path.Combine(Path.GetTempPath(), "obtatests-hang-" & Guid.NewGuid.ToString("N") & ".sh")
+        File.WriteAllText(Script, "#!/bin/sh" & vbLf & "exec sleep 60" & vbLf)
+        Process.Start("chmod", "+x " & Script).WaitForExit()
+        Try
+            Dim Monitor As New SNMPMonitorConfiguration With {.OID = Script, .Active = True}
+            Dim Result As SNMP_Data = Nothing
+            Dim Command As New CommandLineMonitorClass(Monitor.OID, 2000, Monitor, 0)
+            AddHandler Command.CommandLineOutput, Sub(Data, ProcessOutput, Conf, StatTime) Result = Data
+            Dim Watch As Stopwatch = Stopwatch.StartNew()
+            Command.StartProcess()
+            Assert.InRange(Watch.ElapsedMilliseconds, 0, 30000)
+            Assert.False(Result.Status)
+        Finally
+            File.Delete(Script)
+        End Try
+    End Sub
 End Class
