@@ -1533,9 +1533,7 @@ Public Module mdSyslogFunctions
     ''' <remarks></remarks>
     Public Function setPredefinedReportTimeAsMilliSeconds(ByVal DefinedReportTime As PredefinedReportTime) As Long
         Try
-            Dim V As Long = setPredefinedReportTimeAsSeconds(DefinedReportTime)
-
-            Return V * 1000
+            Return setPredefinedReportTimeAsSeconds(DefinedReportTime) * 1000
         Catch
         End Try
     End Function
@@ -2012,9 +2010,8 @@ Public Module mdSyslogFunctions
 
     Public Function getRandomInt(ByVal Low As Integer, ByVal High As Integer) As Integer
         Try
-            Dim R As Random = RandomGen
-            SyncLock R
-                Return R.Next(Low, High)
+            SyncLock RandomGen
+                Return RandomGen.Next(Low, High)
             End SyncLock
         Catch ex As Exception
             Return 0
