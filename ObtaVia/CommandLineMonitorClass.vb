@@ -46,12 +46,12 @@ Public Class CommandLineMonitorClass
 
             p.Start()
             p.BeginOutputReadLine()
-            ' The parameterless WaitForExit also waits for the async output handler to reach end
-            ' of stream, so outPutLines is complete when read below.
             If Not p.WaitForExit(_Timeout) Then
                 p.Kill()
                 Throw New TimeoutException("Command did not exit within the configured timeout.")
             End If
+            ' The parameterless WaitForExit also waits for the async output handler to reach end
+            ' of stream, so outPutLines is complete when read below.
             p.WaitForExit()
             SW.Stop()
             _ResponseTime = SW.ElapsedMilliseconds
