@@ -286,7 +286,7 @@ Partial Public Class SyslogHost
                     UpdateSNMPMonitor(snmpconf)
                 Else
 
-                    snmpconf.Status = 1
+                    snmpconf.Status = 0
                     snmpconf.StatusText = newData.StatusText
                     snmpconf.LastTextValue = newData.StatusText & " - Response Time : " & getPrettyTimeFromMilliSeconds(newData.ResponseTime)
                     Select Case newData.Value.ToString
@@ -304,8 +304,8 @@ Partial Public Class SyslogHost
 
 
                         If Not IsNothing(DataBucket) Then
-                            DataBucket.Val = 1
-                            DataBucket.TextVal = "Up"
+                            DataBucket.Val = 0
+                            DataBucket.TextVal = "Down"
                             DataBucket.DateTimeUTC = StatTime
                         Else
                             Dim _UpDataBucket As New DataBucket
