@@ -202,11 +202,12 @@ Partial Public Class SyslogHost
                                         End If
 
                                     Case "Running"
-                                        ' From Running or Restarted, only PROCESS_STOPPED turns
-                                        ' the monitor Critical. Every other event text, known or
-                                        ' not, is reported OK, and the state becomes "Running"
-                                        ' unless the event is PROCESS_RESTARTED.
-                                        If Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_STOPPED" Then
+                                        ' From Running or Restarted, PROCESS_STOPPED or
+                                        ' PROCESS_NOTRUNNING turns the monitor Critical. Every
+                                        ' other event text, known or not, is reported OK, and the
+                                        ' state becomes "Running" unless the event is
+                                        ' PROCESS_RESTARTED.
+                                        If Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_STOPPED" Or Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_NOTRUNNING" Then
                                             Console.WriteLine("Process Stopped ' Avail = 0%/Loss = 100% -> Raiseevent ")
 
                                             Monitor.Status = MonitorStatus.Critical
@@ -225,7 +226,7 @@ Partial Public Class SyslogHost
                                         End If
 
                                     Case "Restarted"
-                                        If Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_STOPPED" Then
+                                        If Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_STOPPED" Or Monitor.ProcessMonitorData.ProcesEvent = "PROCESS_NOTRUNNING" Then
                                             Console.WriteLine("Process Stopped ' Avail = 0%/Loss = 100% -> Raiseevent ")
 
                                             Monitor.Status = MonitorStatus.Critical
