@@ -45,9 +45,7 @@ Partial Public Class SyslogHost
             ' in-memory status is already 0.
             DeviceConfiguration.Status = DeviceStatus.Down
             DeviceConfiguration.AvailabilityLastMonitorDateTime = Date.Now
-            Dim ts As New TimeSpan
-            ts = DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastMonitorDateTime)
-            DeviceConfiguration.AvailabilityDownTime = DeviceConfiguration.AvailabilityDownTime + CLng(ts.TotalSeconds)
+            ' The downtime of the outage is added once, on recovery, from the last successful poll.
             ' This is incremented once per call, so repeated timeouts during one outage each add
             ' to the count.
             DeviceConfiguration.LostAvailabilityCount = DeviceConfiguration.LostAvailabilityCount + 1
@@ -283,9 +281,7 @@ Partial Public Class SyslogHost
 
             DeviceConfiguration.Status = DeviceStatus.Down
             DeviceConfiguration.AvailabilityLastMonitorDateTime = Date.Now
-            Dim ts As New TimeSpan
-            ts = DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastMonitorDateTime)
-            DeviceConfiguration.AvailabilityDownTime = DeviceConfiguration.AvailabilityDownTime + CLng(ts.TotalSeconds)
+            ' The downtime of the outage is added once, on recovery, from the last successful poll.
             DeviceConfiguration.LostAvailabilityCount = DeviceConfiguration.LostAvailabilityCount + 1
             'its not available
             Dim objReturn As New LogMessageEventReturn
