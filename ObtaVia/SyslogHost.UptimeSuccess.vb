@@ -153,6 +153,7 @@ Partial Public Class SyslogHost
                 ' going to the even value.
                 mDiffTime = DeviceConfiguration.AvailabilityLastMonitorDateTime.Subtract(DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime)
                 DeviceConfiguration.AvailabilityDownTime = DeviceConfiguration.AvailabilityDownTime + CLng(mDiffTime.TotalSeconds)
+                checForTIMEOUT_DOWN_Alert()
                 SNMP_Notavailable = False
                 DeviceConfiguration.Status = DeviceStatus.Up
 
@@ -257,9 +258,10 @@ Partial Public Class SyslogHost
                         End If
                     End If
                 End If
-                ' This method moves the last successful time only on recovery and leaves it
-                ' unchanged on ordinary readings. The next downtime computed here therefore counts
-                ' from whatever value was last stored.
+                ' This method moves the last successful time on recovery and on ordinary readings,
+                ' so the next downtime computed here counts from the final good poll.
+                DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime = Date.Now
+            Else
                 DeviceConfiguration.AvailabilityLastSuccesFullMonitorDateTime = Date.Now
             End If
 
@@ -312,7 +314,7 @@ Partial Public Class SyslogHost
     ''' <summary>
     ''' Handles a change of the SNMP system description. Inevent is the text passed to CheckEvent,
     ''' sent to recipients and stored as the event message, while the alert description stays fixed.
-    ''' Exceptions are swallowed without logging.
+    ''' Exceptions are logged.
     ''' </summary>
     Public Sub checkSNMPUptimeSNMPDescriptionChange(ByVal Inevent As String)
         Try
@@ -403,7 +405,7 @@ Partial Public Class SyslogHost
             End If
 
         Catch ex As Exception
-
+            RaiseEvent WriteToErrorLog("checkSNMPUptimeSNMPDescriptionChange " & IPAddress, ex.Message)
         End Try
     End Sub
 
