@@ -76,11 +76,6 @@ Partial Public Class SyslogHost
 
                     .AvailabilitySysUptime = Settings.AvailabilitySysUptime
 
-                    ' If an SNMP, VMware or WMI credential is set, enable snmp statistics
-                    If Not String.IsNullOrEmpty(Settings.CredentialSNMP_ID) Or Not String.IsNullOrEmpty(Settings.CredentialVMware_ID) Or Not String.IsNullOrEmpty(Settings.CredentialWMI_ID) Then
-                        .StatisticsEnableSNMP = True
-                    End If
-
                     If Settings.StatisticsEnableSNMP = True Then
 
                         ' A running statistics timer is kept as is, so a changed
@@ -201,6 +196,7 @@ Partial Public Class SyslogHost
                     If Not String.IsNullOrEmpty(.LogFileFolder) Then
                         If Not mdSyslogfilesfolders.CheckFolder(.LogFileFolder) Then
                             mdSyslogfilesfolders.CreateFolder(.LogFileFolder & "\" & Settings.IPAddress)
+                            .LogFileFolder &= "\" & Settings.IPAddress
                         End If
                     Else
                         mdSyslogfilesfolders.CheckCreateFolder(ServerConfiguration.DefLogFileFolder & "\" & Settings.IPAddress)
