@@ -49,11 +49,9 @@ Partial Public Class SyslogHost
                                 Dim free As Long = snmp.Value(2) * 1024
                                 ' VB "/" always divides as Double, and the result is rounded when
                                 ' stored in a Long. For used 180924416 and size 1073740799 this
-                                ' gives 16.85, stored as 17. A size of zero makes the result NaN
-                                ' or Infinity, the Long conversion throws, and the Catch returns
-                                ' Nothing.
-                                Dim usedPercent As Long = used / size * 100
-                                Dim freepercent As Long = free / size * 100
+                                ' gives 16.85, stored as 17. A size of zero gives 0 percent.
+                                Dim usedPercent As Long = If(size = 0, 0, used / size * 100)
+                                Dim freepercent As Long = If(size = 0, 0, free / size * 100)
 
                                 returnINOUT.freestorage = free
                                 returnINOUT.usedstorage = used
@@ -70,8 +68,8 @@ Partial Public Class SyslogHost
                                 Dim size As Long = snmp.Value(0) * 1024 * 1024
                                 Dim used As Long = snmp.Value(1) * 1024 * 1024
                                 Dim free As Long = snmp.Value(2) * 1024 * 1024
-                                Dim usedPercent As Long = used / size * 100
-                                Dim freepercent As Long = free / size * 100
+                                Dim usedPercent As Long = If(size = 0, 0, used / size * 100)
+                                Dim freepercent As Long = If(size = 0, 0, free / size * 100)
 
                                 returnINOUT.freestorage = free
                                 returnINOUT.usedstorage = used
@@ -89,8 +87,8 @@ Partial Public Class SyslogHost
                                 Dim size As Long = snmp.Value(0) * 1024
                                 Dim used As Long = snmp.Value(1) * 1024
                                 Dim free As Long = snmp.Value(2) * 1024
-                                Dim usedPercent As Long = used / size * 100
-                                Dim freepercent As Long = free / size * 100
+                                Dim usedPercent As Long = If(size = 0, 0, used / size * 100)
+                                Dim freepercent As Long = If(size = 0, 0, free / size * 100)
 
                                 returnINOUT.freestorage = free
                                 returnINOUT.usedstorage = used
@@ -111,8 +109,8 @@ Partial Public Class SyslogHost
                                 ' This query returns no free value, so free is derived. With size
                                 ' 1024000000 and used 180924416, free is 843075584.
                                 Dim free As Long = size - used
-                                Dim usedPercent As Long = used / size * 100
-                                Dim freepercent As Long = free / size * 100
+                                Dim usedPercent As Long = If(size = 0, 0, used / size * 100)
+                                Dim freepercent As Long = If(size = 0, 0, free / size * 100)
 
                                 returnINOUT.freestorage = free
                                 returnINOUT.usedstorage = used
