@@ -488,6 +488,7 @@ Partial Public Class SyslogHost
                         Return Result
                     Else
                         mdDefaults.ServerDBlog.SendErrorMessage("SNMPEnableNetworkInterface", "Failed to Enable Network Interface - " & mIPAddress & " Interface Index " & IfIndex & " : " & Result.StatusText)
+                        Return Result
                     End If
                 Else
                     Result = New SNMP_Data
@@ -528,6 +529,7 @@ Partial Public Class SyslogHost
                         Return Result
                     Else
                         mdDefaults.ServerDBlog.SendErrorMessage("SNMPDisableNetworkInterface", "Failed to Disable Network Interface - " & mIPAddress & " Interface Index " & IfIndex & " : " & Result.StatusText)
+                        Return Result
                     End If
                 Else
                     Result = New SNMP_Data
