@@ -397,7 +397,7 @@ Partial Public Class SyslogHost
                             db = New DataBucket
                             db.Key = "FANHEALTH"
                             db.Description = "FAN Health"
-                            db.MonType = MonitorType.HWHTEMPMONITOR
+                            db.MonType = MonitorType.SNMP_Poller_HW_IDRAC_FAN
                             db.Val = tNetState
                             db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
@@ -432,8 +432,6 @@ Partial Public Class SyslogHost
                 Exit Sub
             End If
             Dim tFoundIndex As Integer = 0
-            ' The event action is looked up with the fan prefix, whatever type the bucket was
-            ' given.
             tFoundIndex = LogMessageEventCollection.Find("HWHFANMONITOR_" & snmpconf.MonitorID)
             If tFoundIndex >= 0 Then
                 Dim tLogEvent As New mLogMessageEventAction
@@ -451,8 +449,7 @@ Partial Public Class SyslogHost
         End Try
     End Sub
     ''' <summary>
-    ''' Same flow as the disk monitor, for a voltage health code kept in a VOLTAGEHEALTH bucket,
-    ''' except when no reply comes back.
+    ''' Same flow as the disk monitor, for a voltage health code kept in a VOLTAGEHEALTH bucket.
     ''' </summary>
     Public Sub MonitorSNMPHWH_Dell_iDrac_Voltage(snmpconf As PelbeVel.SNMPMonitorConfiguration, StatTime As Long)
         Dim tNetState As Long = 0
@@ -501,7 +498,7 @@ Partial Public Class SyslogHost
                             db = New DataBucket
                             db.Key = "VOLTAGEHEALTH"
                             db.Description = "Voltage Health"
-                            db.MonType = MonitorType.HWHTEMPMONITOR
+                            db.MonType = MonitorType.SNMP_Poller_HW_IDRAC_Voltage
                             db.Val = tNetState
                             db.TextVal = tNetLastChangeString
                             db.DateTimeUTC = StatTime
@@ -518,14 +515,15 @@ Partial Public Class SyslogHost
                     snmpconf.LastValue = tNetState
                     snmpconf.LastTextValue = tNetLastChangeString
                 Else
-                    ' Unlike the other four monitors, a missing reply here stores no sample and
-                    ' does not leave the method. Flow goes on to the threshold check with an empty
-                    ' state text, and the status is written a second time below.
+                    ' As in the other four monitors, a missing reply stores a gap sample and
+                    ' leaves the method before the threshold check.
+                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
                     snmpconf.Status = 0
                     snmpconf.StatusText = "No Value return from device"
                     snmpconf.LastTextValue = ""
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
+                    Exit Sub
                 End If
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
@@ -536,8 +534,7 @@ Partial Public Class SyslogHost
 
                 Exit Sub
             End If
-            ' This is also reached after a missing reply, when the state text is still empty and
-            ' the status is still 0.
+            ' This is reached only after a successful read.
             Dim tFoundIndex As Integer = 0
             tFoundIndex = LogMessageEventCollection.Find("HWHVOLTAGEMONITOR_" & snmpconf.MonitorID)
             If tFoundIndex >= 0 Then
