@@ -139,7 +139,7 @@ Module WindowsEventLogHandler
                                 Eventlog.EventID = getAlertGuid.ToString()
                                 Eventlog.EventCount = tmpEventCheck.EventCount
                                 Eventlog.AlertCount = tmpEventCheck.AlertCounts
-                                Call AddAlertEventMapping(tmpEventCheck.AlertID, DeviceConfiguration.IPAddress, tmpEventCheck.AlertID)
+                                Call AddAlertEventMapping(tmpEventCheck.AlertID, DeviceConfiguration.IPAddress, RetLogMessageEvent.LogMessageName)
                                 Eventlog.CreateAlert = True
                                 Eventlog.CreateEvent = True
                                 ServerDBlog.PutToDBQueue(Eventlog)
