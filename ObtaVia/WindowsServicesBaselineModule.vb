@@ -8,10 +8,10 @@ Module WindowsServicesBaselineModule
     Public Function LoadWindowsServicesDumpFromDisk(ByRef mypath As String) As List(Of WindowsServiceInfo)
         Dim mySerializer As XmlSerializer = New XmlSerializer(GetType(List(Of WindowsServiceInfo)))
         Try
-            ' The file is opened for read and write even though it is only read, so the caller
-            ' needs write access to it. FileShare.ReadWrite lets the load proceed while another
+            ' The file is opened for read only, so the caller needs only read access to it.
+            ' FileShare.ReadWrite lets the load proceed while another
             ' handle has the same file open.
-            Using myStream As New FileStream(mypath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+            Using myStream As New FileStream(mypath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 Dim mytempWindowsServicesDump As List(Of WindowsServiceInfo) = mySerializer.Deserialize(myStream)
                 Return mytempWindowsServicesDump
             End Using
@@ -30,7 +30,7 @@ Module WindowsServicesBaselineModule
         ' yields Nothing rather than a header with zero services.
         Dim mySerializer As XmlSerializer = New XmlSerializer(GetType(List(Of WindowsServiceInfo)))
         Try
-            Using myStream As New FileStream(mypath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+            Using myStream As New FileStream(mypath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 Dim mytempWindowsServicesDump As List(Of WindowsServiceInfo) = mySerializer.Deserialize(myStream)
                 If Not IsNothing(mytempWindowsServicesDump) Then
                     Dim mynewheader As New WindowsServicesDumpHeaderFile
@@ -306,6 +306,9 @@ Module WindowsServicesBaselineModule
     Public Function CreateBaselineFile(ByVal DeviceID As String, ByVal Hostname As String, ByVal IPAddress As String, ByVal CurrentFile As String, ByVal CompareFile As String, ByVal DifferenceStatus As Boolean) As Boolean
         Try
             Dim mybaseline As New WindowsServicesBaseline
+            Dim mybaselineGUIDString As String = Guid.NewGuid.ToString
+            mybaseline.BaselineID = mybaselineGUIDString
+            mybaseline.DeviceID = DeviceID
             mybaseline.BaselineDatetime = Date.Now
             mybaseline.BaselineStatus = False
             mybaseline.Hostname = Hostname
@@ -313,8 +316,8 @@ Module WindowsServicesBaselineModule
             mybaseline.CompareFile = CompareFile
             mybaseline.CurrentFile = CurrentFile
             mybaseline.DiffStatus = DifferenceStatus
-            Dim mystr As String = ServerConfiguration.DefWindowsServicesBaselineFolder & "\" & DeviceID & "\" & Guid.NewGuid.ToString & ".baseline"
-            SaveWindowsServicesBaselineDisk(mystr, mybaseline)
+            Dim mystr As String = ServerConfiguration.DefWindowsServicesBaselineFolder & "\" & DeviceID & "\" & mybaselineGUIDString & ".baseline"
+            If Not SaveWindowsServicesBaselineDisk(mystr, mybaseline) Then Return False
             Return True
         Catch ex As Exception
             Return False
@@ -534,7 +537,7 @@ Module WindowsServicesBaselineModule
     Public Function LoadWindowsServicesBaselineFromDisk(ByRef Filename As String) As WindowsServicesBaseline
         Dim mySerializer As XmlSerializer = New XmlSerializer(GetType(WindowsServicesBaseline))
         Try
-            Using myStream As New FileStream(Filename, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+            Using myStream As New FileStream(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 Return mySerializer.Deserialize(myStream)
             End Using
         Catch ex As Exception
