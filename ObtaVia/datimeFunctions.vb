@@ -14,7 +14,7 @@ Module datimeFunctions
         myTimeDiff = stopdatetime.Subtract(startdatetime)
         If myTimeDiff.Days > 1 Then
             mytimediffText = mytimediffText + myTimeDiff.Days.ToString + " Days "
-        ElseIf myTimeDiff.Days > 0 Then
+        ElseIf myTimeDiff.Days <> 0 Then
             mytimediffText = mytimediffText + myTimeDiff.Days.ToString + " Day "
         End If
         If myTimeDiff.Hours > 1 Then
