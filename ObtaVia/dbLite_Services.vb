@@ -10,7 +10,7 @@ Module dbLite_Services
         Dim col As LiteCollection(Of MACVendors)
         Dim LiteDBPath As String = AppPath
         Try
-            Using LiteDB As Object = New LiteDatabase(LiteDBPath & "\MacOUI.db")
+            Using LiteDB As LiteDatabase = New LiteDatabase(LiteDBPath & "\MacOUI.db")
                 ' "00:1a:2b:33:44:55" becomes "001A2B" after this and the six-character cut.
                 MacPrefix = MacPrefix.Replace(":", "").Replace(".", "").Replace("-", "").ToUpper
                 If MacPrefix.Length > 6 Then MacPrefix = MacPrefix.Substring(0, 6)
@@ -32,7 +32,7 @@ Module dbLite_Services
     Public Function findEnterprisesByOID(OID As Long) As List(Of Enterprises)
         Dim LiteDBPath As String = AppPath
         Try
-            Using LiteDB As Object = New LiteDatabase(LiteDBPath & "\MacOUI.db")
+            Using LiteDB As LiteDatabase = New LiteDatabase(LiteDBPath & "\MacOUI.db")
                 Dim col As LiteCollection(Of Enterprises) = LiteDB.GetCollection(Of Enterprises)("Enterprises")
                 findEnterprisesByOID = col.Find(Query.EQ("OID", OID)).ToList()
             End Using
