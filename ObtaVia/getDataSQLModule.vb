@@ -191,11 +191,11 @@ Public Class getDataSQLModule
                                         SqlString = "select count(*) from (" & SqlString & ") as x"
                                     Else
                                         ' Everything before the first FROM is replaced with SELECT
-                                        ' Count(*), then the text is cut at the first ORDER and
-                                        ' then at the first GROUP. For example, "SELECT id FROM
+                                        ' Count(*), then the text is cut at the first ORDER BY, and
+                                        ' a GROUP BY query is counted as a derived table. For example, "SELECT id FROM
                                         ' log WHERE x=1 ORDER BY id" becomes "SELECT Count(*) FROM
-                                        ' log WHERE x=1 ". FROM is matched as a whole word; ORDER
-                                        ' and GROUP are case-insensitive substrings, so their first
+                                        ' log WHERE x=1 ". FROM is matched as a whole word; ORDER BY
+                                        ' and GROUP BY are case-insensitive substrings, so their first
                                         ' occurrence anywhere in the text is used.
                                         If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
                                             Dim fromstring As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
@@ -203,18 +203,18 @@ Public Class getDataSQLModule
                                                 SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Microsoft.VisualBasic.Len(SqlString) - (fromstring - 1))
                                             End If
                                         End If
-                                        If InStr(UCase(SqlString), "ORDER") > 0 Then
-                                            Dim fromstring As Integer = InStr(UCase(SqlString), "ORDER")
+                                        If InStr(UCase(SqlString), "ORDER BY") > 0 Then
+                                            Dim fromstring As Integer = InStr(UCase(SqlString), "ORDER BY")
                                             If fromstring > 0 Then
                                                 SqlString = Microsoft.VisualBasic.Left(SqlString, fromstring - 1)
                                             End If
                                         End If
-                                        ' Without GROUP BY, the count covers the rows before
-                                        ' grouping and comes back as a single scalar.
-                                        If InStr(UCase(SqlString), "GROUP") > 0 Then
-                                            Dim fromstring As Integer = InStr(UCase(SqlString), "GROUP")
+                                        ' A grouped query is wrapped so the count covers the groups
+                                        ' and comes back as a single scalar.
+                                        If InStr(UCase(SqlString), "GROUP BY") > 0 Then
+                                            Dim fromstring As Integer = InStr(UCase(SqlString), "GROUP BY")
                                             If fromstring > 0 Then
-                                                SqlString = Microsoft.VisualBasic.Left(SqlString, fromstring - 1)
+                                                SqlString = "select count(*) from (" & Replace(SqlString, "SELECT Count(*) ", "SELECT 1 AS n ", 1, 1) & ") as x"
                                             End If
                                         End If
                                     End If
@@ -311,6 +311,7 @@ Public Class getDataSQLModule
         Try
             Dim resultData = New DataSetData
             QueryStartTime = datimeFunctions.DateToUtc(DateTime.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, DateTime.Now.Year)
+            Dim queryTime As Stopwatch = Stopwatch.StartNew()
             Dim selectString As String
             Dim QueryString As String
             Dim rowsCount As Long
@@ -347,16 +348,18 @@ Public Class getDataSQLModule
                                         SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Microsoft.VisualBasic.Len(SqlString) - (fromstring - 1))
                                     End If
                                 End If
-                                If InStr(UCase(SqlString), "ORDER") > 0 Then
-                                    Dim fromstring As Integer = InStr(UCase(SqlString), "ORDER")
+                                If InStr(UCase(SqlString), "ORDER BY") > 0 Then
+                                    Dim fromstring As Integer = InStr(UCase(SqlString), "ORDER BY")
                                     If fromstring > 0 Then
                                         SqlString = Microsoft.VisualBasic.Left(SqlString, fromstring - 1)
                                     End If
                                 End If
-                                If InStr(UCase(SqlString), "GROUP") > 0 Then
-                                    Dim fromstring As Integer = InStr(UCase(SqlString), "GROUP")
+                                ' A grouped query is counted as a derived table of the select as
+                                ' given, so the count covers the groups and aliases in GROUP BY stay valid.
+                                If InStr(UCase(SqlString), "GROUP BY") > 0 Then
+                                    Dim fromstring As Integer = InStr(UCase(SqlString), "GROUP BY")
                                     If fromstring > 0 Then
-                                        SqlString = Microsoft.VisualBasic.Left(SqlString, fromstring - 1)
+                                        SqlString = "select count(*) from (" & selectString & ") as x"
                                     End If
                                 End If
                             End If
@@ -407,9 +410,8 @@ Public Class getDataSQLModule
                             ' line.
                             resultData.SqlString = QueryString & vbNewLine & vbNewLine & selectString
                             QueryStopTime = datimeFunctions.DateToUtc(DateTime.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, DateTime.Now.Year)
-                            ' Unlike the SQL Server path, which uses a Stopwatch in milliseconds,
-                            ' this is the difference of two DateToUtc values.
-                            resultData.QueryTimeElapsed = QueryStopTime - QueryStartTime
+                            ' Like the SQL Server path, this uses a Stopwatch in milliseconds.
+                            resultData.QueryTimeElapsed = queryTime.ElapsedMilliseconds
                             resultData.QueryDateTime = DateTime.Now.ToLongDateString & " " & DateTime.Now.ToLongTimeString
                             SyslogMySQLConnection.Close()
                             If SQLCountString = "NOCOUNT" Then
