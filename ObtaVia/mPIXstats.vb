@@ -71,6 +71,7 @@ Public Class PIXConnectionStatsClass
 
             End If
 
+            SyncLock mConnectionArray
             If mConnectionArray.ContainsKey(ConnectionNr) Then
                 xRtn = mConnectionArray.Item(ConnectionNr)
                 If Not (IsNothing(xRtn)) Then
@@ -84,6 +85,7 @@ Public Class PIXConnectionStatsClass
 
 
             End If
+            End SyncLock
             xRtn.ReturnState = False
             Return (xRtn)
         Catch ex As Exception
