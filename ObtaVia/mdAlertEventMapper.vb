@@ -31,6 +31,7 @@ Module mdAlertEventMapper
                     If UCase(myAlertEventMap.AlertID) = UCase(AlertID) Then
                         mdConfig.mHostObject.Item(myAlertEventMap.Device).SetAlertIDinLogmessage(myAlertEventMap.AlertID, myAlertEventMap.LogMessage)
                         AlertEventCollection.Remove(tlme1.Key)
+                        DelAlertEventMapping = True
                         ' Leaving the loop right after Remove matters, because the enumerator is
                         ' invalid once the table changes.
                         Exit While
@@ -60,6 +61,7 @@ Module mdAlertEventMapper
                     For i = 0 To myAlertList.Count - 1
                         AlertEventCollection.Remove(myAlertList.Item(i))
                     Next
+                    DelAlertEventMappingByDevice = True
                 End If
 
             End If
