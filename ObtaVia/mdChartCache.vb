@@ -357,7 +357,9 @@ Module mdChartCache
                 MyChartCache.chartData = ChartData
                 MyChartCache.chartToken = chartToken
                 MyChartCache.LastQueryTime = datimeFunctions.DateTimeToUtc(Date.Now)
-                ChartCacheList(chartToken) = MyChartCache
+                SyncLock ChartCacheList
+                    ChartCacheList(chartToken) = MyChartCache
+                End SyncLock
                 Return True
             End If
 
