@@ -180,7 +180,7 @@ Module mdConfig
             If ServerConfiguration.UDPSyslogPort = Nothing Then
                 defUDPSyslogPort = 514
                 ' 514 is the standard syslog UDP port. A non-numeric value stored here or in
-                ' TCPSyslogPort makes CInt throw. The empty Catch then skips every default below
+                ' TCPSyslogPort makes CInt throw. The Catch then logs it and skips every default below
                 ' and the final save.
                 ServerConfiguration.UDPSyslogPort = defUDPSyslogPort.ToString
                 Call GlobalServerConfiguration.SaveServerConfigurationToDisk(AppPath & "\serverconfiguration.cfg", ServerConfiguration)
@@ -316,7 +316,7 @@ Module mdConfig
             Call GlobalServerConfiguration.SaveServerConfigurationToDisk(AppPath & "\serverconfiguration.cfg", ServerConfiguration)
 
         Catch ex As Exception
-
+            DebugEventlog.WriteEntry("Error in Loading Server Configuration " & ex.Message, EventLogEntryType.Error)
         End Try
     End Sub
 
@@ -351,7 +351,7 @@ Module mdConfig
                 If Not IsNothing(GrantedHosts) Then
                     DebugEventlog.WriteEntry("GrantedHosts loaded " & GrantedHosts.Count, EventLogEntryType.Information)
                 Else
-                    DebugEventlog.WriteEntry("GrantedHosts could not be loaded " & GrantedHosts.Count, EventLogEntryType.Error)
+                    DebugEventlog.WriteEntry("GrantedHosts could not be loaded ", EventLogEntryType.Error)
                 End If
 
                 ' Each granted device is registered by IP and stored device ID. AddDevice reads
@@ -496,7 +496,7 @@ Module mdConfig
 
         Try
             ' A new host archives its log file and saves syslog to file by default. A duplicate IP
-            ' throws on Add, and the empty Catch drops it without logging.
+            ' throws on Add, and the Catch logs it.
             Dim th As New SyslogHost(mIpAddress)
 
             If HostName = "" Then
@@ -520,7 +520,7 @@ Module mdConfig
             DebugEventlog.WriteEntry("Adding New Host " & mIpAddress, EventLogEntryType.Information)
 
         Catch ex As Exception
-
+            ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("mdConfig.AddNewDeviceToServer", "Error in AddNewDeviceToServer " & ex.Message.ToString)
         End Try
     End Sub
 
@@ -539,7 +539,7 @@ Module mdConfig
                 'Cannot find file logging
                 DebugEventlog.WriteEntry("Cannot find the file: " & confPath, EventLogEntryType.Error)
             Else
-                Dim objFile As System.IO.StreamReader = System.IO.File.OpenText(confPath)
+                Using objFile As System.IO.StreamReader = System.IO.File.OpenText(confPath)
                 datarad = objFile.ReadLine()
 
                 ' In Visual Basic a string compared with Nothing also matches "". So a blank line
@@ -559,6 +559,7 @@ Module mdConfig
                     datarad = objFile.ReadLine()
                     DebugEventlog.WriteEntry("Adding New DeviceType " & _deviceType, EventLogEntryType.Information)
                 Loop
+                End Using
             End If
         Catch ex As Exception
         End Try
