@@ -435,7 +435,7 @@ Module mdDefaults
         Try
             Dim myString As New StringWriter
             Dim myHostEntry As IPHostEntry = Dns.GetHostEntry(DNSName)
-            Dim ip As IPAddress = myHostEntry.AddressList(0)
+            Dim ip As IPAddress = Nothing
             If myHostEntry.AddressList.Length > 0 Then
                 myString.WriteLine("IP Address for " & DNSName)
                 myString.WriteLine("")
@@ -472,7 +472,7 @@ Module mdDefaults
         Try
             Dim myString As New StringWriter
             Dim myHostEntry As IPHostEntry = Dns.GetHostEntry(IPAddress)
-            Dim ip As System.Net.IPAddress = myHostEntry.AddressList(0)
+            Dim ip As System.Net.IPAddress = Nothing
 
             myString.WriteLine("IP Address Report for " & IPAddress)
             myString.WriteLine("")
@@ -628,11 +628,11 @@ Module mdDefaults
 
     Public Sub WriteTextToFile(ByVal Text As String, ByVal Filename As String)
         Try
-            Dim writeFile As New StreamWriter(Filename)
-            writeFile.WriteLine(Text)
-            writeFile.Close()
+            Using writeFile As New StreamWriter(Filename)
+                writeFile.WriteLine(Text)
+            End Using
         Catch ex As Exception
-
+            RaiseEvent ServerError("WriteTextToFile", ex.Message)
         End Try
     End Sub
 
@@ -801,8 +801,8 @@ Module mdDefaults
     ''' shifts the columns. A DBNull value makes CStr throw and ends the export without a report.
     ''' </summary>
     Public Sub DatasetToCSV(ByVal Apppath As String, ByVal ReportDataset As DataSet)
+        Dim writefile As StreamWriter = Nothing
         Try
-            Dim writefile As StreamWriter
             If (File.Exists(Apppath)) Then File.Delete(Apppath)
             writefile = New StreamWriter(Apppath)
             For Each mytable As DataTable In ReportDataset.Tables   'Iterate through the tables in the dataset
@@ -822,6 +822,8 @@ Module mdDefaults
             writefile.Close()
         Catch ex As Exception
 
+        Finally
+            If Not IsNothing(writefile) Then writefile.Close()
         End Try
 
     End Sub
@@ -966,7 +968,7 @@ Module mdDefaults
                     Value = Value / Time
                     OldVal = NewVal
                 ElseIf NewVal < OldVal Then
-                    mydiff = (NewVal + ((2 ^ 64) - OldVal))
+                    mydiff = CLng(CDec(NewVal) + (18446744073709551616D - CDec(OldVal)))
                     Value = mydiff * 8
                     Value = Value / Time
                     OldVal = NewVal
@@ -1033,7 +1035,7 @@ Module mdDefaults
                 If NewVal > OldVal Then
                     CalcDelta = NewVal - OldVal
                 ElseIf OldVal > NewVal Then
-                    CalcDelta = NewVal + ((2 ^ 64) - OldVal)
+                    CalcDelta = CLng(CDec(NewVal) + (18446744073709551616D - CDec(OldVal)))
                 End If
 
             End If
@@ -1046,7 +1048,7 @@ Module mdDefaults
 
     ''' <summary>
     ''' Equal readings return 0. A lower NewVal is counted as a wrap past 4294967295. Example:
-    ''' OldVal 4294967290 and NewVal 5 give 10.
+    ''' OldVal 4294967290 and NewVal 5 give 11.
     ''' </summary>
     Public Function CalcCounter32Bit(ByVal OldVal As Long, ByVal NewVal As Long, ByVal Time As Integer) As Long
         Try
@@ -1058,7 +1060,7 @@ Module mdDefaults
                 mydiff = NewVal - OldVal
 
             ElseIf NewVal < OldVal Then
-                mydiff = (NewVal + (4294967295 - OldVal))
+                mydiff = (NewVal + (4294967296 - OldVal))
 
             End If
             CalcCounter32Bit = mydiff
