@@ -3,13 +3,15 @@ Imports PelbeVel
 Module mdIPSecurityCheck
 
 	''' <summary>
-	''' Adds one entry whose LogMessageName is the numeric form of a fixed address. No range fields
-	''' are set here.
+	''' Adds one entry whose LogMessageName is the numeric form of a fixed address. Both range
+	''' bounds are set to that address.
 	''' </summary>
 	Public Sub InitIPSecurityCheck()
 		Try
 			Dim tmpIPSecuritymessage As New mStatisticsEventAction
 			tmpIPSecuritymessage.LogMessageName = INET_ATON("10.1.101.201").ToString
+			tmpIPSecuritymessage.IPRangeStart = INET_ATON("10.1.101.201")
+			tmpIPSecuritymessage.IPRangeEnd = INET_ATON("10.1.101.201")
 			IPSecurityMessageEventCollection.Add(tmpIPSecuritymessage)
 
 
