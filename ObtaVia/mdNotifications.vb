@@ -40,6 +40,8 @@ Module mdNotifications
             NotificationSettings.Notification_Settings = NotificationParams
             If NotificationCollection.Contains(NotificationID) Then
                 NotificationCollection.Save(NotificationSettings)
+            Else
+                Return False
             End If
             SaveNotificationSettings()
             Return True
@@ -81,6 +83,8 @@ Module mdNotifications
             NotificationSettings.Notification_Settings = NotificationParams
             If NotificationCollection.Contains(NotificationID) Then
                 NotificationCollection.Save(NotificationSettings)
+            Else
+                Return False
             End If
             SaveNotificationSettings()
             Return True
@@ -314,7 +318,7 @@ Module mdNotifications
                                 Case "SMSNEOSEC"
                                     SMSHandler.SendSMSviaUDP(MobileNr, Msgtosend.ToString, ServerConfiguration.SMSServerIP, ServerConfiguration.SMSServerPort)
                                 Case "SMSNOWHTTP"
-                                    SMSHandler.SendSMSViaHTTP(ServerConfiguration.SMSServerIP, ServerConfiguration.SMSServerPort, MobileNr, Msgtosend.ToString)
+                                    If Not SMSHandler.SendSMSViaHTTP(ServerConfiguration.SMSServerIP, ServerConfiguration.SMSServerPort, MobileNr, Msgtosend.ToString) Then Return False
                             End Select
                             Return True
                         End If
@@ -445,6 +449,7 @@ Module mdNotifications
                 ser = Nothing
             End If
         Catch ex As Exception
+            ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("Error in LoadNotificationSettingsFromDisk", ex.Message)
         End Try
     End Sub
 
@@ -457,6 +462,8 @@ Module mdNotifications
             End Using
             ser = Nothing
         Catch ex As Exception
+            ServerDBLogErrorHandler.ServerDBLog_ErrorHandler("Error in SaveNotificationSettingsToDisk", ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -473,6 +480,7 @@ Module mdNotifications
         Try
             Call SaveNotificationSettingsToDisk(AppPath & "\notificationsettings.xml", NotificationCollection)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
