@@ -62,7 +62,7 @@ Module mdSyslogfilesfolders
                 Dim list As String()
 
                 list = Directory.GetFileSystemEntries(FileFolder, FilePattern)
-                intSearchCount = list.GetUpperBound(0)
+                intSearchCount = list.Length
 
                 If intSearchCount > 0 Then
                     Return intSearchCount
