@@ -125,13 +125,19 @@ Public Class SyslogServerClass
             tServer.Start()
 
         Catch ex As Exception
-
+            DebugEventlog.WriteEntry("SyslogServer failed to start : " & ex.Message, EventLogEntryType.Error)
+            Throw
         End Try
     End Sub
     Public Sub SyslogServerStop()
         'For Stoping the UDP Server thread
-        tServer.Abort()
-        tServer.Join()
+        If UDPServer IsNot Nothing Then
+            UDPServer.Close()
+        End If
+        If tServer IsNot Nothing Then
+            tServer.Abort()
+            tServer.Join()
+        End If
     End Sub
     Public Sub SyslogServer()
         Try
@@ -155,7 +161,7 @@ Public Class SyslogServerClass
                 mTotalByteCounts = mTotalByteCounts + aryReceive.Length
 
                 If aryReceive.Length = 0 Then
-                    Return
+                    Continue While
                 End If
 
 
@@ -238,7 +244,9 @@ Public Class TCPSyslog
                 AddHandler TCPSyslogClient.Connected, AddressOf OnConnected
                 AddHandler TCPSyslogClient.Disconnected, AddressOf OnDisconnected
                 AddHandler TCPSyslogClient.Linereceived, AddressOf OnLineReceived
-                mcolClients.Add(TCPSyslogClient.ID, TCPSyslogClient)
+                SyncLock mcolClients.SyncRoot
+                    mcolClients.Add(TCPSyslogClient.ID, TCPSyslogClient)
+                End SyncLock
             End While
         Catch ex As Exception
 
@@ -252,7 +260,9 @@ Public Class TCPSyslog
     End Sub
     Private Sub OnDisconnected(ByVal sender As TCPSyslogClass)
 
-        mcolClients.Remove(sender.ID)
+        SyncLock mcolClients.SyncRoot
+            mcolClients.Remove(sender.ID)
+        End SyncLock
         DebugEventlog.WriteEntry("TCPSyslog Client Disconnected " & sender.ID, EventLogEntryType.FailureAudit)
     End Sub
     Private Sub OnLineReceived(ByVal sender As TCPSyslogClass, ByVal Data As String)
@@ -308,6 +318,7 @@ Public Class TCPSyslogClass
                 'Called when the client closes the connection. (EndRead returns 0)
 
                 RaiseEvent Disconnected(Me)
+                newTcpClient.Close()
                 Exit Sub
             End If
             BuildString(mardata, 0, intcount)
@@ -317,6 +328,7 @@ Public Class TCPSyslogClass
 
         Catch ex As Exception
             RaiseEvent Disconnected(Me)
+            newTcpClient.Close()
         End Try
     End Sub
     Private Sub BuildString(ByVal Bytes() As Byte, ByVal offset As Integer, ByVal count As Integer)
@@ -360,7 +372,7 @@ Friend Module vmInfrastructure
                             If Not IsNothing(lResult) Then
                                 ServerDBlog.SendErrorMessage("InitVirtualInfrastructue", lResult.StatusText)
                             Else
-                                ServerDBlog.SendErrorMessage("InitVirtualInfrastructue", lResult.StatusText)
+                                ServerDBlog.SendErrorMessage("InitVirtualInfrastructue", "No result returned from InitialiseConnection")
                             End If
                         End If
                         VirtualInfrastructureConnections.AddConnection(lvmInfracuts)
@@ -369,7 +381,7 @@ Friend Module vmInfrastructure
             End If
 
         Catch ex As Exception
-
+            DebugEventlog.WriteEntry("InitVirtualInfrastructure failed : " & ex.Message, EventLogEntryType.Error)
         End Try
     End Sub
     Public Function vmCheckIfExistVirtualInfrastructureDeviceByDeviceID(ByVal DeviceID As String) As VMActionResult
