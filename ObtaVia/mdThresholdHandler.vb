@@ -342,8 +342,9 @@ Module mdThresholdHandler
                                 myeventreturn = EventAction.CheckEvent(Date.Now, "")
 
                                 ' In this path Equal_To sends whatever CheckEvent returns and
-                                ' leaves ThresholdExceeded as it was, so the clear branch acts
-                                ' only if another path set it.
+                                ' sets ThresholdExceeded, so the clear branch acts once the value
+                                ' differs again.
+                                snmpconf.ThresholdExceeded = True
                                 snmpconf.Status = 2
                                 snmpconf.StatusText = "Threshold Reached"
                                 SendSystemThresholdAlert("", "", snmpconf, newdata.Value, DeviceConfiguration, myeventreturn, EventAction)
@@ -671,6 +672,7 @@ Module mdThresholdHandler
                                 Dim myeventreturn As New LogMessageEventReturn
                                 'Message generated or not
                                 myeventreturn = EventAction.CheckEvent(Date.Now, "")
+                                snmpconf.ThresholdExceeded = True
                                 snmpconf.Status = 2
                                 snmpconf.StatusText = "Threshold Reached"
                                 ' The value passed is 0 and the threshold string is empty. What
@@ -1090,7 +1092,7 @@ Module mdThresholdHandler
             Else
                 Alert.CreateAlert = True
                 Alert.CreateEvent = True
-                AddAlertEventMapping(AlertID, DeviceConfiguration.IPAddress, Monitor.OID)
+                AddAlertEventMapping(Alert.AlertID, DeviceConfiguration.IPAddress, Monitor.OID)
             End If
 
             ' With no ServerDBlog, nothing is queued but the function still returns True.
@@ -1290,8 +1292,8 @@ Module mdThresholdHandler
                     Select Case Monitor.ThresholdCheckType
                         Case ThresholdCheckType.Greater_Than
                             ' The raise message formats both values with getPrettyTimeFromSeconds.
-                            ' The clear message formats the same fields with
-                            ' getPrettyTimeFromTimeticks instead.
+                            ' The clear message formats the same fields the same
+                            ' way.
                             EventStr = "Threshold for File Last Modified Monitor [" & Monitor.Description & "] is " & Monitor.ThresholdCheckType.ToString & " than " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.ThresholdValue)) & " monitored value is " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.LastValue))
 
                         Case ThresholdCheckType.Less_Than
@@ -1501,10 +1503,10 @@ Module mdThresholdHandler
                 Case MonitorType.File_Last_Modified
                     Select Case Monitor.ThresholdCheckType
                         Case ThresholdCheckType.Greater_Than
-                            EventStr = "Threshold for File Last Modified Monitor [" & Monitor.Description & "] is cleared, " & Monitor.ThresholdCheckType.ToString & " than " & mdSyslogFunctions.getPrettyTimeFromTimeticks(CLng(Monitor.ThresholdValue)) & " monitored value is " & mdSyslogFunctions.getPrettyTimeFromTimeticks(CLng(Monitor.LastValue))
+                            EventStr = "Threshold for File Last Modified Monitor [" & Monitor.Description & "] is cleared, " & Monitor.ThresholdCheckType.ToString & " than " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.ThresholdValue)) & " monitored value is " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.LastValue))
 
                         Case ThresholdCheckType.Less_Than
-                            EventStr = "Threshold for File Last Modified Monitor [" & Monitor.Description & "] is cleared, " & Monitor.ThresholdCheckType.ToString & " than " & mdSyslogFunctions.getPrettyTimeFromTimeticks(CLng(Monitor.ThresholdValue)) & " monitored value is " & mdSyslogFunctions.getPrettyTimeFromTimeticks(CLng(Monitor.LastValue))
+                            EventStr = "Threshold for File Last Modified Monitor [" & Monitor.Description & "] is cleared, " & Monitor.ThresholdCheckType.ToString & " than " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.ThresholdValue)) & " monitored value is " & mdSyslogFunctions.getPrettyTimeFromSeconds(CLng(Monitor.LastValue))
                     End Select
             End Select
             Alert.EventMessage = CheckSQLStr(EventStr)
