@@ -19,6 +19,7 @@ Public Class netScannerClass
     Private _EndRange As Long
     Private _Credentials As List(Of DeviceCredential)
     Private _Settings As DiscoverySettings
+    Private ReadOnly _CollectionLock As New Object
 
     Public ReadOnly Property ScanrStartTime() As DateTime
         Get
@@ -86,8 +87,8 @@ Public Class netScannerClass
                     ' In VB the array bound is the upper index, so this holds endIP - startIP + 1
                     ' slots. For example, start 10 and end 12 give Devices(2), which is three
                     ' addresses. If the range is wider than Int32 allows, CType throws
-                    ' OverflowException. The empty Catch then ends Scan without raising
-                    ' FinishedScan.
+                    ' OverflowException. The Catch then ends Scan and raises FinishedScan with
+                    ' what was collected.
                     Dim Devices(CType(endIP - startIP, Int32)) As Long
                     Dim position As Integer = 0
                     For counter As Long = startIP To endIP
@@ -109,24 +110,25 @@ Public Class netScannerClass
             ' Stopwatch.ElapsedTicks counts in Stopwatch.Frequency units per second, not TimeSpan
             ' ticks of 100 ns. Convert with Stopwatch.Frequency.
             DeviceCollection.DiscoveryTimeTicks = watch.ElapsedTicks
-            ' When _Settings is Nothing, this line throws and the catch swallows it. FinishedScan
-            ' is raised only when settings were assigned. It is also raised when startIP > endIP,
+            ' When _Settings is Nothing, this line throws and the catch raises FinishedScan
+            ' instead. It is also raised when startIP > endIP,
             ' with an empty collection.
             DeviceCollection.RangeIPStart = _Settings.StartIP
             DeviceCollection.RangeIPEnd = _Settings.EndIP
             RaiseEvent Logmessage(DateTime.Now, "Scanner Discovery Ended ")
             RaiseEvent FinishedScan(DeviceCollection)
         Catch ex As Exception
-
+            RaiseEvent FinishedScan(DeviceCollection)
         End Try
     End Sub
 
     ''' <summary>
     ''' Probes one address and always adds exactly one entry to DeviceCollection. An exception
-    ''' thrown part way leaves that address out entirely. The method uses ARP or ICMP depending on
+    ''' thrown part way records that address as not found. The method uses ARP or ICMP depending on
     ''' useArp, and goes through the network agent whenever an agent ID is set.
     ''' </summary>
     Private Sub ScanDevice(ByVal IPAddress As Long, ByVal NetworkAgentID As String)
+        Dim recorded As Boolean = False
         Try
             Dim reply As PingReplyStatus
             If _Settings.useArp = False Then
@@ -154,9 +156,12 @@ Public Class netScannerClass
                 newDiscoveredDevice.IPAddress = IPAddress
                 newDiscoveredDevice.NetworkAgentID = _Settings.NetworkAgentID
                 newDiscoveredDevice.RTT = -1
-                DeviceCollection.NotDiscoveredetDevices = DeviceCollection.NotDiscoveredetDevices + 1
+                SyncLock _CollectionLock
+                    DeviceCollection.NotDiscoveredetDevices = DeviceCollection.NotDiscoveredetDevices + 1
 
-                DeviceCollection.Add(newDiscoveredDevice)
+                    DeviceCollection.Add(newDiscoveredDevice)
+                    recorded = True
+                End SyncLock
                 RaiseEvent DeviceNotFound(newDiscoveredDevice)
             Else
                 If reply.Status = True Then
@@ -175,7 +180,7 @@ Public Class netScannerClass
                     If String.IsNullOrEmpty(reply.MacAddress) Then
                         Try
                             If Not String.IsNullOrEmpty(NetworkAgentID) Then
-                                Dim replyArp As PingReplyStatus = NetworkAgentService.NetworkAgent_PingArp(NetworkAgentID, newDiscoveredDevice.IPAddress)
+                                Dim replyArp As PingReplyStatus = NetworkAgentService.NetworkAgent_PingArp(NetworkAgentID, INET_NTOA(IPAddress))
                                 If Not String.IsNullOrEmpty(replyArp.MacAddress) Then newDiscoveredDevice.MacAddress = replyArp.MacAddress
                             Else
                                 Dim MclassVar As New MacClass
@@ -243,11 +248,11 @@ Public Class netScannerClass
 
                         Next
                     End If
-                    ' All Redfish credentials are tried; the loop has no early exit.
+                    ' Redfish credentials are tried until one succeeds; the loop has no early exit.
                     If _Settings.useRedfish = True Then
                         For Each Credential In _Settings.Credentials
 
-                            If Credential.CredentialType = DeviceCredentialType.Redfish Then
+                            If Credential.CredentialType = DeviceCredentialType.Redfish AndAlso Not newDiscoveredDevice.RedfishSupport Then
                                 newDiscoveredDevice = ScanRedfish(INET_NTOA(IPAddress), Credential, newDiscoveredDevice, NetworkAgentID)
                                 If newDiscoveredDevice.RedfishSupport Then newDiscoveredDevice.DeviceType = "STDSYSLOG"
                             End If
@@ -273,8 +278,11 @@ Public Class netScannerClass
                         End If
                     End If
                     newDiscoveredDevice.Active = True
-                    DeviceCollection.DiscoveredDevices = DeviceCollection.DiscoveredDevices + 1
-                    DeviceCollection.Add(newDiscoveredDevice)
+                    SyncLock _CollectionLock
+                        DeviceCollection.DiscoveredDevices = DeviceCollection.DiscoveredDevices + 1
+                        DeviceCollection.Add(newDiscoveredDevice)
+                        recorded = True
+                    End SyncLock
                     RaiseEvent DeviceFound(newDiscoveredDevice)
 
                 Else
@@ -284,14 +292,28 @@ Public Class netScannerClass
                     newDiscoveredDevice.NetworkAgentID = _Settings.NetworkAgentID
                     newDiscoveredDevice.RTT = -1
 
-                    DeviceCollection.NotDiscoveredetDevices = DeviceCollection.NotDiscoveredetDevices + 1
-                    DeviceCollection.Add(newDiscoveredDevice)
+                    SyncLock _CollectionLock
+                        DeviceCollection.NotDiscoveredetDevices = DeviceCollection.NotDiscoveredetDevices + 1
+                        DeviceCollection.Add(newDiscoveredDevice)
+                        recorded = True
+                    End SyncLock
                     RaiseEvent DeviceNotFound(newDiscoveredDevice)
                 End If
 
             End If
         Catch ex As Exception
-
+            If Not recorded Then
+                Dim failedDevice As DiscoveredDevice = New DiscoveredDevice
+                failedDevice.Active = False
+                failedDevice.IPAddress = IPAddress
+                failedDevice.NetworkAgentID = NetworkAgentID
+                failedDevice.RTT = -1
+                SyncLock _CollectionLock
+                    DeviceCollection.NotDiscoveredetDevices = DeviceCollection.NotDiscoveredetDevices + 1
+                    DeviceCollection.Add(failedDevice)
+                End SyncLock
+                RaiseEvent DeviceNotFound(failedDevice)
+            End If
         End Try
     End Sub
 
@@ -597,7 +619,7 @@ Public Class netScannerClass
             Dim macAddrLen As Integer = macAddr.Length
             StopWatch.Start()
             ' Send ARP
-            SendARP(CType(ipAddr2.Address, UInt32), 0, macAddr, macAddrLen)
+            If SendARP(CType(ipAddr2.Address, UInt32), 0, macAddr, macAddrLen) <> 0 Then macAddrLen = 0
 
             ' Only the byte count reported by SendARP is formatted. When that count is 0 the
             ' string is empty and the address counts as not found.
@@ -632,7 +654,7 @@ Public Class netScannerClass
     Public Function PingDevice(ByVal device As String, ByVal timeout As Integer) As PingReplyStatus
         Dim _Reply As New PingReplyStatus
         Try
-            Dim PingSender As New System.Net.NetworkInformation.Ping
+            Using PingSender As New System.Net.NetworkInformation.Ping
             Dim Reply As System.Net.NetworkInformation.PingReply
             Reply = PingSender.Send(device, timeout)
             If Reply.Status = System.Net.NetworkInformation.IPStatus.Success Then
@@ -646,6 +668,7 @@ Public Class netScannerClass
                 _Reply.Status = False
                 Return _Reply
             End If
+            End Using
         Catch ex As Exception
             _Reply.Status = False
             Return _Reply
