@@ -107,6 +107,7 @@ Module networkMonitors
 
             If ex.Status = WebExceptionStatus.ProtocolError Then
                 toRet = CType(ex.Response, HttpWebResponse).StatusCode
+                ex.Response.Close()
                 scCode = toRet.GetHashCode()
             End If
 
@@ -177,7 +178,7 @@ Module networkMonitors
                     If NetworkStreamExists = True Then
 
                         Dim NetworkStream As System.Net.Sockets.NetworkStream = CType(Connection.[GetType]().GetProperty("NetworkStream", Bindings).GetValue(Connection), System.Net.Sockets.NetworkStream)
-                        Dim fi = NetworkStream.[GetType]().GetFields()
+                        Dim fi = NetworkStream.[GetType]().GetFields(Bindings)
 
                         If Not IsNothing(fi) Then
                             Dim WorkerExists = False
@@ -402,6 +403,9 @@ Module networkMonitors
             Return respData
         Finally
 
+            If Not IsNothing(result) Then result.Dispose()
+            If Not IsNothing(mySearcher) Then mySearcher.Dispose()
+            If Not IsNothing(entry) Then entry.Dispose()
             responseTime = Nothing
             _Stopwatch = Nothing
             entry = Nothing
@@ -430,6 +434,7 @@ Module networkMonitors
             entry.AuthenticationType = AuthenticationTypes.None
 
             Dim mySearcher As New DirectorySearcher(entry, "(objectClass=*)")
+            mySearcher.SearchScope = SearchScope.Base
 
             Dim result As SearchResultCollection
 
@@ -440,6 +445,9 @@ Module networkMonitors
                 'Do nothing
 
             Next
+
+            result.Dispose()
+            mySearcher.Dispose()
 
             Return entry
 
@@ -554,7 +562,7 @@ Module networkMonitors
                 certificateInfo.ResponseTime = _Stopwatch.ElapsedMilliseconds
             End If
 
-            Return Nothing
+            Return certificateInfo
 
         End Try
 
@@ -623,6 +631,17 @@ Module networkMonitors
                     returndata = respData
 
                 End If
+
+            Else
+
+                respData.Status = False
+                respData.StatusText = "No URL defined for Certificate Expiry Monitor, please edit monitor settings."
+                respData.ResponseTime = 0
+                respData.DataLoss = 100
+                respData.MonitorStatus = False
+                respData.DataType = "Integer"
+                respData.Value = 0
+                returndata = respData
 
             End If
 
@@ -805,6 +824,7 @@ Module networkMonitors
 
             If ex.Status = WebExceptionStatus.ProtocolError Then
                 toRet = CType(ex.Response, HttpWebResponse).StatusCode
+                ex.Response.Close()
                 scCode = toRet.GetHashCode()
             End If
 
@@ -836,6 +856,8 @@ Module networkMonitors
 
         Finally
             ' Clean up. 
+            If Not IsNothing(sRdr) Then sRdr.Close()
+            If Not IsNothing(response) Then response.Close()
             MyStream = Nothing
             sRdr = Nothing
             result = Nothing
@@ -939,6 +961,13 @@ Module networkMonitors
                     Case Newtonsoft.Json.Linq.JTokenType.Undefined
 
                 End Select
+
+                respData.DataType = "String"
+                respData.DataLoss = 100
+                respData.Status = True
+                respData.ResponseTime = 0
+                respData.StatusText = "Unsupported data type " & jsonupdate.Type.ToString()
+                Return respData
 
             Else
 
