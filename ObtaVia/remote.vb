@@ -37,7 +37,9 @@ Public Class remote
                 AddHandler client.Connected, AddressOf OnConnected
                 AddHandler client.Disconnected, AddressOf OnDisconnected
                 AddHandler client.Linereceived, AddressOf OnLineReceived
-                mcolClients.Add(client.ID, client)
+                SyncLock mcolClients.SyncRoot
+                    mcolClients.Add(client.ID, client)
+                End SyncLock
             Loop
 
         Catch ex As Exception
@@ -57,7 +59,9 @@ Public Class remote
 
     Private Sub OnDisconnected(sender As RemoteClient)
         Try
-            mcolClients.Remove(sender.ID)
+            SyncLock mcolClients.SyncRoot
+                mcolClients.Remove(sender.ID)
+            End SyncLock
             DebugEventlog.WriteEntry("Management Client Disconnected " & sender.ID, EventLogEntryType.FailureAudit)
 
         Catch ex As Exception
@@ -85,7 +89,12 @@ Public Class remote
     Public Sub SendErrorEvent(xmlErrorEvent As String)
         Try
             Dim RealTimeClient As RemoteClient
-            For Each RealTimeClientd As DictionaryEntry In mcolClients
+            Dim entries() As DictionaryEntry
+            SyncLock mcolClients.SyncRoot
+                entries = New DictionaryEntry(mcolClients.Count - 1) {}
+                mcolClients.CopyTo(entries, 0)
+            End SyncLock
+            For Each RealTimeClientd As DictionaryEntry In entries
                 RealTimeClient = RealTimeClientd.Value
                 RealTimeClient.Send(xmlErrorEvent)
             Next
