@@ -80,10 +80,10 @@ Public Class srcdstClass
             ' A line with no space at all gives Nothing rather than an array.
             If UBound(inEventSplitted) > 0 Then
                 'Find "faddr" Field ***************************
-                Port = InStr(inevent, "faddr")
+                Port = InStr(inevent, " faddr ")
                 If Port > 0 Then
                     For Index = 0 To (UBound(inEventSplitted))
-                        If inEventSplitted(Index) = "from faddr" Then
+                        If inEventSplitted(Index) = "faddr" Then
                             Port = Index
                         End If
 
@@ -105,7 +105,7 @@ Public Class srcdstClass
 
 
                 'Find "from" Field**************************
-                Port = InStr(inevent, "from")
+                Port = InStr(inevent, " from ")
                 If Port > 0 Then
                     ' This loop has no Exit For, so when "from" appears as a token more than once,
                     ' the last occurrence wins.
@@ -139,7 +139,7 @@ Public Class srcdstClass
                 End If
 
                 'Find "src" Field***************************
-                Port = InStr(inevent, "src")
+                Port = InStr(inevent, " src ")
                 If Port > 0 Then
                     ' Unlike the "from" loop, the first "src" token is used.
                     For Index = 0 To (UBound(inEventSplitted))
@@ -172,7 +172,7 @@ Public Class srcdstClass
                 End If
 
                 'Find "dst" or "to PAT address or to" Field***************************
-                Port = InStr(inevent, "to")
+                Port = InStr(inevent, " to ")
                 If Port > 0 Then
                     For Index = 0 To (UBound(inEventSplitted))
                         ' The match is against a whole space-separated token. The text after "to"
@@ -236,7 +236,7 @@ Public Class srcdstClass
                         dstport = ""
                     End If
                 End If
-                Port = InStr(inevent, "dst")
+                Port = InStr(inevent, " dst ")
                 If Port > 0 Then
                     For Index = 0 To (UBound(inEventSplitted))
                         If inEventSplitted(Index) = "dst" Then
@@ -375,11 +375,11 @@ Public Class srcdstClass
                         If CInt(helpsplitted2(0).Replace("h", "")) > 23 Then
                             Dim ihours As Integer
                             Dim inSrcdst_Time_pre_date As String = ""
-                            ihours = CInt(helpsplitted2(0))
+                            ihours = CInt(helpsplitted2(0).Replace("h", ""))
 
                             helpsplitted2(0) = "00"
                             For ientries = 0 To 2
-                                inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & helpsplitted2(ientries)
+                                inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & helpsplitted2(ientries).Replace("m", "").Replace("s", "")
                                 If ientries < 2 Then
                                     inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & ":"
                                 Else
