@@ -273,8 +273,8 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls CPU and memory into the device record and the statistics tables without touching
-    ''' any monitor configuration. Any failure, including snmpTime being Nothing, is swallowed
-    ''' with no log and may leave the device values partly updated.
+    ''' any monitor configuration. Any failure, including snmpTime being Nothing, is logged
+    ''' and may leave the device values partly updated.
     ''' </summary>
     Public Sub MonitorSNMPWindows_CPU_Mem()
 
@@ -312,6 +312,7 @@ Partial Public Class SyslogHost
 
             ServerDBlog.WriteDataDeviceMemUsageStatisticsToDB(mMonUTCTime, INET_ATON(IPAddress), mMemUsed, mMemTotal - mMemUsed, 0)
         Catch e As Exception
+            RaiseEvent WriteToErrorLog("Error in MonitorSNMPWindows_CPU_Mem ", e.Message)
         End Try
 
     End Sub
