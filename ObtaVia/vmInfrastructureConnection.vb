@@ -34,6 +34,9 @@ Public Class vmInfrastructureConnection
                 Exit Property
             Else
                 _ConnectionStateInterval = value
+                If Not IsNothing(ConnectionStateTimer) Then
+                    ConnectionStateTimer.Change(CLng(New TimeSpan(0, 1, 0).TotalMilliseconds), _ConnectionStateInterval)
+                End If
             End If
         End Set
     End Property
@@ -49,6 +52,9 @@ Public Class vmInfrastructureConnection
                 Exit Property
             Else
                 _DiscoveryInterval = value
+                If Not IsNothing(ConnectionDiscoveryTimer) Then
+                    ConnectionDiscoveryTimer.Change(CLng(New TimeSpan(0, 2, 0).TotalMilliseconds), _DiscoveryInterval)
+                End If
             End If
         End Set
     End Property
@@ -64,6 +70,9 @@ Public Class vmInfrastructureConnection
                 Exit Property
             Else
                 _SnapshotDiscoveryInterval = value
+                If Not IsNothing(SnapshotDiscoveryTimer) Then
+                    SnapshotDiscoveryTimer.Change(CLng(New TimeSpan(0, 2, 0).TotalMilliseconds), _SnapshotDiscoveryInterval)
+                End If
             End If
         End Set
     End Property
@@ -73,9 +82,8 @@ Public Class vmInfrastructureConnection
         Try
 
             Dim ConnectionStateTimerDelegate As New System.Threading.TimerCallback(AddressOf CheckConnectionToVirtualInfrastructure)
-            ' Each period is read once, when its timer is created here. Setting the interval
-            ' properties later does not change a timer that already exists, so the defaults of 2,
-            ' 5 and 15 minutes apply.
+            ' Each timer starts here with its default period of 2, 5 or 15 minutes. Setting an
+            ' interval property later changes the period of the timer that already exists.
             ConnectionStateTimer = New System.Threading.Timer(ConnectionStateTimerDelegate, VariantType.Null, CLng(New TimeSpan(0, 1, 0).TotalMilliseconds), ConnectionStateInterval)
 
             Dim ConnectionDiscovertTimerDelegate As New System.Threading.TimerCallback(AddressOf DiscoveryVirtualInfrastructure)
