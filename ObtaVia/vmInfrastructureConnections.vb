@@ -286,8 +286,8 @@ Public Class vmInfrastructureConnections
                 For Each ing As PelbeVel.vmGuest In vmGuests
                     Dim vmInfrastructureDevice As New PelbeVel.vmInfrastructureDevice
                     ' A guest with a Nothing UUID or infrastructure ID throws in ToLower here.
-                    ' The exception ends the whole pass in the empty Catch, so the remaining
-                    ' guests and the vanished-guest pass are skipped.
+                    ' The exception ends the whole pass in the Catch, which returns Status
+                    ' False with the message.
                     vmInfrastructureDevice.vmInstanceUUID = ing.vmInstanceUUID.ToLower
                     vmInfrastructureDevice.vmInfrastructureID = ing.vmInfrastructureID.ToLower()
                     vmInfrastructureDevice.Name = ing.Name
@@ -383,17 +383,15 @@ Public Class vmInfrastructureConnections
                         ' least one guest was reported.
                         If vmGuests.Count > 0 Then
                             For Each vmif In vmInfrastructureGuestDevices
-                                ' Exit For ends the whole pass at the first record without an
-                                ' infrastructure ID or instance UUID. Records after it in the
-                                ' list are not checked on this run.
-                                If String.IsNullOrEmpty(vmif.vmInfrastructureID) Then Exit For
-                                If String.IsNullOrEmpty(vmif.vmInstanceUUID) Then Exit For 'No UUID look for DNS Name
-                                ' This returns Nothing when the agent finds no guest. It also
-                                ' returns Nothing when no connection matches the ID, when the
-                                ' UUID is empty, or when the lookup throws. Every one of these
-                                ' cases marks the record below.
-                                Dim vmGuest = vmInfrastructure_getvmGuestByInstanceUUID(vmif.vmInfrastructureID, vmif.vmInstanceUUID)
-                                If IsNothing(vmGuest) Then
+                                ' A record without an infrastructure ID or instance UUID is
+                                ' skipped, and the records after it are still checked.
+                                If String.IsNullOrEmpty(vmif.vmInfrastructureID) Then Continue For
+                                If String.IsNullOrEmpty(vmif.vmInstanceUUID) Then Continue For 'No UUID look for DNS Name
+                                ' Only Status True with "FALSE" means the guest is gone. A check
+                                ' that could not be made, such as no matching connection or a
+                                ' lookup error, leaves the record unmarked.
+                                Dim vmExistRes = vmInfrastructure_checkIfExistvmGuestByInstanceUUID(vmif.vmInfrastructureID, vmif.vmInstanceUUID)
+                                If Not IsNothing(vmExistRes) AndAlso vmExistRes.Status AndAlso vmExistRes.StatusText = "FALSE" Then
                                     mdDefaults.ServerDBlog.SendErrorMessage("vmInfrastructure_Discover_VirtualResourcesFromConnection", "delete device in db. " & vmif.Hostname)
                                     ' The record is only marked here.
                                     ' vmInfrastructure_DeleteDeviceMarkedForDelete removes it,
@@ -412,9 +410,18 @@ Public Class vmInfrastructureConnections
                 bError = True
             End If
         Catch ex As Exception
-
+            vmResult.Status = False
+            vmResult.StatusText = "Error in vmInfrastructure_DiscoverVirtualDeviceResourcesConnection " & vmInfrastructureID & " " & ex.Message.ToString
+            Return vmResult
         End Try
-
+        If bError Then
+            vmResult.Status = False
+            vmResult.StatusText = "Failed to Discover Virtual Guests From Connection " & vmInfrastructureID
+        Else
+            vmResult.Status = True
+            vmResult.StatusText = "Succesfully finished Discover Virtual Guests From Connection " & vmInfrastructureID
+        End If
+        Return vmResult
     End Function
 
     ''' <summary>
@@ -450,15 +457,25 @@ Public Class vmInfrastructureConnections
                         End If
                     End If
                 Next
-
+                vmResult.DataString.Add("Added " & intDeviceAddCount & " Virtual Datastores")
+                vmResult.DataString.Add("Updated " & intDeviceUpdateCount & " Virtual Datastores")
             Else
                 vmResult.DataString.Add("Failed to discover Virtual Datastores")
                 bError = True
             End If
         Catch ex As Exception
-
+            vmResult.Status = False
+            vmResult.StatusText = "Error in vmInfrastructure_DiscoverVirtualDatastoreResourcesConnection " & vmInfrastructureID & " " & ex.Message.ToString
+            Return vmResult
         End Try
-
+        If bError Then
+            vmResult.Status = False
+            vmResult.StatusText = "Failed to Discover Virtual Datastores From Connection " & vmInfrastructureID
+        Else
+            vmResult.Status = True
+            vmResult.StatusText = "Succesfully finished Discover Virtual Datastores From Connection " & vmInfrastructureID
+        End If
+        Return vmResult
     End Function
 
     ''' <summary>
@@ -524,9 +541,18 @@ Public Class vmInfrastructureConnections
                 bError = True
             End If
         Catch ex As Exception
-
+            vmResult.Status = False
+            vmResult.StatusText = "Error in vmInfrastructure_DiscoverVirtualHostResourcesConnection " & vmInfrastructureID & " " & ex.Message.ToString
+            Return vmResult
         End Try
-
+        If bError Then
+            vmResult.Status = False
+            vmResult.StatusText = "Failed to Discover Virtual Hosts From Connection " & vmInfrastructureID
+        Else
+            vmResult.Status = True
+            vmResult.StatusText = "Succesfully finished Discover Virtual Hosts From Connection " & vmInfrastructureID
+        End If
+        Return vmResult
     End Function
 
     ''' <summary>
@@ -539,6 +565,7 @@ Public Class vmInfrastructureConnections
         Dim vmResult As New PelbeVel.VMActionResult
         Dim bError As Boolean
         Try
+            vmNetworks = vmInfrastructure_DiscoverNetworksFromConnection(vmInfrastructureID)
             If Not IsNothing(vmNetworks) Then
                 For Each ing As PelbeVel.vmNetwork In vmNetworks
                     Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureNetworkByvmMoref(ing.vmInfrastructureID, ing.vmMoref)
@@ -557,6 +584,8 @@ Public Class vmInfrastructureConnections
                         End If
                     End If
                 Next
+            Else
+                bError = True
             End If
             If bError Then
                 vmResult.Status = False
@@ -568,7 +597,9 @@ Public Class vmInfrastructureConnections
                 Return vmResult
             End If
         Catch ex As Exception
-
+            vmResult.Status = False
+            vmResult.StatusText = "Error in vmInfrastructure_DiscoverVirtualNetworkResourcesConnection " & vmInfrastructureID & " " & ex.Message.ToString
+            Return vmResult
         End Try
 
     End Function
@@ -926,6 +957,11 @@ Public Class vmInfrastructureConnections
                     Next
 
                 End If
+                vmResult.Status = True
+                vmResult.StatusText = "Succesfully finished Discover Guest Snapshots From Connection " & vmInfrastructureID
+            Else
+                vmResult.Status = False
+                vmResult.StatusText = "Failed to Discover Guest Snapshots From Connection " & vmInfrastructureID
             End If
         Catch ex As Exception
             vmResult.Status = False
@@ -939,6 +975,7 @@ Public Class vmInfrastructureConnections
 
             End If
         End Try
+        Return vmResult
     End Function
 
     Private Sub checkGuestSnapshotAndAddOrUpdate(vmInfrastructureID As String, Snapshot As PelbeVel.vmSnapshotInfo)
@@ -1845,7 +1882,7 @@ Public Class vmInfrastructureConnections
                                 vmResult.Status = False
                                 ' The agent's own StatusText is appended so the caller sees
                                 ' the reason for the failure. Any exception in this method
-                                ' ends in the empty Catch and yields Nothing.
+                                ' ends in the Catch, which returns Status False with the message.
                                 vmResult.StatusText = "Failed to upload files to Virtual Machine " & upLoadRes.StatusText
                             End If
                         Else
@@ -1862,7 +1899,9 @@ Public Class vmInfrastructureConnections
                 End If
             Next
         Catch ex As Exception
-
+            vmResult.Status = False
+            vmResult.StatusText = "Error in vmInfrastructure_UploadFilesToVirtualMachineFromServerByInstanceUUID : " & ex.Message.ToString
+            Return vmResult
         End Try
     End Function
 
