@@ -112,14 +112,17 @@ Public Class RedfishApiClass
             If tmpJson Is Nothing = False Then
                 If tmpJson.Status = True Then
                     RootStorageData = getRootServiceData(tmpJson.JsonData)
-                    ' If the body fetched but does not parse, no branch returns. The caller then
-                    ' gets Nothing rather than a failed result, so it must check for both.
+                    ' If the body fetched but does not parse, a failed result is returned.
                     If RootStorageData Is Nothing = False Then
 
 
                         serviceresult.Status = True
                         serviceresult.StatusText = "OK"
                         serviceresult.Root = RootStorageData
+                        Return serviceresult
+                    Else
+                        serviceresult.Status = False
+                        serviceresult.StatusText = "Error in redfishDiscoverRootService - Root service data could not be parsed"
                         Return serviceresult
                     End If
                 Else
@@ -598,8 +601,8 @@ Public Class RedfishApiClass
 
             Dim options As RestClientOptions = New RestClientOptions(fulluri)
             ' _Timeout is in seconds. The two-argument constructor never sets it, which leaves it
-            ' at 0 and gives a zero span.
-            options.Timeout = New TimeSpan(0, 0, _Timeout)
+            ' at 0, so the RestSharp default timeout is kept in that case.
+            If _Timeout > 0 Then options.Timeout = New TimeSpan(0, 0, _Timeout)
             ' A server certificate is accepted only when it has no policy errors at all. This
             ' includes name mismatch and untrusted chain.
             options.RemoteCertificateValidationCallback = AddressOf CheckRemoteserverCertificate
@@ -615,7 +618,7 @@ Public Class RedfishApiClass
             End If
 
 
-            Dim client As New RestSharp.RestClient(options)
+            Using client As New RestSharp.RestClient(options)
 
             request = New RestSharp.RestRequest
             request.Method = RestSharp.Method.[Get]
@@ -631,6 +634,7 @@ Public Class RedfishApiClass
             ' usually in InnerException. That is why the Catch block below adds InnerException
             ' text when it is present.
             response = client.ExecuteAsync(request, Nothing).Result
+            End Using
 
             ' Only 200 OK counts as success. Any other status, including other 2xx codes, returns
             ' Status False with the code kept in ResponseCode.
