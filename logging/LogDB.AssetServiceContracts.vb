@@ -183,11 +183,14 @@ Partial Public Class LogDB
                                 .Parameters.AddWithValue("@RenewDate", Asset.RenewDate)
                                 .Parameters.AddWithValue("@RenewedBy", If(Asset.RenewedBy, ""))
                                 .Parameters.AddWithValue("@VendorID", If(Asset.VendorID, ""))
-                                ' When ServiceContractID is Nothing, @ID is an empty string. The
-                                ' affected row count is never read, so success is reported even
-                                ' when no row matches.
+                                ' When ServiceContractID is Nothing, @ID is an empty string. When
+                                ' no row matches, the call reports failure.
                                 .Parameters.AddWithValue("@ID", If(Asset.ServiceContractID, ""))
-                                .ExecuteNonQuery()
+                                If .ExecuteNonQuery() = 0 Then
+                                    writeparameterResult.Status = False
+                                    writeparameterResult.StatusText = "No ServiceContract with ID " & Asset.ServiceContractID & " found"
+                                    Return writeparameterResult
+                                End If
                             End With
                         End Using
                     End Using
@@ -225,7 +228,11 @@ Partial Public Class LogDB
                                 .Parameters.AddWithValue("@RenewedBy", If(Asset.RenewedBy, ""))
                                 .Parameters.AddWithValue("@VendorID", If(Asset.VendorID, ""))
                                 .Parameters.AddWithValue("@ID", If(Asset.ServiceContractID, ""))
-                                .ExecuteNonQuery()
+                                If .ExecuteNonQuery() = 0 Then
+                                    writeparameterResult.Status = False
+                                    writeparameterResult.StatusText = "No ServiceContract with ID " & Asset.ServiceContractID & " found"
+                                    Return writeparameterResult
+                                End If
                             End With
                         End Using
                     End Using
