@@ -265,9 +265,12 @@ Partial Public Class LogDB
                             SQLCmd.Parameters.AddWithValue("@ServiceContractID", If(Asset.ServiceContractID, ""))
                             SQLCmd.Parameters.AddWithValue("@deviceID", If(Asset.deviceID, ""))
                             SQLCmd.Parameters.AddWithValue("@SerialNumber", If(Asset.SerialNumber, ""))
-                            ' The affected row count is not checked, so an update that matches no
-                            ' SerialNumber still reports Status True.
-                            SQLCmd.ExecuteNonQuery()
+                            ' An update that matches no SerialNumber reports Status False.
+                            If SQLCmd.ExecuteNonQuery() = 0 Then
+                                R_Asset.StatusText = "No Device with SerialNumber " & Asset.SerialNumber & " found"
+                                R_Asset.Status = False
+                                Return R_Asset
+                            End If
                         End Using
                     End Using
                     R_Asset.StatusText = "Updated Device with SerialNumber " & Asset.SerialNumber & " to ServiceContract"
@@ -295,7 +298,11 @@ Partial Public Class LogDB
                             SQLCmd.Parameters.AddWithValue("@ServiceContractID", If(Asset.ServiceContractID, ""))
                             SQLCmd.Parameters.AddWithValue("@deviceID", If(Asset.deviceID, ""))
                             SQLCmd.Parameters.AddWithValue("@SerialNumber", If(Asset.SerialNumber, ""))
-                            SQLCmd.ExecuteNonQuery()
+                            If SQLCmd.ExecuteNonQuery() = 0 Then
+                                R_Asset.StatusText = "No Device with SerialNumber " & Asset.SerialNumber & " found"
+                                R_Asset.Status = False
+                                Return R_Asset
+                            End If
                         End Using
                     End Using
                     R_Asset.StatusText = "Updated Device with SerialNumber " & Asset.SerialNumber & " to ServiceContract"
@@ -446,14 +453,15 @@ Partial Public Class LogDB
             ' here branches on mDBDatabaseType. Both must hold a supported value for deletes and
             ' the other calls to reach the database.
             If SelectedDatabaseType = DatabaseType.MSSQL Then
-                ' The filter is DeviceID alone, so the device is removed from every contract it
-                ' appears in. ServiceContractId is used only in the status text.
-                SQLStr = "Delete from Asset_ServiceContract_Device where DeviceID = @DeviceID"
+                ' The filter is DeviceID and ServiceContractID, so the device is removed only from
+                ' the given contract.
+                SQLStr = "Delete from Asset_ServiceContract_Device where DeviceID = @DeviceID and ServiceContractID = @ServiceContractID"
                 Try
                     Using SQLConn As New SqlConnection(mConnectionsString)
                         SQLConn.Open()
                         Using SQLCmd As New SqlCommand(SQLStr, SQLConn)
                             SQLCmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                            SQLCmd.Parameters.AddWithValue("@ServiceContractID", If(ServiceContractId, ""))
                             SQLCmd.ExecuteNonQuery()
                         End Using
                     End Using
@@ -469,12 +477,13 @@ Partial Public Class LogDB
             End If
 
             If SelectedDatabaseType = DatabaseType.MYSQL Then
-                SQLStr = "Delete from Asset_ServiceContract_Device where DeviceID = @DeviceID"
+                SQLStr = "Delete from Asset_ServiceContract_Device where DeviceID = @DeviceID and ServiceContractID = @ServiceContractID"
                 Try
                     Using SQLConn As New MySqlConnection(mConnectionsString)
                         SQLConn.Open()
                         Using SQLCmd As New MySqlCommand(SQLStr, SQLConn)
                             SQLCmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                            SQLCmd.Parameters.AddWithValue("@ServiceContractID", If(ServiceContractId, ""))
                             SQLCmd.ExecuteNonQuery()
                         End Using
                     End Using
