@@ -13,9 +13,9 @@ Partial Public Class LogDB
 
 #Region "extension_sw"
     ''' <summary>
-    ''' Rows are matched on serial number alone, so the device is removed from every contract it is
-    ''' linked to. ServiceContractId appears only in the status text. Success is reported even when
-    ''' no row matched, because the affected row count is not read.
+    ''' Rows are matched on serial number and ServiceContractId, so the device is removed only from
+    ''' the given contract. Success is reported even when no row matched, because the affected row
+    ''' count is not read.
     ''' </summary>
     Public Function Delete_Asset_ServiceContract_Device_BySerialNumber(ByVal SerialNumber As String, ByVal ServiceContractId As String) As ActionResult
         Dim result As New ActionResult
@@ -29,12 +29,13 @@ Partial Public Class LogDB
             ' Each branch returns, so at most one runs. A value other than MSSQL or MYSQL falls
             ' through to the final Return Nothing.
             If SelectedDatabaseType = DatabaseType.MSSQL Then
-                Dim sqlString As String = "Delete from Asset_ServiceContract_Device where serialNumber = @SerialNumber"
+                Dim sqlString As String = "Delete from Asset_ServiceContract_Device where serialNumber = @SerialNumber and ServiceContractID = @ServiceContractID"
                 Try
                     Using conn As New SqlConnection(mConnectionsString)
                         conn.Open()
                         Using command As New SqlCommand(sqlString, conn)
                             command.Parameters.AddWithValue("@SerialNumber", SerialNumber)
+                            command.Parameters.AddWithValue("@ServiceContractID", If(ServiceContractId, ""))
                             command.ExecuteNonQuery()
                         End Using
                     End Using
@@ -52,12 +53,13 @@ Partial Public Class LogDB
                 End Try
             End If
             If SelectedDatabaseType = DatabaseType.MYSQL Then
-                Dim sqlstring As String = "Delete from Asset_ServiceContract_Device where serialNumber = @SerialNumber"
+                Dim sqlstring As String = "Delete from Asset_ServiceContract_Device where serialNumber = @SerialNumber and ServiceContractID = @ServiceContractID"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
                         connection.Open()
                         Using command As New MySqlCommand(sqlstring, connection)
                             command.Parameters.AddWithValue("@SerialNumber", SerialNumber)
+                            command.Parameters.AddWithValue("@ServiceContractID", If(ServiceContractId, ""))
                             command.ExecuteNonQuery()
                         End Using
                     End Using
@@ -556,7 +558,7 @@ Partial Public Class LogDB
             If String.IsNullOrEmpty(DeviceID) = True Then Return False
             If String.IsNullOrEmpty(RoleName) = True Then Return False
             If SelectedDatabaseType = DatabaseType.MSSQL Then
-                Dim sqlstring As String = "Delete from Asset_SW_FeatureRole where DeviceID = @DeviceID and Name = @RoleName"
+                Dim sqlstring As String = "Delete from Asset_SW_FeatureRole where DeviceID = @DeviceID and RoleName = @RoleName"
                 Try
                     Using connection As New SqlConnection(mConnectionsString)
                         connection.Open()
@@ -573,7 +575,7 @@ Partial Public Class LogDB
                 End Try
             End If
             If SelectedDatabaseType = DatabaseType.MYSQL Then
-                Dim sqlstring As String = "Delete from Asset_SW_FeatureRole where DeviceID = @DeviceID and Name = @RoleName"
+                Dim sqlstring As String = "Delete from Asset_SW_FeatureRole where DeviceID = @DeviceID and RoleName = @RoleName"
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
                         connection.Open()
