@@ -34,7 +34,7 @@ Partial Public Class LogDB
                             Using da As New SqlDataAdapter()
                                 da.SelectCommand = m_dbCmd
                                 da.Fill(ds)
-                                If Not IsNothing(ds.Tables(0).Rows.Count) Then
+                                If ds.Tables(0).Rows.Count > 0 Then
                                     Dim dr = ds.Tables(0).Rows(0)
                                     Availability = New AvailabilityByMonitor
                                     If Not IsDBNull(dr.Item(0)) Then
@@ -90,7 +90,7 @@ Partial Public Class LogDB
                             Using da As New MySql.Data.MySqlClient.MySqlDataAdapter()
                                 da.SelectCommand = m_dbCmd
                                 da.Fill(ds)
-                                If Not IsNothing(ds.Tables(0).Rows.Count) Then
+                                If ds.Tables(0).Rows.Count > 0 Then
                                     Dim dr = ds.Tables(0).Rows(0)
                                     Availability = New AvailabilityByMonitor
                                     If Not IsDBNull(dr.Item(0)) Then
@@ -493,7 +493,7 @@ Partial Public Class LogDB
                             Using da As New MySql.Data.MySqlClient.MySqlDataAdapter
                                 da.SelectCommand = dbCmd
                                 da.Fill(DS)
-                                If Not IsNothing(DS.Tables(0).Rows.Count) Then
+                                If DS.Tables(0).Rows.Count > 0 Then
                                     Dim Row As DataRow = DS.Tables(0).Rows(0)
                                     Cred.ID = getDbTextItem(Row, 0)
                                     Cred.Name = getDbTextItem(Row, 1)
@@ -513,6 +513,8 @@ Partial Public Class LogDB
                                     Cred.PrivProtocol = getDbTextItem(Row, 15)
                                     Cred.PrivPassword = getDbTextItem(Row, 16)
                                     Cred.ContextName = getDbTextItem(Row, 17)
+                                Else
+                                    Return Nothing
                                 End If
                             End Using
                         End Using
