@@ -140,8 +140,8 @@ Partial Public Class LogDB
 
                     Return aDeviceTypesCollection
                 Catch ex As Exception
-                    ' On MSSQL a failed read returns Nothing. The MySQL branch returns the
-                    ' collection built so far, which may be empty or partly filled.
+                    ' On MSSQL a failed read returns Nothing. The MySQL branch does the same
+                    ' and always reports the failure.
                     RaiseEvent LogDBError("GetAllDeviceTypes : reading data failed ", ex.ToString)
                     Return Nothing
                 Finally
@@ -186,8 +186,8 @@ Partial Public Class LogDB
 
                     Return aDeviceTypesCollection
                 Catch ex As Exception
-                    If DebugDBClass = True Then RaiseEvent LogDBError("GetAllDeviceTypes", ex.Message)
-                    Return aDeviceTypesCollection
+                    RaiseEvent LogDBError("GetAllDeviceTypes : reading data failed ", ex.ToString)
+                    Return Nothing
                 Finally
 
                     aDeviceTypesCollection = Nothing
@@ -250,8 +250,7 @@ Partial Public Class LogDB
                     Return VendorsList
                 Catch ex As Exception
                     RaiseEvent LogDBError("GetAllDeviceVendors : reading data failed ", ex.ToString)
-                    ' The providers differ on failure: MSSQL returns Nothing, while MySQL returns
-                    ' the possibly partial list. Callers must handle both.
+                    ' On either provider a failed read returns Nothing.
                     Return Nothing
                 Finally
 
@@ -295,8 +294,8 @@ Partial Public Class LogDB
 
                     Return VendorsList
                 Catch ex As Exception
-                    If DebugDBClass = True Then RaiseEvent LogDBError("GetAllDeviceVendors", ex.Message)
-                    Return VendorsList
+                    RaiseEvent LogDBError("GetAllDeviceVendors : reading data failed ", ex.ToString)
+                    Return Nothing
                 Finally
 
                     VendorsList = Nothing
