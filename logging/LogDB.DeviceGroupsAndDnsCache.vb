@@ -437,7 +437,7 @@ Partial Public Class LogDB
 
         If IsNothing(indata) Then
             RaiseEvent LogDBError("UpdateIPFromDNSCache : indata is Null ", "")
-            Return True
+            Return ""
         End If
         Try
             If mDBDatabaseType = DatabaseType.MSSQL Then
