@@ -402,11 +402,10 @@ Partial Public Class LogDB
                     conn.Close()
                     Return ret
                 Catch ex As Exception
-                    If DebugDBClass Then RaiseEvent LogDBError("getIPNetRangeFromDevice", ex.Message)
+                    RaiseEvent LogDBError("GetAllIPNetRanges : reading data failed ", ex.Message)
                     If Not IsNothing(conn) Then conn.Close()
-                    ' On a MySQL failure the collection read so far is returned, possibly partly
-                    ' filled, instead of Nothing.
-                    Return ret
+                    ' On a MySQL failure Nothing is returned, as after an MSSQL failure.
+                    Return Nothing
                 End Try
 
             End If
