@@ -49,6 +49,7 @@ Partial Public Class LogDB
                                 ' Errors from the statement itself are raised only when
                                 ' DebugDBClass is set; the caller sees False either way.
                                 If DebugDBClass Then RaiseEvent LogDBError("DeleteIPnet - DeleteIPnet", ex.Message)
+                                Connection.Close()
                                 Return False
                             End Try
 
@@ -96,10 +97,12 @@ Partial Public Class LogDB
                             MySQLCmd.ExecuteNonQuery()
                         Catch ex As Exception
                             If DebugDBClass Then RaiseEvent LogDBError("DeleteIPnet - DeleteIPnet", ex.Message)
+                            Connection.Close()
                             Return False
                         End Try
 
                     End If
+                    Connection.Close()
                     Return True
                 Catch ex As Exception
                     ' Reported only when DebugDBClass is set. After this Catch the function falls
