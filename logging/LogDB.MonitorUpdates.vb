@@ -267,9 +267,7 @@ Partial Public Class LogDB
                         mydataset = Nothing
                         Return count
                     Catch ex As Exception
-                        If DebugDBClass = True Then
-                            RaiseEvent LogDBError("getServicesStatusByDevice", ex.Message)
-                        End If
+                        RaiseEvent LogDBError("getServicesStatusByDevice : reading data failed ", ex.ToString() & " Sqlstring " & sqlstring)
                         ' Returns the count only if the failure came after it was set. Otherwise
                         ' it returns the initial 0.
                         Return count
@@ -453,9 +451,8 @@ Partial Public Class LogDB
                 End Try
             Else
                 If mDBDatabaseType = DatabaseType.MYSQL Then
-                    ' This MySQL statement omits valuescale, valuescaletype and
-                    ' notificationlistid. Those three columns are written only on SQL Server, and
-                    ' no @notificationlistid parameter is added below.
+                    ' This MySQL statement writes the same columns as the SQL Server one,
+                    ' including valuescale, valuescaletype and notificationlistid.
                     sqlstring = "update snmpmonitors set " &
                         "wql = @wql, " &
                         "oid = @oid, " &
@@ -473,7 +470,10 @@ Partial Public Class LogDB
                         "clearthresholdvalue = @clearthresholdvalue, " &
                         "thresholdstrvalue = @thresholdstrvalue, " &
                         "clearthresholdstrvalue = @clearthresholdstrvalue, " &
-                        "enablenotification=" & _EnableNotification &
+                        "valuescale=" & SNMPMonitor.ValueScale & ", " &
+                        "valuescaletype=" & SNMPMonitor.ValueScaleType & ", " &
+                        "enablenotification=" & _EnableNotification & ", " &
+                        "notificationlistid = @notificationlistid" &
                         " where id = " & SNMPMonitor.MonitorID
 
                     Try
@@ -487,6 +487,7 @@ Partial Public Class LogDB
                                 Sqlcommand.Parameters.AddWithValue("@legend", If(SNMPMonitor.Legend, ""))
                                 Sqlcommand.Parameters.AddWithValue("@thresholdstrvalue", If(SNMPMonitor.ThresholdStrValue, ""))
                                 Sqlcommand.Parameters.AddWithValue("@clearthresholdstrvalue", If(SNMPMonitor.ClearThresholdStrValue, ""))
+                                Sqlcommand.Parameters.AddWithValue("@notificationlistid", If(SNMPMonitor.NotificationListID, ""))
                                 Sqlcommand.Parameters.AddWithValue("@wql", If(SNMPMonitor.WQL, ""))
                                 ' Uses the same comma-to-dot conversion as the SQL Server branch,
                                 ' so both databases receive the same threshold text.
