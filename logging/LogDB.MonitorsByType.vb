@@ -9,8 +9,8 @@ Partial Public Class LogDB
 #Region "Select"
     ''' <summary>
     ''' Reads monitors into a typed list, one entry per row. A Nothing filter returns every monitor.
-    ''' A failure on SQL Server returns Nothing, so callers must check for Nothing as well as for an
-    ''' empty list.
+    ''' A failed read returns Nothing, so callers must check for Nothing as well as for an empty
+    ''' list.
     ''' </summary>
     Public Function SNMPgetAllMonitorsByMonitorTypeAsList(MonTypes As List(Of MonitorType)) As List(Of SNMPMonitorConfiguration)
         Dim SQLString As String
@@ -20,13 +20,16 @@ Partial Public Class LogDB
         Dim mFilter As String = ""
 
         Try
-            ' Nothing means no where clause is added, so all rows in snmpmonitors are read.
+            ' Nothing means no where clause is added, so all rows in snmpmonitors are read. An
+            ' empty list matches no row.
             If Not IsNothing(MonTypes) Then
-                mFilter = " where monitortype = "
+                mFilter = " where 1 = 0"
                 If MonTypes.Count > 0 Then
+                    Dim mTypeValues As New List(Of String)
                     For Each monType As MonitorType In MonTypes
-                        mFilter &= monType
+                        mTypeValues.Add(CInt(monType).ToString)
                     Next
+                    mFilter = " where monitortype in (" & String.Join(",", mTypeValues.ToArray) & ")"
                 End If
             Else
                 mFilter = ""
@@ -146,7 +149,7 @@ Partial Public Class LogDB
             End If
 
             If mDBDatabaseType = DatabaseType.MYSQL Then
-                SQLString = "Select id as 'Id', description as 'Description', oid as 'OID', active as 'Active' from snmpmonitors"
+                SQLString = "Select id as 'Id', device as 'Device', oid as 'OID', description as 'Description', `interval` as 'Interval', active as 'Active', legend as 'Legend', datatype as 'Datatype', enablethreshold as 'Enable Threshold', thresholdvalue as 'Threshold Value', thresholdchecktype as 'Threshold Check Type', thresholdalarmcount as 'Threshold Alarmcount', enableclearthreshold as 'Enable Clear Threshold', clearthresholdvalue as 'Clear Threshold Value', alertseveritylevel as 'Alert Severity Level', Statusseverity, Statustext, lastvalue, lasttextvalue,monitortype, monitoragent, thresholdstrvalue, clearthresholdstrvalue, ValueScale, ValueScaleType, wql, enablenotification, notificationlistid from snmpmonitors " & mFilter
                 Try
                     Using connection As New MySqlConnection(mConnectionsString)
                         connection.Open()
@@ -158,6 +161,78 @@ Partial Public Class LogDB
                                     oDSD.Data = oDS
                                     oDSD.Status = True
                                     oDSD.StatusText = "Data Retrieved"
+                                    For Each row As DataRow In oDS.Tables(0).Rows
+                                        Dim mSnmpMonitor As New SNMPMonitorConfiguration
+                                        mSnmpMonitor.MonitorID = CType(row.Item(0), Integer)
+                                        mSnmpMonitor.Device = CType(row.Item(1), Long)
+                                        mSnmpMonitor.OID = CStr(row.Item(2))
+                                        mSnmpMonitor.Description = CStr(row.Item(3))
+                                        mSnmpMonitor.Interval = CType(row.Item(4), Integer)
+                                        mSnmpMonitor.Active = CBool(row.Item(5))
+                                        mSnmpMonitor.Legend = CStr(row.Item(6))
+                                        mSnmpMonitor.DataType = CInt(row.Item(7))
+                                        mSnmpMonitor.EnableThreshold = CBool(row.Item(8))
+                                        mSnmpMonitor.ThresholdValue = CDbl(row.Item(9))
+                                        mSnmpMonitor.ThresholdCheckType = CInt(row.Item(10))
+                                        mSnmpMonitor.ThresholdAlarmCounts = CInt(row.Item(11))
+                                        mSnmpMonitor.EnableClearThreshold = CBool(row.Item(12))
+                                        mSnmpMonitor.ClearThresholdValue = CDbl(row.Item(13))
+                                        mSnmpMonitor.AlertSeverityLevel = CInt(row.Item(14))
+                                        If Not IsDBNull(row.Item(15)) Then
+                                            mSnmpMonitor.Status = CInt(row.Item(15))
+                                        Else
+                                            mSnmpMonitor.Status = 3
+                                        End If
+                                        If Not IsDBNull(row.Item(16)) Then
+                                            mSnmpMonitor.StatusText = CStr(row.Item(16))
+                                        Else
+                                            mSnmpMonitor.StatusText = ""
+                                        End If
+                                        If Not IsDBNull(row.Item(17)) Then
+                                            mSnmpMonitor.LastValue = CDbl(row.Item(17))
+                                        Else
+                                            mSnmpMonitor.LastValue = 0.0
+                                        End If
+                                        If Not IsDBNull(row.Item(18)) Then
+                                            mSnmpMonitor.LastTextValue = CStr(row.Item(18))
+                                        Else
+                                            mSnmpMonitor.LastTextValue = ""
+                                        End If
+                                        mSnmpMonitor.MonType = CInt(row.Item(19))
+                                        mSnmpMonitor.MonAgentType = CInt(row.Item(20))
+                                        If Not IsDBNull(row.Item(21)) Then
+                                            mSnmpMonitor.ThresholdStrValue = CStr(row.Item(21))
+                                        Else
+                                            mSnmpMonitor.ThresholdStrValue = ""
+                                        End If
+                                        If Not IsDBNull(row.Item(22)) Then
+                                            mSnmpMonitor.ClearThresholdStrValue = CStr(row.Item(22))
+                                        Else
+                                            mSnmpMonitor.ClearThresholdStrValue = ""
+                                        End If
+                                        If Not IsDBNull(row.Item(23)) Then
+                                            mSnmpMonitor.ValueScale = CDbl(row.Item(23))
+                                        Else
+                                            mSnmpMonitor.ValueScale = 0.0
+                                        End If
+                                        If Not IsDBNull(row.Item(24)) Then
+                                            mSnmpMonitor.ValueScaleType = CInt(row.Item(24))
+                                        Else
+                                            mSnmpMonitor.ValueScaleType = ScaleType.None
+                                        End If
+                                        mSnmpMonitor.WQL = row.Item(25).ToString
+                                        If Not IsDBNull(row.Item(26)) Then
+                                            mSnmpMonitor.EnableNotification = CInt(row.Item(26))
+                                        Else
+                                            mSnmpMonitor.EnableNotification = False
+                                        End If
+                                        If Not IsDBNull(row.Item(27)) Then
+                                            mSnmpMonitor.NotificationListID = row.Item(27).ToString
+                                        Else
+                                            mSnmpMonitor.NotificationListID = ""
+                                        End If
+                                        mResult.Add(mSnmpMonitor)
+                                    Next
                                 End If
                             End Using
                         End Using
@@ -165,7 +240,7 @@ Partial Public Class LogDB
                     Return mResult
                 Catch ex As Exception
                     RaiseEvent LogDBError("SNMPgetAllMonitorsAsList", ex.Message)
-                    Return mResult
+                    Return Nothing
                 End Try
             End If
             ' Reached only when the database type is neither MSSQL nor MYSQL.
