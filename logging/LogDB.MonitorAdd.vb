@@ -34,14 +34,13 @@ Partial Public Class LogDB
                                 adp.SelectCommand = cmd
                                 adp.Fill(ds)
 
-                                If Not IsNothing(ds.Tables(0).Rows.Count) Then
+                                If ds.Tables(0).Rows.Count > 0 Then
                                     Result.Data = ds
                                     Result.Status = True
                                     Result.StatusText = "Data Retrieved"
 
-                                    ' When no row matches, the Rows.Count test above still passes,
-                                    ' because Count is an Integer and never Nothing. Rows(0) then
-                                    ' throws, and the inner Catch reports the error and returns
+                                    ' Rows(0) is read only when the query returned a row. When no
+                                    ' row matches, this block is skipped and the method returns
                                     ' Nothing.
                                     Dim row As DataRow = ds.Tables(0).Rows(0)
                                     ' Items are read by position, so these indexes must follow the
@@ -200,7 +199,7 @@ Partial Public Class LogDB
                                 adp.SelectCommand = cmd
                                 adp.Fill(ds)
 
-                                If Not IsNothing(ds.Tables(0).Rows.Count) Then
+                                If ds.Tables(0).Rows.Count > 0 Then
                                     Result.Data = ds
                                     Result.Status = True
                                     Result.StatusText = "Data Retrieved"
@@ -288,9 +287,16 @@ Partial Public Class LogDB
                                     Else : Res.ValueScaleType = ScaleType.NewValue
                                     End If
 
-                                    ' Unlike the SQL Server branch, columns 23 and 24 are not
-                                    ' copied here. LastValue and LastTextValue therefore keep the
-                                    ' values of the newly created object.
+                                    ' LastValue and LastTextValue have no Else branch. On null
+                                    ' they keep the values the new object was created with.
+                                    If Not IsDBNull(row.Item(23)) Then
+                                        Res.LastValue = CType(row.Item(23), Double) 'LastValue
+                                    End If
+
+                                    If Not IsDBNull(row.Item(24)) Then
+                                        Res.LastTextValue = CType(row.Item(24), String) 'LastTextValue
+                                    End If
+
                                     Res.WQL = row.Item(25).ToString 'WQL
 
                                     If Not IsDBNull(row.Item(26)) Then
