@@ -34,7 +34,7 @@ Partial Public Class LogDB
             selectSQL = "SELECT EventID from events WHERE EventID = @@identity"
 
             ' SQL string to insert a new event row
-            insertSQL = "insert into events with (ROWLOCK) (timecollected,device,logmessage,severity,facility,event, devicetype, eventcount) values('" & inUtcTime & "'," & INET_ATON(Device) & ", @LogMessageType, '" & CInt(severity) & "', '" & CInt(Facility) & "', @EventData, @DeviceType, '" & EventCount & "')"
+            insertSQL = "insert into events with (ROWLOCK) (timecollected,device,logmessage,severity,facility,event, devicetype, eventcount, Source, Category) values('" & inUtcTime & "'," & INET_ATON(Device) & ", @LogMessageType, '" & CInt(severity) & "', '" & CInt(Facility) & "', @EventData, @DeviceType, '" & EventCount & "', @EventSource, @EventCategory)"
 
             If mDBDatabaseType = DatabaseType.MSSQL Then
 
@@ -51,6 +51,8 @@ Partial Public Class LogDB
                             da.InsertCommand.Parameters.AddWithValue("@LogMessageType", If(LogMessageType, ""))
                             da.InsertCommand.Parameters.AddWithValue("@EventData", If(EventData, ""))
                             da.InsertCommand.Parameters.AddWithValue("@DeviceType", If(DeviceType, ""))
+                            da.InsertCommand.Parameters.AddWithValue("@EventSource", If(EventSource, ""))
+                            da.InsertCommand.Parameters.AddWithValue("@EventCategory", If(EventCategory, ""))
                             da.InsertCommand.ExecuteNonQuery()
 
                             ' Now get the event ID of the last added event.
@@ -77,7 +79,7 @@ Partial Public Class LogDB
             ' running then, and the function returns 0.
             If mDBDatabaseType = DatabaseType.MYSQL Then
                 ' MySQL uses its own column names and INET_ATON
-                insertSQL = "insert into events (datetime,device,logmessage,severity,facility,event, devicetype, eventcount) values('" & inUtcTime & "', INET_ATON(@Device), @LogMessageType, '" & CInt(severity) & "', '" & CInt(Facility) & "', @EventData, @DeviceType, '" & EventCount & "')"
+                insertSQL = "insert into events (datetime,device,logmessage,severity,facility,event, devicetype, eventcount, source, category) values('" & inUtcTime & "', INET_ATON(@Device), @LogMessageType, '" & CInt(severity) & "', '" & CInt(Facility) & "', @EventData, @DeviceType, '" & EventCount & "', @EventSource, @EventCategory)"
 
                 ' SQL string to get EVENTID of last added event
                 selectSQL = "SELECT EventID from events WHERE EventID = @@identity"
@@ -95,6 +97,8 @@ Partial Public Class LogDB
                             da.InsertCommand.Parameters.AddWithValue("@LogMessageType", If(LogMessageType, ""))
                             da.InsertCommand.Parameters.AddWithValue("@EventData", If(EventData, ""))
                             da.InsertCommand.Parameters.AddWithValue("@DeviceType", If(DeviceType, ""))
+                            da.InsertCommand.Parameters.AddWithValue("@EventSource", If(EventSource, ""))
+                            da.InsertCommand.Parameters.AddWithValue("@EventCategory", If(EventCategory, ""))
                             da.InsertCommand.ExecuteNonQuery()
 
                             da.SelectCommand = New MySqlCommand(selectSQL, db)
@@ -475,12 +479,11 @@ Partial Public Class LogDB
 
             If mDBDatabaseType = DatabaseType.MYSQL Then
 
-                ' The MySQL alert uses the alertsource and timecreated columns. It writes
-                ' TimeFirstEventUtcTime into both timefirstevent and timelastevent and fixes
-                ' alertcount at 1, so inData.TimeLastEventUtcTime and inData.AlertCount are not
-                ' used. Its event insert also leaves out childid, Source, Category, EventUser and
+                ' The MySQL alert uses the alertsource and timecreated columns.
+                ' It writes inData.TimeLastEventUtcTime and inData.AlertCount as given.
+                ' Its event insert also leaves out childid, Source, Category, EventUser and
                 ' eventcode.
-                AlertsString = "INSERT INTO ALERTS (alertid,alertsource,alertname,description,severity,resolution,timecreated,timefirstevent,timelastevent,alertcount) VALUES (@AlertID,INET_ATON(@Device),@EventTag,@Description," & inData.AlertSeverity & "," & inData.AlertResolution & "," & inData.AlertTimeCreatedUtcTime & "," & inData.TimeFirstEventUtcTime & "," & inData.TimeFirstEventUtcTime & ",1)"
+                AlertsString = "INSERT INTO ALERTS (alertid,alertsource,alertname,description,severity,resolution,timecreated,timefirstevent,timelastevent,alertcount) VALUES (@AlertID,INET_ATON(@Device),@EventTag,@Description," & inData.AlertSeverity & "," & inData.AlertResolution & "," & inData.AlertTimeCreatedUtcTime & "," & inData.TimeFirstEventUtcTime & "," & inData.TimeLastEventUtcTime & "," & inData.AlertCount & ")"
                 alerteventcolString = "INSERT into alerteventcol (AlertID, EventID) VALUES (@AlertID,@EventID)"
                 EventsString = "insert into events (eventid,datetime,device,logmessage,severity,facility,event, devicetype, eventcount) values(@EventID, @UTCTime, INET_ATON(@Device), @EventTag, @Severity, @Facility, @EventMessage, @DeviceType, '" & inData.EventCount & "')"
 
@@ -550,9 +553,11 @@ Partial Public Class LogDB
         Dim alerteventcolString As String = ""
         Dim EventsString As String = ""
 
-        ' EventMessage is not defaulted here as it is in CreateAlertCreateEvent. A null message
-        ' throws at the length check and the outer handler returns False.
+        ' EventMessage is defaulted here as it is in CreateAlertCreateEvent, so a null message
+        ' is written as an empty string.
         Try
+
+            If String.IsNullOrEmpty(inData.EventMessage) Then inData.EventMessage = ""
 
             ' Sometimes the event log message can be large and we can't store it in the database
             ' In that case the event is broken and in the future we should split the event into several ones
