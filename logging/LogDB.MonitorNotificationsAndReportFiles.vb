@@ -472,11 +472,10 @@ Partial Public Class LogDB
                             SelectDataSetCMD.Fill(SQLData)
                             If Not IsNothing(SQLData) Then
                                 If SQLData.Tables.Count > 0 Then
-                                    ' Exactly one matching row counts as present. Zero rows and
-                                    ' also two or more identical rows both give False. Nothing in
-                                    ' AddNotificationToMonitor stops the same pair being inserted
-                                    ' twice.
-                                    If SQLData.Tables(0).Rows.Count = 1 Then
+                                    ' One or more matching rows count as present and zero rows
+                                    ' give False. Nothing in AddNotificationToMonitor stops the
+                                    ' same pair being inserted twice.
+                                    If SQLData.Tables(0).Rows.Count > 0 Then
                                         Return True
                                     Else
                                         Return False
@@ -509,9 +508,9 @@ Partial Public Class LogDB
                             SelectDataSetCMD.Fill(SQLData)
                             If Not IsNothing(SQLData) Then
                                 If SQLData.Tables.Count > 0 Then
-                                    ' Same one-row rule as the SQL Server branch: a pair stored
-                                    ' twice reads as absent.
-                                    If SQLData.Tables(0).Rows.Count = 1 Then
+                                    ' Same rule as the SQL Server branch: a pair stored twice
+                                    ' still reads as present.
+                                    If SQLData.Tables(0).Rows.Count > 0 Then
                                         Return True
                                     Else
                                         Return False
