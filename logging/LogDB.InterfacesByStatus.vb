@@ -90,8 +90,8 @@ Partial Public Class LogDB
                           " snmpinterfaces.collectstats, snmpinterfaces.ifInbps, snmpinterfaces.ifOutbps " &
                           " FROM snmpinterfaces LEFT OUTER JOIN " &
                           " devices ON devices.ipaddress = snmpinterfaces.device " &
-                          " WHERE (snmpinterfaces.ifOperStatus = 2) AND (snmpinterfaces.collectstats = 0) AND (devices.active = 1) AND (snmpinterfaces.ifAdminStatus = 1) " &
-                          " ORDER(BY) 'Interface ID' "
+                          " WHERE (snmpinterfaces.ifOperStatus = @OperStatus) AND (devices.active = 1) AND (snmpinterfaces.ifAdminStatus = @AdminStatus) " &
+                          " ORDER BY `Interface ID` "
                 Try
 
                     ' Connection 
@@ -100,6 +100,8 @@ Partial Public Class LogDB
 
                         ' Command
                         Using command1 As New MySqlCommand(sql, mConnection)
+                            command1.Parameters.AddWithValue("@OperStatus", OperStatus)
+                            command1.Parameters.AddWithValue("@AdminStatus", Adminstatus)
 
                             ' Data Adapter
                             Using adapter1 As New MySqlDataAdapter
@@ -215,8 +217,8 @@ Partial Public Class LogDB
                           " snmpinterfaces.collectstats, snmpinterfaces.ifInbps, snmpinterfaces.ifOutbps " &
                           " FROM snmpinterfaces LEFT OUTER JOIN " &
                           " devices ON devices.ipaddress = snmpinterfaces.device " &
-                          " WHERE (snmpinterfaces.ifOperStatus = 2) AND (snmpinterfaces.collectstats = 0) AND (devices.active = 1) AND (snmpinterfaces.collectstats = 1) AND (snmpinterfaces.ifAdminStatus = 1) " &
-                          " ORDER(BY) 'Interface ID' "
+                          " WHERE (snmpinterfaces.ifOperStatus = @OperStatus) AND (devices.active = 1) AND (snmpinterfaces.collectstats = 1) AND (snmpinterfaces.ifAdminStatus = @AdminStatus) " &
+                          " ORDER BY `Interface ID` "
                 Try
 
                     ' Connection 
@@ -225,6 +227,8 @@ Partial Public Class LogDB
 
                         ' Command
                         Using command1 As New MySqlCommand(sql, mConnection)
+                            command1.Parameters.AddWithValue("@OperStatus", OperStatus)
+                            command1.Parameters.AddWithValue("@AdminStatus", Adminstatus)
 
                             ' Data Adapter
                             Using adapter1 As New MySqlDataAdapter
@@ -486,7 +490,7 @@ Partial Public Class LogDB
 
             If mDBDatabaseType = DatabaseType.MYSQL Then
                 ' The second column is snmpinterfaces.device, so the column name differs from the
-                ' MSSQL result, and the collectstats and status values are written into the text.
+                ' MSSQL result, and collectStats goes in as a parameter.
                 sql = "SELECT devices.deviceID, snmpinterfaces.device, snmpinterfaces.ifDescr AS 'Description', snmpinterfaces.ifName AS 'Name', snmpinterfaces.ifAlias AS 'Alias', " &
                           " snmpinterfaces.nodeID AS 'Interface ID', snmpinterfaces.ifType AS 'Interface Type', snmpinterfaces.ifMTU AS 'MTU Size'," &
                           " snmpinterfaces.ifSpeed AS 'Speed (bps)', " &
@@ -496,8 +500,8 @@ Partial Public Class LogDB
                           " snmpinterfaces.collectstats, snmpinterfaces.ifInbps, snmpinterfaces.ifOutbps " &
                           " FROM snmpinterfaces LEFT OUTER JOIN " &
                           " devices ON devices.ipaddress = snmpinterfaces.device " &
-                          " WHERE (snmpinterfaces.ifOperStatus = 2) AND (snmpinterfaces.collectstats = 0) AND (devices.active = 1) AND (snmpinterfaces.collectstats = 1) AND (snmpinterfaces.ifAdminStatus = 1) " &
-                          " ORDER(BY) 'Interface ID' "
+                          " WHERE (devices.active = 1) AND (snmpinterfaces.collectstats = @CollectStats) AND (snmpinterfaces.ifAdminStatus = 1) " &
+                          " ORDER BY `Interface ID` "
                 Try
 
                     ' Connection 
@@ -506,6 +510,7 @@ Partial Public Class LogDB
 
                         ' Command
                         Using command1 As New MySqlCommand(sql, mConnection)
+                            command1.Parameters.AddWithValue("@CollectStats", collectStats)
 
                             ' Data Adapter
                             Using adapter1 As New MySqlDataAdapter
