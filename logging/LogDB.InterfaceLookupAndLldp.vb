@@ -117,7 +117,7 @@ Partial Public Class LogDB
         Dim SQLString As String = ""
         Dim SNMP_Interface As SNMP_Interface = Nothing
         Dim storedInterfaceType As Integer
-        ' Maps the enum to the numbers stored in the InterfaceType column: PORT_Unclassified is 0,
+        ' The MSSQL branch filters InterfaceType by these numbers: PORT_Unclassified is 0,
         ' PORT_Trunk is 2, PORT_Uplink is 3, and every other value is 1.
         If InterfaceType = SNMP_InterfaceType.PORT_Unclassified Then
             storedInterfaceType = 0
@@ -142,7 +142,7 @@ Partial Public Class LogDB
                             Using SQLAdapter As New SqlDataAdapter
                                 SQLAdapter.SelectCommand = SQLCmd
                                 SQLAdapter.Fill(DS)
-                                If Not IsNothing(DS.Tables(0).Rows.Count) Then
+                                If DS.Tables(0).Rows.Count > 0 Then
                                     Dim DR As DataRow = DS.Tables(0).Rows(0)
                                     SNMP_Interface = New SNMP_Interface
                                     ' DR indexes follow the SELECT list. Column 4 repeats nodeid
@@ -177,15 +177,18 @@ Partial Public Class LogDB
 
                 SQLString = "Select nodeid, ifdescr as 'Description', ifname as 'Name', ifalias as 'Alias', nodeid as 'Interface ID', iftype as 'Interface Type', ifmtu as 'MTU Size'," &
                 "ifspeed as 'Speed (bps)', ifphysaddress as 'Physical Address', ifadminstatus as 'Administrative Status', ifoperstatus as 'Operational Status'," &
-                    "iflastchange as 'Last Change' from snmpinterfaces where device = " & Device
+                    "iflastchange as 'Last Change', StatusSeverity, StatusText, InterfaceType, CollectStats from snmpinterfaces where device = " & Device & " and InterfaceType = @InterfaceType and nodeid = @InterfaceID"
                 Try
                     Using SQLConnect As New MySqlConnection(mConnectionsString)
                         SQLConnect.Open()
                         Using SQLCmd As New MySqlCommand(SQLString, SQLConnect)
+                            ' InterfaceType holds the enum value, as SNMP_AddInterface stores it.
+                            SQLCmd.Parameters.AddWithValue("@InterfaceType", CInt(InterfaceType))
+                            SQLCmd.Parameters.AddWithValue("@InterfaceID", InterfaceID)
                             Using SQLAdapter As New MySqlDataAdapter
                                 SQLAdapter.SelectCommand = SQLCmd
                                 SQLAdapter.Fill(DS)
-                                If Not IsNothing(DS.Tables(0).Rows.Count) Then
+                                If DS.Tables(0).Rows.Count > 0 Then
                                     Dim DR As DataRow = DS.Tables(0).Rows(0)
                                     SNMP_Interface = New SNMP_Interface
                                     SNMP_Interface.IfIndex = DR(0)
@@ -245,7 +248,7 @@ Partial Public Class LogDB
             If Not IsNothing(InterfaceDataset) Then
                 ' Each row must have at least 19 columns in this fixed order, with ifInbps and
                 ' ifOutbps at 17 and 18. A missing column or a failed cast is caught below, and
-                ' the list returns only the rows already converted, with no event raised.
+                ' the list returns only the rows already converted, and an error event is raised.
                 For Each dr As DataRow In InterfaceDataset.Tables(0).Rows
                     Dim newinterface As New SNMP_Interface_status
                     With newinterface
@@ -316,6 +319,7 @@ Partial Public Class LogDB
             Return result
 
         Catch ex As Exception
+            RaiseEvent LogDBError("SNMPConvertDatasetDataToSNMP_Interface_Status_List", ex.ToString)
             Return result
         End Try
 
