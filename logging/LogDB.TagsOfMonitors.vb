@@ -144,11 +144,8 @@ Partial Public Class LogDB
                     Return Nothing
 
                 Catch ex As Exception
-                    ' Unlike the SQL Server branch, a MySQL failure is reported only when
-                    ' DebugDBClass is True. Otherwise the caller sees only Nothing.
-                    If DebugDBClass = True Then
-                        RaiseEvent LogDBError("Get_Tag_ByTagName", ex.Message)
-                    End If
+                    ' As in the SQL Server branch, a MySQL failure is always reported.
+                    RaiseEvent LogDBError("Get_Tag_ByTagName", ex.Message)
 
                     Return Nothing
                 End Try
@@ -694,9 +691,9 @@ Partial Public Class LogDB
                                 DBAdapter.Fill(dataset)
 
                                 If IsNothing(dataset) = False Then
-                                    ' Only exactly one matching row gives "TRUE". Zero rows give
-                                    ' "FALSE", and so do two or more duplicate links.
-                                    If dataset.Tables(0).Rows.Count = 1 Then
+                                    ' One or more matching rows give "TRUE", including duplicate
+                                    ' links. Zero rows give "FALSE".
+                                    If dataset.Tables(0).Rows.Count >= 1 Then
 
                                         Actionresult.Status = True
                                         Actionresult.StatusText = "TRUE"
@@ -748,7 +745,7 @@ Partial Public Class LogDB
                                 DBAdapter.Fill(dataset)
 
                                 If IsNothing(dataset) = False Then
-                                    If dataset.Tables(0).Rows.Count = 1 Then
+                                    If dataset.Tables(0).Rows.Count >= 1 Then
 
                                         Actionresult.Status = True
                                         Actionresult.StatusText = "TRUE"
