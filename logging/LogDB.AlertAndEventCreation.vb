@@ -33,7 +33,7 @@ Partial Public Class LogDB
                                 inData.EventID.ToString & "', '" &
                                 inData.UTCTime & " ', " &
                                 INET_ATON(inData.Device) & ", '" &
-                                inData.EventTag & "', '" &
+                                CheckSQLStr(inData.EventTag) & "', '" &
                                 inData.Severity & "', '" &
                                 inData.Facility & "', '" &
                                 inData.EventMessage.ToString & "', '" &
@@ -78,11 +78,11 @@ Partial Public Class LogDB
                                 inData.EventID.ToString & "', '" &
                                 inData.UTCTime & " ',  INET_ATON(""" &
                                 inData.Device & """), '" &
-                                inData.EventTag & "', '" &
+                                MySqlHelper.EscapeString(inData.EventTag) & "', '" &
                                 inData.Severity & "', '" &
                                 inData.Facility & "', '" &
                                 inData.EventMessage.ToString & "', '" &
-                                inData.DeviceType.ToString & "', '" &
+                                MySqlHelper.EscapeString(inData.DeviceType.ToString) & "', '" &
                                 inData.EventCount.ToString & "'," & inData.EventChildID & ")"
                             dbcommand.Connection = conn
                             dbcommand.CommandText = UpDateSQLString
@@ -159,15 +159,15 @@ Partial Public Class LogDB
                                 inData.EventID.ToString & "', '" &
                                 inData.UTCTime & " '," &
                                 INET_ATON(inData.Device) & ", '" &
-                                inData.EventTag & "', '" &
+                                CheckSQLStr(inData.EventTag) & "', '" &
                                 inData.Severity & "', '" &
                                 inData.Facility & "', '" &
                                 inData.EventMessage.ToString & "', '" &
                                 inData.DeviceType.ToString & "', '" &
                                 inData.EventCount.ToString & "','" &
-                                inData.EventSource & "','" &
-                                inData.EventCategory & "','" &
-                                inData.EventUser & "'," &
+                                CheckSQLStr(inData.EventSource) & "','" &
+                                CheckSQLStr(inData.EventCategory) & "','" &
+                                CheckSQLStr(inData.EventUser) & "'," &
                                 inData.EventChildID & "," &
                                 CInt(inData.EventCode) & ")"
                             dbcommand.CommandTimeout = _SqlCommandTimeout
@@ -204,7 +204,7 @@ Partial Public Class LogDB
                                 inData.EventID.ToString & "', '" &
                                 inData.UTCTime & " ', INET_ATON(""" &
                                 inData.Device & """), '" &
-                                inData.EventTag & "', '" &
+                                MySqlHelper.EscapeString(inData.EventTag) & "', '" &
                                 inData.Severity & "', '" &
                                 inData.Facility & "', '" &
                                 inData.EventMessage.ToString & "', '" &
@@ -306,9 +306,9 @@ Partial Public Class LogDB
 
 
                 If indata.EventID = Nothing Then
-                    SQLString = "INSERT INTO SRCDSTFORENSICS with (ROWLOCK) (eventid,timecollected,eventtag,device,devicetype,srcip,srcport,dstip,dstport,protocol,ack,[user],reason,SiteType,Site,ThreatLevel,Category) VALUES ('" & indata.SrcDstID & "'," & indata.UTCTime & ",'" & indata.EventTag & "','" & INET_ATON(indata.Device) & "','" & indata.DeviceType & "','" & INET_ATON(indata.srcIP) & "'," & indata.srcPort & ",'" & INET_ATON(indata.DstIP) & "'," & indata.DstPort & ",'" & indata.Protocol & "','" & indata.Ack & "','" & indata.StatUser & "','" & indata.StatReason & " ','" & indata.SiteType & "','" & indata.Site & "','" & indata.ThreatLevel & "','" & indata.Category & "')"
+                    SQLString = "INSERT INTO SRCDSTFORENSICS with (ROWLOCK) (eventid,timecollected,eventtag,device,devicetype,srcip,srcport,dstip,dstport,protocol,ack,[user],reason,SiteType,Site,ThreatLevel,Category) VALUES ('" & indata.SrcDstID & "'," & indata.UTCTime & ",'" & indata.EventTag & "','" & INET_ATON(indata.Device) & "','" & indata.DeviceType & "','" & INET_ATON(indata.srcIP) & "'," & indata.srcPort & ",'" & INET_ATON(indata.DstIP) & "'," & indata.DstPort & ",'" & indata.Protocol & "','" & indata.Ack & "','" & CheckSQLStr(indata.StatUser) & "','" & CheckSQLStr(indata.StatReason) & " ','" & indata.SiteType & "','" & CheckSQLStr(indata.Site) & "','" & indata.ThreatLevel & "','" & CheckSQLStr(indata.Category) & "')"
                 Else
-                    SQLString = "INSERT INTO SRCDSTFORENSICS with (ROWLOCK) (eventid,timecollected,eventtag,device,devicetype,srcip,srcport,dstip,dstport,protocol,ack,SiteType,Site,ThreatLevel,Category) VALUES ('" & indata.EventID & "'," & indata.UTCTime & ",'" & indata.EventTag & "','" & INET_ATON(indata.Device) & "','" & indata.DeviceType & "','" & INET_ATON(indata.srcIP) & "'," & indata.srcPort & ",'" & INET_ATON(indata.DstIP) & "'," & indata.DstPort & ",'" & indata.Protocol & "','" & indata.Ack & "','" & indata.SiteType & "','" & indata.Site & "','" & indata.ThreatLevel & "','" & indata.Category & "')"
+                    SQLString = "INSERT INTO SRCDSTFORENSICS with (ROWLOCK) (eventid,timecollected,eventtag,device,devicetype,srcip,srcport,dstip,dstport,protocol,ack,SiteType,Site,ThreatLevel,Category) VALUES ('" & indata.EventID & "'," & indata.UTCTime & ",'" & indata.EventTag & "','" & INET_ATON(indata.Device) & "','" & indata.DeviceType & "','" & INET_ATON(indata.srcIP) & "'," & indata.srcPort & ",'" & INET_ATON(indata.DstIP) & "'," & indata.DstPort & ",'" & indata.Protocol & "','" & indata.Ack & "','" & indata.SiteType & "','" & CheckSQLStr(indata.Site) & "','" & indata.ThreatLevel & "','" & CheckSQLStr(indata.Category) & "')"
                 End If
 
                 Try
