@@ -41,7 +41,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -74,7 +74,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -219,7 +219,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -251,7 +251,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -661,7 +661,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -693,7 +693,7 @@ Partial Public Class LogDB
                                 If DS.Tables.Count > 0 Then
                                     RetDS.Data = DS
                                     RetDS.Status = True
-                                    RetDS.TotalRecords = DS.Tables.Count
+                                    RetDS.TotalRecords = DS.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
