@@ -43,11 +43,11 @@ Partial Public Class LogDB
                                     myDA.Fill(oDS)
                                     ' On SQL Server the answer is True only when exactly one
                                     ' row comes back and its first column equals UserID when
-                                    ' compared again in VB. Two matching rows give False. So
-                                    ' does a match that only the database collation accepts.
+                                    ' compared again in VB, ignoring letter case and trailing
+                                    ' spaces. Two matching rows give False.
                                     If oDS.Tables.Count = 1 Then
                                         If oDS.Tables(0).Rows.Count = 1 Then
-                                            If oDS.Tables(0).Rows(0)(0) = UserID Then
+                                            If String.Compare(CStr(oDS.Tables(0).Rows(0)(0)).TrimEnd(), If(UserID, "").TrimEnd(), StringComparison.OrdinalIgnoreCase) = 0 Then
                                                 Return 1
                                             Else
                                                 Return 0
@@ -429,13 +429,14 @@ Partial Public Class LogDB
 
                                     res = New MonitorData
                                     res.ID = rcdData(1)
-                                    ' No DBNull checks are made here. A NULL column that
-                                    ' cannot be converted throws into the Catch below, which
+                                    ' NULL numeric columns become 0 and a NULL valuestr
+                                    ' becomes an empty string. Any other column that cannot
+                                    ' be converted throws into the Catch below, which
                                     ' returns res as far as it was filled.
-                                    res.avgval = rcdData(2)
-                                    res.minval = rcdData(3)
-                                    res.maxval = CDbl(rcdData(4))
-                                    res.strVal = rcdData(5)
+                                    res.avgval = If(IsDBNull(rcdData(2)), 0, rcdData(2))
+                                    res.minval = If(IsDBNull(rcdData(3)), 0, rcdData(3))
+                                    res.maxval = CDbl(If(IsDBNull(rcdData(4)), 0, rcdData(4)))
+                                    res.strVal = If(IsDBNull(rcdData(5)), "", rcdData(5))
                                     res.Loss = rcdData(6)
                                     res.response = rcdData(7)
                                     res.LastCheck = rcdData(0)
