@@ -9,7 +9,7 @@ Partial Public Class LogDB
 
     ''' <summary>
     ''' Reads every configured virtual-machine platform. Returns a new list, which may be empty,
-    ''' when the query succeeds. Returns Nothing when the MSSQL read fails or the database type is
+    ''' when the query succeeds. Returns Nothing when the read fails or the database type is
     ''' unrecognised.
     ''' </summary>
     Public Function vmgetAllInfrastructureConfigurations() As List(Of vmInfrastructureConfiguration)
@@ -139,12 +139,11 @@ Partial Public Class LogDB
                     Return tVMInfrastructureList
 
                 Catch ex As Exception
-                    ' MySQL failures raise LogDBError only when DebugDBClass is set. The MSSQL
-                    ' branches raise it every time.
-                    If DebugDBClass Then RaiseEvent LogDBError("getAllvmInfrastructureConfigurations", ex.Message)
-                    ' Unlike the MSSQL branch, a failure here returns the rows already mapped, not
-                    ' Nothing. A bad row midway yields a partial list.
-                    Return tVMInfrastructureList
+                    ' MySQL failures raise LogDBError every time, as the MSSQL branch does.
+                    RaiseEvent LogDBError("getAllvmInfrastructureConfigurations : reading data failed ", ex.ToString)
+                    ' As in the MSSQL branch, a failure here returns Nothing rather than the rows
+                    ' already mapped.
+                    Return Nothing
                 End Try
             End If
 
