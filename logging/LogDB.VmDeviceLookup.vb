@@ -16,8 +16,7 @@ Partial Public Class LogDB
 
 	''' <summary>
 	''' Returns every row of vmInfrastructureDevice as a list, using the backend chosen by
-	''' mDBDatabaseType. It returns Nothing for an unknown backend and on an MSSQL failure. On a
-	''' MySQL failure it returns whatever rows were read before the error.
+	''' mDBDatabaseType. It returns Nothing for an unknown backend and on any failure.
 	''' </summary>
 	Public Function vmgetAllInfrastructureDevices() As List(Of vmInfrastructureDevice)
 		Dim myListInfrastructureDevices As List(Of vmInfrastructureDevice) = New List(Of vmInfrastructureDevice)
@@ -111,7 +110,7 @@ Partial Public Class LogDB
 
 				Catch ex As Exception
 					' On MSSQL the error event is always raised, with the full exception text. On
-					' MySQL it is raised only when DebugDBClass is set, and only with the message.
+					' MySQL it is also always raised, but only with the message.
 					RaiseEvent LogDBError("vmgetAllInfrastructureDevices : reading data failed ", ex.ToString)
 					Return Nothing
 				Finally
@@ -143,9 +142,7 @@ Partial Public Class LogDB
 								mySqlAdapter.SelectCommand = MyCommand
 								mySqlAdapter.Fill(myDS)
 
-								' Only the four ID columns are copied on this path. The state
-								' columns in the query are not read, so those fields keep the
-								' object's defaults.
+								' The ID and state columns are copied as on the MSSQL path.
 								If IsNothing(myDS.Tables(0).Rows.Count) = False Then
 									For Each row As System.Data.DataRow In myDS.Tables(0).Rows
 										Dim myvmInfrastructureDevice As vmInfrastructureDevice = New vmInfrastructureDevice
@@ -154,6 +151,34 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
+										If Not IsDBNull(row.Item(4)) Then
+											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
+										Else
+											myvmInfrastructureDevice.PowerState = ""
+										End If
+										If Not IsDBNull(row.Item(5)) Then
+											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
+										Else
+											myvmInfrastructureDevice.GuestState = ""
+										End If
+										If Not IsDBNull(row.Item(6)) Then
+											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
+										Else
+											myvmInfrastructureDevice.GuestToolsState = 0
+										End If
+										If Not IsDBNull(row.Item(7)) Then
+											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
+										Else
+											myvmInfrastructureDevice.GuestToolsVersion = ""
+										End If
+										If Not IsDBNull(row.Item(8)) Then
+											Select Case CInt(row.Item(8))
+												Case 0
+													myvmInfrastructureDevice.GuestSnapshots = False
+												Case 1
+													myvmInfrastructureDevice.GuestSnapshots = True
+											End Select
+										End If
 
 										myListInfrastructureDevices.Add(myvmInfrastructureDevice)
 									Next
@@ -168,12 +193,10 @@ Partial Public Class LogDB
 
 				Catch ex As Exception
 
-					If DebugDBClass = True Then
-						RaiseEvent LogDBError("vmgetAllInfrastructureDevices", ex.Message)
-					End If
-					' Returns the list built so far. A failure partway through Fill or the loop
-					' yields a partial list rather than Nothing.
-					Return myListInfrastructureDevices
+					RaiseEvent LogDBError("vmgetAllInfrastructureDevices", ex.Message)
+					' A failure partway through Fill or the loop yields Nothing rather than a
+					' partial list.
+					Return Nothing
 				End Try
 			End If
 
@@ -481,11 +504,8 @@ Partial Public Class LogDB
 
 				Catch ex As Exception
 
-					' On this path a failure is reported only when DebugDBClass is set, and the
-					' caller gets Nothing either way.
-					If DebugDBClass = True Then
-						RaiseEvent LogDBError("vmgetInfrastructureDevicesByDeviceID", ex.Message)
-					End If
+					' On this path a failure is always reported, and the caller gets Nothing.
+					RaiseEvent LogDBError("vmgetInfrastructureDevicesByDeviceID", ex.Message)
 					Return Nothing
 				End Try
 			End If
@@ -630,15 +650,42 @@ Partial Public Class LogDB
 
 								If IsNothing(myDS.Tables(0).Rows.Count) = False Then
 									For Each row As System.Data.DataRow In myDS.Tables(0).Rows
-										' This path fills only the four ID fields. The power,
-										' guest, tools and snapshot columns in the query are not
-										' read into the object.
+										' This path fills the four ID fields and then the power,
+										' guest, tools and snapshot columns in the query.
 										myvmInfrastructureDevice = New vmInfrastructureDevice With {
 										.DeviceID = row.Item(0).ToString,
 										.vmInfrastructureID = row.Item(1).ToString,
 										.vmInstanceUUID = row.Item(2).ToString,
 										.DeviceCredentialID = row.Item(3).ToString
 										}
+										If Not IsDBNull(row.Item(4)) Then
+											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
+										Else
+											myvmInfrastructureDevice.PowerState = ""
+										End If
+										If Not IsDBNull(row.Item(5)) Then
+											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
+										Else
+											myvmInfrastructureDevice.GuestState = ""
+										End If
+										If Not IsDBNull(row.Item(6)) Then
+											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
+										Else
+											myvmInfrastructureDevice.GuestToolsState = 0
+										End If
+										If Not IsDBNull(row.Item(7)) Then
+											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
+										Else
+											myvmInfrastructureDevice.GuestToolsVersion = ""
+										End If
+										If Not IsDBNull(row.Item(8)) Then
+											Select Case CInt(row.Item(8))
+												Case 0
+													myvmInfrastructureDevice.GuestSnapshots = False
+												Case 1
+													myvmInfrastructureDevice.GuestSnapshots = True
+											End Select
+										End If
 
 										Return myvmInfrastructureDevice
 									Next
@@ -653,11 +700,8 @@ Partial Public Class LogDB
 
 				Catch ex As Exception
 
-					' On MySQL the error is reported only when DebugDBClass is set, and the caller
-					' gets Nothing either way.
-					If DebugDBClass = True Then
-						RaiseEvent LogDBError("vmgetInfrastructureDevicesByDeviceID", ex.Message)
-					End If
+					' On MySQL the error is always reported, and the caller gets Nothing.
+					RaiseEvent LogDBError("vmgetInfrastructureDevicesByDeviceID", ex.Message)
 					Return Nothing
 				End Try
 			End If
