@@ -209,13 +209,19 @@ Partial Public Class LogDB
                                         tmo.vmInfrastructureID = itm.Item(1).ToString
                                         tmo.vmInstanceUUID = itm.Item(2).ToString
                                         tmo.DeviceCredentialID = itm.Item(3).ToString
-                                        ' These three reads have no DBNull check. A NULL in
-                                        ' GuestToolsState or GuestToolsVersion makes the
-                                        ' conversion throw, and the catch below turns the whole
-                                        ' call into Nothing, not just the one row.
+                                        ' A NULL in GuestToolsState or GuestToolsVersion falls
+                                        ' back to 0 or an empty string.
                                         tmo.GuestState = itm.Item(4).ToString
-                                        tmo.GuestToolsState = CInt(itm.Item(5))
-                                        tmo.GuestToolsVersion = CStr(itm.Item(6))
+                                        If IsDBNull(itm.Item(5)) = False Then
+                                            tmo.GuestToolsState = CInt(itm.Item(5))
+                                        Else
+                                            tmo.GuestToolsState = 0
+                                        End If
+                                        If IsDBNull(itm.Item(6)) = False Then
+                                            tmo.GuestToolsVersion = CStr(itm.Item(6))
+                                        Else
+                                            tmo.GuestToolsVersion = ""
+                                        End If
                                         If IsDBNull(itm.Item(7)) = False Then
                                             Select Case CInt(itm.Item(7))
                                                 Case 0
@@ -224,6 +230,36 @@ Partial Public Class LogDB
                                                     tmo.GuestSnapshots = True
                                                 Case Else
                                             End Select
+                                        End If
+                                        If IsDBNull(itm.Item(8)) = False Then
+                                            tmo.GuestHWVersion = CInt(itm.Item(8))
+                                        Else
+                                            tmo.GuestHWVersion = 0
+                                        End If
+                                        If IsDBNull(itm.Item(9)) = True Then
+                                            tmo.MarkedForDelete = False
+                                        Else
+                                            Select Case CInt(itm.Item(9))
+                                                Case 1
+                                                    tmo.MarkedForDelete = True
+                                                Case Else
+                                                    tmo.MarkedForDelete = False
+                                            End Select
+                                        End If
+                                        If IsDBNull(itm.Item(10)) = True Then
+                                            tmo.NumCPU = 0
+                                        Else
+                                            tmo.NumCPU = CInt(itm.Item(10))
+                                        End If
+                                        If IsDBNull(itm.Item(11)) = True Then
+                                            tmo.MemoryMB = 0
+                                        Else
+                                            tmo.MemoryMB = CInt(itm.Item(11))
+                                        End If
+                                        If IsDBNull(itm.Item(12)) = True Then
+                                            tmo.Name = ""
+                                        Else
+                                            tmo.Name = CStr(itm.Item(12))
                                         End If
                                         vmInfrastructureDevices.Add(tmo)
                                     Next
@@ -272,9 +308,9 @@ Partial Public Class LogDB
                                 da.SelectCommand = ctn
                                 da.Fill(retData)
                                 If IsNothing(retData.Tables(0).Rows) = False Then
-                                    ' Exactly one matching row counts as existing; zero rows and
-                                    ' duplicate rows both report "FALSE".
-                                    If retData.Tables(0).Rows.Count = 1 Then
+                                    ' One or more matching rows count as existing; only zero rows
+                                    ' report "FALSE".
+                                    If retData.Tables(0).Rows.Count >= 1 Then
                                         actresp.Status = True
                                         actresp.StatusText = "TRUE"
                                         Return actresp
@@ -313,7 +349,7 @@ Partial Public Class LogDB
                                 da.SelectCommand = ctn
                                 da.Fill(retData)
                                 If IsNothing(retData.Tables(0).Rows) = False Then
-                                    If retData.Tables(0).Rows.Count = 1 Then
+                                    If retData.Tables(0).Rows.Count >= 1 Then
                                         actresp.Status = True
                                         actresp.StatusText = "TRUE"
                                         Return actresp
