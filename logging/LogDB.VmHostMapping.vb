@@ -283,7 +283,7 @@ Partial Public Class LogDB
 
     ''' <summary>
     ''' Status reports whether the lookup ran. Existence is carried in StatusText: "TRUE" for
-    ''' exactly one matching row, "FALSE" for none or for duplicates. Status is False only for a
+    ''' one or more matching rows, "FALSE" for none. Status is False only for a
     ''' missing UUID or a failure, and StatusText then gives the reason.
     ''' </summary>
     Public Function vmcheckIfExistInfrastructureHostByInstanceUUID(ByVal InstanceUUID As String) As VMActionResult
@@ -312,7 +312,7 @@ Partial Public Class LogDB
                                 sqlDataAdapter.SelectCommand = sqlCommand
                                 sqlDataAdapter.Fill(DS)
                                 If Not IsNothing(DS.Tables(0).Rows) Then
-                                    If DS.Tables(0).Rows.Count = 1 Then
+                                    If DS.Tables(0).Rows.Count >= 1 Then
                                         vmActionResult.Status = True
                                         vmActionResult.StatusText = "TRUE"
                                         Return vmActionResult
@@ -358,7 +358,7 @@ Partial Public Class LogDB
                                 sqlDataAdapter.SelectCommand = sqlCommand
                                 sqlDataAdapter.Fill(DS)
                                 If Not IsNothing(DS.Tables(0).Rows) Then
-                                    If DS.Tables(0).Rows.Count = 1 Then
+                                    If DS.Tables(0).Rows.Count >= 1 Then
                                         vmActionResult.Status = True
                                         vmActionResult.StatusText = "TRUE"
                                         Return vmActionResult
@@ -453,7 +453,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    If DebugDBClass Then RaiseEvent LogDBError("vmcheckIfExistInfrastructureHostByDeviceID", ex.Message)
+                    RaiseEvent LogDBError("vmcheckIfExistInfrastructureHostByDeviceID", ex.Message)
                     Return False
                 End Try
             End If
@@ -528,8 +528,8 @@ Partial Public Class LogDB
                             Using sqlDataAdapter As New MySqlDataAdapter
                                 sqlDataAdapter.SelectCommand = sqlCommand
                                 sqlDataAdapter.Fill(DS)
-                                If IsNothing(DS.Tables(0).Rows.Count) Then
-                                    If DS.Tables(0).Rows.Count = 1 Then
+                                If DS.Tables(0).Rows.Count = 1 Then
+                                    If Not IsDBNull(DS.Tables(0).Rows(0).Item(0)) AndAlso Not String.IsNullOrEmpty(DS.Tables(0).Rows(0).Item(0).ToString()) Then
                                         Return True
                                     Else
                                         Return False
@@ -541,7 +541,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    If DebugDBClass Then RaiseEvent LogDBError("vmcheckIfInfrastructureHostIsMappedByInstanceUUID", ex.Message)
+                    RaiseEvent LogDBError("vmcheckIfInfrastructureHostIsMappedByInstanceUUID", ex.Message)
                     Return False
                 End Try
             End If
