@@ -257,7 +257,7 @@ Partial Public Class LogDB
         Try
             ' connect to sql database add
             If mDBDatabaseType = DatabaseType.MSSQL Then
-                Dim cmd As String = "Select vmInfrastructureID, vmMoref, NetworkName, SwitchType from vmInfrastructureNetwork where vmInfrastructureID = @vmInfrastructureID and vmInstanceUUID = @vmInstanceUUID and vmMoref = @NetworkMoref"
+                Dim cmd As String = "Select g.vmInfrastructureID, g.vmInstanceUUID, g.ID, g.Name, g.Connected, g.IPAddress, g.IPv6Address, g.MacAddress, g.NetworkName, g.NICType, g.SwitchPort from vmInfrastructureDeviceGuestNic g inner join vmInfrastructureNetwork n on n.vmInfrastructureID = g.vmInfrastructureID and n.NetworkName = g.NetworkName where g.vmInfrastructureID = @vmInfrastructureID and g.vmInstanceUUID = @vmInstanceUUID and n.vmMoref = @NetworkMoref"
                 Try
                     Using dbSQLConnection As New SqlConnection(mConnectionsString)
                         dbSQLConnection.Open()
@@ -343,14 +343,14 @@ Partial Public Class LogDB
             End If
 
             If mDBDatabaseType = DatabaseType.MYSQL Then
-                ' This query filters on vmInfrastructureID and vmMoref only, so it binds two
-                ' parameters where the MSSQL query binds three.
-                Dim cmd As String = "Select vmInfrastructureID, vmMoref, NetworkName, SwitchType from vmInfrastructureNetwork where vmInfrastructureID = @vmInfrastructureID and vmMoref = @NetworkMoref"
+                ' This query binds the same three parameters as the MSSQL query.
+                Dim cmd As String = "Select g.vmInfrastructureID, g.vmInstanceUUID, g.ID, g.Name, g.Connected, g.IPAddress, g.IPv6Address, g.MacAddress, g.NetworkName, g.NICType, g.SwitchPort from vmInfrastructureDeviceGuestNic g inner join vmInfrastructureNetwork n on n.vmInfrastructureID = g.vmInfrastructureID and n.NetworkName = g.NetworkName where g.vmInfrastructureID = @vmInfrastructureID and g.vmInstanceUUID = @vmInstanceUUID and n.vmMoref = @NetworkMoref"
                 Try
                     Using dbMySQLConnection As New MySqlConnection(mConnectionsString)
                         dbMySQLConnection.Open()
                         Dim objMySQLCommand As New MySqlCommand(cmd, dbMySQLConnection)
                         objMySQLCommand.Parameters.AddWithValue("@vmInfrastructureID", If(vmInfrastructureID, ""))
+                        objMySQLCommand.Parameters.AddWithValue("@vmInstanceUUID", If(vmInstanceUUID, ""))
                         objMySQLCommand.Parameters.AddWithValue("@NetworkMoref", If(NetworkMoref, ""))
 
                         Using adapter As New MySqlDataAdapter()
