@@ -54,6 +54,7 @@ Partial Public Class LogDB
                     mConnectionsString = "user id=" & dbUsername & ";" & "password=" & dbPassword & ";initial catalog=" & dbDatabaseName & ";data source=" & dbDSN & ";Connect Timeout=120;min pool size=10;max pool size=100"
                     ConnEvents.ConnectionString = "user id=" & dbUsername & ";" & "password=" & dbPassword & ";initial catalog=" & dbDatabaseName & ";data source=" & dbDSN & ";Connect Timeout=120;min pool size=10;max pool size=100"
                 End If
+                RemoveHandler ConnEvents.StateChange, AddressOf DBStateChanged
                 AddHandler ConnEvents.StateChange, AddressOf DBStateChanged
                 ConnEvents.Open()
                 mDBConnectionState = True
@@ -146,15 +147,18 @@ Partial Public Class LogDB
                 Dim currentMinutes = DateTime.Now.Minute
                 ' dbStats must already be created, because SyncLock on Nothing throws and ends the
                 ' loop.
+                Dim minuteWrites, minuteQueued As Long
                 SyncLock dbStats
-                    dbStats(currentMinutes) = dbStatsWritesPrMinutes
-                    dbQueueBufferStats(currentMinutes) = dbQueueBufferPrMinutes
+                    minuteWrites = dbStatsWritesPrMinutes
+                    minuteQueued = dbQueueBufferPrMinutes
+                    dbStatsWritesPrMinutes = 0
+                    dbQueueBufferPrMinutes = 0
+                    dbStats(currentMinutes) = minuteWrites
+                    dbQueueBufferStats(currentMinutes) = minuteQueued
                 End SyncLock
 
-                WriteDataStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToShortTimeString, DateTime.Now.Year), mServerID, dbStatsWritesPrMinutes)
-                WriteDBQueueBufferStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToShortTimeString, DateTime.Now.Year), mServerID, dbQueueBufferPrMinutes)
-                dbStatsWritesPrMinutes = 0
-                dbQueueBufferPrMinutes = 0
+                WriteDataStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToShortTimeString, DateTime.Now.Year), mServerID, minuteWrites)
+                WriteDBQueueBufferStatisticsToDB(DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToShortTimeString, DateTime.Now.Year), mServerID, minuteQueued)
                 Threading.Thread.Sleep(60000)
             Loop
         Catch ex As Exception
@@ -254,7 +258,7 @@ Partial Public Class LogDB
                 Else
                     ' A full pass leaves index equal to files.Length, which becomes the stored
                     ' counter.
-                    For index = 0 To files.GetUpperBound(0)
+                    For index = GlobalReturnFilesCounter To files.GetUpperBound(0)
                         Dim QueueData As New pelbeVel.DbQueueData
 
                         QueueData = ReadDBQueueDataFromFileQueue(files.GetValue(index))
@@ -350,6 +354,8 @@ Partial Public Class LogDB
     ''' </summary>
     Public Function checkDBFileQueueCount() As Integer
         Try
+            ' getFileCount lists the folder afresh, so replay starts again at its first file.
+            GlobalReturnFilesCounter = 0
             Return getFileCount(mDBFileQueueFolder, "*.dbtr")
         Catch ex As Exception
             RaiseEvent LogDBError("checkDBFileQueueCount", ex.Message)
@@ -382,7 +388,7 @@ Partial Public Class LogDB
             da.SelectCommand.CommandTimeout = 120
             da.Fill(dataset)
             End If
-            If Not IsNothing(dataset.Tables(0).Rows.Count) Then
+            If dataset.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(dataset.Tables(0).Rows(0).Item(0)) Then
                 Return dataset.Tables(0).Rows(0).Item(0)
             End If
             Return ""
