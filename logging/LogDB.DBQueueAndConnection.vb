@@ -403,13 +403,16 @@ Partial Public Class LogDB
                     If Not IsNothing(sqlConnect) Then
 
                         sqlConnect.Open()
+                        Dim sqlTrans As MySqlTransaction = sqlConnect.BeginTransaction()
                         sqlCommand.Connection = sqlConnect
+                        sqlCommand.Transaction = sqlTrans
                         sqlCommand.CommandText = SqlArchiveStr
                         sqlCommand.ExecuteNonQuery()
 
 
                         sqlCommand.CommandText = SqlMaintstr
                         sqlCommand.ExecuteNonQuery()
+                        sqlTrans.Commit()
 
                         sqlConnect.Close()
                         sqlCommand = Nothing
@@ -418,6 +421,7 @@ Partial Public Class LogDB
                     End If
 
                 Catch ex As Exception
+                    RaiseEvent LogDBError("SrcDstStatsMaint", ex.ToString)
                     If Not IsNothing(sqlConnect) Then
                         sqlConnect.Close()
                     End If
@@ -624,6 +628,7 @@ Partial Public Class LogDB
                     If Not IsNothing(dbQueueTimer) Then
 
                         dbQueueTimer.Dispose()
+                        dbQueueTimer = Nothing
 
                     End If
 
@@ -659,6 +664,9 @@ Partial Public Class LogDB
 
                 End If
 
+            ElseIf Not IsNothing(dbFileLogDataTimer) Then
+                dbFileLogDataTimer.Dispose()
+                dbFileLogDataTimer = Nothing
             End If
         End Set
     End Property
@@ -811,7 +819,9 @@ Partial Public Class LogDB
 
     Public Function PutToDBQueueRemote(ByVal DbData As PelbeVel.DbQueueData) As Boolean Implements mdInterface.LogDbClass.PutToDBQueueRemote
         Try
-            DbQueue.Enqueue(DbData)
+            SyncLock DbQueue
+                DbQueue.Enqueue(DbData)
+            End SyncLock
             Return True
 
         Catch ex As Exception
