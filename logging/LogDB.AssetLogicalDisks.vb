@@ -10,7 +10,7 @@ Partial Public Class LogDB
 
 
     ''' <summary>
-    ''' Returns True only for a non-empty DeviceID that has exactly one row. Every failure, and an
+    ''' Returns True for a non-empty DeviceID that has one or more rows. Every failure, and an
     ''' empty id, gives False.
     ''' </summary>
     Public Function CheckIfExist_Asset_HW_Computersytem(DeviceID As String) As Boolean Implements mdInterface.LogDbClass.CheckIfExist_Asset_HW_Computersytem
@@ -29,10 +29,9 @@ Partial Public Class LogDB
                             Using dbadapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
                                 dbadapter.SelectCommand = dbcmd
                                 dbadapter.Fill(dbdata)
-                                ' Only exactly one row counts as existing. Two rows with the same
-                                ' DeviceID give False, just like no rows, so a caller that then
-                                ' inserts would add a third.
-                                If dbdata.Tables(0).Rows.Count = 1 Then
+                                ' One or more rows count as existing, so two rows with the same
+                                ' DeviceID do not make a caller insert a third.
+                                If dbdata.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -42,8 +41,7 @@ Partial Public Class LogDB
                     End Using
                 Catch ex As Exception
                     ' SQL Server read failures are always reported, with the full exception text.
-                    ' MySQL failures below are reported only when DebugDBClass is set, and then
-                    ' with the message only.
+                    ' MySQL failures below are reported with the message only.
                     RaiseEvent LogDBError("CheckIfExist_Asset_HW_Computersytem : reading data failed ", ex.ToString)
                     Return False
                 Finally
@@ -63,7 +61,7 @@ Partial Public Class LogDB
                             Using dbadapter As MySqlDataAdapter = New MySqlDataAdapter
                                 dbadapter.SelectCommand = dbcmd
                                 dbadapter.Fill(dbdata)
-                                If dbdata.Tables(0).Rows.Count = 1 Then
+                                If dbdata.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -72,9 +70,9 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    ' This reports only in debug mode. Otherwise a connection or query failure
-                    ' looks the same as a missing record.
-                    If DebugDBClass Then RaiseEvent LogDBError("CheckIfExist_Asset_HW_Computersytem", ex.Message)
+                    ' This is always reported, so a connection or query failure can be told apart
+                    ' from a missing record in the log.
+                    RaiseEvent LogDBError("CheckIfExist_Asset_HW_Computersytem", ex.Message)
                     Return False
                 End Try
             End If
@@ -146,8 +144,7 @@ Partial Public Class LogDB
                     ' fallback.
                     Return Nothing
                 Catch ex As Exception
-                    ' This is reported in every mode. The MySQL branch below reports only when
-                    ' DebugDBClass is set.
+                    ' This is reported in every mode, as is the MySQL branch below.
                     RaiseEvent LogDBError("Get_Asset_HW_ComputerSystem : reading data failed ", ex.ToString)
                     Return Nothing
                 Finally
@@ -195,7 +192,7 @@ Partial Public Class LogDB
                     End Using
                     Return Nothing
                 Catch ex As Exception
-                    If DebugDBClass Then RaiseEvent LogDBError("Get_Asset_HW_ComputerSystem", ex.Message)
+                    RaiseEvent LogDBError("Get_Asset_HW_ComputerSystem", ex.Message)
                     Return Nothing
                 End Try
             End If
@@ -451,10 +448,10 @@ Partial Public Class LogDB
                             Using dbadapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
                                 dbadapter.SelectCommand = dbcmd
                                 dbadapter.Fill(dbdata)
-                                ' Exactly one row is required. If the pair DeviceID "PC01" with
-                                ' Name "C:" is stored twice, this returns False, and
-                                ' Add_Asset_HW_LogicalDisk would add another copy.
-                                If dbdata.Tables(0).Rows.Count = 1 Then
+                                ' One or more rows count as existing. If the pair DeviceID "PC01"
+                                ' with Name "C:" is stored twice, this still returns True, so
+                                ' Add_Asset_HW_LogicalDisk is not asked to add another copy.
+                                If dbdata.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -481,7 +478,7 @@ Partial Public Class LogDB
                             Using dbadapter As MySqlDataAdapter = New MySqlDataAdapter
                                 dbadapter.SelectCommand = dbcmd
                                 dbadapter.Fill(dbdata)
-                                If dbdata.Tables(0).Rows.Count = 1 Then
+                                If dbdata.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -490,7 +487,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    If DebugDBClass Then RaiseEvent LogDBError("CheckIfExist_Asset_HW_LogicalDisk", ex.Message)
+                    RaiseEvent LogDBError("CheckIfExist_Asset_HW_LogicalDisk", ex.Message)
                     Return False
                 End Try
             End If
