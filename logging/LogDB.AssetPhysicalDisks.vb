@@ -432,11 +432,9 @@ Partial Public Class LogDB
                                 mDataAdp.SelectCommand = mCommand
                                 mDataAdp.Fill(dt)
 
-                                ' True only for exactly one row. Zero rows and two or more
-                                ' duplicate rows both give False. For example, two rows for the
-                                ' same DeviceID and Name report "not existing", and a following
-                                ' Add inserts a third.
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                ' True when one or more rows match, duplicates included. Only
+                                ' zero rows give False.
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -467,7 +465,7 @@ Partial Public Class LogDB
 
                                 mDataAdp.Fill(dt)
 
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -476,9 +474,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    If DebugDBClass = True Then
-                        RaiseEvent LogDBError("CheckIfExist_Asset_HW_PhysicalDisk", ex.Message)
-                    End If
+                    RaiseEvent LogDBError("CheckIfExist_Asset_HW_PhysicalDisk", ex.Message)
                     Return False
                 End Try
             End If
