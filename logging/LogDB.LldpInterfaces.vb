@@ -184,9 +184,9 @@ Partial Public Class LogDB
                                                     .RemoteChassisID = ""
                                                 End If
                                                 If IsDBNull(row(6)) = False Then
-                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").ToList)
+                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").Select(Function(s) s.Trim()).ToList)
                                                 Else
-                                                    .RemotePortDescription = ""
+                                                    .RemoteManagementAddress.Clear()
                                                 End If
                                                 ' A stored time of zero or less leaves discoverTime
                                                 ' as the new object holds it. Only a NULL column
@@ -219,7 +219,7 @@ Partial Public Class LogDB
                     Return Nothing
                 Catch ex As Exception
                     ' The SQL Server branch always raises with the full exception text. The MySQL
-                    ' branch raises only in debug mode and only with the message.
+                    ' branch raises with the message only.
                     RaiseEvent LogDBError("Get_LLDP_Interface_ByDeviceIDAndIfindex : reading data failed ", ex.ToString)
                     Return Nothing
                 Finally
@@ -267,9 +267,9 @@ Partial Public Class LogDB
                                                     .RemoteChassisID = ""
                                                 End If
                                                 If IsDBNull(row(6)) = False Then
-                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").ToList)
+                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").Select(Function(s) s.Trim()).ToList)
                                                 Else
-                                                    .RemotePortDescription = ""
+                                                    .RemoteManagementAddress.Clear()
                                                 End If
                                                 If IsDBNull(row(7)) = False Then
                                                     Dim _DiscUTCTime As Long = row(7)
@@ -297,9 +297,7 @@ Partial Public Class LogDB
                     ' The query ran but gave no row.
                     Return Nothing
                 Catch ex As Exception
-                    If DebugDBClass = True Then
-                        RaiseEvent LogDBError("Get_LLDP_Interface_ByDeviceIDAndIfindex", ex.Message)
-                    End If
+                    RaiseEvent LogDBError("Get_LLDP_Interface_ByDeviceIDAndIfindex", ex.Message)
                     Return Nothing
                 End Try
             End If
@@ -374,9 +372,9 @@ Partial Public Class LogDB
                                                     .discoverTime = Date.MinValue
                                                 End If
                                                 If IsDBNull(row(6)) = False Then
-                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").ToList)
+                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").Select(Function(s) s.Trim()).ToList)
                                                 Else
-                                                    .RemotePortDescription = ""
+                                                    .RemoteManagementAddress.Clear()
                                                 End If
                                                 If IsDBNull(row(8)) = False Then
                                                     .RemoteHostname = row(8).ToString
@@ -440,9 +438,9 @@ Partial Public Class LogDB
                                                     .RemoteChassisID = ""
                                                 End If
                                                 If IsDBNull(row(6)) = False Then
-                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").ToList)
+                                                    .RemoteManagementAddress.AddRange(row(6).ToString.Split(",").Select(Function(s) s.Trim()).ToList)
                                                 Else
-                                                    .RemotePortDescription = ""
+                                                    .RemoteManagementAddress.Clear()
                                                 End If
                                                 If IsDBNull(row(7)) = False Then
                                                     Dim _DiscUTCTime As Long = row(7)
