@@ -383,6 +383,8 @@ Public Class LogFile
                                             Fileproperties.Device = LDevice
 
                                             LogFileCollection.Item(LogData.Device).Filename = LogData.LogfileName
+                                            LogFileCollection.Item(LogData.Device).FilePath = LogData.LogFilePath
+                                            LogFileCollection.Item(LogData.Device).ArchivePath = LogData.ArchiveFolder
                                             LogFileCollection.Item(LogData.Device).Eventcount = 1
                                             ' Handlers get the live shared object, not a copy;
                                             ' later writes keep changing its size and last-write
@@ -439,9 +441,19 @@ Public Class LogFile
         Catch ex As Exception
             ' The loop has no exit, so this and the Finally block run only after an exception ends
             ' the thread.
+            Try
+                DebugLogFileEventLog.WriteEntry("newWriteLogThread " & mLogString & " " & ex.Message, System.Diagnostics.EventLogEntryType.Error)
+            Catch
+            End Try
             If Not IsNothing(Me.FileTimer) Then
                 Me.FileTimer.Change(5000, 5000)
             End If
+            System.Threading.Thread.Sleep(mLogFileTimerInterval)
+            logFileThread = New Thread(logFileThreadStart)
+            logFileThread.IsBackground = True
+            logFileThread.Priority = ThreadPriority.Normal
+            logFileThread.Name = "WriteTimerlog - logFileThreadStart"
+            logFileThread.Start()
         Finally
 
             If Not IsNothing(Me.FileTimer) Then
@@ -608,7 +620,10 @@ Public Class LogFile
                             sw.WriteLine(Logdata.LogDate & " " & Logdata.Device & " " & Logdata.EventData)
                         ElseIf Logdata.FileType = LogFileType.OnlyEventData Then
                             sw.WriteLine(Logdata.EventData)
+                        ElseIf Logdata.FileType = LogFileType.StatusTypeOutPut Then
+                            sw.WriteLine(Logdata.LogDate & vbTab & Logdata.LogSeverityText & vbTab & Logdata.Device & vbTab & Logdata.EventData)
                         End If
+                        sw.Flush()
                         If Not IsNothing(Logdata.Device) AndAlso Logdata.Device.Length > 0 Then
                             If LogFileCollection.Contains(Logdata.Device) Then
                                 ' Records size and time on the device's current entry; the
@@ -649,7 +664,7 @@ Public Class LogFile
                 End If
                 If Not System.IO.File.Exists(ZipPath & ".zip") Then
                     RaiseEvent LogError("ZipIt", "Putting " & FilePath & " To Zip Archive : " & ZipPath & ".zip")
-                    Dim Zip As ZipOutputStream = New ZipOutputStream(File.Create(ZipPath & ".zip"))
+                    Using Zip As ZipOutputStream = New ZipOutputStream(File.Create(ZipPath & ".zip"))
                     Zip.SetLevel(5)
 
                     Using fs1 = System.IO.File.OpenRead(FName)
@@ -689,6 +704,7 @@ Public Class LogFile
                         Zip.Finish()
                         Zip.Close()
 
+                    End Using
                     End Using
                 End If
             Else
