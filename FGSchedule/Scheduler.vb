@@ -103,8 +103,10 @@ Public Class Scheduler
         Try
             ' An end time of DateTime.MinValue means the schedule has no end.
             If mEndDateTime = DateTime.MinValue Or mEndDateTime > Date.Now Then
-                ' The handler is added on every call, so each extra call adds one more Timer_Event
-                ' run per tick.
+                ' The handler is removed before it is added, so repeated calls keep one
+                ' Timer_Event run per tick.
+                RemoveHandler SchTimer.Elapsed,
+                    AddressOf Timer_Event
                 AddHandler SchTimer.Elapsed,
                     AddressOf Timer_Event
                 If mScheduleDateTimeType = ScheduleDateTimeType.Now Then
@@ -120,7 +122,7 @@ Public Class Scheduler
                             mStartDateTime = DateAdd(DateInterval.Hour, mEvery, Date.Now)
                             ScheduleSettings.StartdateTime = mStartDateTime
                         Case ScheduleInterval.Daily
-                            mStartDateTime = DateAdd(DateInterval.Day, 1, mStartDateTime)
+                            mStartDateTime = DateAdd(DateInterval.Day, mEvery, Date.Now)
                             ScheduleSettings.StartdateTime = mStartDateTime
                         Case ScheduleInterval.Monthly
                             mStartDateTime = DateAdd(DateInterval.Month, mEvery, Date.Now)
@@ -205,7 +207,9 @@ Public Class Scheduler
                 End If
             End If
         Catch ex As Exception
-
+            SchTimer.Stop()
+            RaiseEvent ScheduleError(ex.Message)
+            Return StartScheduleStatus.Stopped
         End Try
 
     End Function
@@ -320,7 +324,7 @@ Public Class Scheduler
                         Case ScheduleInterval.Monthly
                             newdate = DateAdd(DateInterval.Month, mEvery, Date.Now)
                         Case ScheduleInterval.Weekly
-                            newdate = DateAdd(DateInterval.Day, 7, Date.Now)
+                            newdate = DateAdd(DateInterval.Day, 7 * mEvery, Date.Now)
                         Case ScheduleInterval.Yearly
                             newdate = DateAdd(DateInterval.Year, mEvery, Date.Now)
                         Case ScheduleInterval.RunOnce
@@ -354,7 +358,7 @@ Public Class Scheduler
                             ' carried on to later runs.
                             newdate = DateAdd(DateInterval.Month, mEvery, mStartDateTime)
                         Case ScheduleInterval.Weekly
-                            newdate = DateAdd(DateInterval.Day, 7, mStartDateTime)
+                            newdate = DateAdd(DateInterval.Day, 7 * mEvery, mStartDateTime)
                         Case ScheduleInterval.Yearly
                             newdate = DateAdd(DateInterval.Year, mEvery, mStartDateTime)
                         Case ScheduleInterval.RunOnce
@@ -388,7 +392,7 @@ Public Class Scheduler
                             Case ScheduleInterval.Monthly
                                 newdate = DateAdd(DateInterval.Month, mEvery, Date.Now)
                             Case ScheduleInterval.Weekly
-                                newdate = DateAdd(DateInterval.Day, 7, Date.Now)
+                                newdate = DateAdd(DateInterval.Day, 7 * mEvery, Date.Now)
                             Case ScheduleInterval.Yearly
                                 newdate = DateAdd(DateInterval.Year, mEvery, Date.Now)
                         End Select
@@ -402,7 +406,7 @@ Public Class Scheduler
             End If
 
         Catch ex As Exception
-
+            RaiseEvent ScheduleError(ex.Message)
         End Try
 
     End Sub
