@@ -39,9 +39,10 @@ Partial Public Class WMIClass
             ' Backslashes are doubled before quotes are escaped. In the other order, the backslash
             ' added for each quote would be doubled as well and the WQL string would break.
             Dim lquery As New ObjectQuery("SELECT * FROM Win32_PerfRawData_PerfProc_Process where Name = '" & Monitor.OID.Replace("\", "\\").Replace("'", "\'") & "'")
-            Dim search As New ManagementObjectSearcher(mgmtScope, lquery)
+            Using search As New ManagementObjectSearcher(mgmtScope, lquery)
 
             lqueryCollection = search.Get()
+            Using lqueryCollection
 
             ' Only exactly one matching instance counts as running. With several instances of the
             ' same name there is no single ID or counter to track.
@@ -132,6 +133,8 @@ Partial Public Class WMIClass
                 lProcessData.ResponseTime = lWMIResponseCalc.ElapsedMilliseconds
                 SaveWMIProcessData(Monitor, lProcessData)
             End If
+            End Using
+            End Using
         Catch e As Exception
             ' All other fields keep their defaults, so SaveWMIProcessData takes its stopped path.
             Dim ProcessData As New PelbeVel.WMI_ProcessData
@@ -349,7 +352,7 @@ Partial Public Class WMIClass
             If IsNothing(queryCollection) = False Then
                 If CheckType = "FILE" Then
                     If queryCollection.Count = 1 Then
-                        Dim m As ManagementObject = queryCollection(0)
+                        Dim m As ManagementObject = queryCollection.Cast(Of ManagementObject)().First()
                         Dim lLastModified As String = m("LastModified")
                         lActionResult.Status = True
                         lActionResult.StatusText = ""
@@ -395,13 +398,21 @@ Partial Public Class WMIClass
                         Return lActionResult
                     End If
                 Else
-                    ' Any other count falls out of the If, and the function then returns Nothing.
+                    ' Other counts are reported as in the FILE branch.
                     If queryCollection.Count = 1 Then
-                        Dim m As ManagementObject = queryCollection(0)
+                        Dim m As ManagementObject = queryCollection.Cast(Of ManagementObject)().First()
                         Dim lLastModified As String = m("LastModified")
                         lActionResult.Status = True
                         lActionResult.StatusText = ""
                         lActionResult.DataString.Add(lLastModified)
+                        Return lActionResult
+                    ElseIf queryCollection.Count > 1 Then
+                        lActionResult.Status = True
+                        lActionResult.StatusText = "Too many files found"
+                        Return lActionResult
+                    Else
+                        lActionResult.Status = False
+                        lActionResult.StatusText = "Could not find file " & Path
                         Return lActionResult
                     End If
                 End If
