@@ -92,11 +92,11 @@ Module SQLModule
                         Myadapter.SelectCommand.CommandTimeout = ServerConfiguration.DSN_CommandTimeout
 
                         ' The count query is derived by replacing everything before the first FROM
-                        ' with "SELECT Count(*) ", then cutting at ORDER and then at GROUP.
+                        ' with "SELECT Count(*) ", then cutting at ORDER BY; a GROUP BY query is
+                        ' counted as a derived table, so the count covers the groups.
                         ' Matching is case-insensitive. For example, "select id from eventlog
                         ' where x=1 order by id" becomes "SELECT Count(*) from eventlog where x=1
-                        ' ". Cutting at GROUP means a grouped query counts the underlying rows,
-                        ' not the groups.
+                        ' ".
                         If SQLCountString = "" Then
                             If Regex.IsMatch(SqlString, "\bFROM\b", RegexOptions.IgnoreCase) Then
                                 Dim InStrPos As Integer = Regex.Match(SqlString, "\bFROM\b", RegexOptions.IgnoreCase).Index + 1
@@ -107,16 +107,16 @@ Module SQLModule
                                     SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Len(SqlString) - (InStrPos - 1))
                                 End If
                             End If
-                            If InStr(UCase(SqlString), "ORDER") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "ORDER")
+                            If InStr(UCase(SqlString), "ORDER BY") > 0 Then
+                                Dim InStrPos As Integer = InStr(UCase(SqlString), "ORDER BY")
                                 If InStrPos > 0 Then
                                     SqlString = Microsoft.VisualBasic.Left(SqlString, InStrPos - 1)
                                 End If
                             End If
-                            If InStr(UCase(SqlString), "GROUP") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "GROUP")
+                            If InStr(UCase(SqlString), "GROUP BY") > 0 Then
+                                Dim InStrPos As Integer = InStr(UCase(SqlString), "GROUP BY")
                                 If InStrPos > 0 Then
-                                    SqlString = Microsoft.VisualBasic.Left(SqlString, InStrPos - 1)
+                                    SqlString = "select count(*) from (" & Replace(SqlString, "SELECT Count(*) ", "SELECT 1 AS n ", 1, 1) & ") as x"
                                 End If
                             End If
                         Else
@@ -204,16 +204,16 @@ Module SQLModule
                                     SqlString = "SELECT Count(*) " & Microsoft.VisualBasic.Right(SqlString, Len(SqlString) - (InStrPos - 1))
                                 End If
                             End If
-                            If InStr(UCase(SqlString), "ORDER") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "ORDER")
+                            If InStr(UCase(SqlString), "ORDER BY") > 0 Then
+                                Dim InStrPos As Integer = InStr(UCase(SqlString), "ORDER BY")
                                 If InStrPos > 0 Then
                                     SqlString = Microsoft.VisualBasic.Left(SqlString, InStrPos - 1)
                                 End If
                             End If
-                            If InStr(UCase(SqlString), "GROUP") > 0 Then
-                                Dim InStrPos As Integer = InStr(UCase(SqlString), "GROUP")
+                            If InStr(UCase(SqlString), "GROUP BY") > 0 Then
+                                Dim InStrPos As Integer = InStr(UCase(SqlString), "GROUP BY")
                                 If InStrPos > 0 Then
-                                    SqlString = Microsoft.VisualBasic.Left(SqlString, InStrPos - 1)
+                                    SqlString = "select count(*) from (" & SyslogMySQLCommand.CommandText & ") as x"
                                 End If
                             End If
                         Else
