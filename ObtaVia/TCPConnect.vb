@@ -139,6 +139,7 @@ Public Class TCPConnect
                 Return SNMP_Data
             End If
 
+            _Connected = False
             TCP = New Net.Sockets.TcpClient()
             TCP.ReceiveTimeout = _Timeout  ' give it a timeout
             sw.Reset()
