@@ -84,12 +84,18 @@ Module mdRemoteReportCreator
                         reporter.MakeReport(recentReportData, ServerConfiguration.DefReportPath & "\" & ReportFolder)
                         AttachmentList.Add(ServerConfiguration.DefReportPath & "\" & ReportFolder & "\" & recentReportData.ReportGuid & ".png")
                         reporter = Nothing
+
+                        If recentReportData.AttachDataFile = True Then
+                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & ReportFolder & "\" & recentReportData.ReportGuid & ".csv", recentReportData.Data.Data)
+                            AttachmentList.Add(ServerConfiguration.DefReportPath & "\" & ReportFolder & "\" & recentReportData.ReportGuid & ".csv")
+                        End If
                     End If
 
                     Try
                         ServerDBlog.SendErrorMessage("GetDataSetReport Mail", "Sending Mail Start")
                         Dim reader As New StreamReader(ServerConfiguration.DefReportPath & "\" & ReportFolder & "\" & recentReportData.ReportGuid & ".html")
                         Dim Message As String = reader.ReadToEnd
+                        reader.Close()
 
                         If IsNothing(recentReportData.MailRecepienst) = False Then
                             Dim Attachments(0) As String
@@ -238,6 +244,7 @@ Module mdRemoteReportCreator
 
                 Dim reader As New StreamReader(DefReportPath & "\" & ReportFolder & "\" & CollectionReportGuid & ".html")
                 Dim Message As String = reader.ReadToEnd
+                reader.Close()
 
                 If IsNothing(recentReportDataCollection.MailRecepienst) = False AndAlso recentReportDataCollection.MailRecepienst.Count > 0 Then
                     Dim Attachments(0) As String
@@ -268,6 +275,7 @@ Module mdRemoteReportCreator
             End If
             Return recentReportDataCollection
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("GetDataSetReports", "Error when creating report collection " & ex.Message)
             Return Nothing
         End Try
 
