@@ -210,6 +210,7 @@ Partial Friend Class CustomerManager
             End If
             Return recentReportDataCollection
         Catch ex As Exception
+            ServerDBlog.SendErrorMessage("GetDataSetReports", "Error when creating report collection " & ex.Message)
             Return Nothing
         Finally
             GetDsSQL = Nothing
