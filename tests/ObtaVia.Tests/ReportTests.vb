@@ -31,6 +31,28 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub Dataset_CountsTheGroupsOfAGroupedSelect_AndATableNamedWithGroup()
+        Dim Groups As DataSetData = Server.Manager.GetDataset("SELECT id, description FROM devicegroups ORDER BY id")
+        Assert.True(Groups.Status, Groups.StatusText)
+
+        Dim Grouped As DataSetData = Server.Manager.GetDataset("SELECT severity > 3 AS high, COUNT(*) AS n FROM severitytypes GROUP BY high ORDER BY high")
+        Assert.True(Grouped.Status, Grouped.StatusText)
+        Assert.Equal(2L, Grouped.TotalRecords)
+    End Sub
+
+    <Fact>
+    Public Sub ChartOnlyMailedReport_WritesItsDataFile()
+        Dim Report As New ReportData With {.ReportToken = Marker, .ReportGuid = Guid.NewGuid.ToString, .ChartTitle = Marker & " chart",
+            .SQLQuery = "SELECT 'obtatests-chartonly' AS marker, 3 AS n", .SQLCreateQuery = "",
+            .EnableTable = False, .EnableChart = True, .EnableMailReport = True, .AttachDataFile = True}
+
+        Assert.True(Server.Manager.GetDataSetReport(Report).Status)
+        Dim Written As String() = Directory.GetFiles(Path.Combine(Server.Folder, "reports"), Report.ReportGuid & ".*", SearchOption.AllDirectories)
+        Assert.Contains(Written, Function(f) f.EndsWith(".png"))
+        Assert.Contains(Written, Function(f) f.EndsWith(".csv") AndAlso File.ReadAllText(f).Contains("obtatests-chartonly"))
+    End Sub
+
+    <Fact>
     Public Sub Schedule_UpdateServerStatistics_RunNow_CountsTodayIntoStatisticsRow()
         Server.Sql("UPDATE statisticstoday SET OpenAlerts = -1")
         Dim Id As String = AddSchedule(ScheduleActions.getstatistics, Nothing)
