@@ -32,6 +32,7 @@ Module PIXCode
 
             Response = CType(Request.GetResponse, System.Net.HttpWebResponse)
         Catch exp1 As Exception
+            If TypeOf exp1 Is WebException AndAlso Not IsNothing(CType(exp1, WebException).Response) Then CType(exp1, WebException).Response.Close()
             If Not IsNothing(exp1.InnerException) Then
                 Dim ErrorText As String
                 RaiseEvent PIXActionError("CiscoPIX_HTTPS_Action - Cert", exp1.Message)
@@ -155,6 +156,7 @@ Module PIXCode
 
                 Response = CType(Request.GetResponse, HttpWebResponse)
             Catch exp2 As Exception
+                If TypeOf exp2 Is WebException AndAlso Not IsNothing(CType(exp2, WebException).Response) Then CType(exp2, WebException).Response.Close()
                 Return exp2.Message
             End Try
 
@@ -272,6 +274,7 @@ Module PIXCode
                     Exit Sub
                 End If
             Catch exp2 As Exception
+                If TypeOf exp2 Is WebException AndAlso Not IsNothing(CType(exp2, WebException).Response) Then CType(exp2, WebException).Response.Close()
                 RaiseEvent PIXImageReturn(Host, exp2.Message)
                 Exit Sub
             End Try
