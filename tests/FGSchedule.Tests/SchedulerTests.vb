@@ -5,17 +5,17 @@ Imports Xunit
 Public Class SchedulerTests
 
     ''' <summary>
-    ''' A schedule due this minute, as mdScheduler builds one: every 5 minutes from an exact start.
+    ''' A schedule due this minute, as mdScheduler builds one: every 5 minutes (or as given) from an exact start.
     ''' The timer polls every 200 ms instead of every minute.
     ''' </summary>
-    Private Function StartDueSchedule(ByVal Fired As List(Of ScheduleActions)) As FGSchedule.Scheduler
+    Private Function StartDueSchedule(ByVal Fired As List(Of ScheduleActions), Optional ByVal Interval As ScheduleInterval = ScheduleInterval.Minutes, Optional ByVal Every As Long = 5) As FGSchedule.Scheduler
         ' Keep clear of a minute boundary, since the due check compares whole minutes.
         If Date.Now.Second > 55 Then Thread.Sleep((61 - Date.Now.Second) * 1000)
         Dim Settings As New ScheduleSettings
         Settings.Description = "due"
         Settings.Action = ScheduleActions.ClearAllStatistics
-        Settings.Every = 5
-        Settings.Interval = ScheduleInterval.Minutes
+        Settings.Every = Every
+        Settings.Interval = Interval
         Settings.ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime
         Settings.StartdateTime = Date.Now
         Dim Schedule As New FGSchedule.Scheduler
@@ -51,5 +51,17 @@ Public Class SchedulerTests
 
         Assert.Empty(Fired)
         Assert.Equal(ScheduleStatus.Stopped, Schedule.Settings.status)
+    End Sub
+
+    <Fact>
+    Public Sub WeeklyScheduleEveryTwoWeeksMovesOnByTwoWeeks()
+        Dim Fired As New List(Of ScheduleActions)
+        Dim Schedule As FGSchedule.Scheduler = StartDueSchedule(Fired, ScheduleInterval.Weekly, 2)
+        Dim Start As DateTime = Schedule.Settings.StartdateTime
+        Thread.Sleep(1000)
+        Schedule.StopScheduler()
+
+        Assert.Single(Fired)
+        Assert.Equal(Start.AddDays(14), Schedule.Settings.StartdateTime)
     End Sub
 End Class

@@ -113,6 +113,7 @@ Public Class NetworkTests
                     {"missing", Monitor(MonitorType.WebPage, Url & "/missing", "")},
                     {"json", Monitor(MonitorType.WebPageJSON, Url & "/data.json", ",,,HTTP,sensor.value")},
                     {"decimal", Monitor(MonitorType.WebPageJSON, Url & "/data.json", ",,,HTTP,sensor.ratio")},
+                    {"null", Monitor(MonitorType.WebPageJSON, Url & "/data.json", ",,,HTTP,sensor.state")},
                     {"secure", Monitor(MonitorType.SecureWebPage, "127.0.0.1:" & Web.HttpsPort & "/index.html", "")},
                     {"certificate", Monitor(MonitorType.HTTPS_Certificate_Expiry_Date, "127.0.0.1", ",,," & Web.HttpsPort)},
                     {"tcp", Monitor(MonitorType.TCPPORT, CStr(Web.HttpPort), "127.0.0.1")},
@@ -142,6 +143,8 @@ Public Class NetworkTests
                 Assert.Equal("0", Stored("mistyped", "m.statusseverity"))
                 Assert.Equal("42", Stored("json", "m.lastvalue"))
                 Assert.Equal("17.5", Stored("decimal", "d.avgval"))
+                ' A JSON null is a value the check read, not a failed check.
+                Assert.Equal("OK", Stored("null", "m.statustext"))
                 Assert.StartsWith("200 OK", Stored("secure", "m.statustext"))
                 Assert.InRange(CInt(Stored("certificate", "m.lastvalue")), 29, 30)
                 Assert.StartsWith("Expire in", Stored("certificate", "m.lasttextvalue"))
@@ -189,7 +192,7 @@ Public Class NetworkTests
         Public Sub New()
             Directory.CreateDirectory(Folder)
             File.WriteAllText(Path.Combine(Folder, "index.html"), "<html>obtatests</html>")
-            File.WriteAllText(Path.Combine(Folder, "data.json"), "{""sensor"": {""value"": 42, ""ratio"": 17.5}}")
+            File.WriteAllText(Path.Combine(Folder, "data.json"), "{""sensor"": {""value"": 42, ""ratio"": 17.5, ""state"": null}}")
             Servers = New PythonServer(ServerFixture.RepoFile("tests", "ObtaVia.Tests", "netservers.py"), """" & Folder & """ " & HttpPort & " " & HttpsPort & " " & FtpPort)
         End Sub
 
