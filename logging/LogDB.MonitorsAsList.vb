@@ -14,7 +14,7 @@ Partial Public Class LogDB
 
     ''' <summary>
     ''' Loads every monitor row of one device as typed SNMPMonitorConfiguration objects. Returns an
-    ''' empty list when the device has no rows. Returns Nothing when the MSSQL read fails or the
+    ''' empty list when the device has no rows. Returns Nothing when the read fails or the
     ''' database type is not handled.
     ''' </summary>
     Public Function SNMPgetAllMonitorsByDeviceAsList(ByVal Device As Long) As List(Of SNMPMonitorConfiguration)
@@ -160,29 +160,11 @@ Partial Public Class LogDB
 
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
 
-                sSQL = "Select id as 'Id', description as 'Description', oid as 'OID', active as 'Active' from snmpmonitors where device = " & Device
-                Try
-                    Using mysqlConnection As New MySqlClient.MySqlConnection(mConnectionsString)
-                        mysqlConnection.Open()
-                        Using sqlCommand As New MySqlClient.MySqlCommand(sSQL, mysqlConnection)
-                            Using sqlDataAdapter As New MySqlClient.MySqlDataAdapter
-                                sqlDataAdapter.SelectCommand = sqlCommand
-                                sqlDataAdapter.Fill(monDataset)
-                                If Not IsNothing(monDataset.Tables(0).Rows.Count) Then
-                                    localData.Data = monDataset
-                                    localData.Status = True
-                                    localData.StatusText = "Data Retrieved"
-                                End If
-                            End Using
-                        End Using
-                    End Using
-                    Return monitors
-                Catch ex As Exception
-
-                    RaiseEvent LogDBError("SNMPgetAllMonitorsByDeviceAsList", ex.Message)
-
-                    Return monitors
-                End Try
+                ' The MySQL rows are read and mapped, in the column order above, by
+                ' SNMPgetAllMonitorsByMonitorTypeAsList; the monitors of this device are kept.
+                monitors = SNMPgetAllMonitorsByMonitorTypeAsList(Nothing)
+                If IsNothing(monitors) Then Return Nothing
+                Return monitors.FindAll(Function(mon) mon.Device = Device)
 
             Else
                 ' some other database type
@@ -211,8 +193,8 @@ Partial Public Class LogDB
 
     ''' <summary>
     ''' Same mapping as SNMPgetAllMonitorsByDeviceAsList, but over every monitor row with no device
-    ''' filter. Returns an empty list when the table is empty. Returns Nothing on an MSSQL read
-    ''' failure or an unhandled database type.
+    ''' filter. Returns an empty list when the table is empty. Returns Nothing on a read failure
+    ''' or an unhandled database type.
     ''' </summary>
     Public Function SNMPgetAllMonitorsAsList() As List(Of SNMPMonitorConfiguration)
         Dim sSQL As String
@@ -336,29 +318,9 @@ Partial Public Class LogDB
 
             ElseIf mDBDatabaseType = DatabaseType.MYSQL Then
 
-                sSQL = "Select id as 'Id', description as 'Description', oid as 'OID', active as 'Active' from snmpmonitors"
-                Try
-                    Using databaseConnection As New MySqlClient.MySqlConnection(mConnectionsString)
-                        databaseConnection.Open()
-                        Using sqlCommand As New MySqlClient.MySqlCommand(sSQL, databaseConnection)
-                            Using sqlDataAdapter As New MySqlClient.MySqlDataAdapter
-                                sqlDataAdapter.SelectCommand = sqlCommand
-                                sqlDataAdapter.Fill(monDataset)
-                                If Not IsNothing(monDataset.Tables(0).Rows.Count()) Then
-                                    localData.Data = monDataset
-                                    localData.Status = True
-                                    localData.StatusText = "Data Retrieved"
-                                End If
-                            End Using
-                        End Using
-                    End Using
-                    Return monitors
-                Catch ex As Exception
-
-                    RaiseEvent LogDBError("SNMPgetAllMonitorsAsList", ex.Message)
-
-                    Return monitors
-                End Try
+                ' The MySQL rows are read and mapped, in the column order above, by
+                ' SNMPgetAllMonitorsByMonitorTypeAsList.
+                Return SNMPgetAllMonitorsByMonitorTypeAsList(Nothing)
 
             Else
                 ' some other database type
