@@ -100,9 +100,8 @@ Partial Public Class LogDB
 
 #Region "MonitorLists"
     ''' <summary>
-    ''' Returns the ID and description of one list. If no row has this ID, reading Rows(0) throws,
-    ''' so the caller gets an info object with default values and LogDBError is raised. An
-    ''' unsupported database type returns Nothing.
+    ''' Returns the ID and description of one list. If no row has this ID, the caller gets an info
+    ''' object with default values. An unsupported database type returns Nothing.
     ''' </summary>
     Public Function GetMonitorListInfo(ByVal MonitorListID As Integer) As MonitorListInfo
         Dim strSQLComand As String = ""
@@ -118,7 +117,7 @@ Partial Public Class LogDB
                             Using DB As New SqlClient.SqlDataAdapter
                                 DB.SelectCommand = cmd
                                 DB.Fill(myDS)
-                                If Not IsNothing(myDS.Tables(0).Rows.Count) Then
+                                If myDS.Tables(0).Rows.Count > 0 Then
                                     Dim tmpDR As DataRow = myDS.Tables(0).Rows(0)
                                     tmpListInfo.ID = tmpDR.Item(0)
                                     tmpListInfo.Description = tmpDR.Item(1)
@@ -140,7 +139,7 @@ Partial Public Class LogDB
                             Using DB As New MySqlClient.MySqlDataAdapter
                                 DB.SelectCommand = cmd
                                 DB.Fill(myDS)
-                                If Not IsNothing(myDS.Tables(0).Rows.Count) Then
+                                If myDS.Tables(0).Rows.Count > 0 Then
                                     Dim tmpDR As DataRow = myDS.Tables(0).Rows(0)
                                     tmpListInfo.ID = tmpDR.Item(0)
                                     tmpListInfo.Description = tmpDR.Item(1)
