@@ -58,4 +58,51 @@ Public Class LogDBTests
         Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 45))
         Assert.Empty(Directory.GetFiles(Folder, "*.dbtr"))
     End Sub
+
+    <Fact>
+    Public Sub MonitorUpdate_KeepsScaleAndNotificationList()
+        Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
+        Dim Device As Long = New Random().Next(100000, 900000)
+        Assert.True(Db.SNMP_AddMonitor(Device, "1.3.6.1.2.1.1.3.0", "uptime", 60, True, "ticks", 1), String.Join(Environment.NewLine, Errors))
+        Dim ID As Integer = CInt(Db.SNMPgetMonitorByDevice(Device, "1.3.6.1.2.1.1.3.0").Data.Tables(0).Rows(0)("id"))
+        Dim Monitor = Db.SNMPgetMonitorByDevice(Device, ID)
+        Monitor.ValueScale = 2.5
+        Monitor.ValueScaleType = ScaleType.PercentageValue
+        Monitor.NotificationListID = "list-1"
+        Assert.True(Db.SNMP_UpdateMonitor(Monitor), String.Join(Environment.NewLine, Errors))
+        Dim Stored = Db.SNMPgetMonitorByDevice(Device, ID)
+        Assert.Equal(2.5, Stored.ValueScale)
+        Assert.Equal(ScaleType.PercentageValue, Stored.ValueScaleType)
+        Assert.Equal("list-1", Stored.NotificationListID)
+    End Sub
+
+    <Fact>
+    Public Sub MonitorsByType_ListsTheMonitorsOfEveryGivenType()
+        Dim Db = NewLogDB()
+        Dim Device As Long = New Random().Next(100000, 900000)
+        Dim Description As String = "name " & Guid.NewGuid.ToString
+        Assert.True(Db.SNMP_AddMonitor(Device, "1.3.6.1.2.1.1.5.0", Description, 60, True, "", 1))
+        Dim Listed = Db.SNMPgetAllMonitorsByMonitorTypeAsList(New List(Of MonitorType) From {MonitorType.Memory, MonitorType.CPU})
+        Assert.NotNull(Listed)
+        Dim Monitor = Listed.Single(Function(m) m.Description = Description)
+        Assert.Equal(Device, Monitor.Device)
+        Assert.Equal("1.3.6.1.2.1.1.5.0", Monitor.OID)
+    End Sub
+
+    <Fact>
+    Public Sub ServiceContractDevice_RemovedFromOneContractOnly()
+        Dim Db = NewLogDB()
+        Dim DeviceID As String = Guid.NewGuid.ToString
+        Dim First As String = Guid.NewGuid.ToString
+        Dim Second As String = Guid.NewGuid.ToString
+        For Each Contract In {First, Second}
+            Dim Link As New Asset_ServiceContract_Device With {.ServiceContractID = Contract, .deviceID = DeviceID, .SerialNumber = "SN-" & DeviceID}
+            Assert.True(Db.Add_Asset_ServiceContract_Device_To_ServiceContract(Link).Status)
+        Next
+        Assert.True(Db.Delete_Asset_ServiceContract_Device_ByDeviceID(DeviceID, First).Status)
+        Assert.Null(Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(First))
+        Assert.Equal(DeviceID, Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(Second).Single().deviceID)
+    End Sub
 End Class
