@@ -360,11 +360,10 @@ Partial Public Class LogDB
                                 DAMsdb.SelectCommand = CMD
                                 DAMsdb.Fill(subDset)
                                 ' Status True only says the query ran, and the answer is in
-                                ' StatusText. Two or more matching rows count as "FALSE", the same
-                                ' as none.
+                                ' StatusText. Two or more matching rows count as "TRUE", like one.
                                 If Not IsNothing(subDset.Tables(0).Rows) Then
                                     ' we need to find one row only to get true
-                                    If subDset.Tables(0).Rows.Count = 1 Then
+                                    If subDset.Tables(0).Rows.Count >= 1 Then
                                         actionresult.Status = True
                                         actionresult.StatusText = "TRUE"
                                         Return actionresult
@@ -417,7 +416,7 @@ Partial Public Class LogDB
                                 DAMsdb.Fill(subDset)
                                 If Not IsNothing(subDset.Tables(0).Rows) Then
                                     ' we need to find one row only to get true
-                                    If subDset.Tables(0).Rows.Count = 1 Then
+                                    If subDset.Tables(0).Rows.Count >= 1 Then
                                         actionresult.Status = True
                                         actionresult.StatusText = "TRUE"
                                         Return actionresult
