@@ -531,9 +531,9 @@ Partial Public Class LogDB
                                 sqlDataAdapter.SelectCommand = sqlCommand
                                 sqlDataAdapter.Fill(mContent)
 
-                                ' Only exactly one matching row counts as existing. Zero rows, or
-                                ' two duplicate rows, both give StatusText "FALSE".
-                                If mContent.Tables(0).Rows.Count = 1 Then
+                                ' One or more matching rows count as existing. Only zero rows
+                                ' give StatusText "FALSE".
+                                If mContent.Tables(0).Rows.Count >= 1 Then
                                     'ok record was found
                                     mvmActionResult.Status = True
                                     mvmActionResult.StatusText = "TRUE"
@@ -580,7 +580,7 @@ Partial Public Class LogDB
                                 sqlDataAdapter.SelectCommand = sqlCommand
                                 sqlDataAdapter.Fill(mContent)
 
-                                If mContent.Tables(0).Rows.Count = 1 Then
+                                If mContent.Tables(0).Rows.Count >= 1 Then
                                     'ok record was found
                                     mvmActionResult.Status = True
                                     mvmActionResult.StatusText = "TRUE"
