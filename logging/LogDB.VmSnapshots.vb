@@ -437,9 +437,9 @@ Partial Public Class LogDB
                             Using sda As New SqlDataAdapter
                                 sda.SelectCommand = cmd
                                 sda.Fill(ds)
-                                ' "TRUE" is reported only for exactly one matching row. Zero rows,
-                                ' and also two or more rows, report "FALSE".
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                ' "TRUE" is reported for one or more matching rows. Zero rows
+                                ' report "FALSE".
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     If Not IsDBNull(ds.Tables(0).Rows(0)(0)) Then
                                         retActionresult.Status = True
                                         retActionresult.StatusText = "TRUE"
@@ -482,7 +482,7 @@ Partial Public Class LogDB
                             Using sda As New MySqlDataAdapter
                                 sda.SelectCommand = cmd
                                 sda.Fill(ds)
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     If Not IsDBNull(ds.Tables(0).Rows(0)(0)) Then
                                         retActionresult.Status = True
                                         retActionresult.StatusText = "TRUE"
