@@ -435,9 +435,9 @@ Partial Public Class LogDB
                                 sqlDA.SelectCommand = selectCMD
                                 sqlDA.Fill(ds)
 
-                                ' Only exactly one matching row counts as existing; zero rows and
-                                ' also two or more duplicates both give "FALSE" with Status True.
-                                If (ds.Tables(0).Rows.Count = 1) Then
+                                ' One or more matching rows count as existing; only zero rows
+                                ' give "FALSE" with Status True.
+                                If (ds.Tables(0).Rows.Count >= 1) Then
                                     myAnswer.Status = True
                                     myAnswer.StatusText = "TRUE"
                                     Return myAnswer
@@ -471,7 +471,7 @@ Partial Public Class LogDB
                                 sqlDA.SelectCommand = selectCMD
                                 sqlDA.Fill(ds)
 
-                                If (ds.Tables(0).Rows.Count = 1) Then
+                                If (ds.Tables(0).Rows.Count >= 1) Then
                                     myAnswer.Status = True
                                     myAnswer.StatusText = "TRUE"
                                     Return myAnswer
