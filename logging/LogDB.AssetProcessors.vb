@@ -349,8 +349,8 @@ Partial Public Class LogDB
     End Function
 
     ''' <summary>
-    ''' Exactly one matching row counts as existing. Zero rows, or two or more duplicate rows for
-    ''' the same DeviceID and Name, both return False.
+    ''' One or more matching rows count as existing. Only zero rows for the DeviceID and Name
+    ''' return False.
     ''' </summary>
     Public Function CheckIfExist_Asset_HW_Processor(DeviceID As String, Name As String) As Boolean Implements mdInterface.LogDbClass.CheckIfExist_Asset_HW_Processor
         Dim strSQL As String
@@ -378,7 +378,7 @@ Partial Public Class LogDB
                             Using da As New SqlDataAdapter
                                 da.SelectCommand = command
                                 da.Fill(ds)
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -407,7 +407,7 @@ Partial Public Class LogDB
                             Using da As New MySqlDataAdapter
                                 da.SelectCommand = command
                                 da.Fill(ds)
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -416,7 +416,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    If DebugDBClass = True Then RaiseEvent LogDBError("CheckIfExist_Asset_HW_Processor", ex.Message)
+                    RaiseEvent LogDBError("CheckIfExist_Asset_HW_Processor", ex.Message)
                     Return False
                 End Try
             End If
