@@ -118,9 +118,9 @@ Partial Public Class LogDB
                             Using da As New SqlDataAdapter()
                                 da.SelectCommand = scmd
                                 da.Fill(dt)
-                                ' Only exactly one row counts as existing. If duplicates are
-                                ' stored for the pair, this returns False just as if none were.
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                ' One or more rows count as existing, so duplicates stored for
+                                ' the pair do not read as none.
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -130,7 +130,7 @@ Partial Public Class LogDB
                     End Using
                 Catch ex As Exception
                     ' ex.ToString carries the stack trace as well. The MySQL branch reports only
-                    ' ex.Message, and only when DebugDBClass is set.
+                    ' ex.Message.
                     RaiseEvent LogDBError("CheckIfExist_Asset_SW_FeatureRole : reading data failed ", ex.ToString())
                     Return False
                 Finally
@@ -149,8 +149,8 @@ Partial Public Class LogDB
                             Using da As New MySqlDataAdapter()
                                 da.SelectCommand = scmd
                                 da.Fill(dt)
-                                ' Same exactly-one-row rule as the SQL Server branch.
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                ' Same one-or-more-rows rule as the SQL Server branch.
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -159,11 +159,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    ' Unlike the SQL Server branch, a failure here is silent unless DebugDBClass
-                    ' is set.
-                    If DebugDBClass Then
-                        RaiseEvent LogDBError("CheckIfExist_Asset_SW_FeatureRole", ex.Message)
-                    End If
+                    RaiseEvent LogDBError("CheckIfExist_Asset_SW_FeatureRole", ex.Message)
                     Return False
                 End Try
             End If
@@ -322,9 +318,9 @@ Partial Public Class LogDB
                             Using da As New SqlDataAdapter()
                                 da.SelectCommand = scmd
                                 da.Fill(dt)
-                                ' Only exactly one row counts as existing. Two stored rows for the
-                                ' same pair return False.
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                ' One or more rows count as existing. Two stored rows for the
+                                ' same pair return True.
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -349,7 +345,7 @@ Partial Public Class LogDB
                             Using da As New MySqlDataAdapter()
                                 da.SelectCommand = scmd
                                 da.Fill(dt)
-                                If dt.Tables(0).Rows.Count = 1 Then
+                                If dt.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -358,11 +354,7 @@ Partial Public Class LogDB
                         End Using
                     End Using
                 Catch ex As Exception
-                    ' Unlike the SQL Server branch, a failure here is silent unless DebugDBClass
-                    ' is set.
-                    If DebugDBClass Then
-                        RaiseEvent LogDBError("CheckIfExist_Asset_SW_WindowsService", ex.Message)
-                    End If
+                    RaiseEvent LogDBError("CheckIfExist_Asset_SW_WindowsService", ex.Message)
                     Return False
                 End Try
             End If
