@@ -7,9 +7,9 @@ Imports MySql.Data.MySqlClient
 Partial Public Class LogDB : Implements mdInterface.LogDbClass
 
     ''' <summary>
-    ''' Returns True only when exactly one stored route matches the device, destination, mask and
-    ''' gateway. No match, duplicate matches, an empty DeviceID, a query failure or an unknown
-    ''' database type all return False. A False result therefore does not show whether the query
+    ''' Returns True when one or more stored routes match the device, destination, mask and
+    ''' gateway. No match, an empty DeviceID, a query failure or an unknown database type all
+    ''' return False. A False result therefore does not show whether the query
     ''' ran.
     ''' </summary>
     Public Function CheckIfExist_Asset_NET_IPv4Routes(DeviceID As String, Destination As Long, Netmask As Long, Gateway As Long) As Boolean
@@ -48,9 +48,9 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                                 Sqldataadapter.SelectCommand = Sqlcommand
                                 Sqldataadapter.Fill(result)
 
-                                ' Two or more identical stored routes give False, the same as
-                                ' none.
-                                If result.Tables(0).Rows.Count = 1 Then
+                                ' Two or more identical stored routes give True, the same as
+                                ' one.
+                                If result.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -65,7 +65,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
 
                 Catch ex As Exception
                     ' SQL Server failures are always raised with the full exception text. MySQL
-                    ' failures are raised only when DebugDBClass is set.
+                    ' failures are raised with the message.
                     RaiseEvent LogDBError("CheckIfExist_Asset_NET_IPv4Routes : reading data failed ", ex.ToString)
                     Return False
                 Finally
@@ -92,7 +92,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                                 Mydataadapter.SelectCommand = Mycommand
                                 Mydataadapter.Fill(result)
 
-                                If result.Tables(0).Rows.Count = 1 Then
+                                If result.Tables(0).Rows.Count >= 1 Then
                                     Return True
                                 Else
                                     Return False
@@ -105,9 +105,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                     End Using
 
                 Catch ex As Exception
-                    If DebugDBClass = True Then
-                        RaiseEvent LogDBError("CheckIfExist_Asset_NET_IPv4Routes", ex.Message)
-                    End If
+                    RaiseEvent LogDBError("CheckIfExist_Asset_NET_IPv4Routes", ex.Message)
                     Return False
                 End Try
             End If
