@@ -42,10 +42,10 @@ Partial Public Class LogDB
                                 da.SelectCommand = com
                                 da.Fill(ds)
                                 ' Status True only means the query ran. Whether the record exists
-                                ' is carried in StatusText as "TRUE" or "FALSE". Exactly one
-                                ' matching row counts as existing, so two duplicate rows for the
-                                ' same DeviceID and entIndex report "FALSE".
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                ' is carried in StatusText as "TRUE" or "FALSE". One or more
+                                ' matching rows count as existing, so two duplicate rows for the
+                                ' same DeviceID and entIndex report "TRUE".
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     result.Status = True
                                     result.StatusText = "TRUE"
                                     Return result
@@ -81,9 +81,9 @@ Partial Public Class LogDB
                             Using da As New MySqlDataAdapter
                                 da.SelectCommand = com
                                 da.Fill(ds)
-                                ' As in the SQL Server branch, exactly one row gives "TRUE", and
-                                ' zero or several rows give "FALSE" with Status still True.
-                                If ds.Tables(0).Rows.Count = 1 Then
+                                ' As in the SQL Server branch, one or more rows give "TRUE", and
+                                ' zero rows give "FALSE" with Status still True.
+                                If ds.Tables(0).Rows.Count >= 1 Then
                                     result.Status = True
                                     result.StatusText = "TRUE"
                                     Return result
