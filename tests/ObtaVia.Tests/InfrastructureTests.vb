@@ -35,6 +35,11 @@ Public Class InfrastructureTests
             Assert.True(Server.Manager.vm_DiscoverVirtualResourcesFromVirtualInfrastructureConnection(ID).Status)
             Assert.Equal(CLng(Guests.Count), Server.Sql("SELECT COUNT(*) FROM vminfrastructuredevice WHERE vminfrastructureid = @p", ID))
             Assert.Equal(CLng(Hosts.Count), Server.Sql("SELECT COUNT(*) FROM vminfrastructurehost WHERE vminfrastructureid = @p", ID))
+            ' A stored host mapped to a device reads back as mapped.
+            Dim StoredHost As vmInfrastructureHost = Server.Manager.vm_getInfrastructureHostsByVirtualInfrastructureID(ID).First()
+            StoredHost.DeviceID = "obtatests-esx"
+            Assert.True(Server.Manager.vm_MapInfrastructureHostToDeviceID(StoredHost), "map host")
+            Assert.True(Server.Manager.vm_checkIfInfrastructureHostIsMappedByInstanceUUID(StoredHost.vmInstanceUUID), "host mapped")
             ' The snapshot pass runs on the connection's own timer; it is called here as the timer calls it.
             GetType(ServerBase).Assembly.GetType("ObtaVia.mdDefaults").GetField("VirtualInfrastructureConnections").GetValue(Nothing).vmInfrastructure_DiscoverVirtualResourcesFromConnectionGuestSnapshots(ID)
             For Each Table As String In {"deviceguestnic", "datastore", "network", "snapshot"}
@@ -42,6 +47,8 @@ Public Class InfrastructureTests
             Next
 
             Dim Guest As vmGuest = Guests.First(Function(g) g.PowerState = "poweredOn")
+            ' The stored guest row carries the power state discovery wrote.
+            Assert.Equal("poweredOn", Server.Manager.vm_getInfrastructureDeviceByInstanceUUID(Guest.vmInstanceUUID).PowerState)
             Assert.True(Server.Manager.vm_PowerOffvmGuestByInstanceUUID(ID, Guest.vmInstanceUUID))
             Assert.Equal("poweredOff", Server.Manager.vm_getvmGuestByInstanceUUID(ID, Guest.vmInstanceUUID).PowerState)
             Assert.True(Server.Manager.vm_PowerOnvmGuestByInstanceUUID(ID, Guest.vmInstanceUUID))
