@@ -263,10 +263,7 @@ Partial Public Class LogDB
                                     ' mydataset to Nothing later only drops the local reference.
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
-                                    ' TotalRecords receives the number of tables, not rows. A
-                                    ' single SELECT fills one table, so 50 users still give
-                                    ' TotalRecords = 1.
-                                    MyDataSet2.TotalRecords = mydataset.Tables.Count
+                                    MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -290,7 +287,7 @@ Partial Public Class LogDB
                                 If mydataset.Tables.Count > 0 Then
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
-                                    MyDataSet2.TotalRecords = mydataset.Tables.Count
+                                    MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -465,7 +462,7 @@ Partial Public Class LogDB
                                     Dim x As DataSet = mydataset
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
-                                    MyDataSet2.TotalRecords = mydataset.Tables.Count
+                                    MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -497,7 +494,7 @@ Partial Public Class LogDB
                         Dim x As DataSet = mydataset
                         MyDataSet2.Data = mydataset
                         MyDataSet2.Status = True
-                        MyDataSet2.TotalRecords = mydataset.Tables.Count
+                        MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                         conn.Close()
                         Return MyDataSet2
                     End If
@@ -543,7 +540,7 @@ Partial Public Class LogDB
                                 If mydataset.Tables.Count > 0 Then
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
-                                    MyDataSet2.TotalRecords = mydataset.Tables.Count
+                                    MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
@@ -572,7 +569,7 @@ Partial Public Class LogDB
                                 If mydataset.Tables.Count > 0 Then
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
-                                    MyDataSet2.TotalRecords = mydataset.Tables.Count
+                                    MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
                                 Else
                                     Return Nothing
                                 End If
