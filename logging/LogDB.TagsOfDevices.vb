@@ -300,9 +300,9 @@ Partial Public Class LogDB
                                 da.SelectCommand = SQLcmd1
                                 da.Fill(ds)
                                 If Not IsNothing(ds) Then
-                                    ' Exactly one matching row counts as assigned. Zero rows and
-                                    ' more than one row both give "FALSE".
-                                    If ds.Tables(0).Rows.Count = 1 Then
+                                    ' One or more matching rows count as assigned, including
+                                    ' duplicate links. Zero rows give "FALSE".
+                                    If ds.Tables(0).Rows.Count >= 1 Then
                                         Response.Status = True
                                         Response.StatusText = "TRUE"
                                         Return Response
@@ -343,7 +343,7 @@ Partial Public Class LogDB
                                 da.SelectCommand = SQLcmd1
                                 da.Fill(ds)
                                 If Not IsNothing(ds) Then
-                                    If ds.Tables(0).Rows.Count = 1 Then
+                                    If ds.Tables(0).Rows.Count >= 1 Then
                                         Response.Status = True
                                         Response.StatusText = "TRUE"
                                         Return Response
