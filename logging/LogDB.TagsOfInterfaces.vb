@@ -382,7 +382,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
             If mDBDatabaseType = DatabaseType.MSSQL Then
 
                 ' Status True only means the query ran. The answer is in StatusText: "TRUE" when
-                ' exactly one row matches TagId, DeviceId and nodeid, and "FALSE" when none match.
+                ' one or more rows match TagId, DeviceId and nodeid, and "FALSE" when none match.
                 ' Status False means the query failed, and StatusText then holds the error text.
                 Sqlquery = "Select TagID from Tags_NetworkInterfaces where TagId = @TagId and DeviceID = @DeviceId and nodeid = " & NetworkInterfaceID
                 Try
@@ -397,7 +397,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                                 If Not IsNothing(ds) Then
                                     ' Rows.Count is read from the first table, which Fill creates
                                     ' for a SELECT even when no rows come back.
-                                    If ds.Tables(0).Rows.Count = 1 Then
+                                    If ds.Tables(0).Rows.Count >= 1 Then
                                         actionresult.Status = True
                                         actionresult.StatusText = "TRUE"
                                         Return actionresult
@@ -438,7 +438,7 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
                                 SQlDA.SelectCommand = sqlcmd
                                 SQlDA.Fill(ds)
                                 If Not IsNothing(ds) Then
-                                    If ds.Tables(0).Rows.Count = 1 Then
+                                    If ds.Tables(0).Rows.Count >= 1 Then
                                         actionresult.Status = True
                                         actionresult.StatusText = "TRUE"
                                         Return actionresult
