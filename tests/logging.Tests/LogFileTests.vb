@@ -50,4 +50,27 @@ Public Class LogFileTests
         Assert.True(WaitFor(Function() Not File.Exists(FirstFile), 20))
         Assert.Contains("second line", File.ReadAllText(Path.Combine(Folder, "second.log")))
     End Sub
+
+    <Fact>
+    Public Sub NewLogFolder_LaterFileIsArchivedFromTheNewFolder()
+        EnsureCounterCategory()
+        Dim OldFolder As String = NewFolder()
+        Dim OldArchive As String = NewFolder()
+        Dim Folder As String = NewFolder()
+        Dim Archive As String = NewFolder()
+        Dim Log As New logging.LogFile(LogFileType.FullOutPut, "test", 200)
+
+        ' The device's log and archive folders change with its second file; its third file sends
+        ' the second one, written in the new folder, to the new archive folder.
+        Log.PutToLogQueue(Entry(OldFolder, OldArchive, "first.log", "first line"))
+        Log.PutToLogQueue(Entry(Folder, Archive, "second.log", "second line"))
+        Log.PutToLogQueue(Entry(Folder, Archive, "third.log", "third line"))
+        Dim ZipFile As String = Path.Combine(Archive, "second.log.zip")
+        Assert.True(WaitFor(Function() File.Exists(ZipFile) AndAlso Not File.Exists(Path.Combine(Folder, "second.log")), 40))
+        Using Zip As New System.IO.Compression.ZipArchive(File.OpenRead(ZipFile))
+            Using Reader As New StreamReader(Zip.GetEntry("second.log").Open())
+                Assert.Contains("second line", Reader.ReadToEnd())
+            End Using
+        End Using
+    End Sub
 End Class
