@@ -105,4 +105,33 @@ Public Class LogDBTests
         Assert.Null(Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(First))
         Assert.Equal(DeviceID, Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(Second).Single().deviceID)
     End Sub
+
+    <Fact>
+    Public Sub InterfacesByStatus_ListsTheDownInterfaceOfAnActiveDevice()
+        Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
+        Dim Third As Integer = New Random().Next(0, 255)
+        Dim Fourth As Integer = New Random().Next(1, 254)
+        Dim Device As Long = 10L * 16777216 + 80L * 65536 + Third * 256 + Fourth
+        Assert.True(Db.CreateDevice(Guid.NewGuid.ToString, "10.80." & Third & "." & Fourth, "testhost", 6, DeviceState.Enabled, 0, "test device"))
+        Dim Port As New SNMP_IfIndexOperationalStatus
+        Port.NodeIndex = 5
+        Port.NodeDescr = "GigabitEthernet0/5"
+        Port.NodeIfName = "Gi0/5"
+        Port.NodeIfAlias = "uplink"
+        Port.NodeType = 6
+        Port.NodeMTU = 1500
+        Port.NodeSpeed = 1000000000
+        Port.NodePhysAddress = "00:11:22:33:44:55"
+        Port.NodeAdminStatus = Interface_AdminStatus.up
+        Port.NodeOperStatus = Interface_OperStatus.down
+        Port.NodeLastChange = "0"
+        Port.InterfaceType = SNMP_InterfaceType.NormalInterface
+        Assert.True(Db.SNMP_AddInterface(Device, Port), String.Join(Environment.NewLine, Errors))
+
+        Dim Result = Db.SNMPgetAllInterfacesByStatus(Interface_AdminStatus.up, Interface_OperStatus.down)
+        Assert.True(Result.Data IsNot Nothing, String.Join(Environment.NewLine, Errors))
+        Assert.Contains(Result.Data.Tables(0).Rows.Cast(Of System.Data.DataRow)(), Function(Row) CLng(Row("device")) = Device AndAlso CLng(Row("Interface ID")) = 5)
+    End Sub
 End Class
