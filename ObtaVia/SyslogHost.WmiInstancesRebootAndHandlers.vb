@@ -134,10 +134,10 @@ Partial Public Class SyslogHost
 
                         End If
 
-                    ' From Running, only PROCESS_STOPPED leads to Stopped. Every other event type,
-                    ' known or not, keeps the process counted as running.
+                    ' From Running, PROCESS_STOPPED or PROCESS_NOTRUNNING leads to Stopped. Every
+                    ' other event type, known or not, keeps the process counted as running.
                     Case "Running"
-                        If EventType = "PROCESS_STOPPED" Then
+                        If EventType = "PROCESS_STOPPED" Or EventType = "PROCESS_NOTRUNNING" Then
                             'Process Tjeneste Stopped
                             Console.WriteLine("Process Stopped ' Avail = 0%/Loss = 100% -> Raiseevent ")
                             Monitor.Status = 2
@@ -158,7 +158,7 @@ Partial Public Class SyslogHost
                     ' Same transitions as Running. PROCESS_RESTARTED keeps the state at
                     ' "Restarted", and any other non-stop event sets it back to "Running".
                     Case "Restarted"
-                        If EventType = "PROCESS_STOPPED" Then
+                        If EventType = "PROCESS_STOPPED" Or EventType = "PROCESS_NOTRUNNING" Then
                             'Process Tjeneste Stopped
                             Console.WriteLine("Process Stopped ' Avail = 0%/Loss = 100% -> Raiseevent ")
                             Monitor.Status = 2
