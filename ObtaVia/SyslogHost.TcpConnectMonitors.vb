@@ -318,7 +318,7 @@ Partial Public Class SyslogHost
 					' below update the stored status only.
 					Me.UpdateSNMPMonitor(snmpconf)
 				Else
-					snmpconf.Status = 1
+					snmpconf.Status = 0
 					snmpconf.StatusText = newData.StatusText
 					snmpconf.LastTextValue = newData.StatusText & " - Response Time : " & getPrettyTimeFromMilliSeconds(newData.ResponseTime)
 					Select Case newData.Value.ToString()
