@@ -623,7 +623,7 @@ Partial Public Class SyslogHost
                             Dim mdb As New DataBucket
                             mdb.Key = "FANHEALTH"
                             mdb.Description = "FAN Health"
-                            mdb.MonType = MonitorType.SNMP_HW_Lenovo_BMC_Temp
+                            mdb.MonType = MonitorType.CISCO_FAN
                             mdb.Val = MNumValue
                             mdb.TextVal = mText
                             mdb.DateTimeUTC = StatTime
