@@ -250,6 +250,47 @@ Public Class MonitorTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AgentPingResultDown_MonitorAndStateStoredDown()
+        Dim Marker As String = "jmon-agentping-" & Guid.NewGuid.ToString("N")
+        Dim Added As SNMP_Data = Server.Manager.SNMPAddMonitor(New SNMPMonitorConfiguration With {.Device = DeviceNumber, .OID = "127.0.0.9", .Description = Marker,
+            .Active = True, .MonType = MonitorType.ICMP, .MonAgentType = MonitorAgentType.WSA, .Interval = 1})
+        Assert.True(Added.Status, Added.StatusText)
+        Dim Monitor As SNMPMonitorConfiguration = CType(Added.Value, SNMPMonitorConfiguration)
+        Try
+            ' The agent reports its pings through the agent service: first answered, then not.
+            Dim Agent As New AgentService
+            Dim Stamp As Long = CLng((Date.UtcNow - New Date(1970, 1, 1)).TotalSeconds)
+            Agent.Agent_AddNetworkMonitorData(Stamp, "", DeviceNumber, Monitor, New SNMP_Data With {.MonitorStatus = True, .Status = True, .Value = "Up", .StatusText = "Success"})
+            Agent.Agent_AddNetworkMonitorData(Stamp + 60, "", DeviceNumber, Monitor, New SNMP_Data With {.MonitorStatus = True, .Status = False, .Value = "Down", .StatusText = "TimedOut", .DataLoss = 100})
+
+            Assert.Equal(1L, Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & Monitor.MonitorID & " AND statusseverity = 0"))
+            Dim Loaded As SNMPMonitorConfiguration = Server.Manager.getAllLoadedMonitors(Device).Cast(Of SNMPMonitorConfiguration).First(Function(m) m.MonitorID = Monitor.MonitorID)
+            Assert.Equal("Down", Loaded.DataBuckets.First(Function(b) b.Key = "PORTSTATE").TextVal)
+        Finally
+            Server.Sql("DELETE FROM snmpdata WHERE id = " & Monitor.MonitorID)
+            Server.Manager.SNMPDeleteMonitor(DeviceNumber, Monitor.MonitorID)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InterfaceEnableDisable_RefusedByDevice_ReturnTheDevicesReason()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Try
+            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+            Settings.CredentialSNMP_ID = CredentialID
+            Server.Manager.SaveDeviceSettings(Device, Settings)
+            ' snmpd has no interface 999999 and refuses the write of its ifAdminStatus.
+            For Each Result As SNMP_Data In {Server.Manager.SNMPEnableNetworkInterface(Device, 999999), Server.Manager.SNMPDisableNetworkInterface(Device, 999999)}
+                Assert.NotNull(Result)
+                Assert.False(Result.Status)
+                Assert.Contains("noCreation", Result.StatusText)
+            Next
+        Finally
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Gives the device the SNMP credential and an SNMP availability check each minute, as the
     ''' console saves them; the first check (10 s after the timer starts) marks it up.
