@@ -35,7 +35,7 @@ Partial Public Class LogDB
                 mFilter = ""
             End If
             If mDBDatabaseType = DatabaseType.MSSQL Then
-                ' The mapping below reads columns by position (0 to 27), so this select list and
+                ' SNMPMonitorConfigurationFromRow reads columns by position (0 to 27), so this select list and
                 ' the row.Item indexes must change together. Inserting a column here shifts every
                 ' later index. NOLOCK reads without shared locks, so rows from uncommitted
                 ' transactions can appear.
@@ -49,91 +49,7 @@ Partial Public Class LogDB
                                 adapter.Fill(oDS)
                                 If Not IsNothing(oDS.Tables(0).Rows.Count) Then
                                     For Each row As DataRow In oDS.Tables(0).Rows
-                                        Dim mSnmpMonitor As New SNMPMonitorConfiguration
-                                        ' Columns 0 to 14, 19 and 20 are converted without a
-                                        ' DBNull check. A NULL in any of them makes the cast
-                                        ' throw, and the whole call then returns Nothing instead
-                                        ' of skipping that row.
-                                        mSnmpMonitor.MonitorID = CType(row.Item(0), Integer)
-                                        mSnmpMonitor.Device = CType(row.Item(1), Long)
-                                        mSnmpMonitor.OID = CStr(row.Item(2))
-                                        mSnmpMonitor.Description = CStr(row.Item(3))
-                                        mSnmpMonitor.Interval = CType(row.Item(4), Integer)
-                                        mSnmpMonitor.Active = CBool(row.Item(5))
-                                        mSnmpMonitor.Legend = CStr(row.Item(6))
-                                        mSnmpMonitor.DataType = CInt(row.Item(7))
-                                        mSnmpMonitor.EnableThreshold = CBool(row.Item(8))
-                                        mSnmpMonitor.ThresholdValue = CDbl(row.Item(9))
-                                        mSnmpMonitor.ThresholdCheckType = CInt(row.Item(10))
-                                        mSnmpMonitor.ThresholdAlarmCounts = CInt(row.Item(11))
-                                        mSnmpMonitor.EnableClearThreshold = CBool(row.Item(12))
-                                        mSnmpMonitor.ClearThresholdValue = CDbl(row.Item(13))
-                                        mSnmpMonitor.AlertSeverityLevel = CInt(row.Item(14))
-                                        If Not IsDBNull(row.Item(15)) Then
-                                            mSnmpMonitor.Status = CInt(row.Item(15))
-                                        Else
-                                            ' A NULL status severity is reported as 3.
-                                            mSnmpMonitor.Status = 3
-                                        End If
-                                        If Not IsDBNull(row.Item(16)) Then
-                                            mSnmpMonitor.StatusText = CStr(row.Item(16))
-                                        Else
-                                            mSnmpMonitor.StatusText = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(17)) Then
-                                            mSnmpMonitor.LastValue = CDbl(row.Item(17))
-                                        Else
-                                            ' A NULL last value reads as 0.0, so it cannot be told
-                                            ' apart from a real reading of zero.
-                                            mSnmpMonitor.LastValue = 0.0
-                                        End If
-                                        If Not IsDBNull(row.Item(18)) Then
-                                            mSnmpMonitor.LastTextValue = CStr(row.Item(18))
-                                        Else
-                                            mSnmpMonitor.LastTextValue = ""
-                                        End If
-                                        mSnmpMonitor.MonType = CInt(row.Item(19))
-                                        mSnmpMonitor.MonAgentType = CInt(row.Item(20))
-                                        If Not IsDBNull(row.Item(21)) Then
-                                            mSnmpMonitor.ThresholdStrValue = CStr(row.Item(21))
-                                        Else
-                                            mSnmpMonitor.ThresholdStrValue = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(22)) Then
-                                            mSnmpMonitor.ClearThresholdStrValue = CStr(row.Item(22))
-                                        Else
-                                            mSnmpMonitor.ClearThresholdStrValue = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(23)) Then
-                                            mSnmpMonitor.ValueScale = CDbl(row.Item(23))
-                                        Else
-                                            mSnmpMonitor.ValueScale = 0.0
-                                        End If
-                                        If Not IsDBNull(row.Item(24)) Then
-                                            mSnmpMonitor.ValueScaleType = CInt(row.Item(24))
-                                        Else
-                                            ' A monitor with no stored scale type is treated as
-                                            ' unscaled.
-                                            mSnmpMonitor.ValueScaleType = ScaleType.None
-                                        End If
-                                        ' No DBNull check is needed here, because DBNull.ToString
-                                        ' returns an empty string.
-                                        mSnmpMonitor.WQL = row.Item(25).ToString
-                                        If Not IsDBNull(row.Item(26)) Then
-                                            mSnmpMonitor.EnableNotification = CInt(row.Item(26))
-                                        Else
-                                            ' A NULL notification flag means notifications are off
-                                            ' for this monitor.
-                                            mSnmpMonitor.EnableNotification = False
-                                        End If
-                                        If Not IsDBNull(row.Item(27)) Then
-                                            ' The notification list id is kept as text, and NULL
-                                            ' becomes an empty string.
-                                            mSnmpMonitor.NotificationListID = row.Item(27).ToString
-                                        Else
-                                            mSnmpMonitor.NotificationListID = ""
-                                        End If
-                                        mResult.Add(mSnmpMonitor)
+                                        mResult.Add(SNMPMonitorConfigurationFromRow(row))
                                     Next
                                 End If
                             End Using
@@ -162,76 +78,7 @@ Partial Public Class LogDB
                                     oDSD.Status = True
                                     oDSD.StatusText = "Data Retrieved"
                                     For Each row As DataRow In oDS.Tables(0).Rows
-                                        Dim mSnmpMonitor As New SNMPMonitorConfiguration
-                                        mSnmpMonitor.MonitorID = CType(row.Item(0), Integer)
-                                        mSnmpMonitor.Device = CType(row.Item(1), Long)
-                                        mSnmpMonitor.OID = CStr(row.Item(2))
-                                        mSnmpMonitor.Description = CStr(row.Item(3))
-                                        mSnmpMonitor.Interval = CType(row.Item(4), Integer)
-                                        mSnmpMonitor.Active = CBool(row.Item(5))
-                                        mSnmpMonitor.Legend = CStr(row.Item(6))
-                                        mSnmpMonitor.DataType = CInt(row.Item(7))
-                                        mSnmpMonitor.EnableThreshold = CBool(row.Item(8))
-                                        mSnmpMonitor.ThresholdValue = CDbl(row.Item(9))
-                                        mSnmpMonitor.ThresholdCheckType = CInt(row.Item(10))
-                                        mSnmpMonitor.ThresholdAlarmCounts = CInt(row.Item(11))
-                                        mSnmpMonitor.EnableClearThreshold = CBool(row.Item(12))
-                                        mSnmpMonitor.ClearThresholdValue = CDbl(row.Item(13))
-                                        mSnmpMonitor.AlertSeverityLevel = CInt(row.Item(14))
-                                        If Not IsDBNull(row.Item(15)) Then
-                                            mSnmpMonitor.Status = CInt(row.Item(15))
-                                        Else
-                                            mSnmpMonitor.Status = 3
-                                        End If
-                                        If Not IsDBNull(row.Item(16)) Then
-                                            mSnmpMonitor.StatusText = CStr(row.Item(16))
-                                        Else
-                                            mSnmpMonitor.StatusText = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(17)) Then
-                                            mSnmpMonitor.LastValue = CDbl(row.Item(17))
-                                        Else
-                                            mSnmpMonitor.LastValue = 0.0
-                                        End If
-                                        If Not IsDBNull(row.Item(18)) Then
-                                            mSnmpMonitor.LastTextValue = CStr(row.Item(18))
-                                        Else
-                                            mSnmpMonitor.LastTextValue = ""
-                                        End If
-                                        mSnmpMonitor.MonType = CInt(row.Item(19))
-                                        mSnmpMonitor.MonAgentType = CInt(row.Item(20))
-                                        If Not IsDBNull(row.Item(21)) Then
-                                            mSnmpMonitor.ThresholdStrValue = CStr(row.Item(21))
-                                        Else
-                                            mSnmpMonitor.ThresholdStrValue = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(22)) Then
-                                            mSnmpMonitor.ClearThresholdStrValue = CStr(row.Item(22))
-                                        Else
-                                            mSnmpMonitor.ClearThresholdStrValue = ""
-                                        End If
-                                        If Not IsDBNull(row.Item(23)) Then
-                                            mSnmpMonitor.ValueScale = CDbl(row.Item(23))
-                                        Else
-                                            mSnmpMonitor.ValueScale = 0.0
-                                        End If
-                                        If Not IsDBNull(row.Item(24)) Then
-                                            mSnmpMonitor.ValueScaleType = CInt(row.Item(24))
-                                        Else
-                                            mSnmpMonitor.ValueScaleType = ScaleType.None
-                                        End If
-                                        mSnmpMonitor.WQL = row.Item(25).ToString
-                                        If Not IsDBNull(row.Item(26)) Then
-                                            mSnmpMonitor.EnableNotification = CInt(row.Item(26))
-                                        Else
-                                            mSnmpMonitor.EnableNotification = False
-                                        End If
-                                        If Not IsDBNull(row.Item(27)) Then
-                                            mSnmpMonitor.NotificationListID = row.Item(27).ToString
-                                        Else
-                                            mSnmpMonitor.NotificationListID = ""
-                                        End If
-                                        mResult.Add(mSnmpMonitor)
+                                        mResult.Add(SNMPMonitorConfigurationFromRow(row))
                                     Next
                                 End If
                             End Using
@@ -414,6 +261,98 @@ Partial Public Class LogDB
             oDS = Nothing
             SQLString = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Maps one snmpmonitors row, in the column order of the selects of
+    ''' SNMPgetAllMonitorsByMonitorTypeAsList, to a SNMPMonitorConfiguration.
+    ''' </summary>
+    Private Function SNMPMonitorConfigurationFromRow(row As DataRow) As SNMPMonitorConfiguration
+        Dim mSnmpMonitor As New SNMPMonitorConfiguration
+        ' Columns 0 to 14, 19 and 20 are converted without a
+        ' DBNull check. A NULL in any of them makes the cast
+        ' throw, and the whole call then returns Nothing instead
+        ' of skipping that row.
+        mSnmpMonitor.MonitorID = CType(row.Item(0), Integer)
+        mSnmpMonitor.Device = CType(row.Item(1), Long)
+        mSnmpMonitor.OID = CStr(row.Item(2))
+        mSnmpMonitor.Description = CStr(row.Item(3))
+        mSnmpMonitor.Interval = CType(row.Item(4), Integer)
+        mSnmpMonitor.Active = CBool(row.Item(5))
+        mSnmpMonitor.Legend = CStr(row.Item(6))
+        mSnmpMonitor.DataType = CInt(row.Item(7))
+        mSnmpMonitor.EnableThreshold = CBool(row.Item(8))
+        mSnmpMonitor.ThresholdValue = CDbl(row.Item(9))
+        mSnmpMonitor.ThresholdCheckType = CInt(row.Item(10))
+        mSnmpMonitor.ThresholdAlarmCounts = CInt(row.Item(11))
+        mSnmpMonitor.EnableClearThreshold = CBool(row.Item(12))
+        mSnmpMonitor.ClearThresholdValue = CDbl(row.Item(13))
+        mSnmpMonitor.AlertSeverityLevel = CInt(row.Item(14))
+        If Not IsDBNull(row.Item(15)) Then
+            mSnmpMonitor.Status = CInt(row.Item(15))
+        Else
+            ' A NULL status severity is reported as 3.
+            mSnmpMonitor.Status = 3
+        End If
+        If Not IsDBNull(row.Item(16)) Then
+            mSnmpMonitor.StatusText = CStr(row.Item(16))
+        Else
+            mSnmpMonitor.StatusText = ""
+        End If
+        If Not IsDBNull(row.Item(17)) Then
+            mSnmpMonitor.LastValue = CDbl(row.Item(17))
+        Else
+            ' A NULL last value reads as 0.0, so it cannot be told
+            ' apart from a real reading of zero.
+            mSnmpMonitor.LastValue = 0.0
+        End If
+        If Not IsDBNull(row.Item(18)) Then
+            mSnmpMonitor.LastTextValue = CStr(row.Item(18))
+        Else
+            mSnmpMonitor.LastTextValue = ""
+        End If
+        mSnmpMonitor.MonType = CInt(row.Item(19))
+        mSnmpMonitor.MonAgentType = CInt(row.Item(20))
+        If Not IsDBNull(row.Item(21)) Then
+            mSnmpMonitor.ThresholdStrValue = CStr(row.Item(21))
+        Else
+            mSnmpMonitor.ThresholdStrValue = ""
+        End If
+        If Not IsDBNull(row.Item(22)) Then
+            mSnmpMonitor.ClearThresholdStrValue = CStr(row.Item(22))
+        Else
+            mSnmpMonitor.ClearThresholdStrValue = ""
+        End If
+        If Not IsDBNull(row.Item(23)) Then
+            mSnmpMonitor.ValueScale = CDbl(row.Item(23))
+        Else
+            mSnmpMonitor.ValueScale = 0.0
+        End If
+        If Not IsDBNull(row.Item(24)) Then
+            mSnmpMonitor.ValueScaleType = CInt(row.Item(24))
+        Else
+            ' A monitor with no stored scale type is treated as
+            ' unscaled.
+            mSnmpMonitor.ValueScaleType = ScaleType.None
+        End If
+        ' No DBNull check is needed here, because DBNull.ToString
+        ' returns an empty string.
+        mSnmpMonitor.WQL = row.Item(25).ToString
+        If Not IsDBNull(row.Item(26)) Then
+            mSnmpMonitor.EnableNotification = CInt(row.Item(26))
+        Else
+            ' A NULL notification flag means notifications are off
+            ' for this monitor.
+            mSnmpMonitor.EnableNotification = False
+        End If
+        If Not IsDBNull(row.Item(27)) Then
+            ' The notification list id is kept as text, and NULL
+            ' becomes an empty string.
+            mSnmpMonitor.NotificationListID = row.Item(27).ToString
+        Else
+            mSnmpMonitor.NotificationListID = ""
+        End If
+        Return mSnmpMonitor
     End Function
 #End Region
 
