@@ -63,38 +63,7 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											' CInt throws on a value it cannot convert. The outer
-											' Catch then drops the whole list and returns Nothing.
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										' Only 0 and 1 are mapped. DBNull or any other number
-										' leaves GuestSnapshots at the object's default.
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 										myListInfrastructureDevices.Add(myvmInfrastructureDevice)
 									Next
 								Else
@@ -151,34 +120,7 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 
 										myListInfrastructureDevices.Add(myvmInfrastructureDevice)
 									Next
@@ -278,34 +220,7 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 										If Not IsDBNull(row.Item(9)) Then
 											myvmInfrastructureDevice.RunningOS = CStr(row.Item(9))
 										Else
@@ -418,34 +333,7 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 										If Not IsDBNull(row.Item(9)) Then
 											myvmInfrastructureDevice.RunningOS = CStr(row.Item(9))
 										Else
@@ -572,34 +460,7 @@ Partial Public Class LogDB
 										myvmInfrastructureDevice.vmInfrastructureID = row.Item(1).ToString
 										myvmInfrastructureDevice.vmInstanceUUID = row.Item(2).ToString
 										myvmInfrastructureDevice.DeviceCredentialID = row.Item(3).ToString
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 										' Returns the first matching row. With no rows the loop is
 										' skipped and the Return after the Using blocks yields
 										' Nothing.
@@ -658,34 +519,7 @@ Partial Public Class LogDB
 										.vmInstanceUUID = row.Item(2).ToString,
 										.DeviceCredentialID = row.Item(3).ToString
 										}
-										If Not IsDBNull(row.Item(4)) Then
-											myvmInfrastructureDevice.PowerState = row.Item(4).ToString
-										Else
-											myvmInfrastructureDevice.PowerState = ""
-										End If
-										If Not IsDBNull(row.Item(5)) Then
-											myvmInfrastructureDevice.GuestState = row.Item(5).ToString
-										Else
-											myvmInfrastructureDevice.GuestState = ""
-										End If
-										If Not IsDBNull(row.Item(6)) Then
-											myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
-										Else
-											myvmInfrastructureDevice.GuestToolsState = 0
-										End If
-										If Not IsDBNull(row.Item(7)) Then
-											myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
-										Else
-											myvmInfrastructureDevice.GuestToolsVersion = ""
-										End If
-										If Not IsDBNull(row.Item(8)) Then
-											Select Case CInt(row.Item(8))
-												Case 0
-													myvmInfrastructureDevice.GuestSnapshots = False
-												Case 1
-													myvmInfrastructureDevice.GuestSnapshots = True
-											End Select
-										End If
+										CopyvmInfrastructureDeviceState(row, myvmInfrastructureDevice)
 
 										Return myvmInfrastructureDevice
 									Next
@@ -717,4 +551,43 @@ Partial Public Class LogDB
 
 #End Region
 
+
+	''' <summary>
+	''' Copies the power, guest, tools and snapshot columns (4 to 8) of a vmInfrastructureDevice
+	''' row, as the selects of this file list them, into myvmInfrastructureDevice.
+	''' </summary>
+	Private Sub CopyvmInfrastructureDeviceState(ByVal row As System.Data.DataRow, ByVal myvmInfrastructureDevice As vmInfrastructureDevice)
+		If Not IsDBNull(row.Item(4)) Then
+			myvmInfrastructureDevice.PowerState = row.Item(4).ToString
+		Else
+			myvmInfrastructureDevice.PowerState = ""
+		End If
+		If Not IsDBNull(row.Item(5)) Then
+			myvmInfrastructureDevice.GuestState = row.Item(5).ToString
+		Else
+			myvmInfrastructureDevice.GuestState = ""
+		End If
+		If Not IsDBNull(row.Item(6)) Then
+			' CInt throws on a value it cannot convert. The caller's
+			' Catch then returns Nothing.
+			myvmInfrastructureDevice.GuestToolsState = CInt(row.Item(6))
+		Else
+			myvmInfrastructureDevice.GuestToolsState = 0
+		End If
+		If Not IsDBNull(row.Item(7)) Then
+			myvmInfrastructureDevice.GuestToolsVersion = CStr(row.Item(7))
+		Else
+			myvmInfrastructureDevice.GuestToolsVersion = ""
+		End If
+		' Only 0 and 1 are mapped. DBNull or any other number
+		' leaves GuestSnapshots at the object's default.
+		If Not IsDBNull(row.Item(8)) Then
+			Select Case CInt(row.Item(8))
+				Case 0
+					myvmInfrastructureDevice.GuestSnapshots = False
+				Case 1
+					myvmInfrastructureDevice.GuestSnapshots = True
+			End Select
+		End If
+	End Sub
 End Class
