@@ -350,7 +350,7 @@ Partial Public Class WMIClass
             Dim search As New ManagementObjectSearcher(mgmtScope, query)
             queryCollection = search.Get()
             If IsNothing(queryCollection) = False Then
-                If CheckType = "FILE" Then
+                If CheckType <> "FOLDER" Then
                     If queryCollection.Count = 1 Then
                         Dim m As ManagementObject = queryCollection.Cast(Of ManagementObject)().First()
                         Dim lLastModified As String = m("LastModified")
@@ -367,7 +367,7 @@ Partial Public Class WMIClass
                         lActionResult.StatusText = "Could not find file " & Path
                         Return lActionResult
                     End If
-                ElseIf CheckType = "FOLDER" Then
+                Else
                     If queryCollection.Count > 0 Then
                         Dim lDate As Date
                         Dim lDatestring As String
@@ -395,24 +395,6 @@ Partial Public Class WMIClass
                     Else
                         lActionResult.Status = True
                         lActionResult.StatusText = "No files found"
-                        Return lActionResult
-                    End If
-                Else
-                    ' Other counts are reported as in the FILE branch.
-                    If queryCollection.Count = 1 Then
-                        Dim m As ManagementObject = queryCollection.Cast(Of ManagementObject)().First()
-                        Dim lLastModified As String = m("LastModified")
-                        lActionResult.Status = True
-                        lActionResult.StatusText = ""
-                        lActionResult.DataString.Add(lLastModified)
-                        Return lActionResult
-                    ElseIf queryCollection.Count > 1 Then
-                        lActionResult.Status = True
-                        lActionResult.StatusText = "Too many files found"
-                        Return lActionResult
-                    Else
-                        lActionResult.Status = False
-                        lActionResult.StatusText = "Could not find file " & Path
                         Return lActionResult
                     End If
                 End If
