@@ -131,7 +131,7 @@ Partial Public Class WMIClass
                     oSearchQuery.QueryString = "Select * from " & oparams(0)
                 End If
 
-                Dim oSearcher = New ManagementObjectSearcher(mgmtScope, oSearchQuery)
+                Using oSearcher As New ManagementObjectSearcher(mgmtScope, oSearchQuery)
 
                 Dim ManagementObjectCollection As ManagementObjectCollection
 
@@ -145,6 +145,7 @@ Partial Public Class WMIClass
                 oStopwatch.Stop()
                 ' The response time covers only the Get call. It is measured in milliseconds.
                 ResponseTime = oStopwatch.ElapsedMilliseconds
+                Using ManagementObjectCollection
 
                 ' An empty result still raises both events, so the warning and the zero value are
                 ' stored.
@@ -204,7 +205,7 @@ Partial Public Class WMIClass
                                 Monitor.OldTimestampValue = currentPerformanceMonitorObject.Item("Timestamp_PerfTime")
                             Case 1073874176
                                 Monitor.OldCounterValue = currentPerformanceMonitorObject.Item(oparams(1))
-                                Monitor.OldTimestampValue = currentPerformanceMonitorObject.Item("Timestamp_Sys100NS")
+                                Monitor.OldTimestampValue = currentPerformanceMonitorObject.Item(oparams(1) & "_Base")
                             Case 1073939458
                                 Monitor.LastValue = currentPerformanceMonitorObject.Item(oparams(1))
                             Case 1073939459
@@ -337,10 +338,10 @@ Partial Public Class WMIClass
                                     Monitor.OldTimestampValue = TimestampValue
                                 Case 1073874176
                                     DisplayValue = currentPerformanceMonitorObject.Item(oparams(1))
-                                    TimestampValue = currentPerformanceMonitorObject.Item("Timestamp_Sys100NS")
+                                    TimestampValue = currentPerformanceMonitorObject.Item(oparams(1) & "_Base")
 
 
-                                    Monitor.LastValue = ((DisplayValue - Monitor.OldCounterValue) / (CType(TimestampValue, Double) / Monitor.OldTimestampValue))
+                                    Monitor.LastValue = ((DisplayValue - Monitor.OldCounterValue) / (CType(TimestampValue, Double) - Monitor.OldTimestampValue))
 
                                     Monitor.OldCounterValue = DisplayValue
                                     Monitor.OldTimestampValue = TimestampValue
@@ -354,7 +355,7 @@ Partial Public Class WMIClass
                                     DisplayValue = currentPerformanceMonitorObject.Item(oparams(1))
                                     TimestampValue = currentPerformanceMonitorObject.Item("Timestamp_PerfTime")
 
-                                    Monitor.LastValue = ((DisplayValue - Monitor.OldCounterValue) / (TimestampValue - Monitor.OldTimestampValue))
+                                    Monitor.LastValue = DisplayValue
                                     Monitor.OldCounterValue = DisplayValue
                                     Monitor.OldTimestampValue = TimestampValue
 
@@ -376,6 +377,8 @@ Partial Public Class WMIClass
                     End If
 
                 Next
+                End Using
+                End Using
 
                 ' True only means the query ran and returned objects, even when no case matched
                 ' the counter type.
