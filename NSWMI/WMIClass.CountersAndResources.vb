@@ -26,15 +26,16 @@ Partial Public Class WMIClass
                     ' checkWMIInstanceString before it is placed in the quoted literal.
                     queryC.QueryString = "Select * from " & procAr(0) & " where Name = '" & checkWMIInstanceString(procAr(2)) & "'"
                 ElseIf procAr.Length = 2 Then
-                    ' With two parts, the timestamp and frequency columns are selected explicitly
-                    ' because the rate cases read them by name.
-                    queryC.QueryString = "Select Timestamp_Sys100NS, Timestamp_PerfTime, Frequency_PerfTime, Frequency_Sys100NS, " & procAr(1) & " from " & procAr(0)
+                    ' With two parts, all columns are selected too, because the rate cases read the
+                    ' timestamps and frequencies by name and some cases read the "_Base" companion.
+                    queryC.QueryString = "Select * from " & procAr(0)
                 End If
-                Dim mso As New Management.ManagementObjectSearcher(mgmtScope, queryC)
+                Using mso As New Management.ManagementObjectSearcher(mgmtScope, queryC)
                 sw.Reset()
                 sw.Start()
                 mco = mso.Get
                 sw.Stop()
+                Using mco
                 ' Only the query execution is timed, and the milliseconds are narrowed to Integer.
                 resp = sw.ElapsedMilliseconds
                 ' No matching instance counts as a warning, not an error, and the stored baseline
@@ -91,7 +92,7 @@ Partial Public Class WMIClass
                                 Monitor.OldTimestampValue = mo("Timestamp_PerfTime")
                             Case 1073874176
                                 Monitor.OldCounterValue = mo(procAr(1))
-                                Monitor.OldTimestampValue = mo("Timestamp_Sys100NS")
+                                Monitor.OldTimestampValue = mo(procAr(1) & "_Base")
                             Case 1073939458
                                 Monitor.LastValue = mo(procAr(1))
                             Case 1073939459
@@ -104,10 +105,15 @@ Partial Public Class WMIClass
                         Monitor.RunFirstTime = True
                         Monitor.Status = 1
                         Monitor.StatusText = "OK"
-                        ' This replaces the value that raw counter types set above, so the first
-                        ' poll always reports 0.
-                        Monitor.LastValue = 0
-                        Monitor.LastTextValue = "Calculating"
+                        ' Raw counter types keep the value set above; the others report 0 until
+                        ' the second poll.
+                        Select Case CounterTpe
+                            Case 65536, 65792, 1073939458, 1073939459
+                                Monitor.LastTextValue = Monitor.LastValue.ToString & " " & Monitor.Legend
+                            Case Else
+                                Monitor.LastValue = 0
+                                Monitor.LastTextValue = "Calculating"
+                        End Select
                     Else
                         If Monitor.RunFirstTime Then
 
@@ -192,11 +198,10 @@ Partial Public Class WMIClass
                                     Monitor.OldTimestampValue = StartingTime2
                                 Case 1073874176
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_Sys100NS")
-                                    ' The elapsed term here is a ratio of the two timestamps, not
-                                    ' a difference. Compare against the other cases before
-                                    ' changing it.
-                                    Monitor.LastValue = (newcounterValue - Monitor.OldCounterValue) / ((StartingTime2 / Monitor.OldTimestampValue))
+                                    StartingTime2 = mo(procAr(1) & "_Base")
+                                    ' The delta is divided by the change in the matching "_Base"
+                                    ' value, which is kept in the timestamp field.
+                                    Monitor.LastValue = (newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue)
                                     Monitor.OldCounterValue = newcounterValue
                                     Monitor.OldTimestampValue = StartingTime2
                                 Case 1073939458
@@ -208,9 +213,8 @@ Partial Public Class WMIClass
                                 Case 1073939712
                                     newcounterValue = mo(procAr(1))
                                     StartingTime2 = mo("Timestamp_PerfTime")
-                                    ' This divides by raw PerfTime ticks without the frequency, so
-                                    ' the result is per tick, not per second.
-                                    Monitor.LastValue = (newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue)
+                                    ' A base counter is reported as its raw value.
+                                    Monitor.LastValue = newcounterValue
                                     Monitor.OldCounterValue = newcounterValue
                                     Monitor.OldTimestampValue = StartingTime2
                             End Select
@@ -224,6 +228,8 @@ Partial Public Class WMIClass
                     End If
                 Next
                 Return Monitor
+                End Using
+                End Using
             Else
                 Return Monitor
             End If
@@ -366,7 +372,7 @@ Partial Public Class WMIClass
         Try
             cpuList = New ArrayList
             Dim queryC As New ObjectQuery("Select DeviceID from Win32_Processor")
-            Dim mso As New ManagementObjectSearcher(mgmtScope, queryC)
+            Using mso As New ManagementObjectSearcher(mgmtScope, queryC)
             For Each mob As ManagementObject In mso.Get
                 Dim smc As New PelbeVel.SNMPMonitorConfiguration
                 smc.MonAgentType = PelbeVel.MonitorAgentType.WMI
@@ -378,6 +384,7 @@ Partial Public Class WMIClass
                 smc.Active = True
                 cpuList.Add(smc)
             Next
+            End Using
             Return cpuList
         Catch ex As Exception
             RaiseEvent WMIError(mServer, "WMI_ERROR", Nothing, "Error in WMIgetHostResourcesCPU " & ex.Message)
@@ -391,7 +398,7 @@ Partial Public Class WMIClass
             storageList = New ArrayList
             ' The MediaType filter limits the candidates to the disks offered as storage monitors.
             Dim queryC As New ObjectQuery("Select Name from Win32_LogicalDisk where MediaType=12")
-            Dim mso As New ManagementObjectSearcher(mgmtScope, queryC)
+            Using mso As New ManagementObjectSearcher(mgmtScope, queryC)
             For Each mob As ManagementObject In mso.Get
                 Dim smc As New PelbeVel.SNMPMonitorConfiguration
                 smc.MonAgentType = PelbeVel.MonitorAgentType.WMI
@@ -401,6 +408,7 @@ Partial Public Class WMIClass
                 smc.Active = True
                 storageList.Add(smc)
             Next
+            End Using
             Return storageList
         Catch ex As Exception
             ' Failures here are reported under the CPU method's name in the error text.
