@@ -225,17 +225,19 @@ Partial Public Class WMIClass
         Try
             Dim lReportTime As ReportTime = mdSyslogFunctions.SetPredefinedReportTime(PredefinedReportTime.Today, DateTime.MinValue)
             Dim lQuery As New ObjectQuery("select * from Win32_NTLogEvent WHERE LogFile = '" & checkWMIInstanceString(Logfile) & "' and EventType = " & CStr(EventType) & " and TimeWritten >= '" & lReportTime.TimeFromText & "' and TimeWritten < '" & lReportTime.TimeToText & "'")
-            Dim lSearcher As New ManagementObjectSearcher(mgmtScope, lQuery)
+            Using lSearcher As New ManagementObjectSearcher(mgmtScope, lQuery)
             ' Results are streamed and forward-only, so the collection can be walked once. The
             ' count therefore comes from a single loop.
             lSearcher.Options.ReturnImmediately = True
             lSearcher.Options.Rewindable = False
-            Dim lResults As ManagementObjectCollection = lSearcher.Get()
+            Using lResults As ManagementObjectCollection = lSearcher.Get()
             Dim lCount As Integer = 0
             For Each lEvent As ManagementObject In lResults
                 lCount += 1
             Next
             Return lCount
+            End Using
+            End Using
         Catch ex As Exception
             Return 0
         End Try
@@ -319,8 +321,12 @@ Partial Public Class WMIClass
             Dim lWatch As New Stopwatch()
             Dim lLastTime As String = CStr(SinceTime)
             lWatch.Start()
-            lQuery.QueryString = "SELECT * FROM Win32_NTLogEvent WHERE TimeGenerated > '" & lLastTime & "'"
-            Dim lSearcher As New ManagementObjectSearcher(mgmtScope, lQuery)
+            If String.IsNullOrEmpty(Logfile) Then
+                lQuery.QueryString = "SELECT * FROM Win32_NTLogEvent WHERE TimeGenerated > '" & lLastTime & "'"
+            Else
+                lQuery.QueryString = "SELECT * FROM Win32_NTLogEvent WHERE LogFile = '" & checkWMIInstanceString(Logfile) & "' and TimeGenerated > '" & lLastTime & "'"
+            End If
+            Using lSearcher As New ManagementObjectSearcher(mgmtScope, lQuery)
             Dim lEvent As Object
             Dim lCount As Integer = 0
             ' There is no per-entry Try here. One failing conversion ends the loop and the method
@@ -379,9 +385,9 @@ Partial Public Class WMIClass
             Next
             lEvent = Nothing
             lQuery = Nothing
-            lSearcher = Nothing
             lWatch.Stop()
             Return lLastTime
+            End Using
         Catch ex As Exception
             Console.WriteLine("Error in WMISynCronousEventWatcher " & ex.Message)
             Return Nothing
@@ -412,9 +418,11 @@ Partial Public Class WMIClass
             ' WMI hands back objects in batches of this size while the loop runs.
             lOptions.BlockSize = 2048
             Dim lSearcher As New ManagementObjectSearcher(mgmtScope, lQuery, lOptions)
+            Using lSearcher
             lSearcher.Options = lOptions
             Dim lCount As Integer = 0
-            For Each lEvent As ManagementObject In lSearcher.Get()
+            Using lResults As ManagementObjectCollection = lSearcher.Get()
+            For Each lEvent As ManagementObject In lResults
                 Dim lMessage As New EventMessage()
                 lCount += 1
                 lMessage.DeviceType = "EVTLOG"
@@ -496,10 +504,12 @@ Partial Public Class WMIClass
                 End Try
                 lEvents.Add(lMessage)
             Next
+            End Using
             lQuery = Nothing
             lSearcher = Nothing
             lWatch.Stop()
             Return lEvents
+            End Using
         Catch ex As Exception
             Console.WriteLine("Error in WMISynCronousEventWatcher " & ex.Message)
             Return Nothing
