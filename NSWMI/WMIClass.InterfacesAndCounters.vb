@@ -188,6 +188,8 @@ Partial Public Class WMIClass
             Return Nothing
         Finally
             mgmtquery = Nothing
+            If mgmtObjects IsNot Nothing Then mgmtObjects.Dispose()
+            If mgmtSearcher IsNot Nothing Then mgmtSearcher.Dispose()
             mgmtSearcher = Nothing
             mgmtObjects = Nothing
             ' The list was already handed to the caller by Return, so setting the local to Nothing
@@ -210,7 +212,7 @@ Partial Public Class WMIClass
         Try
             mgmtquery = New ObjectQuery()
             mgmtquery.QueryString = WMIQuery
-            Dim mgmtSearcher As ManagementObjectSearcher = New ManagementObjectSearcher(mgmtScope, mgmtquery)
+            Using mgmtSearcher As ManagementObjectSearcher = New ManagementObjectSearcher(mgmtScope, mgmtquery)
             mgmtObjects = mgmtSearcher.Get()
             For Each Entry As ManagementObject In mgmtObjects
                 Interface1.InterfaceType = SNMP_InterfaceType.WMI
@@ -224,12 +226,14 @@ Partial Public Class WMIClass
                 Interface1.NodeSpeed = Entry("Speed")
                 Interface1.NodePhysAddress = Entry("MACAddress")
             Next
+            End Using
             Return Interface1
         Catch ex As Exception
             Return Nothing
         Finally
             WMIQuery = Nothing
             mgmtquery = Nothing
+            If mgmtObjects IsNot Nothing Then mgmtObjects.Dispose()
             mgmtObjects = Nothing
             ' The return value is taken before Finally runs, so clearing the local here does not
             ' affect what the caller receives.
@@ -278,6 +282,8 @@ Partial Public Class WMIClass
             Return Nothing
         Finally
             mgmtquery = Nothing
+            If mgmtObjects IsNot Nothing Then mgmtObjects.Dispose()
+            If mgmtSearcher IsNot Nothing Then mgmtSearcher.Dispose()
             mgmtSearcher = Nothing
             mgmtObjects = Nothing
             Interfaces = Nothing
@@ -323,6 +329,8 @@ Partial Public Class WMIClass
             Return Nothing
         Finally
             mgmtquery = Nothing
+            If mgmtObjects IsNot Nothing Then mgmtObjects.Dispose()
+            If mgmtSearcher IsNot Nothing Then mgmtSearcher.Dispose()
             mgmtSearcher = Nothing
             mgmtObjects = Nothing
             Interfaces = Nothing
