@@ -68,16 +68,16 @@ Partial Public Class WMIClass
                 If WMIgetLastBootTime() <> Nothing Then
                     Return True
                 Else
-                    ' Reading this property can reconnect. WMIConnect called with its default sets
-                    ' AgentLessEventMonitoring to True and starts the event log watcher.
-                    If WMIConnect() Then
+                    ' Reading this property can reconnect. WMIConnect is called with the stored
+                    ' AgentLessEventMonitoring value, so the watcher setting is kept.
+                    If WMIConnect(_EnableEventlogWathcer) Then
                         Return True
                     Else
                         Return False
                     End If
                 End If
             Else
-                If WMIConnect() Then
+                If WMIConnect(_EnableEventlogWathcer) Then
                     Return True
                 Else
                     Return False
@@ -209,9 +209,11 @@ Partial Public Class WMIClass
             Dim lastBoot As String = ""
             query = New ObjectQuery("SELECT LastBootUpTime FROM Win32_OperatingSystem")
             searcher = New ManagementObjectSearcher(mgmtScope, query)
-            For Each mo As ManagementObject In searcher.Get
-                lastBoot = CStr(mo("LastBootUpTime"))
-            Next
+            Using results As ManagementObjectCollection = searcher.Get
+                For Each mo As ManagementObject In results
+                    lastBoot = CStr(mo("LastBootUpTime"))
+                Next
+            End Using
             If String.IsNullOrEmpty(lastBoot) Then
                 Return DateTime.MinValue
             End If
@@ -221,6 +223,7 @@ Partial Public Class WMIClass
         Finally
             query = Nothing
             If Not IsNothing(searcher) Then
+                searcher.Dispose()
                 searcher = Nothing
             End If
         End Try
@@ -233,10 +236,11 @@ Partial Public Class WMIClass
         Dim upTime As Long
         Try
             Dim query As New ObjectQuery("Select SystemUpTime From Win32_PerfFormattedData_PerfOS_System")
-            Dim searcher As New ManagementObjectSearcher(mgmtScope, query)
+            Using searcher As New ManagementObjectSearcher(mgmtScope, query)
             For Each mo As ManagementObject In searcher.Get
                 upTime = CLng(mo("SystemUpTime"))
             Next
+            End Using
             If String.IsNullOrEmpty(CStr(upTime)) Then
                 Return 0
             End If
@@ -252,7 +256,7 @@ Partial Public Class WMIClass
     Public Function WMIQueryServices() As IList(Of WindowsServiceInfo)
         Try
             Dim query As New ObjectQuery("SELECT DisplayName, Name, StartMode, State FROM Win32_Service WHERE State = 'Stopped' and StartMode = 'Auto'")
-            Dim searcher As New ManagementObjectSearcher(mgmtScope, query)
+            Using searcher As New ManagementObjectSearcher(mgmtScope, query)
             Dim headers As New ArrayList
             Dim fields As New ArrayList
             Dim i As Integer
@@ -272,6 +276,7 @@ Partial Public Class WMIClass
                         Case "DisplayName"
                             service.DisplayName = Convert.ToString(mo(fields(i).ToString))
                         Case "Name"
+                            service.Name = Convert.ToString(mo(fields(i).ToString))
                         Case "State"
                             service.State = Convert.ToString(mo(fields(i).ToString))
                         Case "StartMode"
@@ -281,6 +286,7 @@ Partial Public Class WMIClass
                 services.Add(service)
             Next
             Return services
+            End Using
         Catch ex As Exception
             Console.WriteLine("Error in WMIQueryServices " & ex.Message)
             RaiseEvent WMIError(mServer, "WINDOWS_SERVICE_ERROR", Nothing, "Error in WMIQueryServices " & ex.Message)
@@ -293,7 +299,7 @@ Partial Public Class WMIClass
         Dim results As ManagementObjectCollection
         Try
             query = New ObjectQuery(WMIString)
-            Dim searcher As New ManagementObjectSearcher(mgmtScope, query)
+            Using searcher As New ManagementObjectSearcher(mgmtScope, query)
             ds.Tables.Add("wmitable")
             results = searcher.Get
             ' Columns come only from the first returned object; Exit For stops after it. Later
@@ -355,6 +361,7 @@ Partial Public Class WMIClass
                 Next
             End If
             Return ds
+            End Using
         Catch ex As Exception
             Console.WriteLine("Error in WMIQuery " & ex.Message)
             ds.Tables(0).Columns.Add("Error Message")
