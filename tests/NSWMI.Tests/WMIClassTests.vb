@@ -23,4 +23,11 @@ Public Class WMIClassTests
         Assert.False(String.IsNullOrEmpty(wmi.LoginStatus))
     End Sub
 
+    <Fact>
+    Public Sub IsConnectedReconnectKeepsEventLogWatcherOff()
+        Dim wmi As New WMIClass(Credential("monitor", "LAB"), "127.0.0.1", False)
+        Assert.False(wmi.IsConnected)
+        Assert.False(wmi.AgentLessEventMonitoring)
+    End Sub
+
 End Class
