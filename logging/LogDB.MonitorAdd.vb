@@ -133,11 +133,11 @@ Partial Public Class LogDB
                                         ' value the new SNMPMonitorConfiguration already had.
                                         Select Case CType(row.Item(22), Integer) 'Valuescaletype
                                             Case CType(ScaleType.NewValue, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.NewValue, ScaleType)
+                                                Res.ValueScaleType = ScaleType.NewValue
                                             Case CType(ScaleType.PercentageValue, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.PercentageValue, ScaleType)
+                                                Res.ValueScaleType = ScaleType.PercentageValue
                                             Case CType(ScaleType.ValuesPerSecond, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.ValuesPerSecond, ScaleType)
+                                                Res.ValueScaleType = ScaleType.ValuesPerSecond
                                         End Select
                                     Else : Res.ValueScaleType = ScaleType.NewValue
                                     End If
@@ -278,11 +278,11 @@ Partial Public Class LogDB
                                     If Not IsDBNull(row.Item(22)) Then
                                         Select Case CType(row.Item(22), Integer) 'Valuescaletype
                                             Case CType(ScaleType.NewValue, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.NewValue, ScaleType)
+                                                Res.ValueScaleType = ScaleType.NewValue
                                             Case CType(ScaleType.PercentageValue, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.PercentageValue, ScaleType)
+                                                Res.ValueScaleType = ScaleType.PercentageValue
                                             Case CType(ScaleType.ValuesPerSecond, Integer)
-                                                Res.ValueScaleType = CType(ScaleType.ValuesPerSecond, ScaleType)
+                                                Res.ValueScaleType = ScaleType.ValuesPerSecond
                                         End Select
                                     Else : Res.ValueScaleType = ScaleType.NewValue
                                     End If
