@@ -115,7 +115,7 @@ Partial Public Class LogDB
                                         If Not IsDBNull(row.Item(24)) Then
                                             mon.ValueScaleType = CType(row.Item(24), ScaleType)
                                         Else
-                                            mon.ValueScaleType = CType(0, ScaleType)
+                                            mon.ValueScaleType = ScaleType.None
                                         End If
                                         If Not IsDBNull(row.Item(25)) Then
                                             mon.WQL = row.Item(25).ToString
@@ -278,7 +278,7 @@ Partial Public Class LogDB
                                         If Not IsDBNull(row.Item(24)) Then
                                             mon.ValueScaleType = CType(row.Item(24), ScaleType)
                                         Else
-                                            mon.ValueScaleType = CType(0, ScaleType)
+                                            mon.ValueScaleType = ScaleType.None
                                         End If
                                         ' There is no DBNull check here, unlike the per-device
                                         ' method. DBNull.ToString returns an empty string, so a
