@@ -294,7 +294,7 @@ Partial Public Class LogDB
                                         ' A NULL scale is returned as 0, and a NULL scale type as
                                         ' the enum member with value 0.
                                         If Not IsDBNull(row.Item(23)) Then SNMPMonitor.ValueScale = CType(row.Item(23), Double) Else SNMPMonitor.ValueScale = 0
-                                        If Not IsDBNull(row.Item(24)) Then SNMPMonitor.ValueScaleType = CType(row.Item(24), ScaleType) Else SNMPMonitor.ValueScaleType = CType(0, ScaleType)
+                                        If Not IsDBNull(row.Item(24)) Then SNMPMonitor.ValueScaleType = CType(row.Item(24), ScaleType) Else SNMPMonitor.ValueScaleType = ScaleType.None
                                         ' DBNull.ToString returns an empty string, so a NULL wql
                                         ' becomes "" without an explicit check.
                                         SNMPMonitor.WQL = row.Item(25).ToString
