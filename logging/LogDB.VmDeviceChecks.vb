@@ -114,8 +114,7 @@ Partial Public Class LogDB
                                             tmo.Hostname = ""
                                         End If
                                         If IsDBNull(itm.Item(12)) = False Then
-                                            Dim List1 As String() = Split(CStr(itm.Item(12)), ",")
-                                            tmo.IPAddresses = List1.ToList
+                                            tmo.IPAddresses = Split(CStr(itm.Item(12)), ",").ToList
                                         Else
                                             tmo.IPAddresses = New List(Of String)
                                         End If
