@@ -727,13 +727,12 @@ Public Class LogFile
     ''' Returns an empty string on any error.
     ''' </summary>
     Public Function ComputeMD5(ByVal Filename As String) As String
-        Dim BA As Byte()
         Try
             Dim MD5Hash As String = ""
             Using FStream As New FileStream(Filename, FileMode.Open)
                 Dim md5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
 
-                BA = md5.ComputeHash(FStream)
+                md5.ComputeHash(FStream)
 
                 MD5Hash = BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
 
@@ -748,14 +747,11 @@ Public Class LogFile
     ''' Reads the whole file into memory before hashing.
     ''' </summary>
     Public Function ComputeMD5New(ByVal Filename As String) As String
-        Dim BA As Byte()
         Try
-            Dim MD5Hash As String = ""
             Dim md5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
-            BA = md5.ComputeHash(File.ReadAllBytes(Filename))
-            MD5Hash = BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
+            md5.ComputeHash(File.ReadAllBytes(Filename))
 
-            Return MD5Hash
+            Return BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
         Catch ex As Exception
             Console.WriteLine("Error in ComputeMD5 " & ex.Message)
             Return ""
