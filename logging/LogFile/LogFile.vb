@@ -684,7 +684,7 @@ Public Class LogFile
                             chunkCount = CLng(CDbl(totalLen) / CDbl(chunkSize)) / 10
                         End If
 
-                        Dim bytesRead As Long = 0
+                        Dim chunksRead As Long = 0
 
                         Do
                             ' The loop ends when Read returns 0; the final Write of 0 bytes adds
@@ -695,7 +695,7 @@ Public Class LogFile
 
 
 
-                            bytesRead += 1
+                            chunksRead += 1
                         Loop While I > 0
                         Console.WriteLine("Adding file : to zip " & FName)
 
