@@ -32,7 +32,6 @@ Partial Public Class LogDB
                 If IsNothing(ConnEvents) Then
                     ConnEvents = New SqlClient.SqlConnection
                 End If
-                Dim test = ConnEvents.State
                 ' A SqlConnection's ConnectionString cannot be changed while it is open, so a
                 ' connection reused from an earlier call is closed first.
                 If ConnEvents.State = ConnectionState.Open Then
