@@ -22,7 +22,6 @@ Partial Public Class LogDB
         Dim SQLString As String = ""
         Dim Availability As AvailabilityByMonitor = Nothing
         Dim ds As DataSet = New DataSet
-        Dim U As New DataSetData
         Try
             If mDBDatabaseType = DatabaseType.MSSQL Then
                 SQLString = "select convert(DECIMAL(15,2),(avail * 100.00)/ total) as 'Avail %',Loss as 'Packet Loss',	Total as 'Total Packets', MonitorType, MonitorAgent From (select sum(case when loss = 0 then 1 else 0 end) as 'Avail',sum(case when loss = 100 then 1 else 0 end) as 'Loss',count(loss) as 'Total', snmpmonitors.monitortype as 'MonitorType', snmpmonitors.monitoragent as 'MonitorAgent' from snmpdata, snmpmonitors with (NOLOCK) where snmpdata.id = snmpmonitors.id and timecollected between " & ReportTime.TimeFrom.ToString & " and " & ReportTime.TimeTo.ToString &
