@@ -319,7 +319,7 @@ Partial Public Class LogDB
         Dim MyArray As String(,) = New String(3, 0) {}
         Dim mySQL As String
         Dim mydataset As New DataSet
-        Dim MyDataSet2 As New List(Of PelbeVel.UserSettings)
+        Dim userList As New List(Of PelbeVel.UserSettings)
         Try
             ' Role is read as the raw numeric column here, not as the description text that
             ' UsrMgmt_getAllUsers returns.
@@ -371,7 +371,7 @@ Partial Public Class LogDB
             Return Nothing
         Finally
             mydataset = Nothing
-            MyDataSet2 = Nothing
+            userList = Nothing
             mySQL = Nothing
         End Try
     End Function
@@ -381,7 +381,7 @@ Partial Public Class LogDB
     ''' database types.
     ''' </summary>
     Private Function UsersFromDataSet(ByVal mydataset As DataSet) As List(Of PelbeVel.UserSettings)
-        Dim MyDataSet2 As New List(Of PelbeVel.UserSettings)
+        Dim userList As New List(Of PelbeVel.UserSettings)
         For Each DataRow As DataRow In mydataset.Tables(0).Rows
             Dim myUserpref As New PelbeVel.UserSettings
             With myUserpref
@@ -432,9 +432,9 @@ Partial Public Class LogDB
                     .ChangePassword = False
                 End If
             End With
-            MyDataSet2.Add(myUserpref)
+            userList.Add(myUserpref)
         Next
-        Return MyDataSet2
+        Return userList
     End Function
 
     ''' <summary>
