@@ -459,7 +459,6 @@ Partial Public Class LogDB
                                 mydataAdapter.SelectCommand = mycmd
                                 mydataAdapter.Fill(mydataset)
                                 If mydataset.Tables.Count > 0 Then
-                                    Dim x As DataSet = mydataset
                                     MyDataSet2.Data = mydataset
                                     MyDataSet2.Status = True
                                     MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
@@ -491,7 +490,6 @@ Partial Public Class LogDB
                     ' With no table, the code falls through to the Return Nothing after the If
                     ' blocks.
                     If mydataset.Tables.Count > 0 Then
-                        Dim x As DataSet = mydataset
                         MyDataSet2.Data = mydataset
                         MyDataSet2.Status = True
                         MyDataSet2.TotalRecords = mydataset.Tables(0).Rows.Count
