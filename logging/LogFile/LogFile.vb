@@ -435,8 +435,6 @@ Public Class LogFile
                 ' before it is written.
                 System.Threading.Thread.Sleep(mLogFileTimerInterval)
 
-                Dim myDateTime1 As DateTime = DateTime.Now
-                Dim myTimeStr As String = myDateTime1.ToString("dd-MM-yyyy HH:mm:ss.fff")
             Loop
         Catch ex As Exception
             ' The loop has no exit, so this and the Finally block run only after an exception ends
@@ -558,8 +556,6 @@ Public Class LogFile
                 LogQueueCount = 0
                 System.Threading.Monitor.Exit(Me.ArchiveThreadStart) ' <== Unlock this function
                 System.Threading.Thread.Sleep(5000)
-                Dim myDateTime1 As DateTime = DateTime.Now
-                Dim myTimeStr As String = myDateTime1.ToString("dd-MM-yyyy HH:mm:ss.fff")
             Loop
         Catch ex As Exception
             RaiseEvent LogError("Error in ArchivingThread", mLogString & " - End " & ex.Message)
