@@ -670,9 +670,7 @@ Public Class LogFile
                             ReDim buffer(fs1.Length)
                         End If
 
-                        Dim ZipFileEntry As ZipEntry = New ZipEntry(ZipFilename)
-
-                        Zip.PutNextEntry(ZipFileEntry)
+                        Zip.PutNextEntry(New ZipEntry(ZipFilename))
 
                         Dim totalLen As Long = fs1.Length
                         Dim chunkCount As Long
