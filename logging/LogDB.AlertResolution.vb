@@ -612,7 +612,7 @@ Partial Public Class LogDB
                     Return False
                 End Try
             End If
-        Catch excep3 As Exception
+        Catch excep As Exception
         Finally
             sqlAlertUpdate = Nothing
         End Try
