@@ -54,8 +54,7 @@ Partial Public Class LogDB
                                 ' no value comes back, a default Guid is substituted and still
                                 ' reported as the inserted ID.
                                 If result Is Nothing Then
-                                    Dim BuildInGuid As New Guid
-                                    result = BuildInGuid
+                                    result = New Guid
                                 End If
                                 ' This requires the Id column to come back as a Guid. Any other
                                 ' type throws here, the catch below handles it, and the row stays
