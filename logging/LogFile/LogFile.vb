@@ -435,8 +435,6 @@ Public Class LogFile
                 ' before it is written.
                 System.Threading.Thread.Sleep(mLogFileTimerInterval)
 
-                Dim myDateTime1 As DateTime = DateTime.Now
-                Dim myTimeStr As String = myDateTime1.ToString("dd-MM-yyyy HH:mm:ss.fff")
             Loop
         Catch ex As Exception
             ' The loop has no exit, so this and the Finally block run only after an exception ends
@@ -558,8 +556,6 @@ Public Class LogFile
                 LogQueueCount = 0
                 System.Threading.Monitor.Exit(Me.ArchiveThreadStart) ' <== Unlock this function
                 System.Threading.Thread.Sleep(5000)
-                Dim myDateTime1 As DateTime = DateTime.Now
-                Dim myTimeStr As String = myDateTime1.ToString("dd-MM-yyyy HH:mm:ss.fff")
             Loop
         Catch ex As Exception
             RaiseEvent LogError("Error in ArchivingThread", mLogString & " - End " & ex.Message)
@@ -674,9 +670,7 @@ Public Class LogFile
                             ReDim buffer(fs1.Length)
                         End If
 
-                        Dim ZipFileEntry As ZipEntry = New ZipEntry(ZipFilename)
-
-                        Zip.PutNextEntry(ZipFileEntry)
+                        Zip.PutNextEntry(New ZipEntry(ZipFilename))
 
                         Dim totalLen As Long = fs1.Length
                         Dim chunkCount As Long
@@ -684,7 +678,7 @@ Public Class LogFile
                             chunkCount = CLng(CDbl(totalLen) / CDbl(chunkSize)) / 10
                         End If
 
-                        Dim bytesRead As Long = 0
+                        Dim chunksRead As Long = 0
 
                         Do
                             ' The loop ends when Read returns 0; the final Write of 0 bytes adds
@@ -695,7 +689,7 @@ Public Class LogFile
 
 
 
-                            bytesRead += 1
+                            chunksRead += 1
                         Loop While I > 0
                         Console.WriteLine("Adding file : to zip " & FName)
 
@@ -727,13 +721,12 @@ Public Class LogFile
     ''' Returns an empty string on any error.
     ''' </summary>
     Public Function ComputeMD5(ByVal Filename As String) As String
-        Dim BA As Byte()
         Try
             Dim MD5Hash As String = ""
             Using FStream As New FileStream(Filename, FileMode.Open)
                 Dim md5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
 
-                BA = md5.ComputeHash(FStream)
+                md5.ComputeHash(FStream)
 
                 MD5Hash = BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
 
@@ -748,14 +741,11 @@ Public Class LogFile
     ''' Reads the whole file into memory before hashing.
     ''' </summary>
     Public Function ComputeMD5New(ByVal Filename As String) As String
-        Dim BA As Byte()
         Try
-            Dim MD5Hash As String = ""
             Dim md5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
-            BA = md5.ComputeHash(File.ReadAllBytes(Filename))
-            MD5Hash = BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
+            md5.ComputeHash(File.ReadAllBytes(Filename))
 
-            Return MD5Hash
+            Return BitConverter.ToString(md5.Hash).Replace("-", "").ToLower
         Catch ex As Exception
             Console.WriteLine("Error in ComputeMD5 " & ex.Message)
             Return ""
