@@ -61,12 +61,12 @@ Partial Public Class SyslogHost
                             mUTCTime = datimeFunctions.DateToUtc(DateAndTime.Month(Date.Now), DateAndTime.Day(Date.Now), Date.Now.ToLongTimeString, Date.Today.Year)
                             mLogMessageEventHandlerReturn.UTCTime = mUTCTime
                             If LogMessageEventCollection(mlogmessageindex).EventNotificationEnabled = True Then
-                                Dim zlogmessageeventnotificationindex As Integer
-                                For zlogmessageeventnotificationindex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
+                                Dim notificationIndex As Integer
+                                For notificationIndex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
                                     ' One notification goes out per recipient entry, each
                                     ' converted with CStr, and an empty list sends none. A reboot
                                     ' is reported with minor severity.
-                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(zlogmessageeventnotificationindex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.minor)
+                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(notificationIndex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.minor)
                                 Next
                             End If
                             ' New alert: a fresh GUID becomes the alert ID and both counts start
@@ -187,11 +187,11 @@ Partial Public Class SyslogHost
                             mUTCTime = datimeFunctions.DateToUtc(DateAndTime.Month(Date.Now), DateAndTime.Day(Date.Now), Date.Now.ToLongTimeString, Date.Today.Year)
                             mLogMessageEventHandlerReturn.UTCTime = mUTCTime
                             If LogMessageEventCollection(mlogmessageindex).EventNotificationEnabled = True Then
-                                Dim zlogmessageeventnotificationindex As Integer
-                                For zlogmessageeventnotificationindex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
+                                Dim notificationIndex As Integer
+                                For notificationIndex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
                                     ' Recovery is reported with information severity, unlike the
                                     ' minor severity used for a reboot.
-                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(zlogmessageeventnotificationindex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
+                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(notificationIndex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
                                 Next
                             End If
                             If mLogMessageEventHandlerReturn.CreateAlert = True Then
@@ -337,9 +337,9 @@ Partial Public Class SyslogHost
                         mUTCTime = datimeFunctions.DateToUtc(DateAndTime.Month(Date.Now), DateAndTime.Day(Date.Now), Date.Now.ToLongTimeString, Date.Today.Year)
                         mLogMessageEventHandlerReturn.UTCTime = mUTCTime
                         If LogMessageEventCollection(mlogmessageindex).EventNotificationEnabled = True Then
-                            Dim zlogmessageeventnotificationindex As Integer
-                            For zlogmessageeventnotificationindex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
-                                RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(zlogmessageeventnotificationindex)), Inevent, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
+                            Dim notificationIndex As Integer
+                            For notificationIndex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
+                                RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(notificationIndex)), Inevent, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
                             Next
                         End If
                         If mLogMessageEventHandlerReturn.CreateAlert = True Then
@@ -466,9 +466,9 @@ Partial Public Class SyslogHost
                             mUTCTime = datimeFunctions.DateToUtc(DateAndTime.Month(Date.Now), DateAndTime.Day(Date.Now), Date.Now.ToLongTimeString, Date.Today.Year)
                             mLogMessageEventHandlerReturn.UTCTime = mUTCTime
                             If LogMessageEventCollection(mlogmessageindex).EventNotificationEnabled = True Then
-                                Dim zlogmessageeventnotificationindex As Integer
-                                For zlogmessageeventnotificationindex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
-                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(zlogmessageeventnotificationindex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
+                                Dim notificationIndex As Integer
+                                For notificationIndex = 0 To LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Count - 1
+                                    RaiseEvent AlertByNotification(CStr(LogMessageEventCollection(mlogmessageindex).EventNotificationArray.Item(notificationIndex)), alertdescription, mLogMessageEventHandlerReturn, PelbeVel.SeverityTypes.information)
                                 Next
                             End If
                             If mLogMessageEventHandlerReturn.CreateAlert = True Then
