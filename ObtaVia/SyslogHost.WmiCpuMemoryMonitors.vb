@@ -134,11 +134,11 @@ Partial Public Class SyslogHost
             ' stored and the status still saved.
             foundindex = LogMessageEventCollection.Find("CPUMONITOR_" & snmpconf.MonitorID)
             If foundindex >= 0 Then
-                Dim val1myLogMessageEventAction As New mLogMessageEventAction
-                val1myLogMessageEventAction = LogMessageEventCollection(foundindex)
+                Dim eventAction As New mLogMessageEventAction
+                eventAction = LogMessageEventCollection(foundindex)
                 ' The threshold check returns the configuration it may have changed. It is
                 ' reassigned here so the status write below saves that result.
-                snmpconf = checkSystemMonitorThreshold(snmpconf, CPULoad, DeviceConfiguration, StatTime, val1myLogMessageEventAction)
+                snmpconf = checkSystemMonitorThreshold(snmpconf, CPULoad, DeviceConfiguration, StatTime, eventAction)
             Else
 
             End If
@@ -195,9 +195,9 @@ Partial Public Class SyslogHost
                 Dim foundindex As Integer = 0
                 foundindex = LogMessageEventCollection.Find("CPUMONITOR_" & snmpconf.MonitorID)
                 If foundindex >= 0 Then
-                    Dim val1myLogMessageEventAction As New mLogMessageEventAction
-                    val1myLogMessageEventAction = LogMessageEventCollection(foundindex)
-                    snmpconf = checkSystemMonitorThreshold(snmpconf, CPULoad, DeviceConfiguration, StatTime, val1myLogMessageEventAction)
+                    Dim eventAction As New mLogMessageEventAction
+                    eventAction = LogMessageEventCollection(foundindex)
+                    snmpconf = checkSystemMonitorThreshold(snmpconf, CPULoad, DeviceConfiguration, StatTime, eventAction)
                 Else
 
                 End If
@@ -374,11 +374,11 @@ Partial Public Class SyslogHost
             Dim foundindex As Integer = 0
             foundindex = LogMessageEventCollection.Find("MEMORYMONITOR_" & snmpconf.MonitorID)
             If foundindex >= 0 Then
-                Dim val1myLogMessageEventAction As New mLogMessageEventAction
-                val1myLogMessageEventAction = LogMessageEventCollection(foundindex)
+                Dim eventAction As New mLogMessageEventAction
+                eventAction = LogMessageEventCollection(foundindex)
                 ' Memory thresholds are checked against memoryFree as an absolute value, not a
                 ' percentage, so limits must be set in the same units as memoryFree.
-                snmpconf = checkSystemMonitorThreshold(snmpconf, memoryFree, DeviceConfiguration, StatTime, val1myLogMessageEventAction)
+                snmpconf = checkSystemMonitorThreshold(snmpconf, memoryFree, DeviceConfiguration, StatTime, eventAction)
             Else
             End If
             Call ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
@@ -533,11 +533,11 @@ Partial Public Class SyslogHost
             Dim foundindex As Integer = 0
             foundindex = LogMessageEventCollection.Find("MEMORYMONITOR_" & snmpconf.MonitorID)
             If foundindex >= 0 Then
-                Dim val1myLogMessageEventAction As New mLogMessageEventAction
-                val1myLogMessageEventAction = LogMessageEventCollection(foundindex)
+                Dim eventAction As New mLogMessageEventAction
+                eventAction = LogMessageEventCollection(foundindex)
                 ' As in the remote path, the threshold is checked against free memory rather than
                 ' a percentage.
-                snmpconf = checkSystemMonitorThreshold(snmpconf, memoryFree, DeviceConfiguration, StatTime, val1myLogMessageEventAction)
+                snmpconf = checkSystemMonitorThreshold(snmpconf, memoryFree, DeviceConfiguration, StatTime, eventAction)
             Else
             End If
             ' On success this path calls UpdateMonitorStatus before the database write. In the
