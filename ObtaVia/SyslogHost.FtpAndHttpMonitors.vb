@@ -399,9 +399,9 @@ Partial Public Class SyslogHost
 
         Dim act As mLogMessageEventAction
         Dim e() As String
-        Dim ad As String = ""
-        Dim p As String = ""
-        Dim m As String = ""
+        Dim userName As String = ""
+        Dim password As String = ""
+        Dim domain As String = ""
         Try
             If Not String.IsNullOrEmpty(snmpconf.WQL) Then
                 e = Split(snmpconf.WQL, ",")
@@ -412,14 +412,14 @@ Partial Public Class SyslogHost
                         ' Any other count leaves all three empty, but the test still runs.
                         Select Case e.Length
                             Case 2
-                                ad = e(0)
-                                p = e(1)
+                                userName = e(0)
+                                password = e(1)
                             Case 3
-                                ad = e(0)
-                                p = e(1)
-                                m = e(2)
+                                userName = e(0)
+                                password = e(1)
+                                domain = e(2)
                         End Select
-                        newData = networkMonitors.HTTPTest(WebProtocols.HTTP, snmpconf.OID, 30000, ad, p, m)
+                        newData = networkMonitors.HTTPTest(WebProtocols.HTTP, snmpconf.OID, 30000, userName, password, domain)
                     Else
                         newData = networkMonitors.HTTPTest(WebProtocols.HTTP, snmpconf.OID, 30000, "", "", "")
                     End If
