@@ -317,7 +317,7 @@ Partial Public Class SyslogHost
     ''' nothing is counted while LogMessageCount is Nothing.
     ''' </summary>
     Public Sub UpdateLogMessageCount(ByVal LogMessage As String)
-        Dim x As LogMessageClass
+        Dim newEntry As LogMessageClass
 
         Try
             If Not String.IsNullOrEmpty(LogMessage) Then
@@ -337,10 +337,10 @@ Partial Public Class SyslogHost
                     Next
 
                     ' A message not seen before is added with a count of 1.
-                    x = New LogMessageClass
-                    x.mCount = 1
-                    x.mLogMessage = LogMessage
-                    LogMessageCount.Add(x)
+                    newEntry = New LogMessageClass
+                    newEntry.mCount = 1
+                    newEntry.mLogMessage = LogMessage
+                    LogMessageCount.Add(newEntry)
                     Exit Sub
 
                 End If
