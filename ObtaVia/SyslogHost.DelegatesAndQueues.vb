@@ -325,7 +325,7 @@ Public Class syslogInputQueueClass
         End Try
     End Function
     Public Function Clone() As Queue
-        Dim th As New Queue
+        Dim queueCopy As New Queue
         Try
 
             ' The synchronized wrapper locks this same SyncRoot for each Enqueue and Dequeue, so
@@ -335,9 +335,9 @@ Public Class syslogInputQueueClass
             SyncLock SyslogQueue.SyncRoot
                 ' Queue.Clone is a shallow copy: the returned queue holds the same syslogQueueData
                 ' objects, which the caller then owns.
-                th = SyslogQueue.Clone
+                queueCopy = SyslogQueue.Clone
                 SyslogQueue.Clear()
-                Return th
+                Return queueCopy
             End SyncLock
 
         Catch ex As Exception
