@@ -86,15 +86,15 @@ Partial Public Class SyslogHost
             'SO FOR THAT REASON WE WILL HAVE ONLY LONG FOR TIME NOW THE COMPARISON
 
             Dim query As IEnumerable(Of SNMP_InterfaceTraffic) = From i As SNMP_InterfaceTraffic In snmpInterfaces Where i.IfInterface = IfInterface AndAlso i.InterfaceType = InterfaceType
-            Dim dv2 As List(Of SNMP_InterfaceTraffic) = query.Select(Function(i) i).ToList()
+            Dim matchingInterfaces As List(Of SNMP_InterfaceTraffic) = query.Select(Function(i) i).ToList()
 
 
             ' Only a single matching entry is processed. With no match or with duplicates, nothing
             ' is queued and the status is not updated.
-            If Not IsNothing(dv2) And dv2.Count = 1 Then
+            If Not IsNothing(matchingInterfaces) And matchingInterfaces.Count = 1 Then
 
                 dSNMPInterfaceV = New SNMP_InterfaceTraffic
-                dSNMPInterfaceV = dv2(0)
+                dSNMPInterfaceV = matchingInterfaces(0)
 
                 ' RunFirstTime True means no usable baseline exists yet. That branch stores the
                 ' counters and queues a zero row.
@@ -481,9 +481,9 @@ Partial Public Class SyslogHost
         Try
             Dim query As IEnumerable(Of SNMP_InterfaceTraffic) = From i As SNMP_InterfaceTraffic In snmpInterfaces Where i.IfInterface = IfInterface
 
-            Dim dv2 As Object = query.Select(Function(i) i)
+            Dim matchingInterfaces As Object = query.Select(Function(i) i)
 
-            If Not IsNothing(dv2) Then
+            If Not IsNothing(matchingInterfaces) Then
                 dSNMPInterfaceV = New SNMP_InterfaceTraffic
                 ' The entry is taken by list position IfInterface, not by the query result above.
                 dSNMPInterfaceV = snmpInterfaces(IfInterface)
