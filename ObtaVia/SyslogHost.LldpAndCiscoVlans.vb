@@ -53,23 +53,23 @@ Partial Public Class SyslogHost
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.3.")
                             Dim remoteMAnAddr As New SNMP_lldpRemManAddr
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.3.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.3.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
-                            Dim liste As List(Of String) = New List(Of String)
-                            liste = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
                             remoteMAnAddr.lldpRemManAddrIfSubtype = line.Value()
-                            remoteMAnAddr.lldpRemLocalPortNum = CInt(Split2(1))
-                            remoteMAnAddr.lldpRemIndex = CInt(Split2(2))
+                            remoteMAnAddr.lldpRemLocalPortNum = CInt(indexParts(1))
+                            remoteMAnAddr.lldpRemIndex = CInt(indexParts(2))
 
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    liste.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", liste.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
                                     remoteMAnAddr.IpVersion = 4
                                     remoteMAnAddr.lldpRemManAddr = ipadd
 
@@ -78,8 +78,8 @@ Partial Public Class SyslogHost
                                     ' IPv6 addresses are kept as 16 dot-joined decimal bytes, not
                                     ' in colon notation, so lookups by address must use the same
                                     ' form.
-                                    liste.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", liste.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
                                     remoteMAnAddr.IpVersion = 6
                                     remoteMAnAddr.lldpRemManAddr = ipadd
 
@@ -90,25 +90,25 @@ Partial Public Class SyslogHost
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.4.")
 #Region "HRSTORE"
 
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.4.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.4.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
 
-                            Dim listi As List(Of String) = New List(Of String)
-                            listi = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
 
                                 Case 16 ' IPV6
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
                             End Select
 
@@ -117,37 +117,37 @@ Partial Public Class SyslogHost
                             ' port number. A walk
                             ' returns rows in OID order, so column 3 entries exist before columns
                             ' 4 and 5 are read. Rows with no matching entry are dropped.
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(indexParts(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrIfId = line.Value
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.5.")
 #Region "HRSTORE"
 
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.5.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.5.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
 
-                            Dim listi As List(Of String) = New List(Of String)
-                            listi = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
 
                                 Case 16 ' IPV6
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
                             End Select
 
 #End Region
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(indexParts(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrOID = line.Value.ToString
                     End Select
