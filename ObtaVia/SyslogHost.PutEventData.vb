@@ -1333,22 +1333,22 @@ Partial Public Class SyslogHost
                            ' the remaining tokens are kept.
                            If EventAnalyze(2) = "Probe" Then
                               If EventAnalyze.Length > 14 Then
-                                 Dim testi As String
-                                 Dim testArray() As String
+                                 Dim reasonText As String
+                                 Dim reasonTokens() As String
                                  Dim FromStr As String
-                                 testi = ""
+                                 reasonText = ""
                                  Dim idx As Integer
                                  For idx = 14 To EventAnalyze.Length - 1
 
-                                    testi = testi & EventAnalyze(idx) & " "
+                                    reasonText = reasonText & EventAnalyze(idx) & " "
                                  Next
-                                 testArray = Split(testi, " ")
+                                 reasonTokens = Split(reasonText, " ")
                                  FromStr = ""
-                                 For Each testchar As String In testArray
-                                    If testchar.ToLower = "from" Then
+                                 For Each reasonToken As String In reasonTokens
+                                    If reasonToken.ToLower = "from" Then
                                        Exit For
                                     Else
-                                       FromStr = FromStr & testchar & " "
+                                       FromStr = FromStr & reasonToken & " "
                                     End If
                                  Next
                                  FromStr = FromStr.TrimEnd(" ")
@@ -1356,22 +1356,22 @@ Partial Public Class SyslogHost
                               End If
                            Else
                               If EventAnalyze.Length > 13 Then
-                                 Dim testi As String
-                                 Dim testArray() As String
+                                 Dim reasonText As String
+                                 Dim reasonTokens() As String
                                  Dim FromStr As String
-                                 testi = ""
+                                 reasonText = ""
                                  Dim idx As Integer
                                  For idx = 13 To EventAnalyze.Length - 1
 
-                                    testi = testi & EventAnalyze(idx) & " "
+                                    reasonText = reasonText & EventAnalyze(idx) & " "
                                  Next
-                                 testArray = Split(testi, " ")
+                                 reasonTokens = Split(reasonText, " ")
                                  FromStr = ""
-                                 For Each testchar As String In testArray
-                                    If testchar.ToLower = "from" Then
+                                 For Each reasonToken As String In reasonTokens
+                                    If reasonToken.ToLower = "from" Then
                                        Exit For
                                     Else
-                                       FromStr = FromStr & testchar & " "
+                                       FromStr = FromStr & reasonToken & " "
                                     End If
                                  Next
                                  FromStr = FromStr.TrimEnd(" ")
