@@ -153,13 +153,13 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("DHCPMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' The threshold check returns the monitor object and it replaces snmpconf.
                         ' That is why it runs before SNMP_UpdateMonitorStatus, so any changes it
                         ' makes are persisted. The value checked is the free count, not a
                         ' percentage.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, FreeAddresses, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, FreeAddresses, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If
@@ -363,11 +363,11 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' The returned object replaces snmpconf before the status is saved, so
                         ' threshold results are persisted with it.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If
@@ -562,11 +562,11 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' As in the other storage monitor, free bytes are checked while LastValue
                         ' shows the used percentage.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If
