@@ -169,12 +169,12 @@ Partial Public Class SyslogHost
                     ' threshold is checked.
                     monitorIndex = Me.LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If monitorIndex >= 0 Then
-                        Dim logmeevAct As New PelbeVel.mLogMessageEventAction
-                        logmeevAct = Me.LogMessageEventCollection.Item(monitorIndex)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = Me.LogMessageEventCollection.Item(monitorIndex)
                         ' The value checked is free space in bytes, not the used percent stored in
                         ' LastValue. snmpconf is replaced by the returned object, so the check
                         ' must run before SNMP_UpdateMonitorStatus.
-                        snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, freestorage, DeviceConfiguration, StatTime, logmeevAct)
+                        snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, freestorage, DeviceConfiguration, StatTime, eventAction)
                     End If
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
@@ -359,11 +359,11 @@ Partial Public Class SyslogHost
                     Dim monitorIndex As Integer = 0
                     monitorIndex = Me.LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If monitorIndex >= 0 Then
-                        Dim logmeevAct As New PelbeVel.mLogMessageEventAction
-                        logmeevAct = Me.LogMessageEventCollection.Item(monitorIndex)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = Me.LogMessageEventCollection.Item(monitorIndex)
                         ' As in the Netapp method, the threshold sees free bytes and the returned
                         ' configuration replaces snmpconf.
-                        snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, freestorage, DeviceConfiguration, StatTime, logmeevAct)
+                        snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, freestorage, DeviceConfiguration, StatTime, eventAction)
                     End If
                     mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
 
@@ -476,11 +476,11 @@ Partial Public Class SyslogHost
             ' storage keys.
             monitorIndex = Me.LogMessageEventCollection.Find("CPUMONITOR")
             If monitorIndex >= 0 Then
-                Dim logmeevAct As New PelbeVel.mLogMessageEventAction
-                logmeevAct = Me.LogMessageEventCollection.Item(monitorIndex)
+                Dim eventAction As New PelbeVel.mLogMessageEventAction
+                eventAction = Me.LogMessageEventCollection.Item(monitorIndex)
                 ' The returned configuration replaces snmpconf, so the save below stores the
                 ' threshold result.
-                snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, cpuusage, DeviceConfiguration, stattime, logmeevAct)
+                snmpconf = mdThresholdHandler.checkSystemMonitorThreshold(snmpconf, cpuusage, DeviceConfiguration, stattime, eventAction)
             End If
             mdDefaults.ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
         Catch ex As Exception
