@@ -27,11 +27,11 @@ Partial Public Class SyslogHost
                     ' description and legend, and is added otherwise. Each key has its own Try, so
                     ' a failure on one key does not stop the others.
                     Try
-                        Dim trD As DataBucket
-                        trD = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZESTORAGE")
-                        If Not IsNothing(trD) Then
-                            trD.Val = TotalSize
-                            trD.DateTimeUTC = StatTime
+                        Dim foundDataBucket As DataBucket
+                        foundDataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZESTORAGE")
+                        If Not IsNothing(foundDataBucket) Then
+                            foundDataBucket.Val = TotalSize
+                            foundDataBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "TOTALSIZESTORAGE"
@@ -46,11 +46,11 @@ Partial Public Class SyslogHost
 
                     End Try
                     Try
-                        Dim trD As DataBucket
-                        trD = DataBucketKeyExist(snmpconf.DataBuckets, "FREESTORAGE")
-                        If Not IsNothing(trD) Then
-                            trD.Val = freeStorage
-                            trD.DateTimeUTC = StatTime
+                        Dim foundDataBucket As DataBucket
+                        foundDataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREESTORAGE")
+                        If Not IsNothing(foundDataBucket) Then
+                            foundDataBucket.Val = freeStorage
+                            foundDataBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "FREESTORAGE"
@@ -65,11 +65,11 @@ Partial Public Class SyslogHost
 
                     End Try
                     Try
-                        Dim trD As DataBucket
-                        trD = DataBucketKeyExist(snmpconf.DataBuckets, "FREESTORAGEPERCENT")
-                        If Not IsNothing(trD) Then
-                            trD.Val = percentfree
-                            trD.DateTimeUTC = StatTime
+                        Dim foundDataBucket As DataBucket
+                        foundDataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREESTORAGEPERCENT")
+                        If Not IsNothing(foundDataBucket) Then
+                            foundDataBucket.Val = percentfree
+                            foundDataBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "FREESTORAGEPERCENT"
@@ -84,11 +84,11 @@ Partial Public Class SyslogHost
 
                     End Try
                     Try
-                        Dim trD As DataBucket
-                        trD = DataBucketKeyExist(snmpconf.DataBuckets, "USEDSTORAGE")
-                        If Not IsNothing(trD) Then
-                            trD.Val = UsedStorage
-                            trD.DateTimeUTC = StatTime
+                        Dim foundDataBucket As DataBucket
+                        foundDataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDSTORAGE")
+                        If Not IsNothing(foundDataBucket) Then
+                            foundDataBucket.Val = UsedStorage
+                            foundDataBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "USEDSTORAGE"
@@ -103,11 +103,11 @@ Partial Public Class SyslogHost
 
                     End Try
                     Try
-                        Dim trD As DataBucket
-                        trD = DataBucketKeyExist(snmpconf.DataBuckets, "USEDSTORAGEPERCENT")
-                        If Not IsNothing(trD) Then
-                            trD.Val = percentused
-                            trD.DateTimeUTC = StatTime
+                        Dim foundDataBucket As DataBucket
+                        foundDataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDSTORAGEPERCENT")
+                        If Not IsNothing(foundDataBucket) Then
+                            foundDataBucket.Val = percentused
+                            foundDataBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "USEDSTORAGEPERCENT"
