@@ -138,9 +138,9 @@ Partial Public Class SyslogHost
                                 ' The raw value goes to getPrettyTimeFromSeconds, while
                                 ' AvailabilitySysUptime stores it times 100. For example, 3600
                                 ' becomes 360000.
-                                Dim actualmilliseconds2 As Long = WMIAgent.WMIgetSystemUpTime()
-                                DeviceConfiguration.AvailabilitySysUptime = actualmilliseconds2 * 100
-                                DeviceConfiguration.SNMP_SysUPTime = mdSyslogFunctions.getPrettyTimeFromSeconds(actualmilliseconds2)
+                                Dim upTimeSeconds As Long = WMIAgent.WMIgetSystemUpTime()
+                                DeviceConfiguration.AvailabilitySysUptime = upTimeSeconds * 100
+                                DeviceConfiguration.SNMP_SysUPTime = mdSyslogFunctions.getPrettyTimeFromSeconds(upTimeSeconds)
 
                                 ' A monitor runs only when both MonType and MonAgentType match.
                                 ' WMI types need Agent_win and the Windows DHCP types need
