@@ -323,8 +323,8 @@ Partial Public Class SyslogHost
     Private Sub PIXStatsConnectionTimerCallBack(ByVal State As Object)
         Try
             Dim ndate As Date = Date.Now
-            Dim ndate0 As DateTime = New DateTime(Date.Now.Year, Date.Now.Month, Date.Now.Day, 0, 0, 0)
-            Dim pixStatIndex As Long = DateDiff(DateInterval.Minute, ndate0, ndate)
+            Dim midnight As DateTime = New DateTime(Date.Now.Year, Date.Now.Month, Date.Now.Day, 0, 0, 0)
+            Dim pixStatIndex As Long = DateDiff(DateInterval.Minute, midnight, ndate)
             PIXConnectionStatsPrMinute(pixStatIndex) = PIXStats.getConnectionStatsCount()
         Catch ex As Exception
 
