@@ -75,7 +75,7 @@ Partial Public Class SyslogHost
             Dim ifAdmin As Integer = 0
             Dim ifOper As Integer = 0
             Dim LastChange As String = ""
-            Dim IfSpeed1 As Long = 0
+            Dim speed As Long = 0
             Dim ifTimeNow As Long = 0
             Dim ifTimeDiff As Long = 0
 
@@ -404,17 +404,17 @@ Partial Public Class SyslogHost
                     ifAdmin = ifAdminStatus
                     ifOper = ifOperStatus
                     LastChange = ifLastChange
-                    IfSpeed1 = CLng(IfSpeed)
+                    speed = CLng(IfSpeed)
                     dSNMPInterfaceV.oldifAdminStatus = ifAdmin
                     dSNMPInterfaceV.oldifOperStatus = ifOper
                     dSNMPInterfaceV.oldifLastChange = LastChange
-                    dSNMPInterfaceV.oldifSpeed = IfSpeed1
+                    dSNMPInterfaceV.oldifSpeed = speed
                     If Failed = True Then
                         ' A failed sample writes the caller's StatusText with flag 0. Otherwise
                         ' the text is "Ok" with flag 1.
-                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), StatusText, 0, InterfaceType, IfSpeed1)
+                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), StatusText, 0, InterfaceType, speed)
                     Else
-                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), "Ok", 1, InterfaceType, IfSpeed1)
+                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), "Ok", 1, InterfaceType, speed)
                     End If
                 Catch ex As Exception
 
