@@ -188,14 +188,14 @@ Partial Public Class SyslogHost
                             DataBucket.DateTimeUTC = StatTime
 
                         Else
-                            Dim databucket1 As New DataBucket
-                            databucket1.Key = "PROCESSCOUNT"
-                            databucket1.Description = "Total Process Count - " & snmpconf.OID
-                            databucket1.MonType = MonitorType.PROCESSCOUNT
-                            databucket1.Val = MonValue
-                            databucket1.DateTimeUTC = StatTime
-                            databucket1.Legend = "Nr"
-                            snmpconf.DataBuckets.Add(databucket1)
+                            Dim newDataBucket As New DataBucket
+                            newDataBucket.Key = "PROCESSCOUNT"
+                            newDataBucket.Description = "Total Process Count - " & snmpconf.OID
+                            newDataBucket.MonType = MonitorType.PROCESSCOUNT
+                            newDataBucket.Val = MonValue
+                            newDataBucket.DateTimeUTC = StatTime
+                            newDataBucket.Legend = "Nr"
+                            snmpconf.DataBuckets.Add(newDataBucket)
                         End If
                     Catch ex As Exception
 
@@ -309,14 +309,14 @@ Partial Public Class SyslogHost
                             DataBucket.DateTimeUTC = StatTime
 
                         Else
-                            Dim databucket1 As New DataBucket
-                            databucket1.Key = "TOTALDHCPADDR"
-                            databucket1.Description = "Total Addreses in DHCP Scope"
-                            databucket1.MonType = MonitorType.TOTALDHCPADDR
-                            databucket1.Val = totalAddresses
-                            databucket1.DateTimeUTC = StatTime
-                            databucket1.Legend = "Addresses"
-                            snmpconf.DataBuckets.Add(databucket1)
+                            Dim newDataBucket As New DataBucket
+                            newDataBucket.Key = "TOTALDHCPADDR"
+                            newDataBucket.Description = "Total Addreses in DHCP Scope"
+                            newDataBucket.MonType = MonitorType.TOTALDHCPADDR
+                            newDataBucket.Val = totalAddresses
+                            newDataBucket.DateTimeUTC = StatTime
+                            newDataBucket.Legend = "Addresses"
+                            snmpconf.DataBuckets.Add(newDataBucket)
                         End If
                     Catch ex As Exception
 
@@ -331,14 +331,14 @@ Partial Public Class SyslogHost
 
                         Else
                             'not available create!
-                            Dim databucket1 As New DataBucket
-                            databucket1.Key = "FREEDHCPADDR"
-                            databucket1.Description = "Free Addresses in Scope"
-                            databucket1.MonType = MonitorType.TOTALDHCPADDR
-                            databucket1.Val = FreeAddress
-                            databucket1.DateTimeUTC = StatTime
-                            databucket1.Legend = "Addresses"
-                            snmpconf.DataBuckets.Add(databucket1)
+                            Dim newDataBucket As New DataBucket
+                            newDataBucket.Key = "FREEDHCPADDR"
+                            newDataBucket.Description = "Free Addresses in Scope"
+                            newDataBucket.MonType = MonitorType.TOTALDHCPADDR
+                            newDataBucket.Val = FreeAddress
+                            newDataBucket.DateTimeUTC = StatTime
+                            newDataBucket.Legend = "Addresses"
+                            snmpconf.DataBuckets.Add(newDataBucket)
                         End If
                     Catch ex As Exception
 
@@ -353,14 +353,14 @@ Partial Public Class SyslogHost
 
                         Else
                             'not availabe create!
-                            Dim databucket1 As New DataBucket
-                            databucket1.Key = "USEDDHCPADDR"
-                            databucket1.Description = "Used Addresses in Scope"
-                            databucket1.MonType = MonitorType.TOTALDHCPADDR
-                            databucket1.Val = UsedAddress
-                            databucket1.DateTimeUTC = StatTime
-                            databucket1.Legend = "Addresses"
-                            snmpconf.DataBuckets.Add(databucket1)
+                            Dim newDataBucket As New DataBucket
+                            newDataBucket.Key = "USEDDHCPADDR"
+                            newDataBucket.Description = "Used Addresses in Scope"
+                            newDataBucket.MonType = MonitorType.TOTALDHCPADDR
+                            newDataBucket.Val = UsedAddress
+                            newDataBucket.DateTimeUTC = StatTime
+                            newDataBucket.Legend = "Addresses"
+                            snmpconf.DataBuckets.Add(newDataBucket)
                         End If
                     Catch ex As Exception
 
@@ -484,15 +484,15 @@ Partial Public Class SyslogHost
                             DataBucket.Val = FailoverStatus
                         Else
                             'not availabe create!
-                            Dim databucket1 As New DataBucket
-                            databucket1.Key = "DHCPFAILOVERSTATUS"
-                            databucket1.Description = "DHCP Failover Status"
-                            databucket1.MonType = MonitorType.DHCPFAILOVERSTATUS
-                            databucket1.TextVal = FailoverStatusTxt
-                            databucket1.Val = FailoverStatus
-                            databucket1.DateTimeUTC = StatTime
-                            databucket1.Legend = "Status"
-                            snmpconf.DataBuckets.Add(databucket1)
+                            Dim newDataBucket As New DataBucket
+                            newDataBucket.Key = "DHCPFAILOVERSTATUS"
+                            newDataBucket.Description = "DHCP Failover Status"
+                            newDataBucket.MonType = MonitorType.DHCPFAILOVERSTATUS
+                            newDataBucket.TextVal = FailoverStatusTxt
+                            newDataBucket.Val = FailoverStatus
+                            newDataBucket.DateTimeUTC = StatTime
+                            newDataBucket.Legend = "Status"
+                            snmpconf.DataBuckets.Add(newDataBucket)
                         End If
                     Catch ex As Exception
 
