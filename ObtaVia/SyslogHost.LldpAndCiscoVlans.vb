@@ -245,8 +245,6 @@ Partial Public Class SyslogHost
         ' The Catch has no Return, so an exception makes this function return Nothing.
         Try
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                Dim debugtext As String = ""
-                Dim debugtext2 As String = ""
                 ' The interface list is read the same way on both paths. Only the VLAN access and
                 ' trunk queries go through the agent.
                 InterfaceList = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
