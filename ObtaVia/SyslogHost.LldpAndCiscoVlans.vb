@@ -387,8 +387,8 @@ Partial Public Class SyslogHost
     ''' </summary>
     Function WalkToInterfaceVLANConfiguration(ByVal NetworkAgentID As String, ByVal InterfaceList As List(Of SNMP_Interface), ByVal intfaccess As List(Of SNMP_InterfaceAccess), ByVal InterfaceTrunks As List(Of SNMP_InterfaceTrunkState)) As List(Of PelbeVel.SNMP_Interface_VLAN_conf)
         Dim bytrunk As Boolean
-        Dim debugtext As String = ""
-        Dim debugtext2 As String = ""
+        Dim trunkDebugText As String = ""
+        Dim vlanDebugText As String = ""
         Dim myinfo As New NSSnmpInfo.SNMP_Info
         Dim list As New List(Of SNMP_Interface_VLAN_conf)
         Try
@@ -406,7 +406,7 @@ Partial Public Class SyslogHost
                             ' disabled row leaves the interface as non-trunk.
                             If line.TrunkState = Interface_TrunkState.Enable Then
                                 bytrunk = True
-                                debugtext = " > " & line.TrunkState.ToString
+                                trunkDebugText = " > " & line.TrunkState.ToString
                                 myvlanconf.InterfaceTrunkState = line
                                 If bytrunk Then
                                     Dim Vlantrunks As SNMP_TrunkVLANS
@@ -434,7 +434,7 @@ Partial Public Class SyslogHost
                     ' trunk state with VLan. If several entries match, the last one wins.
                     For Each Access In If(intfaccess, New List(Of SNMP_InterfaceAccess))
                         If Access.IfIndex = intf.IfIndex Then
-                            debugtext2 = " > VLAN " & Access.VlaNId
+                            vlanDebugText = " > VLAN " & Access.VlaNId
                             Dim mytrunkstate As New SNMP_InterfaceTrunkState
                             mytrunkstate.TrunkState = Interface_TrunkState.VLan
                             mytrunkstate.IfIndex = intf.IfIndex
@@ -445,8 +445,8 @@ Partial Public Class SyslogHost
                     ' Interfaces with neither a trunk nor an access entry are still added, with
                     ' only IfInterface set.
                     list.Add(myvlanconf)
-                    debugtext = ""
-                    debugtext2 = " "
+                    trunkDebugText = ""
+                    vlanDebugText = " "
                 End If
             Next
             Return list
