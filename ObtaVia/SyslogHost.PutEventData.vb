@@ -1782,9 +1782,9 @@ Partial Public Class SyslogHost
                ' 22) each lose their last character, which is a trailing punctuation mark in the
                ' message.
                DbQueueData.StatUser = getsrcdst.CleanUsername(EventAnalyze2(6))
-               DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(9), CStr(EventAnalyze2(9)).Length - 1))
+               DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(9), EventAnalyze2(9).Length - 1))
                DbQueueData.StatDstIP = IPAddress
-               DbQueueData.StatProtocol = (Microsoft.VisualBasic.Left(EventAnalyze2(14), CStr(EventAnalyze2(14)).Length - 1))
+               DbQueueData.StatProtocol = (Microsoft.VisualBasic.Left(EventAnalyze2(14), EventAnalyze2(14).Length - 1))
                ' IPsecOverNatT and IKE are grouped as "IPsec". WebVPN, SSL and AnyConnect-Parent
                ' are grouped as "SSLVPN". Other values are kept as sent.
                Select Case DbQueueData.StatProtocol
@@ -1805,8 +1805,8 @@ Partial Public Class SyslogHost
                   DbQueueData.StatReason = reason
                End If
 
-               DbQueueData.StatRecvBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(22), CStr(EventAnalyze2(22)).Length - 1))
-               DbQueueData.StatSendBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(19), CStr(EventAnalyze2(19)).Length - 1))
+               DbQueueData.StatRecvBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(22), EventAnalyze2(22).Length - 1))
+               DbQueueData.StatSendBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(19), EventAnalyze2(19).Length - 1))
                ' Received bytes come from token 22 and sent bytes from token 19. The total is
                ' their sum.
                DbQueueData.StatTotalBytes = DbQueueData.StatRecvBytes + DbQueueData.StatSendBytes
@@ -2066,7 +2066,7 @@ Partial Public Class SyslogHost
                   DbQueueData.DeviceType = DeviceType
                   DbQueueData.EventTag = sEventTag
                   DbQueueData.StatUser = getsrcdst.CleanUsername(EventAnalyze2(4))
-                  DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), CStr(EventAnalyze2(2)).Length - 1))
+                  DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), EventAnalyze2(2).Length - 1))
                   DbQueueData.StatDstIP = IPAddress
                   DbQueueData.StatProtocol = "IPSec"
                   Dim pos As Integer
@@ -2106,8 +2106,8 @@ Partial Public Class SyslogHost
                   ' The user is token 16 and the source is token 2, each without its last
                   ' character. This writes a forensic record (srcIP, DstIP, Protocol), not a
                   ' session statistics record.
-                  DbQueueData.StatUser = getsrcdst.CleanUsername(Microsoft.VisualBasic.Left(EventAnalyze2(16), CStr(EventAnalyze2(16)).Length - 1))
-                  DbQueueData.srcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), CStr(EventAnalyze2(2)).Length - 1))
+                  DbQueueData.StatUser = getsrcdst.CleanUsername(Microsoft.VisualBasic.Left(EventAnalyze2(16), EventAnalyze2(16).Length - 1))
+                  DbQueueData.srcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), EventAnalyze2(2).Length - 1))
                   DbQueueData.DstIP = IPAddress
                   DbQueueData.Protocol = "IPSec"
                   Dim pos As Integer
