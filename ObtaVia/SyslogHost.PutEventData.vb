@@ -1764,10 +1764,10 @@ Partial Public Class SyslogHost
 
          Case "113019"
             Dim DbQueueData As DbQueueData
-            Dim EventAnalyze2() As String
+            Dim eventWords() As String
             Try
                DbQueueData = New DbQueueData
-               EventAnalyze2 = Split(inEvent, " ")
+               eventWords = Split(inEvent, " ")
                ' The VPN session duration is parsed from comma-separated fields, and the start
                ' time is the message time minus that duration.
                DbQueueData.StatTimeSec = getTimeInSecASAVPN(inEvent, ",")
@@ -1781,10 +1781,10 @@ Partial Public Class SyslogHost
                ' The source address (token 9), protocol (token 14) and byte counts (tokens 19 and
                ' 22) each lose their last character, which is a trailing punctuation mark in the
                ' message.
-               DbQueueData.StatUser = getsrcdst.CleanUsername(EventAnalyze2(6))
-               DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(9), EventAnalyze2(9).Length - 1))
+               DbQueueData.StatUser = getsrcdst.CleanUsername(eventWords(6))
+               DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(eventWords(9), eventWords(9).Length - 1))
                DbQueueData.StatDstIP = IPAddress
-               DbQueueData.StatProtocol = (Microsoft.VisualBasic.Left(EventAnalyze2(14), EventAnalyze2(14).Length - 1))
+               DbQueueData.StatProtocol = (Microsoft.VisualBasic.Left(eventWords(14), eventWords(14).Length - 1))
                ' IPsecOverNatT and IKE are grouped as "IPsec". WebVPN, SSL and AnyConnect-Parent
                ' are grouped as "SSLVPN". Other values are kept as sent.
                Select Case DbQueueData.StatProtocol
@@ -1805,8 +1805,8 @@ Partial Public Class SyslogHost
                   DbQueueData.StatReason = reason
                End If
 
-               DbQueueData.StatRecvBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(22), EventAnalyze2(22).Length - 1))
-               DbQueueData.StatSendBytes = CLng(Microsoft.VisualBasic.Left(EventAnalyze2(19), EventAnalyze2(19).Length - 1))
+               DbQueueData.StatRecvBytes = CLng(Microsoft.VisualBasic.Left(eventWords(22), eventWords(22).Length - 1))
+               DbQueueData.StatSendBytes = CLng(Microsoft.VisualBasic.Left(eventWords(19), eventWords(19).Length - 1))
                ' Received bytes come from token 22 and sent bytes from token 19. The total is
                ' their sum.
                DbQueueData.StatTotalBytes = DbQueueData.StatRecvBytes + DbQueueData.StatSendBytes
@@ -1817,7 +1817,7 @@ Partial Public Class SyslogHost
                RaiseEvent WriteToErrorLog("PutEventData - Cisco ASA VPN - 113019", ex.Message)
             Finally
                DbQueueData = Nothing
-               EventAnalyze2 = Nothing
+               eventWords = Nothing
             End Try
 
             ' ASA VPN Connect
@@ -2048,11 +2048,11 @@ Partial Public Class SyslogHost
             Case "AUTH/28"
 
                Dim DbQueueData As DbQueueData
-               Dim EventAnalyze2() As String
+               Dim eventWords() As String
 
                DbQueueData = New DbQueueData
                Try
-                  EventAnalyze2 = Split(inEvent, " ")
+                  eventWords = Split(inEvent, " ")
                   ' The duration is token 14, the user is token 4, the source is token 2 without
                   ' its last character, received bytes are token 22 and sent bytes are token 18.
                   ' The protocol is the fixed string "IPSec", which differs in case from "IPsec"
@@ -2065,8 +2065,8 @@ Partial Public Class SyslogHost
                   DbQueueData.Device = mIPAddress
                   DbQueueData.DeviceType = DeviceType
                   DbQueueData.EventTag = sEventTag
-                  DbQueueData.StatUser = getsrcdst.CleanUsername(EventAnalyze2(4))
-                  DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), EventAnalyze2(2).Length - 1))
+                  DbQueueData.StatUser = getsrcdst.CleanUsername(eventWords(4))
+                  DbQueueData.StatSrcIP = (Microsoft.VisualBasic.Left(eventWords(2), eventWords(2).Length - 1))
                   DbQueueData.StatDstIP = IPAddress
                   DbQueueData.StatProtocol = "IPSec"
                   Dim pos As Integer
@@ -2077,8 +2077,8 @@ Partial Public Class SyslogHost
                      reason = Microsoft.VisualBasic.Right(inEvent, inEvent.Length - (pos + 7))
                      DbQueueData.StatReason = reason
                   End If
-                  DbQueueData.StatRecvBytes = CLng(EventAnalyze2(22))
-                  DbQueueData.StatSendBytes = CLng(EventAnalyze2(18))
+                  DbQueueData.StatRecvBytes = CLng(eventWords(22))
+                  DbQueueData.StatSendBytes = CLng(eventWords(18))
                   DbQueueData.StatTotalBytes = DbQueueData.StatRecvBytes + DbQueueData.StatSendBytes
                   DbQueueData.CreateSrcDstStatistics = True
                   ServerDBlog.PutToDBQueue(DbQueueData)
@@ -2087,18 +2087,18 @@ Partial Public Class SyslogHost
                   RaiseEvent WriteToErrorLog("PutEventData - CISCOVPN - AUTH/28", ex.Message)
                Finally
                   DbQueueData = Nothing
-                  EventAnalyze2 = Nothing
+                  eventWords = Nothing
                End Try
             Case "AUTH/5"
                Dim DbQueueData As DbQueueData
-               Dim EventAnalyze2() As String
+               Dim eventWords() As String
 
                DbQueueData = New DbQueueData
                Try
                   ' Check if there is a source and dest event that is not finished
                   If OldEventIdentity = EventIdentity Then
                   End If
-                  EventAnalyze2 = Split(inEvent, " ")
+                  eventWords = Split(inEvent, " ")
                   DbQueueData.UTCTime = UtcTime
                   DbQueueData.Device = mIPAddress
                   DbQueueData.DeviceType = DeviceType
@@ -2106,8 +2106,8 @@ Partial Public Class SyslogHost
                   ' The user is token 16 and the source is token 2, each without its last
                   ' character. This writes a forensic record (srcIP, DstIP, Protocol), not a
                   ' session statistics record.
-                  DbQueueData.StatUser = getsrcdst.CleanUsername(Microsoft.VisualBasic.Left(EventAnalyze2(16), EventAnalyze2(16).Length - 1))
-                  DbQueueData.srcIP = (Microsoft.VisualBasic.Left(EventAnalyze2(2), EventAnalyze2(2).Length - 1))
+                  DbQueueData.StatUser = getsrcdst.CleanUsername(Microsoft.VisualBasic.Left(eventWords(16), eventWords(16).Length - 1))
+                  DbQueueData.srcIP = (Microsoft.VisualBasic.Left(eventWords(2), eventWords(2).Length - 1))
                   DbQueueData.DstIP = IPAddress
                   DbQueueData.Protocol = "IPSec"
                   Dim pos As Integer
@@ -2131,7 +2131,7 @@ Partial Public Class SyslogHost
                   RaiseEvent WriteToErrorLog("PutEventData - CISCOVPN - AUTH/5", ex.Message)
                Finally
                   DbQueueData = Nothing
-                  EventAnalyze2 = Nothing
+                  eventWords = Nothing
                End Try
          End Select
       ElseIf DeviceConfiguration.DeviceType = "WINDOWSAGENT" Then
