@@ -155,7 +155,7 @@ Partial Public Class SyslogHost
     Public Function NetworkAgent_CiscoSaveRunningConfig(ByVal NetworkAgentID As String, ByVal device As String, ByVal Cred As DeviceCredential, ByVal Version As Integer) As Boolean
         ' This random value is the ccCopyTable row index. The three sets and the final get must
         ' all use the same value.
-        Dim masterrandom As Integer = mdSyslogFunctions.getRandomInt(1, 254)
+        Dim copyRowIndex As Integer = mdSyslogFunctions.getRandomInt(1, 254)
 
         Dim iSnmpDataValArry As New List(Of SNMP_Data_Value)
         Dim iSnmpSetValue As New List(Of SNMP_Data_Value)
@@ -169,16 +169,16 @@ Partial Public Class SyslogHost
         Try
 
             ' Source file type 4 is runningConfig in that MIB.
-            iSNMPData = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 4)
+            iSNMPData = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & copyRowIndex.ToString, SNMP_DataType.SNMP_Integer, 4)
             iSnmpDataValArry.Add(iSNMPData)
 
             ' Destination file type 3 is startupConfig.
-            iSNMPData_SR = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 3)
+            iSNMPData_SR = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & copyRowIndex.ToString, SNMP_DataType.SNMP_Integer, 3)
             iSnmpDataValArry.Add(iSNMPData_SR)
 
             ' Row status 4 (createAndGo) creates the row and starts the copy in the same request
             ' as source and destination. The result of the set is not checked.
-            iSNMPData_SC = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & masterrandom.ToString, SNMP_DataType.SNMP_Integer, 4)
+            iSNMPData_SC = New SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & copyRowIndex.ToString, SNMP_DataType.SNMP_Integer, 4)
             iSnmpDataValArry.Add(iSNMPData_SC)
             NetworkAgentService.NetworkAgent_SNMPSet(NetworkAgentID, device, iSnmpDataValArry, Cred, Cred.Timeout)
 
@@ -187,7 +187,7 @@ Partial Public Class SyslogHost
             Threading.Thread.Sleep(3000)
 
             ' Column .10 is ccCopyState for the same row.
-            locCopyStatus = NetworkAgentService.NetworkAgent_SNMPGet(NetworkAgentID, device, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." & masterrandom.ToString, Cred, Cred.Timeout)
+            locCopyStatus = NetworkAgentService.NetworkAgent_SNMPGet(NetworkAgentID, device, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." & copyRowIndex.ToString, Cred, Cred.Timeout)
 
             ' True only when the get succeeds and ccCopyState is 3 (successful). The value is
             ' written to the console.
