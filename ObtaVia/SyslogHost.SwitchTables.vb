@@ -227,7 +227,6 @@ Partial Public Class SyslogHost
                         ' IPAddress
                         Dim tempInterface As New SNMP_ipnetToMediaTable
                         tempInterface = NewInterfaces.Find(Function(i) i.ID = tempID)
-                        Dim tempCoder As New System.Text.UTF8Encoding
                         tempInterface.IPAddress = tData.Value.ToString
                 End Select
 
