@@ -320,7 +320,7 @@ Partial Public Class SyslogHost
 
                     ' The timestamp is stored even when this first sample failed. The next call
                     ' compares against it.
-                    dSNMPInterfaceV.timelast = CLng(ifTimeNow)
+                    dSNMPInterfaceV.timelast = ifTimeNow
                     If Failed = True Then
                         ' Zero baselines make the following successful call only re-store the
                         ' counters.
