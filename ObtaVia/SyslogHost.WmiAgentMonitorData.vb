@@ -87,15 +87,15 @@ Partial Public Class SyslogHost
                                     ' Types 0 and 2 store the numeric value and type 1 stores
                                     ' text. For any other type only the timestamp changes.
                                     Select Case Monitor.DataType
-                                        Case 0
+                                        Case mDatatype.Val
                                             tmpDatabucket.Val = Monitor.LastValue
                                             tmpDatabucket.DataType = 0
-                                        Case 1
+                                        Case mDatatype.Txt
                                             ' A null LastTextValue throws here. The swallowed
                                             ' exception leaves the bucket unchanged.
                                             tmpDatabucket.TextVal = Monitor.LastTextValue.ToString()
                                             tmpDatabucket.DataType = 1
-                                        Case 2
+                                        Case mDatatype.ValTxt
                                             tmpDatabucket.Val = Monitor.LastValue
                                             tmpDatabucket.DataType = 2
 
@@ -109,13 +109,13 @@ Partial Public Class SyslogHost
                                     ' For an unknown DataType, the new bucket is still added, but
                                     ' with no value set.
                                     Select Case Monitor.DataType
-                                        Case 0
+                                        Case mDatatype.Val
                                             newDataBucket.Val = Monitor.LastValue
                                             newDataBucket.DataType = 0
-                                        Case 1
+                                        Case mDatatype.Txt
                                             newDataBucket.TextVal = Monitor.LastTextValue.ToString()
                                             newDataBucket.DataType = 1
-                                        Case 2
+                                        Case mDatatype.ValTxt
                                             newDataBucket.Val = Monitor.LastValue
                                             newDataBucket.DataType = 2
                                     End Select
