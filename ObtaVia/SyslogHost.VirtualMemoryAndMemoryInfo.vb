@@ -19,13 +19,12 @@ Partial Public Class SyslogHost
 #Region "WMI"
     ''' <summary>
     ''' Reads virtual memory over the WMI agent, stores the row and data values, builds the status
-    ''' text and runs the threshold check. Despite its name, memUsed holds the total virtual memory
-    ''' and memcachedvalue holds the used part.
+    ''' text and runs the threshold check.
     ''' </summary>
     Public Sub MonitorWMI_VirtualMemory(ByVal snmpconf As SNMPMonitorConfiguration, ByVal StatTime As Long)
         Try
-            Dim memcachedvalue As Long = 0
             Dim memUsed As Long = 0
+            Dim memTotal As Long = 0
             Dim memFree As Long = 0
             Dim uusedpercent As Long
             Dim ffreepercent As Long
@@ -34,17 +33,17 @@ Partial Public Class SyslogHost
             If Not IsNothing(WMIAgent) Then
                 If WMIAgent.IsConnected Then
                     memFree = WMIAgent.WMIgetFreeVirtualMemory
-                    memUsed = WMIAgent.WMIgetTotalVirtualMemory
+                    memTotal = WMIAgent.WMIgetTotalVirtualMemory
                     ' Used is total minus free. Example: total 8589934592 and free 2147483648 give
                     ' used 6442450944.
-                    memcachedvalue = memUsed - memFree
+                    memUsed = memTotal - memFree
                     ' CLng rounds the double quotient. With the numbers above, used is 75 and free
                     ' is 25. A total of zero makes the quotient NaN, CLng then throws, and the
                     ' outer Catch records status 0.
-                    uusedpercent = CLng(memcachedvalue / memUsed * 100)
-                    ffreepercent = CLng(memFree / memUsed * 100)
+                    uusedpercent = CLng(memUsed / memTotal * 100)
+                    ffreepercent = CLng(memFree / memTotal * 100)
                     ' The arguments are used bytes, then free bytes (total minus used), then 0.
-                    ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memcachedvalue, memUsed - memcachedvalue, 0)
+                    ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
                     ' Each data value has its own Try, so a failure on one key does not stop the
                     ' others from being filled. A key is added on the first run and only updated
                     ' in place after that.
@@ -52,14 +51,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZEVIRTUALMEMORY")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = memUsed
+                            dbucket.Val = memTotal
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "TOTALSIZEVIRTUALMEMORY"
                             dbucket.Description = "Total Virtual Memory size in Bytes"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = memUsed
+                            dbucket.Val = memTotal
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "Bytes"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -111,14 +110,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORY")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = memcachedvalue
+                            dbucket.Val = memUsed
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "USEDVIRTUALMEMORY"
                             dbucket.Description = "Used Virtual Memory in Bytes"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = memcachedvalue
+                            dbucket.Val = memUsed
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "Bytes"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -171,28 +170,28 @@ Partial Public Class SyslogHost
 
             ' Free is clamped to 0 when used is reported above total, so LastmemFreeVal is never
             ' negative.
-            If memUsed = 0 And memcachedvalue = 0 Then
+            If memTotal = 0 And memUsed = 0 Then
                 DeviceConfiguration.LastmemFreeVal = 0
             Else
-                If memUsed < memcachedvalue Then
+                If memTotal < memUsed Then
                     DeviceConfiguration.LastmemFreeVal = 0
                 Else
-                    DeviceConfiguration.LastmemFreeVal = memUsed - memcachedvalue
+                    DeviceConfiguration.LastmemFreeVal = memTotal - memUsed
                 End If
             End If
-            DeviceConfiguration.LastmemUsedVal = memcachedvalue
+            DeviceConfiguration.LastmemUsedVal = memUsed
             Try
                 ' The unit is chosen by the free size, the figure printed. Example: free
                 ' 2147483648 bytes is 2048 MB, which is over 999, so it is shown as "2.00 GB".
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
@@ -230,8 +229,8 @@ Partial Public Class SyslogHost
     ''' is not read from the agent; it is derived as Free plus Used.
     ''' </summary>
     Public Sub MonitorWMI_VirtualMemory_Agent(ByVal snmpconf As SNMPMonitorConfiguration, ByVal StatTime As Long, ByVal Used As Long, ByVal Free As Long, Largest As Long)
-        Dim memcachedvalue As Long = 0
         Dim memUsed As Long = 0
+        Dim memTotal As Long = 0
         Dim memFree As Long = 0
         Dim uusedpercent As Long
         Dim ffreepercent As Long
@@ -239,29 +238,29 @@ Partial Public Class SyslogHost
 
             If Not IsNothing(snmpconf) Then
                 memFree = Free
-                memcachedvalue = Used
+                memUsed = Used
                 ' Example: Used 3221225472 and Free 1073741824 give a total of 4294967296. That
                 ' makes used 75 percent and free 25 percent.
-                memUsed = memFree + memcachedvalue
+                memTotal = memFree + memUsed
                 ' A zero total, meaning both Used and Free are 0, makes CLng throw on NaN, and the
                 ' outer Catch records status 0.
-                uusedpercent = CLng(memcachedvalue / memUsed * 100)
-                ffreepercent = CLng(memFree / memUsed * 100)
-                ' The row gets used bytes and free bytes; memUsed - memcachedvalue equals Free
+                uusedpercent = CLng(memUsed / memTotal * 100)
+                ffreepercent = CLng(memFree / memTotal * 100)
+                ' The row gets used bytes and free bytes; memTotal - memUsed equals Free
                 ' here.
-                ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memcachedvalue, memUsed - memcachedvalue, 0)
+                ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
                 Try
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZEVIRTUALMEMORY")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = memUsed
+                        dbucket.Val = memTotal
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "TOTALSIZEVIRTUALMEMORY"
                         dbucket.Description = "Total Virtual Memory size in Bytes"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = memUsed
+                        dbucket.Val = memTotal
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "Bytes"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -314,14 +313,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORY")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = memcachedvalue
+                        dbucket.Val = memUsed
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "USEDVIRTUALMEMORY"
                         dbucket.Description = "Used Virtual Memory in Bytes"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = memcachedvalue
+                        dbucket.Val = memUsed
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "Bytes"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -355,27 +354,27 @@ Partial Public Class SyslogHost
                 snmpconf.LastValue = memFree
             End If
 
-            If memUsed = 0 And memcachedvalue = 0 Then
+            If memTotal = 0 And memUsed = 0 Then
                 DeviceConfiguration.LastmemFreeVal = 0
             Else
-                If memUsed < memcachedvalue Then
+                If memTotal < memUsed Then
                     DeviceConfiguration.LastmemFreeVal = 0
                 Else
-                    DeviceConfiguration.LastmemFreeVal = memUsed - memcachedvalue
+                    DeviceConfiguration.LastmemFreeVal = memTotal - memUsed
                 End If
             End If
-            DeviceConfiguration.LastmemUsedVal = memcachedvalue
+            DeviceConfiguration.LastmemUsedVal = memUsed
             Try
                 ' The unit is chosen by the free size in MB, the printed figure.
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
