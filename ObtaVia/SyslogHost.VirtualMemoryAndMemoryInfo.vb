@@ -26,8 +26,8 @@ Partial Public Class SyslogHost
             Dim memUsed As Long = 0
             Dim memTotal As Long = 0
             Dim memFree As Long = 0
-            Dim uusedpercent As Long
-            Dim ffreepercent As Long
+            Dim usedPercent As Long
+            Dim freePercent As Long
             ' Without an agent or connection, a zero row is still written and the monitor is saved
             ' with status 0. Exit Sub then skips the text and threshold steps.
             If Not IsNothing(WMIAgent) Then
@@ -40,8 +40,8 @@ Partial Public Class SyslogHost
                     ' CLng rounds the double quotient. With the numbers above, used is 75 and free
                     ' is 25. A total of zero makes the quotient NaN, CLng then throws, and the
                     ' outer Catch records status 0.
-                    uusedpercent = CLng(memUsed / memTotal * 100)
-                    ffreepercent = CLng(memFree / memTotal * 100)
+                    usedPercent = CLng(memUsed / memTotal * 100)
+                    freePercent = CLng(memFree / memTotal * 100)
                     ' The arguments are used bytes, then free bytes (total minus used), then 0.
                     ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
                     ' Each data value has its own Try, so a failure on one key does not stop the
@@ -91,14 +91,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREEVIRTUALMEMORYPERCENT")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = ffreepercent
+                            dbucket.Val = freePercent
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "FREEVIRTUALMEMORYPERCENT"
                             dbucket.Description = "Free Virtual Memory in Percent"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = ffreepercent
+                            dbucket.Val = freePercent
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "%"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -129,14 +129,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORYPERCENT")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = uusedpercent
+                            dbucket.Val = usedPercent
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "USEDVIRTUALMEMORYPERCENT"
                             dbucket.Description = "Used Virtual Memory in Percent"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = uusedpercent
+                            dbucket.Val = usedPercent
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "%"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -186,12 +186,12 @@ Partial Public Class SyslogHost
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
@@ -232,8 +232,8 @@ Partial Public Class SyslogHost
         Dim memUsed As Long = 0
         Dim memTotal As Long = 0
         Dim memFree As Long = 0
-        Dim uusedpercent As Long
-        Dim ffreepercent As Long
+        Dim usedPercent As Long
+        Dim freePercent As Long
         Try
 
             If Not IsNothing(snmpconf) Then
@@ -244,8 +244,8 @@ Partial Public Class SyslogHost
                 memTotal = memFree + memUsed
                 ' A zero total, meaning both Used and Free are 0, makes CLng throw on NaN, and the
                 ' outer Catch records status 0.
-                uusedpercent = CLng(memUsed / memTotal * 100)
-                ffreepercent = CLng(memFree / memTotal * 100)
+                usedPercent = CLng(memUsed / memTotal * 100)
+                freePercent = CLng(memFree / memTotal * 100)
                 ' The row gets used bytes and free bytes; memTotal - memUsed equals Free
                 ' here.
                 ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
@@ -294,14 +294,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREEVIRTUALMEMORYPERCENT")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = ffreepercent
+                        dbucket.Val = freePercent
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "FREEVIRTUALMEMORYPERCENT"
                         dbucket.Description = "Free Virtual Memory in Percent"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = ffreepercent
+                        dbucket.Val = freePercent
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "%"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -332,14 +332,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORYPERCENT")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = uusedpercent
+                        dbucket.Val = usedPercent
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "USEDVIRTUALMEMORYPERCENT"
                         dbucket.Description = "Used Virtual Memory in Percent"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = uusedpercent
+                        dbucket.Val = usedPercent
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "%"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -369,12 +369,12 @@ Partial Public Class SyslogHost
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
