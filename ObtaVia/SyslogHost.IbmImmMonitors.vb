@@ -88,28 +88,28 @@ Partial Public Class SyslogHost
                     Try
                         ' A failure while updating the buckets is swallowed by the empty Catch, so
                         ' the poll is still marked OK below.
-                        Dim existingserout As PelbeVel.DataBucket
+                        Dim existingBucket As PelbeVel.DataBucket
                         ' At most one bucket per key is kept. It is created on the first
                         ' successful poll and updated in place afterwards.
-                        existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
+                        existingBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
 
                         ' Only Val, TextVal and DateTimeUTC are refreshed on an existing bucket.
                         ' Description and Legend keep the values set when it was created.
-                        If Not IsNothing(existingserout) Then
-                            existingserout.Val = CDbl(ValueInt)
-                            existingserout.TextVal = Value
-                            existingserout.DateTimeUTC = StatTime
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = CDbl(ValueInt)
+                            existingBucket.TextVal = Value
+                            existingBucket.DateTimeUTC = StatTime
                         Else
-                            Dim serout As New PelbeVel.DataBucket
-                            serout.Key = "MEMHEALTH"
-                            serout.Description = "Memory Health"
-                            serout.MonType = PelbeVel.MonitorType.TYPE_MemoryHealth
+                            Dim newBucket As New PelbeVel.DataBucket
+                            newBucket.Key = "MEMHEALTH"
+                            newBucket.Description = "Memory Health"
+                            newBucket.MonType = PelbeVel.MonitorType.TYPE_MemoryHealth
 
-                            serout.Val = CDbl(ValueInt)
-                            serout.TextVal = Value
-                            serout.DateTimeUTC = StatTime
-                            serout.Legend = "Health State"
-                            snmpconf.DataBuckets.Add(serout)
+                            newBucket.Val = CDbl(ValueInt)
+                            newBucket.TextVal = Value
+                            newBucket.DateTimeUTC = StatTime
+                            newBucket.Legend = "Health State"
+                            snmpconf.DataBuckets.Add(newBucket)
                         End If
                     Catch ex As Exception
                     End Try
@@ -230,23 +230,23 @@ Partial Public Class SyslogHost
 
                         'add data to the datapackets as well
                         Try
-                            Dim existingserout As PelbeVel.DataBucket
-                            existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
+                            Dim existingBucket As PelbeVel.DataBucket
+                            existingBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
 
-                            If Not IsNothing(existingserout) Then
-                                existingserout.Val = CDbl(ValueInt)
-                                existingserout.TextVal = Value
-                                existingserout.DateTimeUTC = StatTime
+                            If Not IsNothing(existingBucket) Then
+                                existingBucket.Val = CDbl(ValueInt)
+                                existingBucket.TextVal = Value
+                                existingBucket.DateTimeUTC = StatTime
                             Else
-                                Dim serout As New PelbeVel.DataBucket
-                                serout.Key = "DISKHEALTH"
-                                serout.Description = "Disk Health"
-                                serout.MonType = PelbeVel.MonitorType.TYPE_DiskHealth
-                                serout.Val = CDbl(ValueInt)
-                                serout.TextVal = Value
-                                serout.DateTimeUTC = StatTime
-                                serout.Legend = "Health State"
-                                snmpconf.DataBuckets.Add(serout)
+                                Dim newBucket As New PelbeVel.DataBucket
+                                newBucket.Key = "DISKHEALTH"
+                                newBucket.Description = "Disk Health"
+                                newBucket.MonType = PelbeVel.MonitorType.TYPE_DiskHealth
+                                newBucket.Val = CDbl(ValueInt)
+                                newBucket.TextVal = Value
+                                newBucket.DateTimeUTC = StatTime
+                                newBucket.Legend = "Health State"
+                                snmpconf.DataBuckets.Add(newBucket)
                             End If
                         Catch ex As Exception
                         End Try
@@ -374,23 +374,23 @@ Partial Public Class SyslogHost
 
                 'add data to the datapackets as well
                 Try
-                    Dim existingserout As PelbeVel.DataBucket
-                    existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
+                    Dim existingBucket As PelbeVel.DataBucket
+                    existingBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
 
-                    If Not IsNothing(existingserout) Then
-                        existingserout.Val = CDbl(ValueInt)
-                        existingserout.TextVal = Value
-                        existingserout.DateTimeUTC = StatTime
+                    If Not IsNothing(existingBucket) Then
+                        existingBucket.Val = CDbl(ValueInt)
+                        existingBucket.TextVal = Value
+                        existingBucket.DateTimeUTC = StatTime
                     Else
-                        Dim serout As New PelbeVel.DataBucket
-                        serout.Key = "PSUHEALTH"
-                        serout.Description = "Power Supply Health"
-                        serout.MonType = PelbeVel.MonitorType.TYPE_PSUHealth
-                        serout.Val = CDbl(ValueInt)
-                        serout.TextVal = Value
-                        serout.DateTimeUTC = StatTime
-                        serout.Legend = "Health State"
-                        snmpconf.DataBuckets.Add(serout)
+                        Dim newBucket As New PelbeVel.DataBucket
+                        newBucket.Key = "PSUHEALTH"
+                        newBucket.Description = "Power Supply Health"
+                        newBucket.MonType = PelbeVel.MonitorType.TYPE_PSUHealth
+                        newBucket.Val = CDbl(ValueInt)
+                        newBucket.TextVal = Value
+                        newBucket.DateTimeUTC = StatTime
+                        newBucket.Legend = "Health State"
+                        snmpconf.DataBuckets.Add(newBucket)
                     End If
                 Catch ex As Exception
                 End Try
@@ -491,23 +491,23 @@ Partial Public Class SyslogHost
 
                         'add data to the datapackets as well
                         Try
-                            Dim existingserout As PelbeVel.DataBucket
-                            existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
+                            Dim existingBucket As PelbeVel.DataBucket
+                            existingBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
 
-                            If Not IsNothing(existingserout) Then
-                                existingserout.Val = CDbl(ValueInt)
-                                existingserout.TextVal = Value
-                                existingserout.DateTimeUTC = StatTime
+                            If Not IsNothing(existingBucket) Then
+                                existingBucket.Val = CDbl(ValueInt)
+                                existingBucket.TextVal = Value
+                                existingBucket.DateTimeUTC = StatTime
                             Else
-                                Dim serout As New PelbeVel.DataBucket
-                                serout.Key = "FANHEALTH"
-                                serout.Description = "Fan Health"
-                                serout.MonType = PelbeVel.MonitorType.TYPE_FANHealth
-                                serout.Val = CDbl(ValueInt)
-                                serout.TextVal = Value
-                                serout.DateTimeUTC = StatTime
-                                serout.Legend = "Health State"
-                                snmpconf.DataBuckets.Add(serout)
+                                Dim newBucket As New PelbeVel.DataBucket
+                                newBucket.Key = "FANHEALTH"
+                                newBucket.Description = "Fan Health"
+                                newBucket.MonType = PelbeVel.MonitorType.TYPE_FANHealth
+                                newBucket.Val = CDbl(ValueInt)
+                                newBucket.TextVal = Value
+                                newBucket.DateTimeUTC = StatTime
+                                newBucket.Legend = "Health State"
+                                snmpconf.DataBuckets.Add(newBucket)
                             End If
                         Catch ex As Exception
                         End Try
@@ -623,23 +623,23 @@ Partial Public Class SyslogHost
 
                     'add data to the datapackets as well
                     Try
-                        Dim existingserout As PelbeVel.DataBucket
-                        existingserout = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "TEMPHEALTH")
+                        Dim existingBucket As PelbeVel.DataBucket
+                        existingBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "TEMPHEALTH")
 
-                        If Not IsNothing(existingserout) Then
-                            existingserout.Val = CDbl(ValueInt)
-                            existingserout.TextVal = Value
-                            existingserout.DateTimeUTC = StatTime
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = CDbl(ValueInt)
+                            existingBucket.TextVal = Value
+                            existingBucket.DateTimeUTC = StatTime
                         Else
-                            Dim serout As New PelbeVel.DataBucket
-                            serout.Key = "TEMPHEALTH"
-                            serout.Description = "Temperature Health"
-                            serout.MonType = PelbeVel.MonitorType.TYPE_TemperatureHealth
-                            serout.Val = CDbl(ValueInt)
-                            serout.TextVal = Value
-                            serout.DateTimeUTC = StatTime
-                            serout.Legend = "Health State"
-                            snmpconf.DataBuckets.Add(serout)
+                            Dim newBucket As New PelbeVel.DataBucket
+                            newBucket.Key = "TEMPHEALTH"
+                            newBucket.Description = "Temperature Health"
+                            newBucket.MonType = PelbeVel.MonitorType.TYPE_TemperatureHealth
+                            newBucket.Val = CDbl(ValueInt)
+                            newBucket.TextVal = Value
+                            newBucket.DateTimeUTC = StatTime
+                            newBucket.Legend = "Health State"
+                            snmpconf.DataBuckets.Add(newBucket)
                         End If
                     Catch ex As Exception
                     End Try
