@@ -74,16 +74,16 @@ Partial Public Class SyslogHost
                         ResponseTimeDb.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
                         ResponseTimeDb.DateTimeUTC = StatTime
                     Else
-                        Dim _readt As New DataBucket
+                        Dim newBucket As New DataBucket
 
-                        _readt.Key = "RESPONSETIME"
-                        _readt.Description = "ICMP Responsetime"
-                        _readt.MonType = MonitorType.SNMPInt
-                        _readt.Val = ReturnMessage.RTT
-                        _readt.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
-                        _readt.DateTimeUTC = StatTime
-                        _readt.Legend = "ICMP Responsetime"
-                        snmpconf.DataBuckets.Add(_readt)
+                        newBucket.Key = "RESPONSETIME"
+                        newBucket.Description = "ICMP Responsetime"
+                        newBucket.MonType = MonitorType.SNMPInt
+                        newBucket.Val = ReturnMessage.RTT
+                        newBucket.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
+                        newBucket.DateTimeUTC = StatTime
+                        newBucket.Legend = "ICMP Responsetime"
+                        snmpconf.DataBuckets.Add(newBucket)
 
                     End If
 
@@ -252,16 +252,16 @@ Partial Public Class SyslogHost
                             ResponseTimeDb.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
                             ResponseTimeDb.DateTimeUTC = StatTime
                         Else
-                            Dim _readt As New DataBucket
+                            Dim newBucket As New DataBucket
 
-                            _readt.Key = "RESPONSETIME"
-                            _readt.Description = "ICMP Responsetime"
-                            _readt.MonType = MonitorType.SNMPInt
-                            _readt.Val = newData.ResponseTime
-                            _readt.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
-                            _readt.DateTimeUTC = StatTime
-                            _readt.Legend = "ICMP Responsetime"
-                            snmpconf.DataBuckets.Add(_readt)
+                            newBucket.Key = "RESPONSETIME"
+                            newBucket.Description = "ICMP Responsetime"
+                            newBucket.MonType = MonitorType.SNMPInt
+                            newBucket.Val = newData.ResponseTime
+                            newBucket.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
+                            newBucket.DateTimeUTC = StatTime
+                            newBucket.Legend = "ICMP Responsetime"
+                            snmpconf.DataBuckets.Add(newBucket)
 
                         End If
 
@@ -334,16 +334,16 @@ Partial Public Class SyslogHost
                             ResponseTimeDb.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
                             ResponseTimeDb.DateTimeUTC = StatTime
                         Else
-                            Dim _readt As New DataBucket
+                            Dim newBucket As New DataBucket
 
-                            _readt.Key = "RESPONSETIME"
-                            _readt.Description = "ICMP Responsetime"
-                            _readt.MonType = MonitorType.SNMPInt
-                            _readt.Val = newData.ResponseTime
-                            _readt.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
-                            _readt.DateTimeUTC = StatTime
-                            _readt.Legend = "ICMP Responsetime"
-                            snmpconf.DataBuckets.Add(_readt)
+                            newBucket.Key = "RESPONSETIME"
+                            newBucket.Description = "ICMP Responsetime"
+                            newBucket.MonType = MonitorType.SNMPInt
+                            newBucket.Val = newData.ResponseTime
+                            newBucket.TextVal = getPrettyTimeFromMilliSeconds(newData.ResponseTime)
+                            newBucket.DateTimeUTC = StatTime
+                            newBucket.Legend = "ICMP Responsetime"
+                            snmpconf.DataBuckets.Add(newBucket)
 
                         End If
 
@@ -446,16 +446,16 @@ Partial Public Class SyslogHost
                         ResponseTimeDb.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
                         ResponseTimeDb.DateTimeUTC = StatTime
                     Else
-                        Dim _readt As New DataBucket
+                        Dim newBucket As New DataBucket
 
-                        _readt.Key = "RESPONSETIME"
-                        _readt.Description = "ICMP Responsetime"
-                        _readt.MonType = MonitorType.SNMPInt
-                        _readt.Val = ReturnMessage.RTT
-                        _readt.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
-                        _readt.DateTimeUTC = StatTime
-                        _readt.Legend = "ICMP Responsetime"
-                        snmpconf.DataBuckets.Add(_readt)
+                        newBucket.Key = "RESPONSETIME"
+                        newBucket.Description = "ICMP Responsetime"
+                        newBucket.MonType = MonitorType.SNMPInt
+                        newBucket.Val = ReturnMessage.RTT
+                        newBucket.TextVal = getPrettyTimeFromMilliSeconds(CInt(ReturnMessage.RTT))
+                        newBucket.DateTimeUTC = StatTime
+                        newBucket.Legend = "ICMP Responsetime"
+                        snmpconf.DataBuckets.Add(newBucket)
 
                     End If
 
