@@ -449,7 +449,7 @@ Partial Public Class SyslogHost
                             If status.Status = True Then
                                 Dim greens As Integer = 0, yellows As Integer = 0, reds As Integer = 0, failuretypes As Integer = 0
 
-                                Dim lastr As String = ""
+                                Dim healthColour As String = ""
 
                                 If IsNothing(status.DataString) = False Then
                                     ' Elements 0 to 3 of DataString are read as the green, yellow,
@@ -457,7 +457,7 @@ Partial Public Class SyslogHost
                                     ' text that CInt cannot convert, throws into the outer Catch.
                                     ' A Nothing DataString leaves every count at zero, so no
                                     ' branch below matches. Then no monitor data row is written,
-                                    ' lastr stays empty, and the status is still set to OK.
+                                    ' healthColour stays empty, and the status is still set to OK.
                                     greens = CInt(status.DataString(0))
                                     yellows = CInt(status.DataString(1))
                                     reds = CInt(status.DataString(2))
@@ -470,25 +470,25 @@ Partial Public Class SyslogHost
                                 ' report Red. The numeric codes are 1 Green, 0 Red, 2 Yellow and 3
                                 ' Unknown.
                                 If greens > 0 And yellows = 0 And reds = 0 And failuretypes = 0 Then
-                                    lastr = "Green"
+                                    healthColour = "Green"
                                     snmpconf.LastValue = 1
-                                    snmpconf.LastTextValue = lastr
-                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, lastr, 100, 0)
+                                    snmpconf.LastTextValue = healthColour
+                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, healthColour, 100, 0)
                                 ElseIf reds > 0 Then
-                                    lastr = "Red"
+                                    healthColour = "Red"
                                     snmpconf.LastValue = 0
-                                    snmpconf.LastTextValue = lastr
-                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, lastr, 100, 0)
+                                    snmpconf.LastTextValue = healthColour
+                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, healthColour, 100, 0)
                                 ElseIf yellows > 0 And reds = 0 Then
-                                    lastr = "Yellow"
+                                    healthColour = "Yellow"
                                     snmpconf.LastValue = 2
-                                    snmpconf.LastTextValue = lastr
-                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, lastr, 100, 0)
+                                    snmpconf.LastTextValue = healthColour
+                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, healthColour, 100, 0)
                                 ElseIf failuretypes > 0 Then
-                                    lastr = "Unknown"
+                                    healthColour = "Unknown"
                                     snmpconf.LastValue = 3
-                                    snmpconf.LastTextValue = lastr
-                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, lastr, 100, 0)
+                                    snmpconf.LastTextValue = healthColour
+                                    ServerDBlog.SNMP_AddMonitorData(INET_ATON(IPAddress), StatTime, snmpconf.MonitorID, snmpconf.LastValue, healthColour, 100, 0)
                                 End If
 
 
@@ -501,7 +501,7 @@ Partial Public Class SyslogHost
                                     If IsNothing(existdb) = False Then
                                         existdb.Val = 1
                                         existdb.DateTimeUTC = StatTime
-                                        existdb.TextVal = lastr
+                                        existdb.TextVal = healthColour
                                     Else
                                         Dim databucket As New DataBucket
                                         databucket.Key = "VMHOSTHARDWAREHEALTHSTATUS"
@@ -524,12 +524,12 @@ Partial Public Class SyslogHost
 
 
                                 ' This monitor uses a string threshold. It compares the colour
-                                ' word in lastr, not a number.
+                                ' word in healthColour, not a number.
                                 eindex = LogMessageEventCollection.Find("VMHOSTHARDWAREHEALTHSTATUS_" & snmpconf.MonitorID)
                                 If eindex >= 0 Then
                                     Dim EventActionObj As New mLogMessageEventAction
                                     EventActionObj = LogMessageEventCollection.Item(eindex)
-                                    snmpconf = checkStringBasedMonitorThreshold(snmpconf, lastr, DeviceConfiguration, StatTime, EventActionObj)
+                                    snmpconf = checkStringBasedMonitorThreshold(snmpconf, healthColour, DeviceConfiguration, StatTime, EventActionObj)
                                 End If
 
                                 ServerDBlog.SNMP_UpdateMonitorStatus(snmpconf)
