@@ -7,16 +7,16 @@ Partial Public Class SyslogHost
     ''' test reports success, 2 when it does not, and 0 when an exception escapes.
     ''' </summary>
     Public Sub MonitorFTP(snmpconf As SNMPMonitorConfiguration, StatTime As Long)
-        Dim e() As String
+        Dim wqlFields() As String
 
         Dim newData As New SNMP_Data
 
         Try
-            ' WQL holds comma-separated fields. e(0), e(1) and e(3) go to FTPTest, and e(2) is the
-            ' SSL flag. Fewer than four fields, or an empty WQL, raises an exception here that the
-            ' outer Catch turns into status 0.
+            ' WQL holds comma-separated fields. wqlFields(0), wqlFields(1) and wqlFields(3) go to
+            ' FTPTest, and wqlFields(2) is the SSL flag. Fewer than four fields, or an empty WQL,
+            ' raises an exception here that the outer Catch turns into status 0.
             If Not String.IsNullOrEmpty(snmpconf.WQL) Then
-                e = Split(snmpconf.WQL, ",")
+                wqlFields = Split(snmpconf.WQL, ",")
             End If
 
             Dim act As mLogMessageEventAction
@@ -24,13 +24,13 @@ Partial Public Class SyslogHost
             Dim ssl As Boolean
             ' Exact, case-sensitive match. Only the text TRUE turns SSL on, so "true" or " TRUE"
             ' leave it off.
-            If e(2) = "TRUE" Then
+            If wqlFields(2) = "TRUE" Then
                 ssl = True
             Else
                 ssl = False
             End If
 
-            newData = networkMonitors.FTPTest(snmpconf.OID, e(0), e(1), ssl, e(3))
+            newData = networkMonitors.FTPTest(snmpconf.OID, wqlFields(0), wqlFields(1), ssl, wqlFields(3))
 
             ' The data row is written before the threshold check, so the stored value is the raw
             ' test result whatever the alert outcome.
@@ -398,26 +398,26 @@ Partial Public Class SyslogHost
         Dim newData As New SNMP_Data
 
         Dim act As mLogMessageEventAction
-        Dim e() As String
+        Dim wqlFields() As String
         Dim userName As String = ""
         Dim password As String = ""
         Dim domain As String = ""
         Try
             If Not String.IsNullOrEmpty(snmpconf.WQL) Then
-                e = Split(snmpconf.WQL, ",")
-                If Not IsNothing(e) Then
+                wqlFields = Split(snmpconf.WQL, ",")
+                If Not IsNothing(wqlFields) Then
 
-                    If e.Length > 0 Then
+                    If wqlFields.Length > 0 Then
                         ' Two fields fill the first two values, and three fields fill all three.
                         ' Any other count leaves all three empty, but the test still runs.
-                        Select Case e.Length
+                        Select Case wqlFields.Length
                             Case 2
-                                userName = e(0)
-                                password = e(1)
+                                userName = wqlFields(0)
+                                password = wqlFields(1)
                             Case 3
-                                userName = e(0)
-                                password = e(1)
-                                domain = e(2)
+                                userName = wqlFields(0)
+                                password = wqlFields(1)
+                                domain = wqlFields(2)
                         End Select
                         newData = networkMonitors.HTTPTest(WebProtocols.HTTP, snmpconf.OID, 30000, userName, password, domain)
                     Else
