@@ -16,7 +16,7 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            Dim t As PelbeVel.SNMP_Data
+            Dim snmpdata As PelbeVel.SNMP_Data
             ' Even a poll routed through a network agent needs the local SNMP client. When it is
             ' Nothing, the monitor is recorded as unavailable and the agent is never tried.
             If vb.IsNothing(snmpTime) = False Then
@@ -25,11 +25,11 @@ Partial Public Class SyslogHost
                 ' An empty or Nothing agent ID polls the device directly. Any other value sends
                 ' the same request through that network agent.
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    t = snmpTime.getSNMPHWH_Dell_iDrac_Disk(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Disk(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
-                    t = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Disk(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Disk(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
-                If vb.IsNothing(t) = True Then
+                If vb.IsNothing(snmpdata) = True Then
                     ' A failed poll is still stored as a sample with value 0, empty text, data
                     ' loss 100 and response time 0, so the history shows the gap.
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
@@ -44,7 +44,7 @@ Partial Public Class SyslogHost
                 End If
                 ' A reply value that cannot be converted to a Long throws into the outer handler.
                 ' That handler marks the monitor down and uses the exception message as its text.
-                tNetState = CLng(t.Value)
+                tNetState = CLng(snmpdata.Value)
                 ' Codes outside 1 to 9 leave the text empty, but the numeric code is still stored
                 ' and the status is still set to OK.
                 Select Case tNetState
@@ -71,7 +71,7 @@ Partial Public Class SyslogHost
                 snmpconf.LastTextValue = tNetLastChangeString
                 ' The sample is written before the bucket and status updates, so it is kept even
                 ' if a later step fails.
-                mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
+                mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, snmpdata.DataLoss, snmpdata.ResponseTime)
 
                 ' Bucket errors are swallowed so that a bad bucket list cannot stop the monitor
                 ' reporting OK.
@@ -91,7 +91,7 @@ Partial Public Class SyslogHost
                         db.Key = "DISKHEALTH"
                         db.Description = "Disk Health"
                         db.MonType = MonitorType.HWHDISKMONITOR
-                        db.Val = CDbl(t.Value)
+                        db.Val = CDbl(snmpdata.Value)
                         db.TextVal = tNetLastChangeString
                         db.DateTimeUTC = StatTime
                         db.Legend = "Health State"
@@ -107,7 +107,7 @@ Partial Public Class SyslogHost
                 snmpconf.StatusText = "OK"
                 ' The disk monitor stores the raw reply value here, while the other monitors store
                 ' the converted code.
-                snmpconf.LastValue = t.Value
+                snmpconf.LastValue = snmpdata.Value
                 snmpconf.LastTextValue = tNetLastChangeString
             Else
                 mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0, "", 100, 0)
@@ -152,17 +152,17 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            Dim t As PelbeVel.SNMP_Data
+            Dim snmpdata As PelbeVel.SNMP_Data
             If vb.IsNothing(snmpTime) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    t = snmpTime.getSNMPHWH_Dell_iDrac_PSU(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_PSU(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
-                    t = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_PSU(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_PSU(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
-                If vb.IsNothing(t) = False Then
-                    tNetState = CLng(t.Value)
+                If vb.IsNothing(snmpdata) = False Then
+                    tNetState = CLng(snmpdata.Value)
                     ' The power supply, temperature, fan and voltage monitors share this 1 to 6
                     ' health scale, so the four copies must change together. Codes outside it
                     ' leave the text empty while the code is still stored.
@@ -185,7 +185,7 @@ Partial Public Class SyslogHost
                     ' the new reading even if the bucket step fails.
                     snmpconf.LastValue = tNetState
                     snmpconf.LastTextValue = tNetLastChangeString
-                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
+                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, snmpdata.DataLoss, snmpdata.ResponseTime)
                     Try
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
                         If vb.IsNothing(db) = False Then
@@ -258,17 +258,17 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            Dim t As PelbeVel.SNMP_Data
+            Dim snmpdata As PelbeVel.SNMP_Data
             If vb.IsNothing(snmpTime) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    t = snmpTime.getSNMPHWH_Dell_iDrac_Temp(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Temp(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
-                    t = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Temp(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Temp(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
-                If vb.IsNothing(t) = False Then
-                    tNetState = CLng(t.Value)
+                If vb.IsNothing(snmpdata) = False Then
+                    tNetState = CLng(snmpdata.Value)
                     Select Case tNetState
                         Case 1
                             tNetLastChangeString = "Other"
@@ -286,7 +286,7 @@ Partial Public Class SyslogHost
                     End Select
                     snmpconf.LastValue = tNetState
                     snmpconf.LastTextValue = tNetLastChangeString
-                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
+                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, snmpdata.DataLoss, snmpdata.ResponseTime)
                     Try
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "TEMPHEALTH")
                         If vb.IsNothing(db) = False Then
@@ -358,17 +358,17 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            Dim t As PelbeVel.SNMP_Data
+            Dim snmpdata As PelbeVel.SNMP_Data
             If vb.IsNothing(snmpTime) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    t = snmpTime.getSNMPHWH_Dell_iDrac_FAN(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_FAN(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
-                    t = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_FAN(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_FAN(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
-                If vb.IsNothing(t) = False Then
-                    tNetState = CLng(t.Value)
+                If vb.IsNothing(snmpdata) = False Then
+                    tNetState = CLng(snmpdata.Value)
                     Select Case tNetState
                         Case 1
                             tNetLastChangeString = "Other"
@@ -386,7 +386,7 @@ Partial Public Class SyslogHost
                     End Select
                     snmpconf.LastValue = tNetState
                     snmpconf.LastTextValue = tNetLastChangeString
-                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
+                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, snmpdata.DataLoss, snmpdata.ResponseTime)
                     Try
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
                         If vb.IsNothing(db) = False Then
@@ -457,17 +457,17 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            Dim t As PelbeVel.SNMP_Data
+            Dim snmpdata As PelbeVel.SNMP_Data
             If vb.IsNothing(snmpTime) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    t = snmpTime.getSNMPHWH_Dell_iDrac_Voltage(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Voltage(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
-                    t = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Voltage(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Voltage(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
-                If vb.IsNothing(t) = False Then
-                    tNetState = CLng(t.Value)
+                If vb.IsNothing(snmpdata) = False Then
+                    tNetState = CLng(snmpdata.Value)
                     Select Case tNetState
                         Case 1
                             tNetLastChangeString = "Other"
@@ -485,7 +485,7 @@ Partial Public Class SyslogHost
                     End Select
                     snmpconf.LastValue = tNetState
                     snmpconf.LastTextValue = tNetLastChangeString
-                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, t.DataLoss, t.ResponseTime)
+                    mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, CDbl(tNetState), tNetLastChangeString, snmpdata.DataLoss, snmpdata.ResponseTime)
                     Try
                         Dim db As DataBucket = PelbeVel.mdSyslogFunctions.DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
                         ' As in the other monitors, the value, text and time are refreshed on an
