@@ -76,11 +76,11 @@ Partial Public Class SyslogHost
                     Try
                         ' Each monitor keeps one bucket per key. An existing bucket has Val,
                         ' TextVal and DateTimeUTC refreshed.
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "VOLTAGEHEALTH"
@@ -196,11 +196,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "MEMHEALTH"
@@ -320,11 +320,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "DISKHEALTH"
@@ -444,11 +444,11 @@ Partial Public Class SyslogHost
                 snmpconf.LastTextValue = aTextValue
                 ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                 Try
-                    Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
-                    If Not IsNothing(a) Then
-                        a.Val = aValue
-                        a.TextVal = aTextValue
-                        a.DateTimeUTC = StatTime
+                    Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
+                    If Not IsNothing(existingBucket) Then
+                        existingBucket.Val = aValue
+                        existingBucket.TextVal = aTextValue
+                        existingBucket.DateTimeUTC = StatTime
                     Else
                         Dim DB As New DataBucket
                         DB.Key = "PSUHEALTH"
@@ -548,11 +548,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "FANHEALTH"
