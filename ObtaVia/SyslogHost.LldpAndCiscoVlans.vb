@@ -40,15 +40,15 @@ Partial Public Class SyslogHost
                     Try
 
                     If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
-                    Dim [Split] As String() = Strings.Split(line.OID, ".")
+                    Dim oidParts As String() = Strings.Split(line.OID, ".")
 
                     Select Case True
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.1.")
                             Dim remoteMAnAddr As New SNMP_lldpRemManAddr
                             remoteMAnAddr.lldpRemManAddrSubType = CInt(line.Value)
-                            remoteMAnAddr.lldpRemManAddr = CInt([Split]([Split].Length - 2))
-                            remoteMAnAddr.lldpRemManAddrIfSubtype = [Split]([Split].Length - 1)
+                            remoteMAnAddr.lldpRemManAddr = CInt(oidParts(oidParts.Length - 2))
+                            remoteMAnAddr.lldpRemManAddrIfSubtype = oidParts(oidParts.Length - 1)
                             LLDPRemoteManAddrList.Add(remoteMAnAddr)
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.3.")
@@ -182,14 +182,14 @@ Partial Public Class SyslogHost
                         Dim LocalPortNum As Long
 
                         If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
-                        Dim [Split] As String() = Strings.Split(line.OID, ".")
+                        Dim oidParts As String() = Strings.Split(line.OID, ".")
 
                         Select Case True
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.1.")
                                 Dim Local As New SNMP_lldpLocPortTable
                                 Local.lldpLocPortNum = line.Value
-                                Local.lldpLocPortNum = CInt([Split]([Split].Length - 1))
+                                Local.lldpLocPortNum = CInt(oidParts(oidParts.Length - 1))
                                 LLDPLocalList.Add(Local)
 
                             ' Entries are created only from column 1 and column 2 rows, keyed by
@@ -197,13 +197,13 @@ Partial Public Class SyslogHost
                             ' first in walk order.
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.2.")
                                 Dim Local As New SNMP_lldpLocPortTable
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 Local.lldpLocPortIdSubtype = line.Value()
-                                Local.lldpLocPortNum = CInt([Split]([Split].Length - 1))
+                                Local.lldpLocPortNum = CInt(oidParts(oidParts.Length - 1))
                                 LLDPLocalList.Add(Local)
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.3.")
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 ' If no earlier row created this port, Find returns Nothing, the
                                 ' next line throws, and the whole call returns Nothing through the
                                 ' Catch.
@@ -211,7 +211,7 @@ Partial Public Class SyslogHost
                                 Local.lldpLocPortId = line.Value.ToString
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.4.")
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 Dim Local As SNMP_lldpLocPortTable = LLDPLocalList.Find(Function(c) c.lldpLocPortNum = LocalPortNum)
                                 Local.lldpLocPortDesc = line.Value.ToString
 
@@ -293,11 +293,11 @@ Partial Public Class SyslogHost
                 For Each line As SNMP_Walk_Data In SNMPWalkOID
 
                     Dim linefull = line.OID
-                    Dim [Split] As String() = Strings.Split(line.OID, ".")
+                    Dim oidParts As String() = Strings.Split(line.OID, ".")
                     ' The last OID part is the VLAN number, for example "...1.1.2.1.104" gives
                     ' VLAN 104. Stripping the leading dot afterwards does not change the last
                     ' part.
-                    Dim VlanIndexText As String = [Split]([Split].Length - 1)
+                    Dim VlanIndexText As String = oidParts(oidParts.Length - 1)
                     If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
                     Select Case True
                         ' Column 1 rows are matched here with no action, so they are ignored
