@@ -292,7 +292,6 @@ Partial Public Class SyslogHost
             If IsNothing(SNMPWalkOID) = False Then
                 For Each line As SNMP_Walk_Data In SNMPWalkOID
 
-                    Dim linefull = line.OID
                     Dim oidParts As String() = Strings.Split(line.OID, ".")
                     ' The last OID part is the VLAN number, for example "...1.1.2.1.104" gives
                     ' VLAN 104. Stripping the leading dot afterwards does not change the last
