@@ -139,8 +139,8 @@ Partial Public Class SyslogHost
                     ' the monitor keeps the "OK" status set above.
                     iEventEntry = LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If iEventEntry >= 0 Then
-                        Dim [Event] As mLogMessageEventAction = New mLogMessageEventAction
-                        [Event] = LogMessageEventCollection.Item(iEventEntry)
+                        Dim eventAction As mLogMessageEventAction = New mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(iEventEntry)
 
                         ' The legend decides which value the threshold is checked against. Every
                         ' byte legend passes the raw free byte count whatever unit it names, and
@@ -150,9 +150,9 @@ Partial Public Class SyslogHost
                             Case "TBytes", "GBytes", "MBytes", "KBytes", "Bytes"
                                 ' The checked monitor is assigned back to snmpconf, so any status
                                 ' the threshold check sets replaces "OK" before it is saved below.
-                                snmpconf = checkSystemMonitorThreshold(snmpconf, freeStorage, Me.DeviceConfiguration, StatTime, [Event])
+                                snmpconf = checkSystemMonitorThreshold(snmpconf, freeStorage, Me.DeviceConfiguration, StatTime, eventAction)
                             Case "%"
-                                snmpconf = checkSystemMonitorThreshold(snmpconf, percentfree, Me.DeviceConfiguration, StatTime, [Event])
+                                snmpconf = checkSystemMonitorThreshold(snmpconf, percentfree, Me.DeviceConfiguration, StatTime, eventAction)
 
                         End Select
                     End If
