@@ -13,7 +13,7 @@ Partial Public Class SyslogHost
     Public Sub AvailabilityMonitor_SNMP()
         Try
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                Dim Uptime As SNMP_Data = snmpTime.SNMPUptimeWithResponse(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, DeviceConfiguration.AvailabilityRetryCount, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                Dim Uptime As SNMP_Data = snmpClient.SNMPUptimeWithResponse(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, DeviceConfiguration.AvailabilityRetryCount, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 If Uptime.Status Then QueueAvailability(1, Uptime.ResponseTime) Else QueueAvailability(1)
             Else
                 Dim snmpres As SNMP_Data = Nothing

@@ -27,12 +27,12 @@ Partial Public Class SyslogHost
             Dim tmpArr() As String = Strings.Split(snmpconf.OID, ".")
             CiscoIndex = tmpArr(tmpArr.Length - 1)
 
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 'Monitor snmp data
                 If String.IsNullOrEmpty(NetworkAgentName) Then
                     ' The direct query does not take snmpconf.OID; only the agent path passes it
                     ' on.
-                    devCPUval = snmpTime.getSNMPCiscoFTD_CPU(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devCPUval = snmpClient.getSNMPCiscoFTD_CPU(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     ' CInt rounds half to even, so 42.5 is stored as 42 and 43.5 as 44.
                     ' LastTextValue below uses the unrounded Double and can show "Used 42.5%".
                     DeviceConfiguration.LastCPUUsedVal = CInt(devCPUval)
@@ -155,12 +155,12 @@ Partial Public Class SyslogHost
             NetworkAgentName = DeviceConfiguration.NetworkAgentID
 
             'Retrieve current status from server
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
 
                 'Monitor snmp data
                 If String.IsNullOrEmpty(NetworkAgentName) Then
-                    devFreeMemory = snmpTime.getSNMPCiscoFTD_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    devTotalMemory = snmpTime.getSNMPCiscoFTD_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devFreeMemory = snmpClient.getSNMPCiscoFTD_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devTotalMemory = snmpClient.getSNMPCiscoFTD_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     ' Used memory is derived, not read. For example, total 8 GiB and free 2 GiB
                     ' give 6 GiB used.
                     devUsedMemory = devTotalMemory - devFreeMemory
@@ -380,10 +380,10 @@ Partial Public Class SyslogHost
             NetworkAgentName = DeviceConfiguration.NetworkAgentID
 
             'Retrieve current status from server
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 'Monitor snmp data
                 If String.IsNullOrEmpty(NetworkAgentName) Then
-                    devCPUval = snmpTime.getSNMPCiscoWLC_CPU(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devCPUval = snmpClient.getSNMPCiscoWLC_CPU(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     DeviceConfiguration.LastCPUUsedVal = CInt(devCPUval)
                 Else
                     devCPUval = NetworkAgent_Cisco_WLC.NetworkAgent_getSNMPCiscoWLC_CPU(NetworkAgentName, Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP)
@@ -480,12 +480,12 @@ Partial Public Class SyslogHost
             NetworkAgentName = DeviceConfiguration.NetworkAgentID
 
             'Retrieve current status from server
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
 
                 'Monitor snmp data
                 If String.IsNullOrEmpty(NetworkAgentName) Then
-                    devFreeMemory = snmpTime.getSNMPCiscoWLC_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    devTotalMemory = snmpTime.getSNMPCiscoWLC_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devFreeMemory = snmpClient.getSNMPCiscoWLC_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    devTotalMemory = snmpClient.getSNMPCiscoWLC_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     devUsedMemory = devTotalMemory - devFreeMemory
                 Else
                     devFreeMemory = NetworkAgent_Cisco_WLC.NetworkAgent_getSNMPCiscoWLC_FreeMem(NetworkAgentName, Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP)

@@ -19,13 +19,13 @@ Partial Public Class SyslogHost
             Dim snmpdata As PelbeVel.SNMP_Data
             ' Even a poll routed through a network agent needs the local SNMP client. When it is
             ' Nothing, the monitor is recorded as unavailable and the agent is never tried.
-            If vb.IsNothing(snmpTime) = False Then
+            If vb.IsNothing(snmpClient) = False Then
 
 
                 ' An empty or Nothing agent ID polls the device directly. Any other value sends
                 ' the same request through that network agent.
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Disk(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_Dell_iDrac_Disk(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Disk(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -153,11 +153,11 @@ Partial Public Class SyslogHost
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
             Dim snmpdata As PelbeVel.SNMP_Data
-            If vb.IsNothing(snmpTime) = False Then
+            If vb.IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_PSU(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_Dell_iDrac_PSU(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_PSU(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -259,11 +259,11 @@ Partial Public Class SyslogHost
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
             Dim snmpdata As PelbeVel.SNMP_Data
-            If vb.IsNothing(snmpTime) = False Then
+            If vb.IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Temp(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_Dell_iDrac_Temp(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Temp(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -359,11 +359,11 @@ Partial Public Class SyslogHost
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
             Dim snmpdata As PelbeVel.SNMP_Data
-            If vb.IsNothing(snmpTime) = False Then
+            If vb.IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_FAN(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_Dell_iDrac_FAN(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_FAN(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -458,11 +458,11 @@ Partial Public Class SyslogHost
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
             Dim snmpdata As PelbeVel.SNMP_Data
-            If vb.IsNothing(snmpTime) = False Then
+            If vb.IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_Dell_iDrac_Voltage(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_Dell_iDrac_Voltage(Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Voltage(NetworkAgentID, Me.IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If

@@ -12,7 +12,7 @@ Partial Public Class SyslogHost
     Private LogMessageCount As New List(Of LogMessageClass)
     Private DenySourceCount As New Collection
 
-    Private snmpTime As New SNMP_Info
+    Private snmpClient As New SNMP_Info
     Private snmpInterfaces As New List(Of SNMP_InterfaceTraffic)
     ''' <summary>
     ''' An upper bound of 1439 gives 1440 slots, one per minute of a 24-hour day (24 x 60).
@@ -391,13 +391,13 @@ Partial Public Class SyslogHost
         ' Handlers are attached once per host in the constructor, before any timer tick or SNMP
         ' reply can reach them.
         AddHandler PIXStats.PIXConnectionStateError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
-        AddHandler snmpTime.ReturnSNMPInOut, AddressOf saveSNMPInOut
-        AddHandler snmpTime.ReturnSNMPInOutAllCounters, AddressOf saveSNMPInOutAllCounters
-        AddHandler snmpTime.ReturnSNMPUptimeError, AddressOf SNMPUptime_Error
-        AddHandler snmpTime.ReturnSNMPUptime, AddressOf SNMPUptime_Success
+        AddHandler snmpClient.ReturnSNMPInOut, AddressOf saveSNMPInOut
+        AddHandler snmpClient.ReturnSNMPInOutAllCounters, AddressOf saveSNMPInOutAllCounters
+        AddHandler snmpClient.ReturnSNMPUptimeError, AddressOf SNMPUptime_Error
+        AddHandler snmpClient.ReturnSNMPUptime, AddressOf SNMPUptime_Success
 
 
-        AddHandler snmpTime.ReturnError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
+        AddHandler snmpClient.ReturnError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
 
         Try
 

@@ -29,8 +29,8 @@ Partial Public Class SyslogHost
         Try
             Dim CPUVal As Long
             Dim intPosition As Integer
-            If Not IsNothing(snmpTime) Then
-                CPUVal = snmpTime.getSNMPFortinetCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+            If Not IsNothing(snmpClient) Then
+                CPUVal = snmpClient.getSNMPFortinetCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
                 ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(stattime, INET_ATON(IPAddress), CPUVal)
                 DeviceConfiguration.LastCPUUsedVal = CPUVal
                 Try
@@ -107,12 +107,12 @@ Partial Public Class SyslogHost
         Dim sNAID As String = ""
         sNAID = DeviceConfiguration.NetworkAgentID
         Try
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 Select Case DeviceConfiguration.SNMP_SysObjectID
                     Case "1.3.6.1.4.1.9.1.724", "1.3.6.1.4.1.9.1.725", "1.3.6.1.4.1.9.1.726", "1.3.6.1.4.1.9.1.727"
                         'Old OID 
                         If String.IsNullOrEmpty(sNAID) Then
-                            CPUVal = snmpTime.getSNMPCiscoOldCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            CPUVal = snmpClient.getSNMPCiscoOldCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
                         Else
                             If NetworkAgentService.NetworkAgentExist(sNAID) Then
                                 CPUVal = NetworkAgent_Cisco_Generel.NetworkAgent_getSNMPCiscoOldCPU5Min(sNAID, IPAddress, DeviceConfiguration.CredentialSNMP)
@@ -126,7 +126,7 @@ Partial Public Class SyslogHost
 
                     Case Else
                         If String.IsNullOrEmpty(sNAID) Then
-                            CPUVal = snmpTime.getSNMPCiscoCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            CPUVal = snmpClient.getSNMPCiscoCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
                         Else
                             If NetworkAgentService.NetworkAgentExist(sNAID) Then
                                 CPUVal = NetworkAgent_Cisco_Generel.NetworkAgent_getSNMPCiscoCPU5Min(sNAID, IPAddress, DeviceConfiguration.CredentialSNMP)
@@ -218,7 +218,7 @@ Partial Public Class SyslogHost
 
             End If
 
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 Select Case DeviceConfiguration.SNMP_SysObjectID
                     ' These four sysObjectIDs read total and free memory and derive used as
                     ' total minus free. Every other ID, including an empty one, reads used and
@@ -226,8 +226,8 @@ Partial Public Class SyslogHost
                     Case "1.3.6.1.4.1.9.1.724", "1.3.6.1.4.1.9.1.725", "1.3.6.1.4.1.9.1.726", "1.3.6.1.4.1.9.1.727"
                         'Old OID 
                         If String.IsNullOrEmpty(sNAID) Then
-                            MemTotalVal = snmpTime.getSNMPCiscoOldMemTotal(IPAddress, sROValue, sRWValue, "")
-                            MemFreeVal = snmpTime.getSNMPCiscoOldMemFree(IPAddress, sROValue, sRWValue, "")
+                            MemTotalVal = snmpClient.getSNMPCiscoOldMemTotal(IPAddress, sROValue, sRWValue, "")
+                            MemFreeVal = snmpClient.getSNMPCiscoOldMemFree(IPAddress, sROValue, sRWValue, "")
                         Else
                             ' No NetworkAgentExist check precedes these agent calls, unlike in
                             ' the CPU monitor.
@@ -255,8 +255,8 @@ Partial Public Class SyslogHost
 
                     Case Else
                         If String.IsNullOrEmpty(sNAID) Then
-                            MemUsedVal = snmpTime.getSNMPCiscoMemUsed(IPAddress, sROValue, sRWValue, "")
-                            MemFreeVal = snmpTime.getSNMPCiscoMemFree(IPAddress, sROValue, sRWValue, "")
+                            MemUsedVal = snmpClient.getSNMPCiscoMemUsed(IPAddress, sROValue, sRWValue, "")
+                            MemFreeVal = snmpClient.getSNMPCiscoMemFree(IPAddress, sROValue, sRWValue, "")
                         Else
                             MemUsedVal = NetworkAgent_Cisco_Generel.NetworkAgent_getSNMPCiscoMemUsed(sNAID, IPAddress, DeviceConfiguration.CredentialSNMP)
                             MemFreeVal = NetworkAgent_Cisco_Generel.NetworkAgent_getSNMPCiscoMemFree(sNAID, IPAddress, DeviceConfiguration.CredentialSNMP)
@@ -447,13 +447,13 @@ Partial Public Class SyslogHost
             ' StatTime is built here from the local clock, because no caller time is passed
             ' in.
             Dim StatTime As Long = datimeFunctions.DateToUtc(Date.Now.Month, Date.Now.Day, Date.Now.ToLongTimeString, Date.Now.Year)
-            Dim CPUVal As Long = snmpTime.getSNMPCiscoWLC_CPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim CPUVal As Long = snmpClient.getSNMPCiscoWLC_CPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(StatTime, INET_ATON(IPAddress), CPUVal)
             DeviceConfiguration.LastCPUUsedVal = CPUVal
 
-            Dim MemTotalVal As Long = snmpTime.getSNMPCiscoWLC_TotalMem(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Dim MemFreeVal As Long = snmpTime.getSNMPCiscoWLC_FreeMem(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim MemTotalVal As Long = snmpClient.getSNMPCiscoWLC_TotalMem(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim MemFreeVal As Long = snmpClient.getSNMPCiscoWLC_FreeMem(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
             DeviceConfiguration.LastmemFreeVal = MemFreeVal
             ' Used memory is total minus free, the same way as on the old Cisco OID path.
             DeviceConfiguration.LastmemUsedVal = MemTotalVal - MemFreeVal
@@ -474,9 +474,9 @@ Partial Public Class SyslogHost
         Try
             sNAID = DeviceConfiguration.NetworkAgentID
             Dim intPosition As Integer
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(sNAID) Then
-                    CPUavgVal = snmpTime.getSNMPCiscoFTD_CPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    CPUavgVal = snmpClient.getSNMPCiscoFTD_CPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     DeviceConfiguration.LastCPUUsedVal = CPUavgVal
                 Else
                     snmpD = NetworkAgent_Cisco_FTD.NetworkAgent_getSNMPCiscoFTD_CPU_AVG(sNAID, IPAddress, DeviceConfiguration.CredentialSNMP)

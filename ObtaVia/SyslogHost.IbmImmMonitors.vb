@@ -27,9 +27,9 @@ Partial Public Class SyslogHost
 
 
             Dim snmpdata As PelbeVel.SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(NetworkagentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_IBM_IMM_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_IBM_IMM_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_Mem(NetworkagentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
 
@@ -178,9 +178,9 @@ Partial Public Class SyslogHost
 
 
             Dim snmpdata As PelbeVel.SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(NetworkagentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_IBM_IMM_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_IBM_IMM_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_Disk(NetworkagentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
 
@@ -313,9 +313,9 @@ Partial Public Class SyslogHost
 
 
             Dim snmpdata As PelbeVel.SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(NetworkagentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_IBM_IMM_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_IBM_IMM_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_PSU(NetworkagentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
 
@@ -448,9 +448,9 @@ Partial Public Class SyslogHost
 
 
             Dim snmpdata As PelbeVel.SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(NetworkagentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_IBM_IMM_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_IBM_IMM_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_FAN(NetworkagentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
 
@@ -574,9 +574,9 @@ Partial Public Class SyslogHost
 
 
             Dim snmpdata As PelbeVel.SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(NetworkagentID) Then
-                    snmpdata = snmpTime.getSNMPHWH_IBM_IMM_Temp(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpdata = snmpClient.getSNMPHWH_IBM_IMM_Temp(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_Temp(NetworkagentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
 

@@ -36,13 +36,13 @@ Partial Public Class SyslogHost
 
         Try
             ' A non-empty agent ID sends the query through that remote network agent instead of
-            ' polling from this server, but snmpTime must still be set for either route to run.
+            ' polling from this server, but snmpClient must still be set for either route to run.
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
-                    SNMPRetrieved = snmpTime.getSNMPKemp_CPU(IPAddress, DeviceConfiguration.CredentialSNMP)
+                    SNMPRetrieved = snmpClient.getSNMPKemp_CPU(IPAddress, DeviceConfiguration.CredentialSNMP)
                     If IsNothing(SNMPRetrieved) = False Then
                         If SNMPRetrieved.Status = True Then
                             ' CInt throws if Value is not numeric, which ends in the outer Catch
@@ -55,7 +55,7 @@ Partial Public Class SyslogHost
                         TotalCPU = 0
                     End If
                     ' A failed or empty reply is stored as 0%, and the monitor below still reports
-                    ' OK; only a missing snmpTime reports the agent as not available.
+                    ' OK; only a missing snmpClient reports the agent as not available.
                     DeviceConfiguration.LastCPUUsedVal = TotalCPU
 
                 Else
@@ -177,7 +177,7 @@ Partial Public Class SyslogHost
 
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
@@ -427,14 +427,14 @@ Partial Public Class SyslogHost
         Dim NetworkAgentID As String = ""
 
         Try
-            ' A non-empty agent ID routes the query through that network agent; snmpTime must
+            ' A non-empty agent ID routes the query through that network agent; snmpClient must
             ' still be set for either route.
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
-                    SNMPRetrieved = snmpTime.getSNMPNetscaler_CPU(IPAddress, DeviceConfiguration.CredentialSNMP)
+                    SNMPRetrieved = snmpClient.getSNMPNetscaler_CPU(IPAddress, DeviceConfiguration.CredentialSNMP)
                     If IsNothing(SNMPRetrieved) = False Then
                         If SNMPRetrieved.Status = True Then
                             ' CInt throws on a non-numeric Value, which ends in the outer Catch
@@ -559,13 +559,13 @@ Partial Public Class SyslogHost
 
         Try
             NetworkAgentID = DeviceConfiguration.NetworkAgentID
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
                     'SNMP is Probed from local syslog event log server 
 
-                    SNMPRetrieved = snmpTime.getSNMPNetscaler_Memory(IPAddress, DeviceConfiguration.CredentialSNMP)
+                    SNMPRetrieved = snmpClient.getSNMPNetscaler_Memory(IPAddress, DeviceConfiguration.CredentialSNMP)
                     If IsNothing(SNMPRetrieved) = False Then
                         If SNMPRetrieved.Status = True Then
 

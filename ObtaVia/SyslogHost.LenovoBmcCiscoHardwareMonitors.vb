@@ -17,13 +17,13 @@ Partial Public Class SyslogHost
         Try 'MonitorSNMPHW_Lenovo_BMC_Temp
             mAgentID = DeviceConfiguration.NetworkAgentID
 
-            ' The snmpTime check comes before the path choice, so the network agent path is
-            ' refused too while snmpTime is unset.
-            If IsNothing(snmpTime) = False Then
+            ' The snmpClient check comes before the path choice, so the network agent path is
+            ' refused too while snmpClient is unset.
+            If IsNothing(snmpClient) = False Then
                 Dim snmpvalue As PelbeVel.SNMP_Data
 
                 If String.IsNullOrEmpty(mAgentID) = True Then
-                    snmpvalue = snmpTime.getSNMPHW_Lenovo_BMC_Temp(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpvalue = snmpClient.getSNMPHW_Lenovo_BMC_Temp(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpvalue = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Temp(mAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -169,11 +169,11 @@ Partial Public Class SyslogHost
         Try 'MonitorSNMPHW_Lenovo_BMC_Voltage
             mAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
                 Dim snmpvalue As PelbeVel.SNMP_Data
 
                 If String.IsNullOrEmpty(mAgentID) = True Then
-                    snmpvalue = snmpTime.getSNMPHW_Lenovo_BMC_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpvalue = snmpClient.getSNMPHW_Lenovo_BMC_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpvalue = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Voltage(mAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -306,11 +306,11 @@ Partial Public Class SyslogHost
         Try 'MonitorSNMPHW_Lenovo_BMC_CPU
             mAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
                 Dim snmpvalue As PelbeVel.SNMP_Data
 
                 If String.IsNullOrEmpty(mAgentID) = True Then
-                    snmpvalue = snmpTime.getSNMPHW_Lenovo_BMC_CPU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpvalue = snmpClient.getSNMPHW_Lenovo_BMC_CPU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpvalue = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_CPU(mAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -436,11 +436,11 @@ Partial Public Class SyslogHost
         Try 'MonitorSNMPHWH_Cisco_PSU
             mAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
                 Dim snmpvalue As PelbeVel.SNMP_Data
 
                 If String.IsNullOrEmpty(mAgentID) = True Then
-                    snmpvalue = snmpTime.getSNMPHWH_Cisco_PSU_HealthState(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpvalue = snmpClient.getSNMPHWH_Cisco_PSU_HealthState(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpvalue = NetworkAgent_HWInventory_Cisco.NetworkAgent_getSNMPHWHCisco_PSU_HealthState(mAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -511,7 +511,7 @@ Partial Public Class SyslogHost
                 Else
 
                     ' A Nothing reply is reported with the same "SNMP Agent Not available" text as
-                    ' an unset snmpTime, so the two cases look alike in the status.
+                    ' an unset snmpClient, so the two cases look alike in the status.
                     mdDefaults.ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, 0.0, "", 100, 0)
                     snmpconf.Status = MonitorStatus.Down
                     snmpconf.StatusText = "SNMP Agent Not available"
@@ -568,11 +568,11 @@ Partial Public Class SyslogHost
         Try 'MonitorSNMPHWH_Cisco_FAN
             mAgentID = DeviceConfiguration.NetworkAgentID
 
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
                 Dim snmpvalue As PelbeVel.SNMP_Data
 
                 If String.IsNullOrEmpty(mAgentID) = True Then
-                    snmpvalue = snmpTime.getSNMPHWH_Dell_iDrac_FAN(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpvalue = snmpClient.getSNMPHWH_Dell_iDrac_FAN(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpvalue = NetworkAgent_HWInventory_Cisco.NetworkAgent_getSNMPHWHCisco_FAN_HealthState(mAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If

@@ -18,9 +18,9 @@ Partial Public Class SyslogHost
 
             'Do the SNMP monitoring here
 
-            Dim cpuLoad1min As Long = snmpTime.getSNMPWindowsCPU1Min(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Dim cpuMemUsed As Long = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Dim cpuMemAvailable As Long = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim cpuLoad1min As Long = snmpClient.getSNMPWindowsCPU1Min(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim cpuMemUsed As Long = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim cpuMemAvailable As Long = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             If cpuMemAvailable = 0 And cpuMemUsed = 0 Then
                 'This in the case something wrong is the SNMP call
@@ -66,8 +66,8 @@ Partial Public Class SyslogHost
             ' value routes the poll through that network agent.
             If IsNothing(Me.DeviceConfiguration.NetworkAgentID) Then
                 'This is a SNMP monitoring device
-                If Not IsNothing(snmpTime) Then
-                    cpu1min = snmpTime.getSNMPWindowsCPU1Min(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                If Not IsNothing(snmpClient) Then
+                    cpu1min = snmpClient.getSNMPWindowsCPU1Min(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     Me.DeviceConfiguration.LastCPUUsedVal = cpu1min
                     ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), cpu1min)
 
@@ -192,11 +192,11 @@ Partial Public Class SyslogHost
 
             If IsNothing(Me.DeviceConfiguration.NetworkAgentID) Then
 
-                If Not IsNothing(snmpTime) Then
+                If Not IsNothing(snmpClient) Then
                     ' The Linux memory getters take only the read community, unlike the CPU
                     ' getter, which also passes the write community.
-                    MemTotal = snmpTime.getSNMPLinux_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    MemFree = snmpTime.getSNMPLinux_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    MemTotal = snmpClient.getSNMPLinux_TotalMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    MemFree = snmpClient.getSNMPLinux_FreeMem(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     MemUsed = MemTotal - MemFree
                 Else
                     ' Zeros are written for used, free and the third column, so this poll still
@@ -446,9 +446,9 @@ Partial Public Class SyslogHost
 
             If IsNothing(Me.DeviceConfiguration.NetworkAgentID) Then
 
-                If Not IsNothing(snmpTime) Then
-                    MemTotal = snmpTime.getSNMPLinux_TotalSwap(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    MemFree = snmpTime.getSNMPLinux_FreeSwap(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                If Not IsNothing(snmpClient) Then
+                    MemTotal = snmpClient.getSNMPLinux_TotalSwap(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    MemFree = snmpClient.getSNMPLinux_FreeSwap(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     MemUsed = MemTotal - MemFree
                 Else
                     ' Zeros are written for used, free and the third column, so this poll still

@@ -26,7 +26,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls one Linux process monitor over SNMP, through the network agent when NetworkAgentID
-    ''' is set, otherwise directly. Does nothing unless the agent type is SNMP and snmpTime is
+    ''' is set, otherwise directly. Does nothing unless the agent type is SNMP and snmpClient is
     ''' set. Status is written several times; the last write, after the threshold check, wins.
     ''' Any failure sets Status 0 with the exception message as status text.
     ''' </summary>
@@ -36,14 +36,14 @@ Partial Public Class SyslogHost
 
             If snmpconf.MonAgentType = PelbeVel.MonitorAgentType.SNMP Then
                 Try
-                    If Not IsNothing(snmpTime) Then
+                    If Not IsNothing(snmpClient) Then
 
                         Dim mLinProc As PelbeVel.ProcessInfo
 
                         If Not String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
                             mLinProc = NetworkAgent_Linux.NetworkAgent_getProcessInfoUbuntu(DeviceConfiguration.NetworkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                         Else
-                            mLinProc = snmpTime.getProcessInfo(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                            mLinProc = snmpClient.getProcessInfo(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
                         End If
 
                         If Not IsNothing(mLinProc) Then
@@ -273,7 +273,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls CPU and memory into the device record and the statistics tables without touching
-    ''' any monitor configuration. Any failure, including snmpTime being Nothing, is logged
+    ''' any monitor configuration. Any failure, including snmpClient being Nothing, is logged
     ''' and may leave the device values partly updated.
     ''' </summary>
     Public Sub MonitorSNMPWindows_CPU_Mem()
@@ -284,10 +284,10 @@ Partial Public Class SyslogHost
             Dim mCpuUsage As Long
 
             '' '' Get CPU usage
-            mCpuUsage = snmpTime.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            mCpuUsage = snmpClient.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
-            Dim mMemUsed As Long = snmpTime.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Dim mMemTotal As Long = snmpTime.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim mMemUsed As Long = snmpClient.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim mMemTotal As Long = snmpClient.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             ' Free memory is clamped to 0 when both values are 0 or used exceeds total, so the
             ' stored device value never goes negative. Example: 8,589,934,592 total and
@@ -319,7 +319,7 @@ Partial Public Class SyslogHost
 
     ''' <summary>
     ''' Polls CPU for one monitor. A failure in the bucket update is ignored so the status is
-    ''' still written; any other failure, including snmpTime being Nothing, sets Status 0 with
+    ''' still written; any other failure, including snmpClient being Nothing, sets Status 0 with
     ''' the message.
     ''' </summary>
     Public Sub MonitorSNMPWindows_CPU(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal StatTime As Long)
@@ -328,7 +328,7 @@ Partial Public Class SyslogHost
             Dim mCpuUsage As Long
 
             '' '' Get CPU usage
-            mCpuUsage = snmpTime.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            mCpuUsage = snmpClient.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             DeviceConfiguration.LastCPUUsedVal = CType(mCpuUsage, Integer)
 
@@ -394,8 +394,8 @@ Partial Public Class SyslogHost
             Dim mMemPercentUsed As Long = 0
             Dim mMemPercentFree As Long = 0
 
-            Dim mMemUsed As Long = snmpTime.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            Dim mMemTotal As Long = snmpTime.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim mMemUsed As Long = snmpClient.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            Dim mMemTotal As Long = snmpClient.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
             Dim mFreeMem As Long = mMemTotal - mMemUsed
             ' Memory percentages are computed before the zero check below. A zero total makes
             ' the division give infinity or NaN, and converting that to Long throws, so the

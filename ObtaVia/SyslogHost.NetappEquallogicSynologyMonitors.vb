@@ -29,7 +29,7 @@ Partial Public Class SyslogHost
     ''' <summary>
     ''' Polls one storage OID directly over SNMP and ignores NetworkAgentID. Any exception not
     ''' caught by a bucket block is logged by the outer Catch and saved as status 0 with the
-    ''' exception message. This includes a missing snmpTime, DeviceConfiguration or
+    ''' exception message. This includes a missing snmpClient, DeviceConfiguration or
     ''' LogMessageEventCollection.
     ''' </summary>
     Public Sub MonitorSNMPNetapp_Storage(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal StatTime As Long)
@@ -39,7 +39,7 @@ Partial Public Class SyslogHost
         Dim monSyncTime As Long = datimeFunctions.DateToUtc(DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.ToLongTimeString(), DateTime.Now.Year)
         Dim NetappStorageData As PelbeVel.SNMP_Data = Nothing
         Try
-            NetappStorageData = snmpTime.getNetappHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+            NetappStorageData = snmpClient.getNetappHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
 
             If Not IsNothing(NetappStorageData) Then
 
@@ -225,7 +225,7 @@ Partial Public Class SyslogHost
             ' An empty or Nothing NetworkAgentID means the device is queried directly. Otherwise
             ' the registered agent does the query.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) = True Then
-                EquallogicStorageData = snmpTime.getEqullogicHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                EquallogicStorageData = snmpClient.getEqullogicHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
             Else
                 ' When the agent ID is set but not registered, the data stays Nothing and the poll
                 ' ends in the "No data retrieved" branch.
@@ -411,9 +411,9 @@ Partial Public Class SyslogHost
             Dim cpuusage As Long
             ' Without an SNMP helper, a 0% sample is written and status 0 is saved. The method
             ' then returns before the threshold check.
-            If IsNothing(snmpTime) = False Then
+            If IsNothing(snmpClient) = False Then
                 If String.IsNullOrEmpty(NetAgentID) Then
-                    cpuusage = snmpTime.getSNMPSynology_CPU_Load5(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    cpuusage = snmpClient.getSNMPSynology_CPU_Load5(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     ' An unregistered agent is logged, a 0% sample is written as without an SNMP
                     ' helper, and status 0 is saved with "No data retrieved".

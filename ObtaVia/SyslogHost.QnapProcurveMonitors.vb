@@ -20,9 +20,9 @@ Partial Public Class SyslogHost
             ' Without an SNMP helper nothing can be polled. The Else branch writes a zero reading
             ' so the statistics series still gets a row for StatTime, marks the monitor Error and
             ' returns before the threshold check.
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(networkAgentID) Then
-                    val = snmpTime.getSNMPQNAPCPUUsage(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    val = snmpClient.getSNMPQNAPCPUUsage(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     ' If the configured agent is not registered, a zero reading is written as on
                     ' the path without an SNMP helper, and the monitor is marked Down.
@@ -122,13 +122,13 @@ Partial Public Class SyslogHost
         Try
             networkAgentID = DeviceConfiguration.NetworkAgentID
 
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
 
                 'qnap mem calc
                 'only total and free from Qnap agent, used and percent calculated
                 If String.IsNullOrEmpty(networkAgentID) Then
-                    memFree = snmpTime.getSNMPQNAPMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    memTotal = snmpTime.getSNMPQNAPMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    memFree = snmpClient.getSNMPQNAPMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    memTotal = snmpClient.getSNMPQNAPMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     ' If the agent is not registered, memFree and memTotal stay 0 and the division
                     ' below decides the outcome.
@@ -320,10 +320,10 @@ Partial Public Class SyslogHost
         Try
             networkAgentID = DeviceConfiguration.NetworkAgentID
 
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(networkAgentID) Then
                     ' The direct read passes only the read community, unlike the QNAP calls.
-                    cpuLoad = snmpTime.getSNMPHpCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    cpuLoad = snmpClient.getSNMPHpCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     DeviceConfiguration.LastCPUUsedVal = cpuLoad
                 Else
                     ' Unlike the QNAP handlers, there is no NetworkAgentExist check on this path,
@@ -406,7 +406,7 @@ Partial Public Class SyslogHost
         Try
             networkAgentID = DeviceConfiguration.NetworkAgentID
 
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
 
                 'in case of HP Procurve, memused is available
                 'compaq device giving back false memused value
@@ -416,9 +416,9 @@ Partial Public Class SyslogHost
                 'so HP memused available...
 
                 If String.IsNullOrEmpty(networkAgentID) Then
-                    memFree = snmpTime.getSNMPHpMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    memTotal = snmpTime.getSNMPHpMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    memUsed = snmpTime.getSNMPHpMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    memFree = snmpClient.getSNMPHpMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    memTotal = snmpClient.getSNMPHpMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    memUsed = snmpClient.getSNMPHpMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     ' The agent path reads the same three values as the direct path, in the same
                     ' order, so both feed identical calculations.

@@ -25,11 +25,11 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 ' An empty agent ID means the device is polled directly from this host. Otherwise
                 ' the request goes through the named network agent.
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHWH_IBM_IMM_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHWH_IBM_IMM_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_Voltage(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -158,9 +158,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Mem(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -272,9 +272,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Disk(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -394,9 +394,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_PSU(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -510,9 +510,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_FAN(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If

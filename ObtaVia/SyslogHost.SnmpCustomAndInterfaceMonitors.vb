@@ -32,7 +32,7 @@ Partial Public Class SyslogHost
                 'Try to get Command SNMP
 
                 If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                    snmpdata = snmpTime.getSNMP_Data(Me.IPAddress, dcred.CommunityRead, dcred.CommunityWrite, snmpconf.OID, dcred.ProtocolVersion)
+                    snmpdata = snmpClient.getSNMP_Data(Me.IPAddress, dcred.CommunityRead, dcred.CommunityWrite, snmpconf.OID, dcred.ProtocolVersion)
                 Else
                     'Via NetworkAgent
                     If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
@@ -409,12 +409,12 @@ Partial Public Class SyslogHost
 
                                         If Not IsNothing(snmpifinfo) Then
                                             'New Function
-                                            snmpTime.ReturnSNMPInOutAllCountersNetworkAgent(DeviceConfiguration.IPAddress, myInterface.InterfaceID, starttime, snmpifinfo, False, 0, "")
+                                            snmpClient.ReturnSNMPInOutAllCountersNetworkAgent(DeviceConfiguration.IPAddress, myInterface.InterfaceID, starttime, snmpifinfo, False, 0, "")
 
                                         Else
 
                                             'Error
-                                            snmpTime.ReturnSNMPInOutAllCountersNetworkAgent(DeviceConfiguration.IPAddress, myInterface.InterfaceID, starttime, snmpifinfo, True, 0, "")
+                                            snmpClient.ReturnSNMPInOutAllCountersNetworkAgent(DeviceConfiguration.IPAddress, myInterface.InterfaceID, starttime, snmpifinfo, True, 0, "")
                                         End If
 
                                     Else
@@ -426,13 +426,13 @@ Partial Public Class SyslogHost
                                     ' uses 64-bit counters only when the device is marked as
                                     ' supporting them.
                                     If DeviceConfiguration.CredentialSNMP.ProtocolVersion = 1 Then 'SNMP1
-                                        snmpTime.getSNMP_IfInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 0, 0)
+                                        snmpClient.getSNMP_IfInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 0, 0)
 
                                     ElseIf DeviceConfiguration.CredentialSNMP.ProtocolVersion = 2 Then 'SNMP2
                                         If DeviceConfiguration.SNMPInterfacesSupport64bit Then
-                                            snmpTime.getSNMP_IfInterfaceHighPerfCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, 0, 0)
+                                            snmpClient.getSNMP_IfInterfaceHighPerfCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, 0, 0)
                                         Else 'Use 32bit
-                                            snmpTime.getSNMP_IfInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 0, 0)
+                                            snmpClient.getSNMP_IfInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", myInterface.InterfaceID, starttime, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 0, 0)
 
                                         End If
 
@@ -444,7 +444,7 @@ Partial Public Class SyslogHost
                         ElseIf myInterface.InterfaceType = SNMP_InterfaceType.StorageFibre Then
                             ' Fibre channel interfaces are polled directly, whatever CollectStats
                             ' and NetworkAgentID say.
-                            snmpTime.getSNMP_IfFibreChannelInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, myInterface.InterfaceID, starttime, 0, myInterface.InterfaceType)
+                            snmpClient.getSNMP_IfFibreChannelInterfaceCounter(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, myInterface.InterfaceID, starttime, 0, myInterface.InterfaceType)
                         End If
                         Catch ex As Exception
                             RaiseEvent WriteToErrorLog("SNMPStatistics - snmpinterface ", "Interface " & myInterface.InterfaceID & " on " & Me.IPAddress & " : " & ex.Message)
@@ -522,17 +522,17 @@ Partial Public Class SyslogHost
 
             'Write DATA to Database
             Dim tempVal As Long
-            tempVal = snmpTime.getSNMPCiscoCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+            tempVal = snmpClient.getSNMPCiscoCPU5Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
             ' The CPU value is stored before memory is read, so a later memory failure still
             ' leaves the CPU row written.
             ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(sampleIntervalUTC, INET_ATON(IPAddress), tempVal)
             DeviceConfiguration.LastCPUUsedVal = CInt(tempVal)
 
             Dim tempMemUsed As Long
-            tempMemUsed = snmpTime.getSNMPCiscoMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+            tempMemUsed = snmpClient.getSNMPCiscoMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
 
             Dim tempmemFree As Long
-            tempmemFree = snmpTime.getSNMPCiscoMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+            tempmemFree = snmpClient.getSNMPCiscoMemFree(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
 
             DeviceConfiguration.LastmemFreeVal = tempmemFree
             DeviceConfiguration.LastmemUsedVal = tempMemUsed
@@ -555,8 +555,8 @@ Partial Public Class SyslogHost
         Dim tempValStr As String = ""
         Try
 
-            If Not IsNothing(snmpTime) Then
-                tempVal = snmpTime.getSNMPNetappCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            If Not IsNothing(snmpClient) Then
+                tempVal = snmpClient.getSNMPNetappCPU(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 ServerDBlog.WriteDataDeviceCPUPercentStatisticsToDB(stattime, INET_ATON(IPAddress), tempVal)
                 ' Check high CPU - Create Alert Netapp only current Value
                 DeviceConfiguration.LastCPUUsedVal = CInt(tempVal)

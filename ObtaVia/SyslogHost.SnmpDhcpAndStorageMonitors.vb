@@ -57,7 +57,7 @@ Partial Public Class SyslogHost
             End If
 
 
-            resp = snmpTime.getWindowsDHCPUsage(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+            resp = snmpClient.getWindowsDHCPUsage(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
 
 
             ' A Nothing response writes no data row, only the status, unlike a response whose
@@ -207,7 +207,7 @@ Partial Public Class SyslogHost
             ' The direct path reads CredentialSNMP with no prior Nothing check. If it is missing,
             ' the exception lands in the outer Catch, which logs it and marks the monitor failed.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                resp = snmpTime.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                resp = snmpClient.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
             Else
                 ' If an agent ID is set but the agent is not registered, resp stays Nothing and
                 ' the "No data retrieved" branch runs.
@@ -417,7 +417,7 @@ Partial Public Class SyslogHost
             ' As in MonitorSNMP_Storage, the direct path reads CredentialSNMP without a Nothing
             ' check. A missing credential ends in the outer Catch.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                resp = snmpTime.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                resp = snmpClient.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
 
             Else
                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then

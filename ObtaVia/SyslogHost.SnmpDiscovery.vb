@@ -110,11 +110,11 @@ Partial Public Class SyslogHost
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_SysObjectID) Then
                             Dim snmpres As New PelbeVel.SNMP_Data
                             ' With no network agent, the device is queried directly through
-                            ' snmpTime. Otherwise the request goes through the named agent, but
+                            ' snmpClient. Otherwise the request goes through the named agent, but
                             ' only if NetworkAgentExist confirms it. When it does not, snmpres
                             ' keeps the freshly created SNMP_Data.
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysObjectID(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 3000, 3)
+                                snmpres = snmpClient.getSNMP_SysObjectID(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 3000, 3)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     ' 1.3.6.1.2.1.1.2.0 is sysObjectID in the standard MIB-II
@@ -146,7 +146,7 @@ Partial Public Class SyslogHost
                                 DeviceConfiguration.SNMP_SysObjectID = DeviceConfiguration.SNMP_SysObjectID.Remove(0, 1)
                             End If
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysObjectID(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 3000, 3)
+                                snmpres = snmpClient.getSNMP_SysObjectID(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, 3000, 3)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.2.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -193,7 +193,7 @@ Partial Public Class SyslogHost
                             Dim snmpSysUptime As String = ""
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -208,7 +208,7 @@ Partial Public Class SyslogHost
                                     ' AvailabilitySysUptime and the text form to SNMP_SysUPTime.
                                     Dim sysUptimeLong As Long = snmpres.Value
                                     DeviceConfiguration.AvailabilitySysUptime = sysUptimeLong
-                                    sysUpTime = snmpTime.convertSysuptimeToStr(sysUptimeLong)
+                                    sysUpTime = snmpClient.convertSysuptimeToStr(sysUptimeLong)
 
                                     DeviceConfiguration.SNMP_SysUPTime = sysUpTime
                                     If debug_SNMPDiscovery Then
@@ -229,7 +229,7 @@ Partial Public Class SyslogHost
                             Dim snmpSysUptime As String = ""
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -240,7 +240,7 @@ Partial Public Class SyslogHost
                                     Dim sysUpTime As String = ""
                                     Dim sysUptimeLong As Long = snmpres.Value
                                     DeviceConfiguration.AvailabilitySysUptime = sysUptimeLong
-                                    sysUpTime = snmpTime.convertSysuptimeToStr(sysUptimeLong)
+                                    sysUpTime = snmpClient.convertSysuptimeToStr(sysUptimeLong)
                                     DeviceConfiguration.SNMP_SysUPTime = sysUpTime
                                     If debug_SNMPDiscovery Then
                                         RaiseEvent WriteToErrorLog("SNMPDiscovery " & DeviceConfiguration.IPAddress, "SNMP SysUpTime " & DeviceConfiguration.SNMP_SysUPTime)
@@ -260,7 +260,7 @@ Partial Public Class SyslogHost
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_Location) Then
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysLocation(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3,
+                                snmpres = snmpClient.getSNMP_SysLocation(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3,
                                                                DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
@@ -281,7 +281,7 @@ Partial Public Class SyslogHost
                         Else
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysLocation(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.getSNMP_SysLocation(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.6.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -313,7 +313,7 @@ Partial Public Class SyslogHost
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_SysContact) Then
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_Syscontact(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite,
+                                snmpres = snmpClient.getSNMP_Syscontact(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite,
                                                               DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
@@ -333,7 +333,7 @@ Partial Public Class SyslogHost
                         Else
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_Syscontact(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite,
+                                snmpres = snmpClient.getSNMP_Syscontact(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite,
                                                               DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
@@ -371,7 +371,7 @@ Partial Public Class SyslogHost
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_SysName) Then
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysName(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.getSNMP_SysName(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                                 ' A Nothing result from either the direct or the network-agent
                                 ' query becomes a failed result, the same way as for the contact.
                                 If IsNothing(snmpres) Then
@@ -404,7 +404,7 @@ Partial Public Class SyslogHost
                             Dim snmpsysname As String = ""
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysName(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.getSNMP_SysName(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.5.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -432,7 +432,7 @@ Partial Public Class SyslogHost
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_SysDescr) Then
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysDescr(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.getSNMP_SysDescr(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.1.0", DeviceConfiguration.CredentialSNMP, 3000)
@@ -452,7 +452,7 @@ Partial Public Class SyslogHost
                         Else
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                snmpres = snmpTime.getSNMP_SysDescr(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                snmpres = snmpClient.getSNMP_SysDescr(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     snmpres = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.1.0", DeviceConfiguration.CredentialSNMP, 3000)

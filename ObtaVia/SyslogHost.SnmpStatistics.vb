@@ -60,7 +60,7 @@ Partial Public Class SyslogHost
                             ' With no network agent ID, uptime is read directly from the device.
                             ' Otherwise it is read through the agent as sysUpTime.0.
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                returnSNMPUptime = snmpTime.SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, 2, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                returnSNMPUptime = snmpClient.SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, 2, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     returnSNMPUptime = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, DeviceConfiguration.AvailabilityTimeout)

@@ -45,7 +45,7 @@ Partial Public Class SyslogHost
 
             If (String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID)) Then
                 'Use Server SNMP Walk
-                snmpres = snmpTime.getSNMPSynologyMemoryUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                snmpres = snmpClient.getSNMPSynologyMemoryUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
             Else
                 'Check NetworkAgent
                 Dim bFound As Boolean = NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID)
@@ -288,7 +288,7 @@ Partial Public Class SyslogHost
 
             If (String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID)) Then
                 'Use Server SNMP Walk
-                snmpres = snmpTime.getQNAPHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)  'Device SNMP CommunityString 
+                snmpres = snmpClient.getQNAPHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)  'Device SNMP CommunityString 
             Else
                 'Check NetworkAgent
                 Dim bFound As Boolean = NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID)
@@ -509,13 +509,13 @@ Partial Public Class SyslogHost
 
             ' When this is Nothing, a zero statistics row and the status "SNMP Agent Not
             ' available" are written.
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 'Go Get the Current Value 
                 '-------------------------
                 Dim snmpres As SNMP_Data
 
                 If (String.IsNullOrEmpty(sNetworkAgentid)) Then
-                    snmpres = snmpTime.getSNMPHWH_Dell_iDrac_CPU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpres = snmpClient.getSNMPHWH_Dell_iDrac_CPU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                     hWHEALTH = snmpres.Value
                 Else
                     hWHEALTH = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_CPU(sNetworkAgentid, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
@@ -608,13 +608,13 @@ Partial Public Class SyslogHost
 
             ' When this is Nothing, a zero data row and the status "SNMP Agent Not available" are
             ' written.
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 'Go Get the Current Value 
                 '-------------------------
                 Dim snmpres As SNMP_Data
 
                 If (String.IsNullOrEmpty(sNetworkAgentid)) Then
-                    snmpres = snmpTime.getSNMPHWH_Dell_iDrac_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    snmpres = snmpClient.getSNMPHWH_Dell_iDrac_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     snmpres = NetworkAgent_Dell_iDrac.NetworkAgent_getSNMPHWHDelliDrac_Mem(sNetworkAgentid, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If

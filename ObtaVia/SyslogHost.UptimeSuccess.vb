@@ -270,7 +270,7 @@ Partial Public Class SyslogHost
             SaveEventConfiguration()
 
             DeviceConfiguration.AvailabilitySysUptime = inSNMPTime
-            DeviceConfiguration.SNMP_SysUPTime = snmpTime.convertSysuptimeToStr(inSNMPTime)
+            DeviceConfiguration.SNMP_SysUPTime = snmpClient.convertSysuptimeToStr(inSNMPTime)
             ' Stored only after the comparison above has used the previous reading. Moving this
             ' earlier would make every reboot look like a normal reading. If an exception is
             ' thrown before this line, the old value stays and the next call compares against it

@@ -458,9 +458,9 @@ Partial Public Class SyslogHost
                 End If
             Else
                 'run by SNMP instead
-                CPUValue = snmpTime.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                memoryUsedVal = snmpTime.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                memoryTotalVal = snmpTime.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                CPUValue = snmpClient.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                memoryUsedVal = snmpClient.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                memoryTotalVal = snmpClient.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             End If
             ' When both total and used are 0, free is recorded as 0. Used above total is also
@@ -545,8 +545,8 @@ Partial Public Class SyslogHost
     Public Function SNMPgetWindowsMemoryInformation() As PelbeVel.MemoryData
         Try
             Dim res As New PelbeVel.MemoryData
-            res.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            res.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            res.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            res.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
             res.freememory = res.totalmemory - res.usedmemory
             Return res
         Catch ex As Exception
@@ -561,9 +561,9 @@ Partial Public Class SyslogHost
         Try
             Dim res As New PelbeVel.MemoryData
 
-            If Not IsNothing(snmpTime) Then
-                res.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                res.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            If Not IsNothing(snmpClient) Then
+                res.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                res.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 res.freememory = res.totalmemory - res.usedmemory
             End If
 
@@ -584,8 +584,8 @@ Partial Public Class SyslogHost
 
             ' An empty string and Nothing both count as having no network agent.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                If Not IsNothing(snmpTime) Then
-                    Return snmpTime.getHostRessourcesProcesses(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                If Not IsNothing(snmpClient) Then
+                    Return snmpClient.getHostRessourcesProcesses(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     Return Nothing
                 End If

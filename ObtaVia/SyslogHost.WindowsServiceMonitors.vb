@@ -39,12 +39,12 @@ Partial Public Class SyslogHost
                 ' string and matches nothing.
                 Dim OIDstart As String = Left(DeviceConfiguration.SNMP_SysObjectID, 16)
                 If OIDstart.Equals("1.3.6.1.4.1.8072") Or OIDstart.Equals("1.3.6.1.4.1.2021") Then 'NET-SNMP
-                    ' Only this branch checks snmpTime; in the Cisco and Windows branches a
-                    ' Nothing snmpTime raises, the Catch logs it, and the function returns
+                    ' Only this branch checks snmpClient; in the Cisco and Windows branches a
+                    ' Nothing snmpClient raises, the Catch logs it, and the function returns
                     ' Nothing.
-                    If Not IsNothing(snmpTime) Then
-                        MemData.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                        MemData.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    If Not IsNothing(snmpClient) Then
+                        MemData.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                        MemData.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                         ' Free memory is derived, not read: total 8192 and used 6144 give free
                         ' 2048.
                         MemData.freememory = MemData.totalmemory - MemData.usedmemory
@@ -62,12 +62,12 @@ Partial Public Class SyslogHost
                         ' For these exact SysObjectIDs total and free are read and used is
                         ' derived; every other match reads used and free and derives total.
                         Case "1.3.6.1.4.1.9.1.724", "1.3.6.1.4.1.9.1.725", "1.3.6.1.4.1.9.1.726", "1.3.6.1.4.1.9.1.727"
-                            MemData.totalmemory = snmpTime.getSNMPCiscoOldMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
-                            MemData.freememory = snmpTime.getSNMPCiscoOldMemFree(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            MemData.totalmemory = snmpClient.getSNMPCiscoOldMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            MemData.freememory = snmpClient.getSNMPCiscoOldMemFree(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
                             MemData.usedmemory = MemData.totalmemory - MemData.freememory
                         Case Else
-                            MemData.usedmemory = snmpTime.getSNMPCiscoMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
-                            MemData.freememory = snmpTime.getSNMPCiscoMemFree(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            MemData.usedmemory = snmpClient.getSNMPCiscoMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
+                            MemData.freememory = snmpClient.getSNMPCiscoMemFree(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, "")
                             ' Example: used 300 and free 700 give total 1000.
                             MemData.totalmemory = MemData.usedmemory + MemData.freememory
                     End Select
@@ -77,8 +77,8 @@ Partial Public Class SyslogHost
             If Not IsNothing(DeviceConfiguration.SNMP_SysObjectID) Then
                 Dim OIDstart As String = Left(DeviceConfiguration.SNMP_SysObjectID, 15)
                 If OIDstart.Equals("1.3.6.1.4.1.311") Then 'MicroSoft Windows
-                    MemData.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                    MemData.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    MemData.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                    MemData.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                     MemData.freememory = MemData.totalmemory - MemData.usedmemory
                 End If
             End If

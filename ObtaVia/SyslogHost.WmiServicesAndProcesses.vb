@@ -18,7 +18,7 @@ Partial Public Class SyslogHost
 #Region "SNMP Storage Information"
 
     ''' <summary>
-    ''' Returns used, free and total bytes for one drive, or Nothing when snmpTime is unset, the
+    ''' Returns used, free and total bytes for one drive, or Nothing when snmpClient is unset, the
     ''' query fails or reports Status False, or any exception occurs. Callers cannot tell these
     ''' cases apart.
     ''' </summary>
@@ -32,13 +32,13 @@ Partial Public Class SyslogHost
         Dim returnINOUT As New StorageData
         Dim snmp As PelbeVel.SNMP_Data
         Try
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 ' Each device type reports in its own unit and value order, so every branch
                 ' converts to bytes itself. A Status of False in any branch falls out of the
                 ' Select to Return Nothing.
                 Select Case DeviceConfiguration.SNMP_SysObjectID
                     Case Is = "1.3.6.1.4.1.789.2.3"
-                        snmp = snmpTime.getNetappHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
+                        snmp = snmpClient.getNetappHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
                         If Not IsNothing(snmp) Then
                             If snmp.Status = True Then
                                 ' The values returned by getNetappHostRessourcesStorageUsed are
@@ -60,7 +60,7 @@ Partial Public Class SyslogHost
                             End If
                         End If
                     Case Is = "1.3.6.1.4.1.12740.17.1"
-                        snmp = snmpTime.getEqullogicHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
+                        snmp = snmpClient.getEqullogicHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
                         If Not IsNothing(snmp) Then
                             If snmp.Status = True Then
                                 ' The values returned by getEqullogicHostRessourcesStorageUsed are
@@ -79,7 +79,7 @@ Partial Public Class SyslogHost
                         End If
                     Case Is = "1.3.6.1.4.1.8072.3.2.10"
                         'Ubuntu 
-                        snmp = snmpTime.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
+                        snmp = snmpClient.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
                         If Not IsNothing(snmp) Then
                             If snmp.Status = True Then
                                 ' Same kilobyte scaling as the getNetappHostRessourcesStorageUsed
@@ -97,7 +97,7 @@ Partial Public Class SyslogHost
                             End If
                         End If
                     Case Else
-                        snmp = snmpTime.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
+                        snmp = snmpClient.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, Drive)
                         If Not IsNothing(snmp) Then
                             If snmp.Status = True Then
                                 ' The generic query returns the allocation unit first, then size

@@ -378,7 +378,7 @@ Partial Public Class SyslogHost
                 If Not IsNothing(credential) Then
                     'Get the result
                     If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                        Result = snmpTime.WriteInterfaceAlias(mIPAddress, credential.CommunityWrite, credential.ProtocolVersion, IfIndex, IfAlias)
+                        Result = snmpClient.WriteInterfaceAlias(mIPAddress, credential.CommunityWrite, credential.ProtocolVersion, IfIndex, IfAlias)
                     Else
                         ' IPAddress returns mIPAddress, so the agent path targets the same address
                         ' as the direct path.
@@ -409,7 +409,7 @@ Partial Public Class SyslogHost
                                     ' The direct save passes both the read and the write
                                     ' community, while the alias write above uses only the write
                                     ' community.
-                                    If snmpTime.CiscoSaveRunningConfig(mIPAddress, credential.CommunityRead, credential.CommunityWrite, credential.ProtocolVersion) Then
+                                    If snmpClient.CiscoSaveRunningConfig(mIPAddress, credential.CommunityRead, credential.CommunityWrite, credential.ProtocolVersion) Then
                                         'Successfully saved the running Configuration'
                                         mdDefaults.ServerDBlog.SendErrorMessage("SNMPUpdateNetworkInterfaceAlias", "Successfully Written Running Configuration to the device - " & mIPAddress)
                                     Else
@@ -474,7 +474,7 @@ Partial Public Class SyslogHost
                 If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
                     ' The direct path sends only the write community and the protocol version. The
                     ' agent path gets the whole credential so it can apply the timeout itself.
-                    Result = snmpTime.EnableSNMPInterface(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, IfIndex)
+                    Result = snmpClient.EnableSNMPInterface(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, IfIndex)
                 Else
                     Result = NetworkAgent_EnableSNMPInterface(DeviceConfiguration.NetworkAgentID, mIPAddress, DeviceConfiguration.CredentialSNMP, DeviceConfiguration.CredentialSNMP.Timeout, IfIndex)
                 End If
@@ -513,7 +513,7 @@ Partial Public Class SyslogHost
             If Not IsNothing(DeviceConfiguration.CredentialSNMP) Then
                 Dim Result As SNMP_Data
                 If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                    Result = snmpTime.DisableSNMPInterface(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, IfIndex)
+                    Result = snmpClient.DisableSNMPInterface(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion, IfIndex)
                 Else
                     ' Mirrors the enable path: same credential check, same choice between agent
                     ' and direct, and a different admin status written on success.
