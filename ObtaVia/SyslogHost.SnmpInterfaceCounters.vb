@@ -20,7 +20,6 @@ Partial Public Class SyslogHost
 
         Dim iface As SNMP_InterfaceTraffic
         Dim qddt As DbQueueData
-        Dim qdLOg As LogFileQueueData
         Try
             Dim InOctetsDelta As Int64 = 0
             Dim OutOctetsDelta As Int64 = 0
@@ -610,7 +609,6 @@ Partial Public Class SyslogHost
             ' save. The log line carries only the IP address.
             RaiseEvent WriteToErrorLog("SaveSNMPInOutAllCounters " & IPAddress, ex.Message)
         Finally
-            qdLOg = Nothing
             iface = Nothing
             qddt = Nothing
 
