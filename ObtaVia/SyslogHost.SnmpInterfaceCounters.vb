@@ -19,7 +19,7 @@ Partial Public Class SyslogHost
     Public Sub saveSNMPInOutAllCounters(ByVal timecollected As DateTime, ByVal ipaddress As String, ByVal IfInterface As Integer, ByVal IfInOctets As Int64, ByVal IfOutOctets As Int64, ByVal IfInUcastPkts As Int64, ByVal IfInNUcastPkts As Int64, ByVal IfInDiscards As Int64, ByVal IfInErrors As Int64, ByVal IfInUnknownProtos As Int64, ByVal IfOutUcastPkts As Int64, ByVal IfOutNUcastPkts As Int64, ByVal IfOutDiscards As Int64, ByVal IfOutErrors As Int64, ByVal IfOutQLen As Int64, ByVal Failed As Boolean, ByVal newUptime As Int64, ByVal oldUptime As Int64, ByVal SNMPversion As Integer, Optional ByVal ifHCInOctets As UInt64 = 0, Optional ByVal ifHCInUcastPkts As UInt64 = 0, Optional ByVal ifHCInNucastPkts As UInt64 = 0, Optional ByVal ifHCOutOctets As UInt64 = 0, Optional ByVal ifHCOutUcastPkts As UInt64 = 0, Optional ByVal ifHCOutNucastPkts As UInt64 = 0, Optional ByVal ifAdminStatus As Integer = 0, Optional ByVal ifOperStatus As Integer = 0, Optional ByVal ifLastChange As String = "", Optional ByVal StatusText As String = "", Optional ByVal InterfaceType As Integer = 0, Optional ByVal IfSpeed As Int64 = 0)
 
         Dim iface As SNMP_InterfaceTraffic
-        Dim qddt As DbQueueData
+        Dim statisticsRow As DbQueueData
         Try
             Dim InOctetsDelta As Int64 = 0
             Dim OutOctetsDelta As Int64 = 0
@@ -358,33 +358,33 @@ Partial Public Class SyslogHost
                         ' SNMPIfLoss 0 marks a good poll and 100 a lost one. Every record type
                         ' queued in this method uses that convention.
                         If SNMPversion = 1 Then
-                            qddt = New DbQueueData
-                            qddt.CreateSNMPStatistics = True
-                            qddt.SNMPDevice = INET_ATON(IPAddress)
+                            statisticsRow = New DbQueueData
+                            statisticsRow.CreateSNMPStatistics = True
+                            statisticsRow.SNMPDevice = INET_ATON(IPAddress)
                             ' The collection time is rebuilt from timecollected's month, day, long
                             ' time string and year, not taken from timeNowMinuteStart.
-                            qddt.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
-                            qddt.SNMPInterfaceID = IfInterface
-                            qddt.SNMPIfInbps = InBytesDelta
-                            qddt.SNMPIfInBytes = InOctetsDelta
-                            qddt.SNMPIfOutbps = OutBytesDelta
-                            qddt.SNMPIfOutBytes = OutOctetsDelta
-                            qddt.SNMPIfInUcastPkts = InUcastPacketsDelta
-                            qddt.SNMPIfInNUcastPkts = InNUcastPacketsDelta
-                            qddt.SNMPIfInDiscards = InDiscardsDelta
-                            qddt.SNMPIfInErrors = InErrosDelta
-                            qddt.SNMPIfInUnknownProtos = InUnknownProtosDelta
-                            qddt.SNMPIfOutUcastPkts = OutUcastPacketsDelta
-                            qddt.SNMPIfOutNUcastPkts = OutNUcastPacketsDelta
-                            qddt.SNMPIfOutDiscards = OutDiscardsDelta
-                            qddt.SNMPIfOutErrors = OutErrorsDelta
-                            qddt.SNMPIfOutQlen = OutQlenDelta
-                            qddt.SNMPIfLoss = 0
-                            qddt.SNMPInterfaceType = InterfaceType
+                            statisticsRow.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
+                            statisticsRow.SNMPInterfaceID = IfInterface
+                            statisticsRow.SNMPIfInbps = InBytesDelta
+                            statisticsRow.SNMPIfInBytes = InOctetsDelta
+                            statisticsRow.SNMPIfOutbps = OutBytesDelta
+                            statisticsRow.SNMPIfOutBytes = OutOctetsDelta
+                            statisticsRow.SNMPIfInUcastPkts = InUcastPacketsDelta
+                            statisticsRow.SNMPIfInNUcastPkts = InNUcastPacketsDelta
+                            statisticsRow.SNMPIfInDiscards = InDiscardsDelta
+                            statisticsRow.SNMPIfInErrors = InErrosDelta
+                            statisticsRow.SNMPIfInUnknownProtos = InUnknownProtosDelta
+                            statisticsRow.SNMPIfOutUcastPkts = OutUcastPacketsDelta
+                            statisticsRow.SNMPIfOutNUcastPkts = OutNUcastPacketsDelta
+                            statisticsRow.SNMPIfOutDiscards = OutDiscardsDelta
+                            statisticsRow.SNMPIfOutErrors = OutErrorsDelta
+                            statisticsRow.SNMPIfOutQlen = OutQlenDelta
+                            statisticsRow.SNMPIfLoss = 0
+                            statisticsRow.SNMPInterfaceType = InterfaceType
 
                             ' The statistics record is queued first, then the interface's current
                             ' in/out rates are overwritten with this poll's values.
-                            ServerDBlog.PutToDBQueue(qddt)
+                            ServerDBlog.PutToDBQueue(statisticsRow)
                             ServerDBlog.SNMP_UpdateInterface_ifInbps_ifOutbps(INET_ATON(ipaddress), IfInterface, InterfaceType, InBytesDelta, OutBytesDelta)
                         ElseIf SNMPversion = 2 Then
                             ' Save 64 bit counters
@@ -394,31 +394,31 @@ Partial Public Class SyslogHost
                                 ' Only the version 2 save has its own Try. A failure here logs
                                 ' with the interface number, skips both the queue and the rate
                                 ' update, and still lets the status update below run.
-                                qddt = New DbQueueData
-                                qddt.CreateSNMPStatistics = True
-                                qddt.SNMPDevice = INET_ATON(IPAddress)
-                                qddt.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
-                                qddt.SNMPInterfaceID = IfInterface
-                                qddt.SNMPIfInbps = InBytesDelta
+                                statisticsRow = New DbQueueData
+                                statisticsRow.CreateSNMPStatistics = True
+                                statisticsRow.SNMPDevice = INET_ATON(IPAddress)
+                                statisticsRow.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
+                                statisticsRow.SNMPInterfaceID = IfInterface
+                                statisticsRow.SNMPIfInbps = InBytesDelta
                                 ' CLng throws OverflowException for a delta above Int64.MaxValue,
                                 ' which lands in the Catch below.
-                                qddt.SNMPIfInBytes = CULng(CLng(InBytesDelta_64))
-                                qddt.SNMPIfOutbps = OutBytesDelta
-                                qddt.SNMPIfOutBytes = CULng(CLng(OutBytesDelta_64))
-                                qddt.SNMPIfInUcastPkts = CULng(CLng(InUcastPacketsDelta_64))
-                                qddt.SNMPIfInNUcastPkts = CULng(CLng(InNUcastPacketsDelta_64))
-                                qddt.SNMPIfInDiscards = InDiscardsDelta
-                                qddt.SNMPIfInErrors = InErrosDelta
-                                qddt.SNMPIfInUnknownProtos = InUnknownProtosDelta
-                                qddt.SNMPIfOutUcastPkts = CULng(CLng(OutUcastPacketsDelta_64))
-                                qddt.SNMPIfOutNUcastPkts = CULng(CLng(OutNUcastPacketsDelta_64))
-                                qddt.SNMPIfOutDiscards = OutDiscardsDelta
-                                qddt.SNMPIfOutErrors = OutErrorsDelta
-                                qddt.SNMPIfOutQlen = OutQlenDelta
-                                qddt.SNMPIfLoss = 0
-                                qddt.SNMPInterfaceType = InterfaceType
+                                statisticsRow.SNMPIfInBytes = CULng(CLng(InBytesDelta_64))
+                                statisticsRow.SNMPIfOutbps = OutBytesDelta
+                                statisticsRow.SNMPIfOutBytes = CULng(CLng(OutBytesDelta_64))
+                                statisticsRow.SNMPIfInUcastPkts = CULng(CLng(InUcastPacketsDelta_64))
+                                statisticsRow.SNMPIfInNUcastPkts = CULng(CLng(InNUcastPacketsDelta_64))
+                                statisticsRow.SNMPIfInDiscards = InDiscardsDelta
+                                statisticsRow.SNMPIfInErrors = InErrosDelta
+                                statisticsRow.SNMPIfInUnknownProtos = InUnknownProtosDelta
+                                statisticsRow.SNMPIfOutUcastPkts = CULng(CLng(OutUcastPacketsDelta_64))
+                                statisticsRow.SNMPIfOutNUcastPkts = CULng(CLng(OutNUcastPacketsDelta_64))
+                                statisticsRow.SNMPIfOutDiscards = OutDiscardsDelta
+                                statisticsRow.SNMPIfOutErrors = OutErrorsDelta
+                                statisticsRow.SNMPIfOutQlen = OutQlenDelta
+                                statisticsRow.SNMPIfLoss = 0
+                                statisticsRow.SNMPInterfaceType = InterfaceType
 
-                                ServerDBlog.PutToDBQueue(qddt)
+                                ServerDBlog.PutToDBQueue(statisticsRow)
                                 ServerDBlog.SNMP_UpdateInterface_ifInbps_ifOutbps(INET_ATON(ipaddress), IfInterface, InterfaceType, InBytesDelta, OutBytesDelta)
 
                             Catch ex As Exception
@@ -443,29 +443,29 @@ Partial Public Class SyslogHost
                         iface.oldIfHCOutNUcastPkts = 0
 
                         ' A lost poll is recorded as all zero counts with SNMPIfLoss 100.
-                        qddt = New DbQueueData
-                        qddt.CreateSNMPStatistics = True
-                        qddt.SNMPDevice = INET_ATON(IPAddress)
-                        qddt.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
-                        qddt.SNMPInterfaceID = IfInterface
-                        qddt.SNMPIfInbps = 0
-                        qddt.SNMPIfInBytes = 0
-                        qddt.SNMPIfOutbps = 0
-                        qddt.SNMPIfOutBytes = 0
-                        qddt.SNMPIfInUcastPkts = 0
-                        qddt.SNMPIfInNUcastPkts = 0
-                        qddt.SNMPIfInDiscards = 0
-                        qddt.SNMPIfInErrors = 0
-                        qddt.SNMPIfInUnknownProtos = 0
-                        qddt.SNMPIfOutUcastPkts = 0
-                        qddt.SNMPIfOutNUcastPkts = 0
-                        qddt.SNMPIfOutDiscards = 0
-                        qddt.SNMPIfOutErrors = 0
-                        qddt.SNMPIfOutQlen = 0
-                        qddt.SNMPIfLoss = 100
-                        qddt.SNMPInterfaceType = InterfaceType
+                        statisticsRow = New DbQueueData
+                        statisticsRow.CreateSNMPStatistics = True
+                        statisticsRow.SNMPDevice = INET_ATON(IPAddress)
+                        statisticsRow.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
+                        statisticsRow.SNMPInterfaceID = IfInterface
+                        statisticsRow.SNMPIfInbps = 0
+                        statisticsRow.SNMPIfInBytes = 0
+                        statisticsRow.SNMPIfOutbps = 0
+                        statisticsRow.SNMPIfOutBytes = 0
+                        statisticsRow.SNMPIfInUcastPkts = 0
+                        statisticsRow.SNMPIfInNUcastPkts = 0
+                        statisticsRow.SNMPIfInDiscards = 0
+                        statisticsRow.SNMPIfInErrors = 0
+                        statisticsRow.SNMPIfInUnknownProtos = 0
+                        statisticsRow.SNMPIfOutUcastPkts = 0
+                        statisticsRow.SNMPIfOutNUcastPkts = 0
+                        statisticsRow.SNMPIfOutDiscards = 0
+                        statisticsRow.SNMPIfOutErrors = 0
+                        statisticsRow.SNMPIfOutQlen = 0
+                        statisticsRow.SNMPIfLoss = 100
+                        statisticsRow.SNMPInterfaceType = InterfaceType
 
-                        ServerDBlog.PutToDBQueue(qddt)
+                        ServerDBlog.PutToDBQueue(statisticsRow)
 
                         ' Zeroes the interface's stored rates so a stale rate is not left showing
                         ' after a lost poll.
@@ -483,29 +483,29 @@ Partial Public Class SyslogHost
                         ' failed 
                         iface.oldIfInOctets = 0
                         iface.oldIfOutOctets = 0
-                        qddt = New DbQueueData
-                        qddt.CreateSNMPStatistics = True
-                        qddt.SNMPDevice = INET_ATON(IPAddress)
-                        qddt.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
-                        qddt.SNMPInterfaceID = IfInterface
-                        qddt.SNMPIfInbps = 0
-                        qddt.SNMPIfInBytes = 0
-                        qddt.SNMPIfOutbps = 0
-                        qddt.SNMPIfOutBytes = 0
-                        qddt.SNMPIfInUcastPkts = 0
-                        qddt.SNMPIfInNUcastPkts = 0
-                        qddt.SNMPIfInDiscards = 0
-                        qddt.SNMPIfInErrors = 0
-                        qddt.SNMPIfInUnknownProtos = 0
-                        qddt.SNMPIfOutUcastPkts = 0
-                        qddt.SNMPIfOutNUcastPkts = 0
-                        qddt.SNMPIfOutDiscards = 0
-                        qddt.SNMPIfOutErrors = 0
-                        qddt.SNMPIfOutQlen = 0
-                        qddt.SNMPIfLoss = 100
-                        qddt.SNMPInterfaceType = InterfaceType
+                        statisticsRow = New DbQueueData
+                        statisticsRow.CreateSNMPStatistics = True
+                        statisticsRow.SNMPDevice = INET_ATON(IPAddress)
+                        statisticsRow.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
+                        statisticsRow.SNMPInterfaceID = IfInterface
+                        statisticsRow.SNMPIfInbps = 0
+                        statisticsRow.SNMPIfInBytes = 0
+                        statisticsRow.SNMPIfOutbps = 0
+                        statisticsRow.SNMPIfOutBytes = 0
+                        statisticsRow.SNMPIfInUcastPkts = 0
+                        statisticsRow.SNMPIfInNUcastPkts = 0
+                        statisticsRow.SNMPIfInDiscards = 0
+                        statisticsRow.SNMPIfInErrors = 0
+                        statisticsRow.SNMPIfInUnknownProtos = 0
+                        statisticsRow.SNMPIfOutUcastPkts = 0
+                        statisticsRow.SNMPIfOutNUcastPkts = 0
+                        statisticsRow.SNMPIfOutDiscards = 0
+                        statisticsRow.SNMPIfOutErrors = 0
+                        statisticsRow.SNMPIfOutQlen = 0
+                        statisticsRow.SNMPIfLoss = 100
+                        statisticsRow.SNMPInterfaceType = InterfaceType
 
-                        ServerDBlog.PutToDBQueue(qddt)
+                        ServerDBlog.PutToDBQueue(statisticsRow)
                         ServerDBlog.SNMP_UpdateInterface_ifInbps_ifOutbps(INET_ATON(ipaddress), IfInterface, InterfaceType, 0, 0)
                     Else
 
@@ -539,29 +539,29 @@ Partial Public Class SyslogHost
 
                         ' A seeding poll queues an all-zero record with SNMPIfLoss 0, so it counts
                         ' as reachable but carries no traffic.
-                        qddt = New DbQueueData
-                        qddt.CreateSNMPStatistics = True
-                        qddt.SNMPDevice = INET_ATON(IPAddress)
-                        qddt.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
-                        qddt.SNMPInterfaceID = IfInterface
-                        qddt.SNMPIfInbps = 0
-                        qddt.SNMPIfInBytes = 0
-                        qddt.SNMPIfOutbps = 0
-                        qddt.SNMPIfOutBytes = 0
-                        qddt.SNMPIfInUcastPkts = 0
-                        qddt.SNMPIfInNUcastPkts = 0
-                        qddt.SNMPIfInDiscards = 0
-                        qddt.SNMPIfInErrors = 0
-                        qddt.SNMPIfInUnknownProtos = 0
-                        qddt.SNMPIfOutUcastPkts = 0
-                        qddt.SNMPIfOutNUcastPkts = 0
-                        qddt.SNMPIfOutDiscards = 0
-                        qddt.SNMPIfOutErrors = 0
-                        qddt.SNMPIfOutQlen = 0
-                        qddt.SNMPIfLoss = 0
-                        qddt.SNMPInterfaceType = InterfaceType
+                        statisticsRow = New DbQueueData
+                        statisticsRow.CreateSNMPStatistics = True
+                        statisticsRow.SNMPDevice = INET_ATON(IPAddress)
+                        statisticsRow.SNMPTimeCollected = datimeFunctions.DateToUtc(timecollected.Month, timecollected.Day, timecollected.ToLongTimeString, timecollected.Year)
+                        statisticsRow.SNMPInterfaceID = IfInterface
+                        statisticsRow.SNMPIfInbps = 0
+                        statisticsRow.SNMPIfInBytes = 0
+                        statisticsRow.SNMPIfOutbps = 0
+                        statisticsRow.SNMPIfOutBytes = 0
+                        statisticsRow.SNMPIfInUcastPkts = 0
+                        statisticsRow.SNMPIfInNUcastPkts = 0
+                        statisticsRow.SNMPIfInDiscards = 0
+                        statisticsRow.SNMPIfInErrors = 0
+                        statisticsRow.SNMPIfInUnknownProtos = 0
+                        statisticsRow.SNMPIfOutUcastPkts = 0
+                        statisticsRow.SNMPIfOutNUcastPkts = 0
+                        statisticsRow.SNMPIfOutDiscards = 0
+                        statisticsRow.SNMPIfOutErrors = 0
+                        statisticsRow.SNMPIfOutQlen = 0
+                        statisticsRow.SNMPIfLoss = 0
+                        statisticsRow.SNMPInterfaceType = InterfaceType
 
-                        ServerDBlog.PutToDBQueue(qddt)
+                        ServerDBlog.PutToDBQueue(statisticsRow)
                         ' InBytesDelta and OutBytesDelta are still 0 here, so this resets the
                         ' stored rates.
                         ServerDBlog.SNMP_UpdateInterface_ifInbps_ifOutbps(INET_ATON(ipaddress), IfInterface, InterfaceType, InBytesDelta, OutBytesDelta)
@@ -610,7 +610,7 @@ Partial Public Class SyslogHost
             RaiseEvent WriteToErrorLog("SaveSNMPInOutAllCounters " & IPAddress, ex.Message)
         Finally
             iface = Nothing
-            qddt = Nothing
+            statisticsRow = Nothing
 
         End Try
     End Sub
