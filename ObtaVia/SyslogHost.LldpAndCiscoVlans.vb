@@ -40,36 +40,36 @@ Partial Public Class SyslogHost
                     Try
 
                     If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
-                    Dim [Split] As String() = Strings.Split(line.OID, ".")
+                    Dim oidParts As String() = Strings.Split(line.OID, ".")
 
                     Select Case True
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.1.")
                             Dim remoteMAnAddr As New SNMP_lldpRemManAddr
                             remoteMAnAddr.lldpRemManAddrSubType = CInt(line.Value)
-                            remoteMAnAddr.lldpRemManAddr = CInt([Split]([Split].Length - 2))
-                            remoteMAnAddr.lldpRemManAddrIfSubtype = [Split]([Split].Length - 1)
+                            remoteMAnAddr.lldpRemManAddr = CInt(oidParts(oidParts.Length - 2))
+                            remoteMAnAddr.lldpRemManAddrIfSubtype = oidParts(oidParts.Length - 1)
                             LLDPRemoteManAddrList.Add(remoteMAnAddr)
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.3.")
                             Dim remoteMAnAddr As New SNMP_lldpRemManAddr
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.3.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.3.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
-                            Dim liste As List(Of String) = New List(Of String)
-                            liste = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
                             remoteMAnAddr.lldpRemManAddrIfSubtype = line.Value()
-                            remoteMAnAddr.lldpRemLocalPortNum = CInt(Split2(1))
-                            remoteMAnAddr.lldpRemIndex = CInt(Split2(2))
+                            remoteMAnAddr.lldpRemLocalPortNum = CInt(indexParts(1))
+                            remoteMAnAddr.lldpRemIndex = CInt(indexParts(2))
 
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    liste.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", liste.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
                                     remoteMAnAddr.IpVersion = 4
                                     remoteMAnAddr.lldpRemManAddr = ipadd
 
@@ -78,8 +78,8 @@ Partial Public Class SyslogHost
                                     ' IPv6 addresses are kept as 16 dot-joined decimal bytes, not
                                     ' in colon notation, so lookups by address must use the same
                                     ' form.
-                                    liste.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", liste.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
                                     remoteMAnAddr.IpVersion = 6
                                     remoteMAnAddr.lldpRemManAddr = ipadd
 
@@ -90,25 +90,25 @@ Partial Public Class SyslogHost
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.4.")
 #Region "HRSTORE"
 
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.4.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.4.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
 
-                            Dim listi As List(Of String) = New List(Of String)
-                            listi = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
 
                                 Case 16 ' IPV6
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
                             End Select
 
@@ -117,37 +117,37 @@ Partial Public Class SyslogHost
                             ' port number. A walk
                             ' returns rows in OID order, so column 3 entries exist before columns
                             ' 4 and 5 are read. Rows with no matching entry are dropped.
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(indexParts(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrIfId = line.Value
 
                         Case line.OID.StartsWith("1.0.8802.1.1.2.1.4.2.1.5.")
 #Region "HRSTORE"
 
-                            Dim shroterOID As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.5.", "")
-                            Dim Split2 As String() = Strings.Split(shroterOID, ".")
+                            Dim oidIndex As String = line.OID.Replace("1.0.8802.1.1.2.1.4.2.1.5.", "")
+                            Dim indexParts As String() = Strings.Split(oidIndex, ".")
                             Dim ipadd As String = ""
 
-                            Dim listi As List(Of String) = New List(Of String)
-                            listi = Split2.ToList
+                            Dim addressParts As List(Of String) = New List(Of String)
+                            addressParts = indexParts.ToList
 
-                            Select Case Split2(4)
+                            Select Case indexParts(4)
 
                                 Case 4 ' IPV4
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
 
                                 Case 16 ' IPV6
 
-                                    listi.RemoveRange(0, 5)
-                                    ipadd = String.Join(".", listi.ToArray)
+                                    addressParts.RemoveRange(0, 5)
+                                    ipadd = String.Join(".", addressParts.ToArray)
 
                             End Select
 
 #End Region
-                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(Split2(1)))
+                            Dim remoteMAnAddr As SNMP_lldpRemManAddr = LLDPRemoteManAddrList.Find(Function(c) c.lldpRemManAddr = ipadd AndAlso c.lldpRemLocalPortNum = CInt(indexParts(1)))
 
                             If IsNothing(remoteMAnAddr) = False Then remoteMAnAddr.lldpRemManAddrOID = line.Value.ToString
                     End Select
@@ -182,14 +182,14 @@ Partial Public Class SyslogHost
                         Dim LocalPortNum As Long
 
                         If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
-                        Dim [Split] As String() = Strings.Split(line.OID, ".")
+                        Dim oidParts As String() = Strings.Split(line.OID, ".")
 
                         Select Case True
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.1.")
                                 Dim Local As New SNMP_lldpLocPortTable
                                 Local.lldpLocPortNum = line.Value
-                                Local.lldpLocPortNum = CInt([Split]([Split].Length - 1))
+                                Local.lldpLocPortNum = CInt(oidParts(oidParts.Length - 1))
                                 LLDPLocalList.Add(Local)
 
                             ' Entries are created only from column 1 and column 2 rows, keyed by
@@ -197,13 +197,13 @@ Partial Public Class SyslogHost
                             ' first in walk order.
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.2.")
                                 Dim Local As New SNMP_lldpLocPortTable
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 Local.lldpLocPortIdSubtype = line.Value()
-                                Local.lldpLocPortNum = CInt([Split]([Split].Length - 1))
+                                Local.lldpLocPortNum = CInt(oidParts(oidParts.Length - 1))
                                 LLDPLocalList.Add(Local)
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.3.")
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 ' If no earlier row created this port, Find returns Nothing, the
                                 ' next line throws, and the whole call returns Nothing through the
                                 ' Catch.
@@ -211,7 +211,7 @@ Partial Public Class SyslogHost
                                 Local.lldpLocPortId = line.Value.ToString
 
                             Case line.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.4.")
-                                LocalPortNum = CLng([Split]([Split].Length - 1))
+                                LocalPortNum = CLng(oidParts(oidParts.Length - 1))
                                 Dim Local As SNMP_lldpLocPortTable = LLDPLocalList.Find(Function(c) c.lldpLocPortNum = LocalPortNum)
                                 Local.lldpLocPortDesc = line.Value.ToString
 
@@ -245,8 +245,6 @@ Partial Public Class SyslogHost
         ' The Catch has no Return, so an exception makes this function return Nothing.
         Try
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                Dim debugtext As String = ""
-                Dim debugtext2 As String = ""
                 ' The interface list is read the same way on both paths. Only the VLAN access and
                 ' trunk queries go through the agent.
                 InterfaceList = ObtaVia.SNMPInterfaces.getAllSNMPInterfacesByList(IPAddress)
@@ -294,12 +292,11 @@ Partial Public Class SyslogHost
             If IsNothing(SNMPWalkOID) = False Then
                 For Each line As SNMP_Walk_Data In SNMPWalkOID
 
-                    Dim linefull = line.OID
-                    Dim [Split] As String() = Strings.Split(line.OID, ".")
+                    Dim oidParts As String() = Strings.Split(line.OID, ".")
                     ' The last OID part is the VLAN number, for example "...1.1.2.1.104" gives
                     ' VLAN 104. Stripping the leading dot afterwards does not change the last
                     ' part.
-                    Dim VlanIndexText As String = [Split]([Split].Length - 1)
+                    Dim VlanIndexText As String = oidParts(oidParts.Length - 1)
                     If line.OID.StartsWith(".") Then line.OID = Microsoft.VisualBasic.Right(line.OID, line.OID.Length - 1)
                     Select Case True
                         ' Column 1 rows are matched here with no action, so they are ignored
@@ -389,8 +386,8 @@ Partial Public Class SyslogHost
     ''' </summary>
     Function WalkToInterfaceVLANConfiguration(ByVal NetworkAgentID As String, ByVal InterfaceList As List(Of SNMP_Interface), ByVal intfaccess As List(Of SNMP_InterfaceAccess), ByVal InterfaceTrunks As List(Of SNMP_InterfaceTrunkState)) As List(Of PelbeVel.SNMP_Interface_VLAN_conf)
         Dim bytrunk As Boolean
-        Dim debugtext As String = ""
-        Dim debugtext2 As String = ""
+        Dim trunkDebugText As String = ""
+        Dim vlanDebugText As String = ""
         Dim myinfo As New NSSnmpInfo.SNMP_Info
         Dim list As New List(Of SNMP_Interface_VLAN_conf)
         Try
@@ -408,7 +405,7 @@ Partial Public Class SyslogHost
                             ' disabled row leaves the interface as non-trunk.
                             If line.TrunkState = Interface_TrunkState.Enable Then
                                 bytrunk = True
-                                debugtext = " > " & line.TrunkState.ToString
+                                trunkDebugText = " > " & line.TrunkState.ToString
                                 myvlanconf.InterfaceTrunkState = line
                                 If bytrunk Then
                                     Dim Vlantrunks As SNMP_TrunkVLANS
@@ -436,7 +433,7 @@ Partial Public Class SyslogHost
                     ' trunk state with VLan. If several entries match, the last one wins.
                     For Each Access In If(intfaccess, New List(Of SNMP_InterfaceAccess))
                         If Access.IfIndex = intf.IfIndex Then
-                            debugtext2 = " > VLAN " & Access.VlaNId
+                            vlanDebugText = " > VLAN " & Access.VlaNId
                             Dim mytrunkstate As New SNMP_InterfaceTrunkState
                             mytrunkstate.TrunkState = Interface_TrunkState.VLan
                             mytrunkstate.IfIndex = intf.IfIndex
@@ -447,8 +444,8 @@ Partial Public Class SyslogHost
                     ' Interfaces with neither a trunk nor an access entry are still added, with
                     ' only IfInterface set.
                     list.Add(myvlanconf)
-                    debugtext = ""
-                    debugtext2 = " "
+                    trunkDebugText = ""
+                    vlanDebugText = " "
                 End If
             Next
             Return list

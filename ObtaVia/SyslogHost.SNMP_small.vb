@@ -25,11 +25,11 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 ' An empty agent ID means the device is polled directly from this host. Otherwise
                 ' the request goes through the named network agent.
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHWH_IBM_IMM_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHWH_IBM_IMM_Voltage(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_IBM_IMM.NetworkAgent_getSNMPHWHIBM_IMM_Voltage(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -76,11 +76,11 @@ Partial Public Class SyslogHost
                     Try
                         ' Each monitor keeps one bucket per key. An existing bucket has Val,
                         ' TextVal and DateTimeUTC refreshed.
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "VOLTAGEHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "VOLTAGEHEALTH"
@@ -158,9 +158,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Mem(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Mem(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -196,11 +196,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "MEMHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "MEMHEALTH"
@@ -272,9 +272,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Disk(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_Disk(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -320,11 +320,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "DISKHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "DISKHEALTH"
@@ -394,9 +394,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_PSU(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_PSU(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -444,11 +444,11 @@ Partial Public Class SyslogHost
                 snmpconf.LastTextValue = aTextValue
                 ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                 Try
-                    Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
-                    If Not IsNothing(a) Then
-                        a.Val = aValue
-                        a.TextVal = aTextValue
-                        a.DateTimeUTC = StatTime
+                    Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "PSUHEALTH")
+                    If Not IsNothing(existingBucket) Then
+                        existingBucket.Val = aValue
+                        existingBucket.TextVal = aTextValue
+                        existingBucket.DateTimeUTC = StatTime
                     Else
                         Dim DB As New DataBucket
                         DB.Key = "PSUHEALTH"
@@ -510,9 +510,9 @@ Partial Public Class SyslogHost
         Try
             aAgentID = DeviceConfiguration.NetworkAgentID
             Dim sdata As SNMP_Data
-            If Not IsNothing(snmpTime) Then
+            If Not IsNothing(snmpClient) Then
                 If String.IsNullOrEmpty(aAgentID) Then
-                    sdata = snmpTime.getSNMPHW_Lenovo_BMC_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
+                    sdata = snmpClient.getSNMPHW_Lenovo_BMC_Fan(IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 Else
                     sdata = NetworkAgent_Lenovo_BMC.NetworkAgent_getSNMPHWLenovo_BMC_FAN(aAgentID, IPAddress, DeviceConfiguration.CredentialSNMP, snmpconf.OID)
                 End If
@@ -548,11 +548,11 @@ Partial Public Class SyslogHost
                     snmpconf.LastTextValue = aTextValue
                     ServerDBlog.SNMP_AddMonitorData(snmpconf.Device, StatTime, snmpconf.MonitorID, aValue, aTextValue, sdata.DataLoss, sdata.ResponseTime)
                     Try
-                        Dim a As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
-                        If Not IsNothing(a) Then
-                            a.Val = aValue
-                            a.TextVal = aTextValue
-                            a.DateTimeUTC = StatTime
+                        Dim existingBucket As DataBucket = DataBucketKeyExist(snmpconf.DataBuckets, "FANHEALTH")
+                        If Not IsNothing(existingBucket) Then
+                            existingBucket.Val = aValue
+                            existingBucket.TextVal = aTextValue
+                            existingBucket.DateTimeUTC = StatTime
                         Else
                             Dim DB As New DataBucket
                             DB.Key = "FANHEALTH"

@@ -57,7 +57,7 @@ Partial Public Class SyslogHost
             End If
 
 
-            resp = snmpTime.getWindowsDHCPUsage(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+            resp = snmpClient.getWindowsDHCPUsage(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
 
 
             ' A Nothing response writes no data row, only the status, unlike a response whose
@@ -153,13 +153,13 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("DHCPMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' The threshold check returns the monitor object and it replaces snmpconf.
                         ' That is why it runs before SNMP_UpdateMonitorStatus, so any changes it
                         ' makes are persisted. The value checked is the free count, not a
                         ' percentage.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, FreeAddresses, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, FreeAddresses, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If
@@ -207,7 +207,7 @@ Partial Public Class SyslogHost
             ' The direct path reads CredentialSNMP with no prior Nothing check. If it is missing,
             ' the exception lands in the outer Catch, which logs it and marks the monitor failed.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                resp = snmpTime.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                resp = snmpClient.getHostRessourcesStorageUsed(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
             Else
                 ' If an agent ID is set but the agent is not registered, resp stays Nothing and
                 ' the "No data retrieved" branch runs.
@@ -363,11 +363,11 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' The returned object replaces snmpconf before the status is saved, so
                         ' threshold results are persisted with it.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If
@@ -417,7 +417,7 @@ Partial Public Class SyslogHost
             ' As in MonitorSNMP_Storage, the direct path reads CredentialSNMP without a Nothing
             ' check. A missing credential ends in the outer Catch.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                resp = snmpTime.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
+                resp = snmpClient.getHostRessourcesStorageUsedUbuntu(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion, snmpconf.OID)
 
             Else
                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
@@ -562,11 +562,11 @@ Partial Public Class SyslogHost
                     idx = LogMessageEventCollection.Find("STORAGEMONITOR_" & snmpconf.MonitorID)
                     If idx >= 0 Then
 
-                        Dim temp As New PelbeVel.mLogMessageEventAction
-                        temp = LogMessageEventCollection.Item(idx)
+                        Dim eventAction As New PelbeVel.mLogMessageEventAction
+                        eventAction = LogMessageEventCollection.Item(idx)
                         ' As in the other storage monitor, free bytes are checked while LastValue
                         ' shows the used percentage.
-                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, temp)
+                        snmpconf = checkSystemMonitorThreshold(snmpconf, freesize, DeviceConfiguration, StatTime, eventAction)
                     Else
 
                     End If

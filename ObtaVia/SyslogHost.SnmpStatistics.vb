@@ -60,7 +60,7 @@ Partial Public Class SyslogHost
                             ' With no network agent ID, uptime is read directly from the device.
                             ' Otherwise it is read through the agent as sysUpTime.0.
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                                returnSNMPUptime = snmpTime.SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, 2, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                                returnSNMPUptime = snmpClient.SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, "", DeviceConfiguration.AvailabilityTimeout, 2, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                             Else
                                 If NetworkAgentService.NetworkAgentExist(DeviceConfiguration.NetworkAgentID) Then
                                     returnSNMPUptime = NetworkAgentService.NetworkAgent_SNMPGet(DeviceConfiguration.NetworkAgentID, DeviceConfiguration.IPAddress, "1.3.6.1.2.1.1.3.0", DeviceConfiguration.CredentialSNMP, DeviceConfiguration.AvailabilityTimeout)
@@ -138,9 +138,9 @@ Partial Public Class SyslogHost
                                 ' The raw value goes to getPrettyTimeFromSeconds, while
                                 ' AvailabilitySysUptime stores it times 100. For example, 3600
                                 ' becomes 360000.
-                                Dim actualmilliseconds2 As Long = WMIAgent.WMIgetSystemUpTime()
-                                DeviceConfiguration.AvailabilitySysUptime = actualmilliseconds2 * 100
-                                DeviceConfiguration.SNMP_SysUPTime = mdSyslogFunctions.getPrettyTimeFromSeconds(actualmilliseconds2)
+                                Dim upTimeSeconds As Long = WMIAgent.WMIgetSystemUpTime()
+                                DeviceConfiguration.AvailabilitySysUptime = upTimeSeconds * 100
+                                DeviceConfiguration.SNMP_SysUPTime = mdSyslogFunctions.getPrettyTimeFromSeconds(upTimeSeconds)
 
                                 ' A monitor runs only when both MonType and MonAgentType match.
                                 ' WMI types need Agent_win and the Windows DHCP types need
@@ -317,7 +317,7 @@ Partial Public Class SyslogHost
     ''' nothing is counted while LogMessageCount is Nothing.
     ''' </summary>
     Public Sub UpdateLogMessageCount(ByVal LogMessage As String)
-        Dim x As LogMessageClass
+        Dim newEntry As LogMessageClass
 
         Try
             If Not String.IsNullOrEmpty(LogMessage) Then
@@ -337,10 +337,10 @@ Partial Public Class SyslogHost
                     Next
 
                     ' A message not seen before is added with a count of 1.
-                    x = New LogMessageClass
-                    x.mCount = 1
-                    x.mLogMessage = LogMessage
-                    LogMessageCount.Add(x)
+                    newEntry = New LogMessageClass
+                    newEntry.mCount = 1
+                    newEntry.mLogMessage = LogMessage
+                    LogMessageCount.Add(newEntry)
                     Exit Sub
 
                 End If

@@ -19,32 +19,31 @@ Partial Public Class SyslogHost
 #Region "WMI"
     ''' <summary>
     ''' Reads virtual memory over the WMI agent, stores the row and data values, builds the status
-    ''' text and runs the threshold check. Despite its name, memUsed holds the total virtual memory
-    ''' and memcachedvalue holds the used part.
+    ''' text and runs the threshold check.
     ''' </summary>
     Public Sub MonitorWMI_VirtualMemory(ByVal snmpconf As SNMPMonitorConfiguration, ByVal StatTime As Long)
         Try
-            Dim memcachedvalue As Long = 0
             Dim memUsed As Long = 0
+            Dim memTotal As Long = 0
             Dim memFree As Long = 0
-            Dim uusedpercent As Long
-            Dim ffreepercent As Long
+            Dim usedPercent As Long
+            Dim freePercent As Long
             ' Without an agent or connection, a zero row is still written and the monitor is saved
             ' with status 0. Exit Sub then skips the text and threshold steps.
             If Not IsNothing(WMIAgent) Then
                 If WMIAgent.IsConnected Then
                     memFree = WMIAgent.WMIgetFreeVirtualMemory
-                    memUsed = WMIAgent.WMIgetTotalVirtualMemory
+                    memTotal = WMIAgent.WMIgetTotalVirtualMemory
                     ' Used is total minus free. Example: total 8589934592 and free 2147483648 give
                     ' used 6442450944.
-                    memcachedvalue = memUsed - memFree
+                    memUsed = memTotal - memFree
                     ' CLng rounds the double quotient. With the numbers above, used is 75 and free
                     ' is 25. A total of zero makes the quotient NaN, CLng then throws, and the
                     ' outer Catch records status 0.
-                    uusedpercent = CLng(memcachedvalue / memUsed * 100)
-                    ffreepercent = CLng(memFree / memUsed * 100)
+                    usedPercent = CLng(memUsed / memTotal * 100)
+                    freePercent = CLng(memFree / memTotal * 100)
                     ' The arguments are used bytes, then free bytes (total minus used), then 0.
-                    ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memcachedvalue, memUsed - memcachedvalue, 0)
+                    ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
                     ' Each data value has its own Try, so a failure on one key does not stop the
                     ' others from being filled. A key is added on the first run and only updated
                     ' in place after that.
@@ -52,14 +51,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZEVIRTUALMEMORY")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = memUsed
+                            dbucket.Val = memTotal
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "TOTALSIZEVIRTUALMEMORY"
                             dbucket.Description = "Total Virtual Memory size in Bytes"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = memUsed
+                            dbucket.Val = memTotal
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "Bytes"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -92,14 +91,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREEVIRTUALMEMORYPERCENT")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = ffreepercent
+                            dbucket.Val = freePercent
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "FREEVIRTUALMEMORYPERCENT"
                             dbucket.Description = "Free Virtual Memory in Percent"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = ffreepercent
+                            dbucket.Val = freePercent
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "%"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -111,14 +110,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORY")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = memcachedvalue
+                            dbucket.Val = memUsed
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "USEDVIRTUALMEMORY"
                             dbucket.Description = "Used Virtual Memory in Bytes"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = memcachedvalue
+                            dbucket.Val = memUsed
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "Bytes"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -130,14 +129,14 @@ Partial Public Class SyslogHost
                         Dim dbucket As DataBucket
                         dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORYPERCENT")
                         If Not IsNothing(dbucket) Then
-                            dbucket.Val = uusedpercent
+                            dbucket.Val = usedPercent
                             dbucket.DateTimeUTC = StatTime
                         Else
                             dbucket = New DataBucket
                             dbucket.Key = "USEDVIRTUALMEMORYPERCENT"
                             dbucket.Description = "Used Virtual Memory in Percent"
                             dbucket.MonType = MonitorType.VirtualMemory
-                            dbucket.Val = uusedpercent
+                            dbucket.Val = usedPercent
                             dbucket.DateTimeUTC = StatTime
                             dbucket.Legend = "%"
                             snmpconf.DataBuckets.Add(dbucket)
@@ -171,28 +170,28 @@ Partial Public Class SyslogHost
 
             ' Free is clamped to 0 when used is reported above total, so LastmemFreeVal is never
             ' negative.
-            If memUsed = 0 And memcachedvalue = 0 Then
+            If memTotal = 0 And memUsed = 0 Then
                 DeviceConfiguration.LastmemFreeVal = 0
             Else
-                If memUsed < memcachedvalue Then
+                If memTotal < memUsed Then
                     DeviceConfiguration.LastmemFreeVal = 0
                 Else
-                    DeviceConfiguration.LastmemFreeVal = memUsed - memcachedvalue
+                    DeviceConfiguration.LastmemFreeVal = memTotal - memUsed
                 End If
             End If
-            DeviceConfiguration.LastmemUsedVal = memcachedvalue
+            DeviceConfiguration.LastmemUsedVal = memUsed
             Try
                 ' The unit is chosen by the free size, the figure printed. Example: free
                 ' 2147483648 bytes is 2048 MB, which is over 999, so it is shown as "2.00 GB".
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
@@ -230,38 +229,38 @@ Partial Public Class SyslogHost
     ''' is not read from the agent; it is derived as Free plus Used.
     ''' </summary>
     Public Sub MonitorWMI_VirtualMemory_Agent(ByVal snmpconf As SNMPMonitorConfiguration, ByVal StatTime As Long, ByVal Used As Long, ByVal Free As Long, Largest As Long)
-        Dim memcachedvalue As Long = 0
         Dim memUsed As Long = 0
+        Dim memTotal As Long = 0
         Dim memFree As Long = 0
-        Dim uusedpercent As Long
-        Dim ffreepercent As Long
+        Dim usedPercent As Long
+        Dim freePercent As Long
         Try
 
             If Not IsNothing(snmpconf) Then
                 memFree = Free
-                memcachedvalue = Used
+                memUsed = Used
                 ' Example: Used 3221225472 and Free 1073741824 give a total of 4294967296. That
                 ' makes used 75 percent and free 25 percent.
-                memUsed = memFree + memcachedvalue
+                memTotal = memFree + memUsed
                 ' A zero total, meaning both Used and Free are 0, makes CLng throw on NaN, and the
                 ' outer Catch records status 0.
-                uusedpercent = CLng(memcachedvalue / memUsed * 100)
-                ffreepercent = CLng(memFree / memUsed * 100)
-                ' The row gets used bytes and free bytes; memUsed - memcachedvalue equals Free
+                usedPercent = CLng(memUsed / memTotal * 100)
+                freePercent = CLng(memFree / memTotal * 100)
+                ' The row gets used bytes and free bytes; memTotal - memUsed equals Free
                 ' here.
-                ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memcachedvalue, memUsed - memcachedvalue, 0)
+                ServerDBlog.WriteDataDeviceVirtualMemUsageStatisticsToDB(StatTime, INET_ATON(Me.IPAddress), memUsed, memTotal - memUsed, 0)
                 Try
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "TOTALSIZEVIRTUALMEMORY")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = memUsed
+                        dbucket.Val = memTotal
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "TOTALSIZEVIRTUALMEMORY"
                         dbucket.Description = "Total Virtual Memory size in Bytes"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = memUsed
+                        dbucket.Val = memTotal
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "Bytes"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -295,14 +294,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "FREEVIRTUALMEMORYPERCENT")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = ffreepercent
+                        dbucket.Val = freePercent
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "FREEVIRTUALMEMORYPERCENT"
                         dbucket.Description = "Free Virtual Memory in Percent"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = ffreepercent
+                        dbucket.Val = freePercent
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "%"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -314,14 +313,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORY")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = memcachedvalue
+                        dbucket.Val = memUsed
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "USEDVIRTUALMEMORY"
                         dbucket.Description = "Used Virtual Memory in Bytes"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = memcachedvalue
+                        dbucket.Val = memUsed
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "Bytes"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -333,14 +332,14 @@ Partial Public Class SyslogHost
                     Dim dbucket As DataBucket
                     dbucket = DataBucketKeyExist(snmpconf.DataBuckets, "USEDVIRTUALMEMORYPERCENT")
                     If Not IsNothing(dbucket) Then
-                        dbucket.Val = uusedpercent
+                        dbucket.Val = usedPercent
                         dbucket.DateTimeUTC = StatTime
                     Else
                         dbucket = New DataBucket
                         dbucket.Key = "USEDVIRTUALMEMORYPERCENT"
                         dbucket.Description = "Used Virtual Memory in Percent"
                         dbucket.MonType = MonitorType.VirtualMemory
-                        dbucket.Val = uusedpercent
+                        dbucket.Val = usedPercent
                         dbucket.DateTimeUTC = StatTime
                         dbucket.Legend = "%"
                         snmpconf.DataBuckets.Add(dbucket)
@@ -355,27 +354,27 @@ Partial Public Class SyslogHost
                 snmpconf.LastValue = memFree
             End If
 
-            If memUsed = 0 And memcachedvalue = 0 Then
+            If memTotal = 0 And memUsed = 0 Then
                 DeviceConfiguration.LastmemFreeVal = 0
             Else
-                If memUsed < memcachedvalue Then
+                If memTotal < memUsed Then
                     DeviceConfiguration.LastmemFreeVal = 0
                 Else
-                    DeviceConfiguration.LastmemFreeVal = memUsed - memcachedvalue
+                    DeviceConfiguration.LastmemFreeVal = memTotal - memUsed
                 End If
             End If
-            DeviceConfiguration.LastmemUsedVal = memcachedvalue
+            DeviceConfiguration.LastmemUsedVal = memUsed
             Try
                 ' The unit is chosen by the free size in MB, the printed figure.
                 If (memFree / 1024) / 1024 > 999 Then
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024 / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " GB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 Else
                     Dim MemValueMB As Double
                     MemValueMB = (memFree / 1024) / 1024
-                    snmpconf.LastTextValue = "Used " & uusedpercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memUsed)
+                    snmpconf.LastTextValue = "Used " & usedPercent & "% - Free " & MemValueMB.ToString("0.00") & " MB of " & mdSyslogFunctions.CalcBytesShortSizeDescr(memTotal)
                     snmpconf.LastValue = memFree
                 End If
             Catch ex2 As Exception
@@ -459,9 +458,9 @@ Partial Public Class SyslogHost
                 End If
             Else
                 'run by SNMP instead
-                CPUValue = snmpTime.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                memoryUsedVal = snmpTime.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                memoryTotalVal = snmpTime.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                CPUValue = snmpClient.getSNMPWindowsCPU1Min(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                memoryUsedVal = snmpClient.getSNMPWindowsMemUsed(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                memoryTotalVal = snmpClient.getSNMPWindowsMemTotal(IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
 
             End If
             ' When both total and used are 0, free is recorded as 0. Used above total is also
@@ -546,8 +545,8 @@ Partial Public Class SyslogHost
     Public Function SNMPgetWindowsMemoryInformation() As PelbeVel.MemoryData
         Try
             Dim res As New PelbeVel.MemoryData
-            res.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-            res.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            res.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            res.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
             res.freememory = res.totalmemory - res.usedmemory
             Return res
         Catch ex As Exception
@@ -562,9 +561,9 @@ Partial Public Class SyslogHost
         Try
             Dim res As New PelbeVel.MemoryData
 
-            If Not IsNothing(snmpTime) Then
-                res.usedmemory = snmpTime.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
-                res.totalmemory = snmpTime.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+            If Not IsNothing(snmpClient) Then
+                res.usedmemory = snmpClient.getSNMPWindowsMemUsed(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                res.totalmemory = snmpClient.getSNMPWindowsMemTotal(Me.IPAddress, Me.DeviceConfiguration.CredentialSNMP.CommunityRead, Me.DeviceConfiguration.CredentialSNMP.CommunityWrite, Me.DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 res.freememory = res.totalmemory - res.usedmemory
             End If
 
@@ -585,8 +584,8 @@ Partial Public Class SyslogHost
 
             ' An empty string and Nothing both count as having no network agent.
             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
-                If Not IsNothing(snmpTime) Then
-                    Return snmpTime.getHostRessourcesProcesses(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
+                If Not IsNothing(snmpClient) Then
+                    Return snmpClient.getHostRessourcesProcesses(mIPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
                 Else
                     Return Nothing
                 End If

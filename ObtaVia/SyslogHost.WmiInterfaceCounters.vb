@@ -75,7 +75,7 @@ Partial Public Class SyslogHost
             Dim ifAdmin As Integer = 0
             Dim ifOper As Integer = 0
             Dim LastChange As String = ""
-            Dim IfSpeed1 As Long = 0
+            Dim speed As Long = 0
             Dim ifTimeNow As Long = 0
             Dim ifTimeDiff As Long = 0
 
@@ -86,15 +86,15 @@ Partial Public Class SyslogHost
             'SO FOR THAT REASON WE WILL HAVE ONLY LONG FOR TIME NOW THE COMPARISON
 
             Dim query As IEnumerable(Of SNMP_InterfaceTraffic) = From i As SNMP_InterfaceTraffic In snmpInterfaces Where i.IfInterface = IfInterface AndAlso i.InterfaceType = InterfaceType
-            Dim dv2 As List(Of SNMP_InterfaceTraffic) = query.Select(Function(i) i).ToList()
+            Dim matchingInterfaces As List(Of SNMP_InterfaceTraffic) = query.Select(Function(i) i).ToList()
 
 
             ' Only a single matching entry is processed. With no match or with duplicates, nothing
             ' is queued and the status is not updated.
-            If Not IsNothing(dv2) And dv2.Count = 1 Then
+            If Not IsNothing(matchingInterfaces) And matchingInterfaces.Count = 1 Then
 
                 dSNMPInterfaceV = New SNMP_InterfaceTraffic
-                dSNMPInterfaceV = dv2(0)
+                dSNMPInterfaceV = matchingInterfaces(0)
 
                 ' RunFirstTime True means no usable baseline exists yet. That branch stores the
                 ' counters and queues a zero row.
@@ -320,7 +320,7 @@ Partial Public Class SyslogHost
 
                     ' The timestamp is stored even when this first sample failed. The next call
                     ' compares against it.
-                    dSNMPInterfaceV.timelast = CLng(ifTimeNow)
+                    dSNMPInterfaceV.timelast = ifTimeNow
                     If Failed = True Then
                         ' Zero baselines make the following successful call only re-store the
                         ' counters.
@@ -404,17 +404,17 @@ Partial Public Class SyslogHost
                     ifAdmin = ifAdminStatus
                     ifOper = ifOperStatus
                     LastChange = ifLastChange
-                    IfSpeed1 = CLng(IfSpeed)
+                    speed = CLng(IfSpeed)
                     dSNMPInterfaceV.oldifAdminStatus = ifAdmin
                     dSNMPInterfaceV.oldifOperStatus = ifOper
                     dSNMPInterfaceV.oldifLastChange = LastChange
-                    dSNMPInterfaceV.oldifSpeed = IfSpeed1
+                    dSNMPInterfaceV.oldifSpeed = speed
                     If Failed = True Then
                         ' A failed sample writes the caller's StatusText with flag 0. Otherwise
                         ' the text is "Ok" with flag 1.
-                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), StatusText, 0, InterfaceType, IfSpeed1)
+                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), StatusText, 0, InterfaceType, speed)
                     Else
-                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), "Ok", 1, InterfaceType, IfSpeed1)
+                        ServerDBlog.SNMP_UpdateInterface_Status(INET_ATON(Me.IPAddress), IfInterface, ifAdmin, ifOper, CLng(LastChange), "Ok", 1, InterfaceType, speed)
                     End If
                 Catch ex As Exception
 
@@ -481,9 +481,9 @@ Partial Public Class SyslogHost
         Try
             Dim query As IEnumerable(Of SNMP_InterfaceTraffic) = From i As SNMP_InterfaceTraffic In snmpInterfaces Where i.IfInterface = IfInterface
 
-            Dim dv2 As Object = query.Select(Function(i) i)
+            Dim matchingInterfaces As Object = query.Select(Function(i) i)
 
-            If Not IsNothing(dv2) Then
+            If Not IsNothing(matchingInterfaces) Then
                 dSNMPInterfaceV = New SNMP_InterfaceTraffic
                 ' The entry is taken by list position IfInterface, not by the query result above.
                 dSNMPInterfaceV = snmpInterfaces(IfInterface)
