@@ -131,22 +131,22 @@ Partial Friend Class CustomerManager
         Dim ar As New ActionResult
         Try
             If Not String.IsNullOrEmpty(TagName) Then
-                Dim ar2 = ServerDBlog.Tags_CheckIfExist_TagName(TagName)
-                If Not IsNothing(ar2) Then
-                    If ar2.Status Then
+                Dim tagNameCheck = ServerDBlog.Tags_CheckIfExist_TagName(TagName)
+                If Not IsNothing(tagNameCheck) Then
+                    If tagNameCheck.Status Then
                         ' The check uses Status to say whether it ran and StatusText to say
                         ' whether the name exists. The text is matched exactly against "TRUE" and
                         ' "FALSE", so the store must keep returning those literals in upper case.
-                        If ar2.StatusText = "TRUE" Then
+                        If tagNameCheck.StatusText = "TRUE" Then
                             ar.Status = False
                             ar.StatusText = "Tag Name " & TagName & " already exist. Please choose another."
                             Return ar
-                        ElseIf ar2.StatusText = "FALSE" Then
+                        ElseIf tagNameCheck.StatusText = "FALSE" Then
                             Return ServerDBlog.Tags_Add_Tag(TagName, TagDescription)
                         End If
                     Else
                         ar.Status = False
-                        ar.StatusText = "Failed to check for Tag Name " & TagName & " : " & ar2.StatusText
+                        ar.StatusText = "Failed to check for Tag Name " & TagName & " : " & tagNameCheck.StatusText
                         Return ar
                     End If
                 Else
@@ -174,15 +174,15 @@ Partial Friend Class CustomerManager
     Public Function Tags_Delete_ByTagId(ByVal TagId As String) As ActionResult Implements ISyslogServerManager.Tags_Delete_ByTagId
         Dim ar As New ActionResult
         Try
-            Dim ARR = ServerDBlog.Tags_Delete_Tag(TagId)
-            If Not IsNothing(ARR) Then
-                If ARR.Status Then
+            Dim tagDeletion = ServerDBlog.Tags_Delete_Tag(TagId)
+            If Not IsNothing(tagDeletion) Then
+                If tagDeletion.Status Then
                     ' The tag record is deleted before its device assignments. If clearing the
                     ' assignments fails or returns Nothing, the caller gets Status False with
                     ' "FALSE", but the tag deleted just above is not restored here.
-                    Dim ar2 = ServerDBlog.Tags_Delete_Tag_From_Tags_DeviceId(TagId)
-                    If Not IsNothing(ar2) Then
-                        If ar2.Status Then
+                    Dim assignmentsDeletion = ServerDBlog.Tags_Delete_Tag_From_Tags_DeviceId(TagId)
+                    If Not IsNothing(assignmentsDeletion) Then
+                        If assignmentsDeletion.Status Then
                             ar.Status = True
                             ar.StatusText = "TRUE"
                             Return ar
@@ -190,7 +190,7 @@ Partial Friend Class CustomerManager
                     End If
 
                 Else
-                    Return ARR
+                    Return tagDeletion
                 End If
             End If
             ar.Status = False
@@ -211,10 +211,10 @@ Partial Friend Class CustomerManager
             If Not IsNothing(Tag) Then
                 ' The tag is checked by ID before it is loaded, so an unknown ID gives "Tag does
                 ' not exist." rather than a lookup on a missing record.
-                Dim ar1 = ServerDBlog.Tags_CheckIfExist_TagId(Tag.TagID)
-                If Not IsNothing(ar1) Then
-                    If ar1.Status Then
-                        If ar1.StatusText = "TRUE" Then
+                Dim tagIdCheck = ServerDBlog.Tags_CheckIfExist_TagId(Tag.TagID)
+                If Not IsNothing(tagIdCheck) Then
+                    If tagIdCheck.Status Then
+                        If tagIdCheck.StatusText = "TRUE" Then
                             Dim CurrentTag = ServerDBlog.Tags_Get_ByTagID(Tag.TagID)
                             If Not IsNothing(CurrentTag) Then
                                 ' The names are compared in upper case, so a change only in letter
@@ -222,14 +222,14 @@ Partial Friend Class CustomerManager
                                 ' update. If either TagName is Nothing, this line throws and the
                                 ' catch below produces the result.
                                 If Not CurrentTag.TagName.ToUpper = Tag.TagName.ToUpper Then
-                                    Dim ar2 = ServerDBlog.Tags_CheckIfExist_TagName(Tag.TagName)
-                                    If Not IsNothing(ar2) Then
-                                        If ar2.Status Then
+                                    Dim tagNameCheck = ServerDBlog.Tags_CheckIfExist_TagName(Tag.TagName)
+                                    If Not IsNothing(tagNameCheck) Then
+                                        If tagNameCheck.Status Then
                                             ' Only "FALSE" lets the rename through. Any other text
                                             ' from a successful check is treated as the name being
                                             ' taken, so a name owned by another tag is never
                                             ' reused.
-                                            If ar2.StatusText = "FALSE" Then
+                                            If tagNameCheck.StatusText = "FALSE" Then
                                                 Return ServerDBlog.Tags_Update_ByTag(Tag)
                                             Else
                                                 ar.Status = False
@@ -247,12 +247,12 @@ Partial Friend Class CustomerManager
                                 ar.StatusText = "Failed to check the updated Tag."
                                 Return ar
                             End If
-                        ElseIf ar1.StatusText = "FALSE" Then
+                        ElseIf tagIdCheck.StatusText = "FALSE" Then
                             ar.Status = False
                             ar.StatusText = "Tag does not exist."
                             Return ar
                         End If
-                    ElseIf ar1.Status = False Then
+                    ElseIf tagIdCheck.Status = False Then
                         ar.Status = False
                         ar.StatusText = "Tag does not exist."
                         Return ar
@@ -368,12 +368,12 @@ Partial Friend Class CustomerManager
             ' Checking first keeps the same tag from being assigned to the same device twice. An
             ' existing pair gives a specific message. A Nothing result, a failed check or any
             ' other text gives the generic failure at 340.
-            Dim ar2 = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToDevice(TagID, DeviceID)
-            If Not IsNothing(ar2) Then
-                If ar2.Status Then
-                    If ar2.StatusText = "FALSE" Then
+            Dim assignmentCheck = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToDevice(TagID, DeviceID)
+            If Not IsNothing(assignmentCheck) Then
+                If assignmentCheck.Status Then
+                    If assignmentCheck.StatusText = "FALSE" Then
                         Return ServerDBlog.Tags_Assign_Tag_ToDevice(TagID, DeviceID)
-                    ElseIf ar2.StatusText = "TRUE" Then
+                    ElseIf assignmentCheck.StatusText = "TRUE" Then
                         ar.Status = False
                         ar.StatusText = "Tag already assigned to device"
                         Return ar
@@ -409,12 +409,12 @@ Partial Friend Class CustomerManager
             ' Same check-then-assign rule as for devices. The pair is identified by DeviceID
             ' together with NetworkInterfaceID, so the same interface number on two devices counts
             ' as two separate targets.
-            Dim ar2 = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToNetworkInterface(TagID, DeviceID, NetworkInterfaceID)
-            If Not IsNothing(ar2) Then
-                If ar2.Status Then
-                    If ar2.StatusText = "FALSE" Then
+            Dim assignmentCheck = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToNetworkInterface(TagID, DeviceID, NetworkInterfaceID)
+            If Not IsNothing(assignmentCheck) Then
+                If assignmentCheck.Status Then
+                    If assignmentCheck.StatusText = "FALSE" Then
                         Return ServerDBlog.Tags_Assign_Tag_ToNetworkInterface(TagID, DeviceID, NetworkInterfaceID)
-                    ElseIf ar2.StatusText = "TRUE" Then
+                    ElseIf assignmentCheck.StatusText = "TRUE" Then
                         ar.Status = False
                         ar.StatusText = "Tag already assigned to NetworkInterface"
                         Return ar
@@ -477,12 +477,12 @@ Partial Friend Class CustomerManager
         Try
             ' Same check-then-assign rule, keyed on TagID and MonitorID. The generic failure at
             ' 436 covers every check outcome except "TRUE" and "FALSE".
-            Dim ar2 = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToMonitor(TagID, MonitorID)
-            If Not IsNothing(ar2) Then
-                If ar2.Status Then
-                    If ar2.StatusText = "FALSE" Then
+            Dim assignmentCheck = ServerDBlog.Tags_CheckIf_TagIsAssigned_ToMonitor(TagID, MonitorID)
+            If Not IsNothing(assignmentCheck) Then
+                If assignmentCheck.Status Then
+                    If assignmentCheck.StatusText = "FALSE" Then
                         Return ServerDBlog.Tags_Assign_Tag_ToMonitor(TagID, MonitorID)
-                    ElseIf ar2.StatusText = "TRUE" Then
+                    ElseIf assignmentCheck.StatusText = "TRUE" Then
                         ar.Status = False
                         ar.StatusText = "Tag already assigned to Monitor"
                         Return ar
