@@ -159,8 +159,8 @@ Partial Friend Class CustomerManager
             If IsNothing(ExistingInterfaces) = False Then
                 'Make sure all selected interfaces are discovered
                 For Each snms As SNMP_Interface In ExistingInterfaces
-                    Dim IfIndechs As Integer
-                    Dim IfIndechsNames As String = 0
+                    Dim storedIfIndex As Integer
+                    Dim storedIfName As String = 0
 
                     Dim ifindexfound As Boolean = False
                     Dim InterfaceType As Integer
@@ -170,13 +170,13 @@ Partial Friend Class CustomerManager
                         ' when no discovered entry has the same key and the same InterfaceType.
                         Case SNMP_InterfaceType.cWMIInterface
 
-                            IfIndechsNames = snms.NodeIfName
-                            IfIndechs = snms.IfIndex
+                            storedIfName = snms.NodeIfName
+                            storedIfIndex = snms.IfIndex
                             InterfaceType = snms.InterfaceType
 
                             For Each SNMPInn In FoundInterfaces
 
-                                If SNMPInn.NodeIfName = IfIndechsNames Then
+                                If SNMPInn.NodeIfName = storedIfName Then
                                     If SNMPInn.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
@@ -187,20 +187,20 @@ Partial Friend Class CustomerManager
                             Next
                             If ifindexfound = False Then
                                 'Get the Interface by the name show the name and the Interface ID
-                                If ServerDBlog.SNMP_RemoveInterfaceByIfName(INET_ATON(Device), IfIndechsNames, InterfaceType) = True Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Removed Succesfully")
+                                If ServerDBlog.SNMP_RemoveInterfaceByIfName(INET_ATON(Device), storedIfName, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfName & " Removed Succesfully")
                                 Else
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Could not be removed")
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfName & " Could not be removed")
                                 End If
 
                             End If
 
                         Case Else
-                            IfIndechs = snms.IfIndex
+                            storedIfIndex = snms.IfIndex
                             InterfaceType = snms.InterfaceType
 
                             For Each SNMPInn In FoundInterfaces
-                                If SNMPInn.NodeIndex = IfIndechs Then
+                                If SNMPInn.NodeIndex = storedIfIndex Then
                                     If SNMPInn.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
@@ -210,10 +210,10 @@ Partial Friend Class CustomerManager
                                 End If
                             Next
                             If ifindexfound = False Then
-                                If ServerDBlog.SNMP_RemoveInterface(INET_ATON(Device), IfIndechs, InterfaceType) = True Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Removed Succesfully")
+                                If ServerDBlog.SNMP_RemoveInterface(INET_ATON(Device), storedIfIndex, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfIndex & " Removed Succesfully")
                                 Else
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Could not be removed")
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfIndex & " Could not be removed")
                                 End If
 
                             End If
