@@ -88,15 +88,15 @@ Partial Friend Class CustomerManager
 
                 WMIInterfaces = mHostObject(Device).WMIgetAllInterfacesFromDevice
                 If IsNothing(WMIInterfaces) = False Then
-                    For Each sinn In WMIInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface In WMIInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
                     Next
                 End If
             ElseIf DeviceConfig.WMIEnable = False And DeviceConfig.AgentEnabled = True Then
                 WMIInterfaces = AgentService.AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
                 If IsNothing(WMIInterfaces) = False Then
-                    For Each sinn In WMIInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface In WMIInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
 
                     Next
                 End If
@@ -123,8 +123,8 @@ Partial Friend Class CustomerManager
 
                 End If
                 If IsNothing(FibreInterfaces) = False Then
-                    For Each sinn As SNMP_IfIndexOperationalStatus In FibreInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface As SNMP_IfIndexOperationalStatus In FibreInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
                     Next
                 End If
             Catch ex As Exception
@@ -158,26 +158,26 @@ Partial Friend Class CustomerManager
 
             If IsNothing(ExistingInterfaces) = False Then
                 'Make sure all selected interfaces are discovered
-                For Each snms As SNMP_Interface In ExistingInterfaces
+                For Each storedInterface As SNMP_Interface In ExistingInterfaces
                     Dim storedIfIndex As Integer
                     Dim storedIfName As String = 0
 
                     Dim ifindexfound As Boolean = False
                     Dim InterfaceType As Integer
-                    Select Case snms.InterfaceType
+                    Select Case storedInterface.InterfaceType
                         ' WMI entries are matched on NodeIfName; all other types are matched on
                         ' NodeIndex against the stored IfIndex. A stored interface is removed only
                         ' when no discovered entry has the same key and the same InterfaceType.
                         Case SNMP_InterfaceType.cWMIInterface
 
-                            storedIfName = snms.NodeIfName
-                            storedIfIndex = snms.IfIndex
-                            InterfaceType = snms.InterfaceType
+                            storedIfName = storedInterface.NodeIfName
+                            storedIfIndex = storedInterface.IfIndex
+                            InterfaceType = storedInterface.InterfaceType
 
-                            For Each SNMPInn In FoundInterfaces
+                            For Each foundInterface In FoundInterfaces
 
-                                If SNMPInn.NodeIfName = storedIfName Then
-                                    If SNMPInn.InterfaceType = InterfaceType Then
+                                If foundInterface.NodeIfName = storedIfName Then
+                                    If foundInterface.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
                                     Else
@@ -196,12 +196,12 @@ Partial Friend Class CustomerManager
                             End If
 
                         Case Else
-                            storedIfIndex = snms.IfIndex
-                            InterfaceType = snms.InterfaceType
+                            storedIfIndex = storedInterface.IfIndex
+                            InterfaceType = storedInterface.InterfaceType
 
-                            For Each SNMPInn In FoundInterfaces
-                                If SNMPInn.NodeIndex = storedIfIndex Then
-                                    If SNMPInn.InterfaceType = InterfaceType Then
+                            For Each foundInterface In FoundInterfaces
+                                If foundInterface.NodeIndex = storedIfIndex Then
+                                    If foundInterface.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
                                     Else
@@ -231,35 +231,35 @@ Partial Friend Class CustomerManager
                 ' Matching here uses only the key: name for agent interfaces, NodeIndex for the
                 ' rest. InterfaceType is not compared, unlike the removal pass above. A match is
                 ' updated in place; otherwise the entry is added. A failed add is not logged.
-                For Each SNMPInn In FoundInterfaces
-                    Select Case SNMPInn.InterfaceType
+                For Each foundInterface In FoundInterfaces
+                    Select Case foundInterface.InterfaceType
 
                         Case SNMP_InterfaceType.cAgentInterface
                             Dim snmpresult As List(Of SNMP_Interface)
-                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIfName.Equals(SNMPInn.NodeIfName)).ToList
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIfName.Equals(foundInterface.NodeIfName)).ToList
                             If snmpresult.Count > 0 Then
 
-                                If ServerDBlog.SNMP_UpdateInterfaceByIfName(INET_ATON(Device), SNMPInn) = False Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface WMI " & SNMPInn.NodeIfName)
+                                If ServerDBlog.SNMP_UpdateInterfaceByIfName(INET_ATON(Device), foundInterface) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface WMI " & foundInterface.NodeIfName)
                                 End If
                             Else
 
-                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), foundInterface) = False Then
                                 End If
                             End If
 
 
                         Case Else
                             Dim snmpresult As List(Of SNMP_Interface)
-                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.IfIndex.Equals(SNMPInn.NodeIndex)).ToList
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.IfIndex.Equals(foundInterface.NodeIndex)).ToList
                             If snmpresult.Count > 0 Then
 
-                                If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), SNMPInn) = False Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface SNMP " & SNMPInn.NodeIndex)
+                                If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), foundInterface) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface SNMP " & foundInterface.NodeIndex)
                                 End If
                             Else
 
-                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), foundInterface) = False Then
                                 End If
                             End If
                     End Select
