@@ -352,51 +352,51 @@ Partial Friend Class CustomerManager
                 ' The remaining queries run only when the returned sysObjectID is numeric once its
                 ' dots are removed.
                 If IsNumeric(Replace(CStr(Result.SysObjectID), ".", "")) Then
-                    Dim snmpResults As New SNMP_Data
-                    snmpResults = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
+                    Dim sysContactData As New SNMP_Data
+                    sysContactData = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
                     ' Each field falls back to an empty string when its read fails, so one missing
                     ' value does not discard the others.
-                    If snmpResults.Status = True Then
-                        Result.SysContact = Trim(snmpResults.Value)
+                    If sysContactData.Status = True Then
+                        Result.SysContact = Trim(sysContactData.Value)
 
                     Else
                         Result.SysContact = ""
                     End If
 
-                    Dim snmpResults2 As New SNMP_Data
-                    snmpResults2 = snmpinfo.getSNMP_SysDescr(Device, ReadCommunity, "", snmpversion)
-                    If snmpResults2.Status = True Then
-                        Result.SysDescription = Trim(snmpResults2.Value)
+                    Dim sysDescrData As New SNMP_Data
+                    sysDescrData = snmpinfo.getSNMP_SysDescr(Device, ReadCommunity, "", snmpversion)
+                    If sysDescrData.Status = True Then
+                        Result.SysDescription = Trim(sysDescrData.Value)
 
                     Else
                         Result.SysDescription = ""
                     End If
-                    Dim snmpResults3 As New SNMP_Data
+                    Dim sysLocationData As New SNMP_Data
                     ' Location and uptime take the version as the sixth argument, with the
                     ' optional middle arguments left at their defaults. Location is stored
                     ' untrimmed.
-                    snmpResults3 = snmpinfo.getSNMP_SysLocation(Device, ReadCommunity, , , , snmpversion)
-                    If snmpResults3.Status = True Then
-                        Result.SysLocation = snmpResults3.Value
+                    sysLocationData = snmpinfo.getSNMP_SysLocation(Device, ReadCommunity, , , , snmpversion)
+                    If sysLocationData.Status = True Then
+                        Result.SysLocation = sysLocationData.Value
 
                     Else
                         Result.SysLocation = ""
                     End If
-                    Dim snmpResults4 As New SNMP_Data
-                    snmpResults4 = snmpinfo.getSNMP_SysName(Device, ReadCommunity, "", snmpversion)
-                    If snmpResults4.Status = True Then
-                        Result.SysName = Trim(snmpResults4.Value)
+                    Dim sysNameData As New SNMP_Data
+                    sysNameData = snmpinfo.getSNMP_SysName(Device, ReadCommunity, "", snmpversion)
+                    If sysNameData.Status = True Then
+                        Result.SysName = Trim(sysNameData.Value)
 
                     Else
                         Result.SysName = ""
                     End If
 
-                    Dim snmpResults5 As New Int64
-                    snmpResults5 = snmpinfo.get_snmpuptime(Device, ReadCommunity, , , , snmpversion)
+                    Dim uptimeTicks As New Int64
+                    uptimeTicks = snmpinfo.get_snmpuptime(Device, ReadCommunity, , , , snmpversion)
                     ' Only a positive uptime is converted; zero or a negative value leaves
                     ' SysUptime empty.
-                    If snmpResults5 > 0 Then
-                        Result.SysUptime = snmpinfo.convertSysuptimeToStr(snmpResults5)
+                    If uptimeTicks > 0 Then
+                        Result.SysUptime = snmpinfo.convertSysuptimeToStr(uptimeTicks)
 
                     Else
                         Result.SysUptime = ""
