@@ -61,53 +61,53 @@ Partial Friend Class CustomerManager
                 ' and Nothing is returned, so callers get no partial data.
                 If IsNumeric(Replace(CStr(SysInfo.SysObjectID), ".", "")) Then
 
-                    Dim resultData As New PelbeVel.SNMP_Data
+                    Dim sysContactData As New PelbeVel.SNMP_Data
                     If String.IsNullOrEmpty(DS.NetworkAgentID) Then
-                        resultData = snmpInfo.getSNMP_Syscontact(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
+                        sysContactData = snmpInfo.getSNMP_Syscontact(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
                     Else
                         ' 1.3.6.1.2.1.1.4.0 is sysContact.
-                        resultData = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.4.0", DS.CredentialSNMP, 2000)
+                        sysContactData = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.4.0", DS.CredentialSNMP, 2000)
                     End If
-                    If resultData.Status = True Then
-                        SysInfo.SysContact = Trim(resultData.Value)
+                    If sysContactData.Status = True Then
+                        SysInfo.SysContact = Trim(sysContactData.Value)
                     Else
                         SysInfo.SysContact = ""
                     End If
-                    Dim resultData1 As New PelbeVel.SNMP_Data
+                    Dim sysDescrData As New PelbeVel.SNMP_Data
                     If String.IsNullOrEmpty(DS.NetworkAgentID) Then
-                        resultData1 = snmpInfo.getSNMP_SysDescr(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
+                        sysDescrData = snmpInfo.getSNMP_SysDescr(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
                     Else
                         ' 1.3.6.1.2.1.1.1.0 is sysDescr.
-                        resultData1 = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.1.0", DS.CredentialSNMP, 2000)
+                        sysDescrData = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.1.0", DS.CredentialSNMP, 2000)
                     End If
-                    If resultData1.Status = True Then
-                        SysInfo.SysDescription = Trim(resultData1.Value)
+                    If sysDescrData.Status = True Then
+                        SysInfo.SysDescription = Trim(sysDescrData.Value)
                     Else
                         SysInfo.SysDescription = ""
                     End If
-                    Dim resultData2 As New PelbeVel.SNMP_Data
+                    Dim sysLocationData As New PelbeVel.SNMP_Data
                     If String.IsNullOrEmpty(DS.NetworkAgentID) Then
-                        resultData2 = snmpInfo.getSNMP_SysLocation(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", 3000, 3, DS.CredentialSNMP.ProtocolVersion)
+                        sysLocationData = snmpInfo.getSNMP_SysLocation(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", 3000, 3, DS.CredentialSNMP.ProtocolVersion)
                     Else
                         ' 1.3.6.1.2.1.1.6.0 is sysLocation.
-                        resultData2 = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.6.0", DS.CredentialSNMP, 2000)
+                        sysLocationData = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.6.0", DS.CredentialSNMP, 2000)
                     End If
-                    If resultData2.Status = True Then
+                    If sysLocationData.Status = True Then
                         ' Unlike contact, description and name, the location is stored without
                         ' trimming.
-                        SysInfo.SysLocation = resultData2.Value
+                        SysInfo.SysLocation = sysLocationData.Value
                     Else
                         SysInfo.SysLocation = ""
                     End If
-                    Dim resultData3 As New PelbeVel.SNMP_Data
+                    Dim sysNameData As New PelbeVel.SNMP_Data
                     If String.IsNullOrEmpty(DS.NetworkAgentID) Then
-                        resultData3 = snmpInfo.getSNMP_SysName(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
+                        sysNameData = snmpInfo.getSNMP_SysName(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", DS.CredentialSNMP.ProtocolVersion)
                     Else
                         ' 1.3.6.1.2.1.1.5.0 is sysName.
-                        resultData3 = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.5.0", DS.CredentialSNMP, 2000)
+                        sysNameData = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.5.0", DS.CredentialSNMP, 2000)
                     End If
-                    If resultData3.Status = True Then
-                        SysInfo.SysName = Trim(resultData3.Value)
+                    If sysNameData.Status = True Then
+                        SysInfo.SysName = Trim(sysNameData.Value)
                     Else
                         SysInfo.SysName = ""
                     End If
@@ -117,12 +117,12 @@ Partial Friend Class CustomerManager
                         snmpuptime = snmpInfo.get_snmpuptime(DS.IPAddress, DS.CredentialSNMP.CommunityRead, "", 3000, 3, DS.CredentialSNMP.ProtocolVersion)
                     Else
                         ' 1.3.6.1.2.1.1.3.0 is sysUpTime.
-                        Dim resultData4 As PelbeVel.SNMP_Data = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.3.0", DS.CredentialSNMP, 2000)
-                        If resultData4.Status = True Then
+                        Dim sysUpTimeData As PelbeVel.SNMP_Data = NetworkAgentService.NetworkAgent_SNMPGet(DS.NetworkAgentID, DS.IPAddress, "1.3.6.1.2.1.1.3.0", DS.CredentialSNMP, 2000)
+                        If sysUpTimeData.Status = True Then
                             ' CLng throws if the agent returns non-numeric uptime text. The outer
                             ' catch then makes the whole call return Nothing, even though the
                             ' other fields were already filled.
-                            snmpuptime = CLng(resultData4.Value)
+                            snmpuptime = CLng(sysUpTimeData.Value)
                         Else
                             snmpuptime = 0
                         End If
