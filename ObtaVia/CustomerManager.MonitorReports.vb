@@ -36,25 +36,25 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
-            Dim it As String = ""
+            Dim reportIndex As Integer
+            Dim interfaceTypeFilter As String = ""
             Try
                 ra = OpenReportDataCollection()
                 ' All three interface types look up the same report definition, and the type is
-                ' applied later as a SQL filter. A type other than 0, 1 or 2 leaves iface at its
+                ' applied later as a SQL filter. A type other than 0, 1 or 2 leaves reportIndex at its
                 ' default of 0, so the first definition in the collection is used.
                 If InterfaceType = PelbeVel.SNMP_InterfaceType.Interface Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
                 ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.VLANinterface Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
                 ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.Tunnel Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_UNICAST")
                 End If
                 ' When the definition is missing, the function ends without a Return and the
                 ' caller gets Nothing. A thrown error also gives Nothing, so the two cases look
                 ' the same to the caller.
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     ' The range is resolved against Time. Each placeholder below is filled from
                     ' these bounds, so they must be set before the Replace calls.
                     t = SetPredefinedReportTime(TimeRange, Time)
@@ -72,8 +72,8 @@ Partial Friend Class CustomerManager
                     ' The enum is written as its number, so type 1 yields " and (Interfacetype =
                     ' 1)". This whole clause replaces the placeholder, so the template must not
                     ' supply its own "and".
-                    it = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
-                    ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACETYPE>", it)
+                    interfaceTypeFilter = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
+                    ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACETYPE>", interfaceTypeFilter)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACEID>", ret.SNMPInterface)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<VIEWSQLFROMTIME>", ret.SQLFromTime)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<VIEWSQLTOTIME>", ret.SQLToTime)
@@ -103,22 +103,22 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
-            Dim it As String = ""
+            Dim reportIndex As Integer
+            Dim interfaceTypeFilter As String = ""
             Try
                 ra = OpenReportDataCollection()
                 ' All three interface types share the NUNICAST definition, and the type is applied
-                ' later as a SQL filter. A type other than 0, 1 or 2 leaves iface at 0, so the
+                ' later as a SQL filter. A type other than 0, 1 or 2 leaves reportIndex at 0, so the
                 ' first definition in the collection is used.
                 If InterfaceType = PelbeVel.SNMP_InterfaceType.Interface Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
                 ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.VLANinterface Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
                 ElseIf InterfaceType = PelbeVel.SNMP_InterfaceType.Tunnel Then
-                    iface = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
+                    reportIndex = ra.Find("SNMP_INTERFACE_STATISTICS_NUNICAST")
                 End If
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
@@ -128,8 +128,8 @@ Partial Friend Class CustomerManager
                     ret.DeviceSelection = " and device = " & INET_ATON(Device) & " "
                     ret.SNMPInterface = InterfaceID
                     ret.InterfaceType = InterfaceType
-                    it = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
-                    ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACETYPE>", it)
+                    interfaceTypeFilter = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
+                    ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACETYPE>", interfaceTypeFilter)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACEID>", ret.SNMPInterface)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<VIEWSQLFROMTIME>", ret.SQLFromTime)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<VIEWSQLTOTIME>", ret.SQLToTime)
@@ -157,13 +157,13 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
-            Dim it As String = ""
+            Dim reportIndex As Integer
+            Dim interfaceTypeFilter As String = ""
             Try
                 ra = OpenReportDataCollection()
-                iface = ra.Find("SNMP_MONITOR")
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                reportIndex = ra.Find("SNMP_MONITOR")
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
@@ -172,7 +172,7 @@ Partial Friend Class CustomerManager
                     ret.SQLCountQuery = "NOCOUNT"
                     ret.DeviceSelection = " and device = " & INET_ATON(Device) & " "
                     ret.SNMPInterface = MonitorID
-                    it = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
+                    interfaceTypeFilter = " and (Interfacetype = " & CInt(ret.InterfaceType) & ")"
                     ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACETYPE>", ret.SNMPInterface)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<SNMPINTERFACEID>", ret.SNMPInterface)
                     ret.SQLQuery = Replace(ret.SQLQuery, "<VIEWSQLFROMTIME>", ret.SQLFromTime)
@@ -201,12 +201,12 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
+            Dim reportIndex As Integer
             Try
                 ra = OpenReportDataCollection()
-                iface = ra.Find("SNMP_MONITOR_AVAILABILITY")
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                reportIndex = ra.Find("SNMP_MONITOR_AVAILABILITY")
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
@@ -279,12 +279,12 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
+            Dim reportIndex As Integer
             Try
                 ra = OpenReportDataCollection()
-                iface = ra.Find("STORAGE_AVAILABILITY")
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                reportIndex = ra.Find("STORAGE_AVAILABILITY")
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
@@ -319,12 +319,12 @@ Partial Friend Class CustomerManager
             Dim t As ReportTime = New ReportTime()
             Dim ret As ReportData = New ReportData()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
+            Dim reportIndex As Integer
             Try
                 ra = OpenReportDataCollection()
-                iface = ra.Find("STORAGE_USAGE")
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                reportIndex = ra.Find("STORAGE_USAGE")
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
@@ -360,12 +360,12 @@ Partial Friend Class CustomerManager
             Dim ret As ReportData = New ReportData()
             Dim t As ReportTime = New ReportTime()
             Dim ds As DataSetData = New DataSetData()
-            Dim iface As Integer
+            Dim reportIndex As Integer
             Try
                 ra = OpenReportDataCollection()
-                iface = ra.Find("STORAGE_USAGE_TREND")
-                If Not iface = -1 Then
-                    ret = ra(iface)
+                reportIndex = ra.Find("STORAGE_USAGE_TREND")
+                If Not reportIndex = -1 Then
+                    ret = ra(reportIndex)
                     t = SetPredefinedReportTime(TimeRange, Time)
                     ret.SQLToTime = t.TimeTo
                     ret.SQLFromTime = t.TimeFrom
