@@ -98,15 +98,15 @@ Partial Friend Class CustomerManager
         Try
             Dim StartPoint As Long = DateTimeToUtc(Date.Now)
             AddHandler GetDsSQL.dbError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
-            Dim i1 As Integer = 0
+            Dim i As Integer = 0
 
-            For i1 = 0 To recentReportDataCollection.ReportCollection.Count - 1
+            For i = 0 To recentReportDataCollection.ReportCollection.Count - 1
                 Dim DS As New PelbeVel.DataSetData
 
                 Dim Guidv4 As New Guid
                 Guidv4 = Guid.NewGuid()
-                recentReportDataCollection.ReportCollection(i1).ReportGuid = Trim(Guidv4.ToString)
-                Dim recentReportData = recentReportDataCollection.ReportCollection(i1)
+                recentReportDataCollection.ReportCollection(i).ReportGuid = Trim(Guidv4.ToString)
+                Dim recentReportData = recentReportDataCollection.ReportCollection(i)
 
                 Dim q As New QueryChartData
                 q.RealtimeReportData = recentReportData
@@ -114,7 +114,7 @@ Partial Friend Class CustomerManager
                 q.RealtimeQueryReport()
                 DS = q.RealtimeReportData.Data
 
-                recentReportDataCollection.ReportCollection(i1).Data = DS
+                recentReportDataCollection.ReportCollection(i).Data = DS
 
                 q = Nothing
                 DS = Nothing
@@ -136,40 +136,40 @@ Partial Friend Class CustomerManager
                 Dim reportwebstr As String
                 Dim sr As IO.StreamReader
                 Dim reportstr As String
-                Dim a1 As Integer = 0
+                Dim reportIndex As Integer = 0
                 Dim rptcol As New PelbeVel.ReportDataCollection
                 rptcol = recentReportDataCollection.ReportCollection
                 reportwebstr = CreateReportHeader(rptcol(0))
-                For a1 = 0 To rptcol.Count - 1
+                For reportIndex = 0 To rptcol.Count - 1
 
-                    rptcol(a1).DatabaseType = ServerConfiguration.DSN_DatabaseType
-                    If rptcol(a1).EnableTable = True And rptcol(a1).EnableChart = False Then
+                    rptcol(reportIndex).DatabaseType = ServerConfiguration.DSN_DatabaseType
+                    If rptcol(reportIndex).EnableTable = True And rptcol(reportIndex).EnableChart = False Then
                         Dim myReport As New FGReport.ReportClass
 
-                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(a1), False, "", "1024")
-                        If rptcol(a1).AttachDataFile = True Then
-                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv", rptcol(a1).Data.Data)
-                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv")
+                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(reportIndex), False, "", "1024")
+                        If rptcol(reportIndex).AttachDataFile = True Then
+                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv", rptcol(reportIndex).Data.Data)
+                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv")
                         End If
-                    ElseIf rptcol(a1).EnableTable = True And rptcol(a1).EnableChart = True Then
+                    ElseIf rptcol(reportIndex).EnableTable = True And rptcol(reportIndex).EnableChart = True Then
                         Dim myReport As New FGReport.ReportClass
 
-                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(a1), True, "cid:" & rptcol(a1).ReportGuid & "@evtelin.dk", "1024")
-                        myReport.MakeReport(rptcol(a1), basepath & "\" & datestr)
-                        FilesToSend.Add(basepath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".png")
-                        If rptcol(a1).AttachDataFile = True Then
-                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv", rptcol(a1).Data.Data)
-                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv")
+                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(reportIndex), True, "cid:" & rptcol(reportIndex).ReportGuid & "@evtelin.dk", "1024")
+                        myReport.MakeReport(rptcol(reportIndex), basepath & "\" & datestr)
+                        FilesToSend.Add(basepath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".png")
+                        If rptcol(reportIndex).AttachDataFile = True Then
+                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv", rptcol(reportIndex).Data.Data)
+                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv")
                         End If
-                    ElseIf rptcol(a1).EnableTable = False And rptcol(a1).EnableChart = True Then
+                    ElseIf rptcol(reportIndex).EnableTable = False And rptcol(reportIndex).EnableChart = True Then
                         Dim myReport As New FGReport.ReportClass
 
-                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(a1), True, "cid:" & rptcol(a1).ReportGuid & "@evtelin.dk", "1024")
-                        myReport.MakeReport(rptcol(a1), basepath & "\" & datestr)
-                        FilesToSend.Add(basepath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".png")
-                        If rptcol(a1).AttachDataFile = True Then
-                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv", rptcol(a1).Data.Data)
-                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(a1).ReportGuid & ".csv")
+                        reportwebstr = reportwebstr & myReport.CreateTableDataSideBySide(rptcol(reportIndex), True, "cid:" & rptcol(reportIndex).ReportGuid & "@evtelin.dk", "1024")
+                        myReport.MakeReport(rptcol(reportIndex), basepath & "\" & datestr)
+                        FilesToSend.Add(basepath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".png")
+                        If rptcol(reportIndex).AttachDataFile = True Then
+                            DatasetToCSV(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv", rptcol(reportIndex).Data.Data)
+                            FilesToSend.Add(ServerConfiguration.DefReportPath & "\" & datestr & "\" & rptcol(reportIndex).ReportGuid & ".csv")
                         End If
                     End If
                     reportwebstr = reportwebstr & "<BR><BR>"
@@ -194,11 +194,11 @@ Partial Friend Class CustomerManager
                     End If
                     Dim MailRecepient As String = ""
                     If recentReportDataCollection.MailRecepienst.Count > 1 Then
-                        For i1 = 0 To recentReportDataCollection.MailRecepienst.Count - 1
-                            If i1 = recentReportDataCollection.MailRecepienst.Count - 1 Then
-                                MailRecepient = MailRecepient & mdScheduler.getEmailAddressFromUsername(CStr(recentReportDataCollection.MailRecepienst.Item(i1)))
+                        For i = 0 To recentReportDataCollection.MailRecepienst.Count - 1
+                            If i = recentReportDataCollection.MailRecepienst.Count - 1 Then
+                                MailRecepient = MailRecepient & mdScheduler.getEmailAddressFromUsername(CStr(recentReportDataCollection.MailRecepienst.Item(i)))
                             Else
-                                MailRecepient = MailRecepient & mdScheduler.getEmailAddressFromUsername(CStr(recentReportDataCollection.MailRecepienst.Item(i1))) & ";"
+                                MailRecepient = MailRecepient & mdScheduler.getEmailAddressFromUsername(CStr(recentReportDataCollection.MailRecepienst.Item(i))) & ";"
                             End If
                         Next
 
@@ -329,10 +329,10 @@ Partial Friend Class CustomerManager
     End Function
     Public Function DeleteAlerts(AlertID() As String, Optional DeleteUnderlayingEvents As Boolean = False) As Boolean Implements ISyslogServerManager.DeleteAlerts
         Try
-            Dim i1 As Integer = 0
+            Dim i As Integer = 0
             Dim AlertIDStr As String
-            For i1 = 0 To AlertID.Length - 1
-                AlertIDStr = AlertID(i1)
+            For i = 0 To AlertID.Length - 1
+                AlertIDStr = AlertID(i)
                 If DeleteUnderlayingEvents = True Then
                     DelAlertEventMapping(AlertIDStr)
                     If ServerDBlog.DeleteEventsByAlertID(AlertIDStr) Then
