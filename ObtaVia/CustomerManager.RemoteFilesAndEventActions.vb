@@ -71,15 +71,15 @@ Partial Class CustomerManager
             Logfile.FilePath = CStr(mHostObject(Device).deviceconfiguration.logfilefolder)
             Logfile.ArchivePath = CStr(mHostObject(Device).deviceconfiguration.archivefolder)
             Logfile.Filename = Filename
-            Dim f0fileinfo As New FileInfo(Logfile.FilePath & "\" & Logfile.Filename)
+            Dim logFileInfo As New FileInfo(Logfile.FilePath & "\" & Logfile.Filename)
             Dim LogFolderFullPath As String = Path.GetFullPath(Logfile.FilePath & "\")
-            If Not f0fileinfo.FullName.StartsWith(LogFolderFullPath, StringComparison.OrdinalIgnoreCase) OrElse f0fileinfo.FullName.Length <= LogFolderFullPath.Length Then
+            If Not logFileInfo.FullName.StartsWith(LogFolderFullPath, StringComparison.OrdinalIgnoreCase) OrElse logFileInfo.FullName.Length <= LogFolderFullPath.Length Then
                 ReturnData.Status = False
                 ReturnData.StatusText = "Failed to put logfile to Archive Queue"
                 ReturnData.RemoteDataPresent = False
                 Return ReturnData
             End If
-            Logfile.FileSize = f0fileinfo.Length
+            Logfile.FileSize = logFileInfo.Length
             'Check if the logfile exist in the database
             If ServerDBlog.checkLogfileExist(Device, Filename) = False Then
                 ' Create the file in the database
