@@ -288,13 +288,10 @@ Partial Class CustomerManager
         End Try
     End Function
     Function getSyslogGraphData() As System.Array Implements ISyslogServerManager.getSyslogGraphData
-        Dim tmp As Object
         Try
 
 
-            tmp = New Object
-            tmp = SysTimeStorageMessages.Clone
-            Return tmp
+            Return SysTimeStorageMessages.Clone
         Catch ex As Exception
             Return Nothing
         End Try
@@ -370,14 +367,10 @@ Partial Class CustomerManager
         End Try
     End Function
     Function getDeviceDenySrcStatus(ByVal device As String) As System.Array Implements ISyslogServerManager.getDeviceDenySrcStatus
-        Dim tmp As New Object
         Try
-            tmp = mHostObject(device).Getdenysrcdststatus
-            Return tmp
+            Return mHostObject(device).Getdenysrcdststatus
         Catch ex As Exception
             Return Nothing
-        Finally
-            tmp = Nothing
         End Try
     End Function
     Sub AddEventAction(device As String, mEventAction As PelbeVel.mLogMessageEventAction) Implements ISyslogServerManager.AddEventAction
