@@ -326,7 +326,6 @@ Partial Class CustomerManager
     End Function
 
     Function getDeviceEventSeverity(ByVal device As String, Timerange As PelbeVel.PredefinedReportTime, Time As DateTime) As DeviceSeverity Implements ISyslogServerManager.getDeviceEventSeverity
-        Dim returnobj = New Object
         Dim tmp As New DeviceSeverity
         Dim Reporttime As New ReportTime
         Try
@@ -341,7 +340,6 @@ Partial Class CustomerManager
         Catch ex As Exception
             Return Nothing
         Finally
-            returnobj = Nothing
             tmp = Nothing
         End Try
     End Function
