@@ -297,30 +297,30 @@ Partial Class CustomerManager
         End Try
     End Function
     Function getDeviceSeverity(ByVal device As String) As DeviceSeverity Implements ISyslogServerManager.getDeviceSeverity
-        Dim returnobj = New Object
+        Dim severityCounts = New Object
         Dim tmp As New DeviceSeverity
 
         Try
-            returnobj = mHostObject(device).Getseveritystatus
-            tmp.Emergency = returnobj(0)
-            tmp.Alert = returnobj(1)
-            tmp.Critical = returnobj(2)
-            tmp.Error = returnobj(3)
-            tmp.Warning = returnobj(4)
-            tmp.Notification = returnobj(5)
-            tmp.Informational = returnobj(6)
-            tmp.Debug = returnobj(7)
-            tmp.EvtLogError = returnobj(8)
-            tmp.EvtLogWarning = returnobj(9)
-            tmp.EvtLogInformation = returnobj(10)
-            tmp.EvtLogSuccessAudit = returnobj(11)
-            tmp.EvtLogFailureAudit = returnobj(12)
+            severityCounts = mHostObject(device).Getseveritystatus
+            tmp.Emergency = severityCounts(0)
+            tmp.Alert = severityCounts(1)
+            tmp.Critical = severityCounts(2)
+            tmp.Error = severityCounts(3)
+            tmp.Warning = severityCounts(4)
+            tmp.Notification = severityCounts(5)
+            tmp.Informational = severityCounts(6)
+            tmp.Debug = severityCounts(7)
+            tmp.EvtLogError = severityCounts(8)
+            tmp.EvtLogWarning = severityCounts(9)
+            tmp.EvtLogInformation = severityCounts(10)
+            tmp.EvtLogSuccessAudit = severityCounts(11)
+            tmp.EvtLogFailureAudit = severityCounts(12)
             tmp.LastEventDate = mHostObject(device).GetLastEventDate()
             Return tmp
         Catch ex As Exception
             Return Nothing
         Finally
-            returnobj = Nothing
+            severityCounts = Nothing
             tmp = Nothing
         End Try
     End Function
