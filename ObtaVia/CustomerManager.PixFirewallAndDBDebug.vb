@@ -252,16 +252,16 @@ Partial Friend Class CustomerManager
         ' default. Only this method attaches the PIXError handler, so errors raised by the other
         ' calls in this region have no subscriber from this class.
         Try
-            Dim obj As New NSPIXActions.PIXActions
-            AddHandler obj.PIXError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
+            Dim pixActions As New NSPIXActions.PIXActions
+            AddHandler pixActions.PIXError, AddressOf ServerDBLogErrorHandler.ServerDBLog_ErrorHandler
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If Port > 0 Then
-                    obj.Port = Port
+                    pixActions.Port = Port
                 End If
-                Return obj.PIX_Write_Terminal()
+                Return pixActions.PIX_Write_Terminal()
 
             Else
                 Return Nothing
@@ -285,7 +285,7 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXSaveConfigurationToServer(ByVal Username As String, ByVal Password As String, ByVal Host As String, ByVal TFTP_Server As String, ByVal Filename As String) As String Implements ISyslogServerManager.getPIXSaveConfigurationToServer
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
             ' Checked before the credentials. An empty server or filename returns this message
             ' instead of Nothing, so callers can tell it apart from a login failure.
@@ -293,10 +293,10 @@ Partial Friend Class CustomerManager
                 Return "No TFTP Server or Filename defined"
             End If
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
-                Return obj.PIX_Write_Net(TFTP_Server, Filename)
+                pixActions.Host = Host
+                Return pixActions.PIX_Write_Net(TFTP_Server, Filename)
 
             Else
                 Return Nothing
@@ -328,7 +328,7 @@ Partial Friend Class CustomerManager
             ' next device.
             For Each xDevice As DeviceSettings In SelectedDevices
 
-                Dim obj As New NSPIXActions.PIXActions
+                Dim pixActions As New NSPIXActions.PIXActions
 
                 Dim filename As String = xDevice.IPAddress & "_.conf"
 
@@ -346,10 +346,10 @@ Partial Friend Class CustomerManager
                     ' A device whose credentials fail to initialise adds no entry. The result list
                     ' can then be shorter than SelectedDevices, and its positions stop lining up
                     ' with the devices.
-                    If obj.InitCredentials(xDevice.HttpsUsername, xDevice.HttpsPassword) Then
+                    If pixActions.InitCredentials(xDevice.HttpsUsername, xDevice.HttpsPassword) Then
 
-                        obj.Host = xDevice.IPAddress
-                        Dim tmpResult As String = obj.PIX_Write_Net(xDevice.TFTPServerIP, filename)
+                        pixActions.Host = xDevice.IPAddress
+                        Dim tmpResult As String = pixActions.PIX_Write_Net(xDevice.TFTPServerIP, filename)
                         arlResults.Add(tmpResult)
 
                     End If
@@ -376,15 +376,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXShowInterfaces(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal Port As Int32 = 0) As String Implements ISyslogServerManager.getPIXShowInterfaces
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If Port > 0 Then
-                    obj.Port = Port
+                    pixActions.Port = Port
                 End If
-                Return obj.PIX_Show_Interface()
+                Return pixActions.PIX_Show_Interface()
             Else
                 Return Nothing
             End If
@@ -405,18 +405,18 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXShowVersion(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal filename As String = "", Optional ByVal Port As Int32 = 0) As String Implements ISyslogServerManager.getPIXShowVersion
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
             Dim Result As String
             Dim MyDevice As New DeviceSettings
 
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If Port > 0 Then
-                    obj.Port = Port
+                    pixActions.Port = Port
                 End If
-                Result = obj.PIX_Show_Version()
+                Result = pixActions.PIX_Show_Version()
                 ' A failure in this block only skips the file write and is logged.
                 ' The version text read above is still returned.
                 Try
@@ -463,15 +463,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXShowCryptoIsakmp(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIXShowCryptoIsakmp
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
-                Return obj.PIX_Show_Crypto_ISAKMP()
+                Return pixActions.PIX_Show_Crypto_ISAKMP()
             Else
                 Return Nothing
             End If
@@ -492,15 +492,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXShowCryptoSa(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal Port As Int32 = 0) As String Implements ISyslogServerManager.getPIXShowCryptoSa
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If Port > 0 Then
-                    obj.Port = Port
+                    pixActions.Port = Port
                 End If
-                Return obj.PIX_Show_Crypto_SA()
+                Return pixActions.PIX_Show_Crypto_SA()
             Else
                 Return Nothing
             End If
@@ -521,15 +521,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXShowUser(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIXShowUser
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
-                Return obj.PIX_Show_User()
+                Return pixActions.PIX_Show_User()
             Else
                 Return Nothing
             End If
@@ -552,19 +552,19 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIX_CLI(ByVal Username As String, ByVal Password As String, ByVal Host As String, ByVal Command As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIX_CLI
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
 
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
 
                 ' An empty command is not sent. The caller gets this message rather than Nothing.
                 If Command <> "" Then
-                    Return obj.PIX_CLI(Command)
+                    Return pixActions.PIX_CLI(Command)
                 Else
                     Return "No command specified, please specify an command"
 
@@ -592,19 +592,19 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIX_Push_CLI(ByVal Username As String, ByVal Password As String, ByVal Host As String, ByVal Command As ArrayList, Optional ByVal WriteToMemory As Boolean = False, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIX_Push_CLI
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
 
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
 
                 ' A Nothing Command throws here, and the catch returns Nothing.
                 If Command.Count > 0 Then
-                    Return obj.PIX_Push_CLI(Command, WriteToMemory)
+                    Return pixActions.PIX_Push_CLI(Command, WriteToMemory)
                 Else
                     Return "No command specified, please specify an command"
 
@@ -634,18 +634,18 @@ Partial Friend Class CustomerManager
 
             For Each xDevice As DeviceSettings In SelectedDevices
 
-                Dim obj As New NSPIXActions.PIXActions
+                Dim pixActions As New NSPIXActions.PIXActions
 
                 ' As with the configuration backup, a credential failure adds no entry, so results
                 ' cannot be matched to devices by position.
-                If obj.InitCredentials(xDevice.HttpsUsername, xDevice.HttpsPassword) Then
+                If pixActions.InitCredentials(xDevice.HttpsUsername, xDevice.HttpsPassword) Then
 
-                    obj.Host = xDevice.IPAddress
+                    pixActions.Host = xDevice.IPAddress
 
                     ' An empty command list adds this message once for each device whose
                     ' credentials initialised.
                     If Command.Count > 0 Then
-                        Dim tmpResult As String = obj.PIX_Push_CLI(Command, WriteToMemory)
+                        Dim tmpResult As String = pixActions.PIX_Push_CLI(Command, WriteToMemory)
                         arlResults.Add(tmpResult)
                     Else
                         Dim tmpResult As String = "No command specified, please specify an command"
@@ -676,20 +676,20 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXUploadImage(ByVal Username As String, ByVal Password As String, ByVal Host As String, ByVal Filename As String, ByVal FlashLocation As FlashFileArea, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIXUploadImage
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
 
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
 
                 ' Returns "" for an empty filename and for a credential failure. Nothing comes
                 ' back only on an exception.
                 If Filename <> "" Then
-                    Return obj.PIX_Push_CiscoPIXImage(FlashLocation, Filename)
+                    Return pixActions.PIX_Push_CiscoPIXImage(FlashLocation, Filename)
                 Else
                     Return ""
 
@@ -720,20 +720,20 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXLoadNewFirmwareFromTFTP(ByVal Username As String, ByVal Password As String, ByVal Host As String, ByVal Filename As String, ByVal FlashLocation As String, ByVal DataPath As String, ByVal TftpServer As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIXLoadNewFirmwareFromTFTP
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
 
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
 
                 ' An empty filename returns "", but a credential failure returns Nothing, unlike
                 ' the image upload above.
                 If Filename <> "" Then
-                    Return obj.PIX_Copy_From_TFTP(TftpServer, Filename, FlashLocation)
+                    Return pixActions.PIX_Copy_From_TFTP(TftpServer, Filename, FlashLocation)
                 Else
                     Return ""
 
@@ -759,19 +759,19 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getPIXReload_Noconfirm(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getPIXReload_Noconfirm
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
 
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
 
                 ' Reloads without a confirmation prompt. A credential failure returns "" here, and
                 ' Nothing only on an exception.
-                Return obj.PIX_Reload_Noconfirm()
+                Return pixActions.PIX_Reload_Noconfirm()
 
 
             Else
@@ -797,15 +797,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getCiscoSwitchShowInterfaces(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getCiscoSwitchShowInterfaces
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
-                Return obj.CiscoSwitch_Show_Interfaces()
+                Return pixActions.CiscoSwitch_Show_Interfaces()
             Else
                 Return Nothing
             End If
@@ -827,15 +827,15 @@ Partial Friend Class CustomerManager
     ''' <remarks></remarks>
     Public Function getCiscoSwitchShowConfiguration(ByVal Username As String, ByVal Password As String, ByVal Host As String, Optional ByVal port As Int32 = 0) As String Implements ISyslogServerManager.getCiscoSwitchShowConfiguration
         Try
-            Dim obj As New NSPIXActions.PIXActions
+            Dim pixActions As New NSPIXActions.PIXActions
 
-            If obj.InitCredentials(Username, Password) Then
+            If pixActions.InitCredentials(Username, Password) Then
 
-                obj.Host = Host
+                pixActions.Host = Host
                 If port > 0 Then
-                    obj.Port = port
+                    pixActions.Port = port
                 End If
-                Return obj.CiscoSwitch_Show_Configuration()
+                Return pixActions.CiscoSwitch_Show_Configuration()
             Else
                 Return Nothing
             End If
