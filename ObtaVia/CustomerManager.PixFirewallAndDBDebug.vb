@@ -338,8 +338,7 @@ Partial Friend Class CustomerManager
                 End If
 
                 If xDevice.TFTPServerIP = "" Or filename = "" Then
-                    Dim tmpResult As String = "No TFTP Server or Filename defined"
-                    arlResults.Add(tmpResult)
+                    arlResults.Add("No TFTP Server or Filename defined")
                     Continue For
 
                 Else
@@ -349,8 +348,7 @@ Partial Friend Class CustomerManager
                     If pixActions.InitCredentials(xDevice.HttpsUsername, xDevice.HttpsPassword) Then
 
                         pixActions.Host = xDevice.IPAddress
-                        Dim tmpResult As String = pixActions.PIX_Write_Net(xDevice.TFTPServerIP, filename)
-                        arlResults.Add(tmpResult)
+                        arlResults.Add(pixActions.PIX_Write_Net(xDevice.TFTPServerIP, filename))
 
                     End If
 
