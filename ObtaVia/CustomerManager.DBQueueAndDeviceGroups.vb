@@ -103,7 +103,7 @@ Partial Friend Class CustomerManager
 
                 For Each entry As DictionaryEntry In mdConfig.mHostObject
 
-                    aEntry = CType(entry, DictionaryEntry)
+                    aEntry = entry
 
                     mdConfig.mHostObject(aEntry.Value.ipaddress).setlogfiletimerstate = state
 

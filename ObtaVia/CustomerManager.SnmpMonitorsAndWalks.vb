@@ -322,10 +322,10 @@ Partial Friend Class CustomerManager
                         'go through the new list of interface and check if the interface is avaiable
                         ' alos chech the interface type
                         For Each _interface As SNMP_IfIndexOperationalStatus In InterfaceList
-                            If CType(_interface, SNMP_IfIndexOperationalStatus).NodeIndex = DBNodeIndex Then
+                            If _interface.NodeIndex = DBNodeIndex Then
                                 'Found the Index hat mathes
                                 'Now check if the type is the Same
-                                If CType(_interface, SNMP_IfIndexOperationalStatus).InterfaceType = DBInterfaceType Then
+                                If _interface.InterfaceType = DBInterfaceType Then
                                     InterfaceFound = True
                                     Exit For
                                 Else
