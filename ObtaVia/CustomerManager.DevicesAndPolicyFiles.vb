@@ -191,12 +191,12 @@ Partial Friend Class CustomerManager
                 AddHandler newHostObject.AlertByNotification, AddressOf AlertByNotification
                 AddHandler newHostObject.WriteToLog, AddressOf WriteToLogFile
                 AddHandler newHostObject.DeviceIPChanged, AddressOf DeviceIPChanged
-                Dim ngh As New GrantedDeviceClass
-                ngh.IPAddress = inDeviceSettings.IPAddress
+                Dim grantedDevice As New GrantedDeviceClass
+                grantedDevice.IPAddress = inDeviceSettings.IPAddress
                 ' GrantedHosts is locked while it is changed. The list is then written to
                 ' grantedhosts.xml, so the file matches memory after every add.
                 SyncLock GrantedHosts
-                    GrantedHosts.Add(ngh)
+                    GrantedHosts.Add(grantedDevice)
                 End SyncLock
                 SaveGrantedHostsList(AppPath & "\grantedhosts.xml", GrantedHosts)
                 ' The database row is created only when no device with this IP exists. An existing

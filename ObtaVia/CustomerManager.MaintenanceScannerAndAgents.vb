@@ -298,36 +298,36 @@ Partial Friend Class CustomerManager
                     'We allow device discovery
                     Try
                         If checkNotGrantedHost(IPAddress) Then
-                            Dim ghost As New GrantedDeviceClass
+                            Dim grantedDevice As New GrantedDeviceClass
                             If mdConfig.ServerConfiguration.DeviceNameLookup Then
                                 Dim tmpHostname As String = getDNSName(IPAddress)
                                 If Not String.IsNullOrEmpty(tmpHostname) Then
-                                    ghost.Hostname = tmpHostname
+                                    grantedDevice.Hostname = tmpHostname
                                 Else
-                                    ghost.Hostname = IPAddress
+                                    grantedDevice.Hostname = IPAddress
                                 End If
                             Else
-                                ghost.Hostname = IPAddress
+                                grantedDevice.Hostname = IPAddress
                             End If
-                            ghost.deviceID = DeviceID
-                            ghost.IPAddress = IPAddress
-                            ghost.DeviceType = "WINDOWSAGENT"
+                            grantedDevice.deviceID = DeviceID
+                            grantedDevice.IPAddress = IPAddress
+                            grantedDevice.DeviceType = "WINDOWSAGENT"
 
-                            GrantedHosts.Add(ghost)
+                            GrantedHosts.Add(grantedDevice)
                             notGrantedHosts.DeleteSource(IPAddress)
-                            mdConfig.AddNewDeviceToServer(IPAddress, ghost.Hostname)
+                            mdConfig.AddNewDeviceToServer(IPAddress, grantedDevice.Hostname)
 
                         Else
-                            Dim ghost As New GrantedDeviceClass
-                            ghost.deviceID = DeviceID
-                            ghost.Hostname = IPAddress
-                            ghost.IPAddress = IPAddress
-                            ghost.DeviceType = "WINDOWSAGENT"
-                            GrantedHosts.Add(ghost)
+                            Dim grantedDevice As New GrantedDeviceClass
+                            grantedDevice.deviceID = DeviceID
+                            grantedDevice.Hostname = IPAddress
+                            grantedDevice.IPAddress = IPAddress
+                            grantedDevice.DeviceType = "WINDOWSAGENT"
+                            GrantedHosts.Add(grantedDevice)
                             mdConfig.AddNewDeviceToServer(IPAddress, "")
                             If ServerConfiguration.DSN_DatabaseType = DatabaseType.MySQL Or ServerConfiguration.DSN_DatabaseType = DatabaseType.MSSQL Then
                                 Dim result As New Boolean
-                                result = ServerDBlog.CreateDevice(ghost.deviceID, IPAddress, ghost.Hostname, 0, DeviceState.Unknown, 0, "")
+                                result = ServerDBlog.CreateDevice(grantedDevice.deviceID, IPAddress, grantedDevice.Hostname, 0, DeviceState.Unknown, 0, "")
                                 If result = False Then
 
                                 Else
