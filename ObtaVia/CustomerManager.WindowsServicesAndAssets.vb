@@ -437,18 +437,18 @@ Partial Friend Class CustomerManager
             ' On entry, NetworkName holds the reference that is used to look up the
             ' infrastructure network. It is replaced in place by that network's NetworkName
             ' only when a record is found. Otherwise the original value stays.
-            Dim Tlist = mdDefaults.ServerDBlog.vmgetInfrastructureDeviceGuestNicByvmInstanceUUID(vmInfrastructureID, vmInstanceUUID)
-            If Not IsNothing(Tlist) Then
-                For Each nic In Tlist
-                    Dim DeviceNetwrokconfig = mdDefaults.ServerDBlog.vmgetInfrastructureNetworkByVirtualInfrastructureIDAndMoref(vmInfrastructureID, nic.NetworkName)
+            Dim guestNics = mdDefaults.ServerDBlog.vmgetInfrastructureDeviceGuestNicByvmInstanceUUID(vmInfrastructureID, vmInstanceUUID)
+            If Not IsNothing(guestNics) Then
+                For Each nic In guestNics
+                    Dim infrastructureNetwork = mdDefaults.ServerDBlog.vmgetInfrastructureNetworkByVirtualInfrastructureIDAndMoref(vmInfrastructureID, nic.NetworkName)
 
-                    If Not IsNothing(DeviceNetwrokconfig) Then
-                        nic.NetworkName = DeviceNetwrokconfig.NetworkName
+                    If Not IsNothing(infrastructureNetwork) Then
+                        nic.NetworkName = infrastructureNetwork.NetworkName
                     End If
 
                 Next
             End If
-            Return Tlist
+            Return guestNics
         Catch ex As Exception
             Return Nothing
         End Try
