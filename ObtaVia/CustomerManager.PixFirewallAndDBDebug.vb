@@ -91,7 +91,7 @@ Partial Friend Class CustomerManager
                 ' Both DeviceID and IPAddress must match. Only the first match is used.
                 If xCurrentSettings.DeviceID = DeviceID And xCurrentSettings.IPAddress = IPAddress Then
                     xCurrentSettings.State = DeviceState.NotManaged
-                    xCurrentSettings.Status = 3
+                    xCurrentSettings.Status = DeviceStatus.NotManaged
                     xDevicSettings = New DeviceSettings
                     xDevicSettings = xCurrentSettings
                     ServerDBlog.SendErrorMessage("DeleteDevice - Device Status set to NotManaged and Disabled", "Device " & IPAddress & " DeviceID : " & DeviceID)

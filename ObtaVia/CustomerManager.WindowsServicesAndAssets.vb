@@ -309,7 +309,7 @@ Partial Friend Class CustomerManager
         ' from one collector ends the loop, and later devices and later collectors are
         ' skipped. The Boolean results are discarded.
         For Each Device In getDeviceSettingsByDeviceType(PelbeVel.Devicetype.WINDOWSAGENT)
-            If Device.Status = 1 Then
+            If Device.Status = DeviceStatus.Up Then
 
                 Asset_Windows.Asset_WindowsComputerSystemDatabase(Device.DeviceID)
                 Asset_Windows.Asset_WindowsLogicalDiskDatabase(Device.DeviceID)
