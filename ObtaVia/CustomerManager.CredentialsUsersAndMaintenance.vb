@@ -94,14 +94,12 @@ Partial Friend Class CustomerManager
     ''' setting is, and an unknown DeviceID does not stop it. Any exception returns Nothing.
     ''' </summary>
     Public Function getTCPConnectStatus(ByVal DeviceID As String, ByVal Server As String, ByVal Port As Integer, ByVal Timeout As Integer) As SNMP_Data Implements ISyslogServerManager.getTCPConnectStatus
-        Dim t As New SNMP_Data
         Try
             Dim new_tcp As New TCPConnect
             new_tcp.Hostname = Server
             new_tcp.Port = Port
             new_tcp.Timeout = Timeout
-            t = new_tcp.Connect()
-            Return t
+            Return new_tcp.Connect()
         Catch ex As Exception
             Return Nothing
         End Try
