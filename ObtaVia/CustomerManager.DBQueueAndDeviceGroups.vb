@@ -290,10 +290,7 @@ Partial Friend Class CustomerManager
     Public Function getServerSyslogWrites() As System.Array Implements PelbeVel.ISyslogServerManager.getServerSyslogWrites
         Try
 
-            Dim aSyslogWrites As Object = New Object
-
-            aSyslogWrites = mdDefaults.mStatistics.getServerStatsSyslogWrites()
-            Return aSyslogWrites
+            Return mdDefaults.mStatistics.getServerStatsSyslogWrites()
 
 
         Catch ex As Exception
@@ -465,10 +462,7 @@ Partial Friend Class CustomerManager
         Try
 
 
-            Dim aDevicegroups As PelbeVel.DeviceGroupCollection
-
-            aDevicegroups = mdDefaults.ServerDBlog.GetAllDeviceGroups()
-            Return aDevicegroups
+            Return mdDefaults.ServerDBlog.GetAllDeviceGroups()
 
         Catch ex As Exception
 
@@ -479,10 +473,7 @@ Partial Friend Class CustomerManager
         Try
 
 
-            Dim aDevicegroups As Collections.Generic.List(Of PelbeVel.DeviceGroupData)
-
-            aDevicegroups = mdDefaults.ServerDBlog.GetAllDeviceGroupsList()
-            Return aDevicegroups
+            Return mdDefaults.ServerDBlog.GetAllDeviceGroupsList()
 
         Catch ex As Exception
 
@@ -494,10 +485,7 @@ Partial Friend Class CustomerManager
         Try
 
 
-            Dim aDevicegroup As PelbeVel.DeviceGroupData
-
-            aDevicegroup = mdDefaults.ServerDBlog.GetDeviceGroup(DeviceGroupId)
-            Return aDevicegroup
+            Return mdDefaults.ServerDBlog.GetDeviceGroup(DeviceGroupId)
 
         Catch ex As Exception
 
@@ -510,10 +498,7 @@ Partial Friend Class CustomerManager
         Try
 
 
-            Dim aMonitorListInfo As Collections.Generic.List(Of PelbeVel.MonitorListInfo)
-
-            aMonitorListInfo = mdDefaults.ServerDBlog.GetAllMonitorLists()
-            Return aMonitorListInfo
+            Return mdDefaults.ServerDBlog.GetAllMonitorLists()
 
         Catch ex As Exception
 
@@ -665,11 +650,7 @@ Partial Friend Class CustomerManager
         Try
 
 
-            Dim aMonitorListInfo As PelbeVel.MonitorListInfo
-
-            aMonitorListInfo = mdDefaults.ServerDBlog.GetMonitorListInfo(MonitorListID)
-
-            Return aMonitorListInfo
+            Return mdDefaults.ServerDBlog.GetMonitorListInfo(MonitorListID)
 
         Catch ex As Exception
 
