@@ -387,9 +387,7 @@ Partial Class CustomerManager
     End Function
     Function getEventActionList(Device As String) As System.Array Implements ISyslogServerManager.getEventActionList
         Try
-            Dim ReturnData As System.Array
-            ReturnData = mHostObject(Device).geteventlist
-            Return ReturnData
+            Return mHostObject(Device).geteventlist
         Catch ex As Exception
             Return Nothing
         End Try
