@@ -88,15 +88,15 @@ Partial Friend Class CustomerManager
 
                 WMIInterfaces = mHostObject(Device).WMIgetAllInterfacesFromDevice
                 If IsNothing(WMIInterfaces) = False Then
-                    For Each sinn In WMIInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface In WMIInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
                     Next
                 End If
             ElseIf DeviceConfig.WMIEnable = False And DeviceConfig.AgentEnabled = True Then
                 WMIInterfaces = AgentService.AgentServiceWMIGetAllNetworkInterfaces(DeviceConfig.DeviceID, DeviceConfig.IPAddress)
                 If IsNothing(WMIInterfaces) = False Then
-                    For Each sinn In WMIInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface In WMIInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
 
                     Next
                 End If
@@ -123,8 +123,8 @@ Partial Friend Class CustomerManager
 
                 End If
                 If IsNothing(FibreInterfaces) = False Then
-                    For Each sinn As SNMP_IfIndexOperationalStatus In FibreInterfaces
-                        FoundInterfaces.Add(sinn)
+                    For Each discoveredInterface As SNMP_IfIndexOperationalStatus In FibreInterfaces
+                        FoundInterfaces.Add(discoveredInterface)
                     Next
                 End If
             Catch ex As Exception
@@ -158,26 +158,26 @@ Partial Friend Class CustomerManager
 
             If IsNothing(ExistingInterfaces) = False Then
                 'Make sure all selected interfaces are discovered
-                For Each snms As SNMP_Interface In ExistingInterfaces
-                    Dim IfIndechs As Integer
-                    Dim IfIndechsNames As String = 0
+                For Each storedInterface As SNMP_Interface In ExistingInterfaces
+                    Dim storedIfIndex As Integer
+                    Dim storedIfName As String = 0
 
                     Dim ifindexfound As Boolean = False
                     Dim InterfaceType As Integer
-                    Select Case snms.InterfaceType
+                    Select Case storedInterface.InterfaceType
                         ' WMI entries are matched on NodeIfName; all other types are matched on
                         ' NodeIndex against the stored IfIndex. A stored interface is removed only
                         ' when no discovered entry has the same key and the same InterfaceType.
                         Case SNMP_InterfaceType.cWMIInterface
 
-                            IfIndechsNames = snms.NodeIfName
-                            IfIndechs = snms.IfIndex
-                            InterfaceType = snms.InterfaceType
+                            storedIfName = storedInterface.NodeIfName
+                            storedIfIndex = storedInterface.IfIndex
+                            InterfaceType = storedInterface.InterfaceType
 
-                            For Each SNMPInn In FoundInterfaces
+                            For Each foundInterface In FoundInterfaces
 
-                                If SNMPInn.NodeIfName = IfIndechsNames Then
-                                    If SNMPInn.InterfaceType = InterfaceType Then
+                                If foundInterface.NodeIfName = storedIfName Then
+                                    If foundInterface.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
                                     Else
@@ -187,21 +187,21 @@ Partial Friend Class CustomerManager
                             Next
                             If ifindexfound = False Then
                                 'Get the Interface by the name show the name and the Interface ID
-                                If ServerDBlog.SNMP_RemoveInterfaceByIfName(INET_ATON(Device), IfIndechsNames, InterfaceType) = True Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Removed Succesfully")
+                                If ServerDBlog.SNMP_RemoveInterfaceByIfName(INET_ATON(Device), storedIfName, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfName & " Removed Succesfully")
                                 Else
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechsNames & " Could not be removed")
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfName & " Could not be removed")
                                 End If
 
                             End If
 
                         Case Else
-                            IfIndechs = snms.IfIndex
-                            InterfaceType = snms.InterfaceType
+                            storedIfIndex = storedInterface.IfIndex
+                            InterfaceType = storedInterface.InterfaceType
 
-                            For Each SNMPInn In FoundInterfaces
-                                If SNMPInn.NodeIndex = IfIndechs Then
-                                    If SNMPInn.InterfaceType = InterfaceType Then
+                            For Each foundInterface In FoundInterfaces
+                                If foundInterface.NodeIndex = storedIfIndex Then
+                                    If foundInterface.InterfaceType = InterfaceType Then
                                         ifindexfound = True
                                         Exit For
                                     Else
@@ -210,10 +210,10 @@ Partial Friend Class CustomerManager
                                 End If
                             Next
                             If ifindexfound = False Then
-                                If ServerDBlog.SNMP_RemoveInterface(INET_ATON(Device), IfIndechs, InterfaceType) = True Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Removed Succesfully")
+                                If ServerDBlog.SNMP_RemoveInterface(INET_ATON(Device), storedIfIndex, InterfaceType) = True Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfIndex & " Removed Succesfully")
                                 Else
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & IfIndechs & " Could not be removed")
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " Interface " & storedIfIndex & " Could not be removed")
                                 End If
 
                             End If
@@ -231,35 +231,35 @@ Partial Friend Class CustomerManager
                 ' Matching here uses only the key: name for agent interfaces, NodeIndex for the
                 ' rest. InterfaceType is not compared, unlike the removal pass above. A match is
                 ' updated in place; otherwise the entry is added. A failed add is not logged.
-                For Each SNMPInn In FoundInterfaces
-                    Select Case SNMPInn.InterfaceType
+                For Each foundInterface In FoundInterfaces
+                    Select Case foundInterface.InterfaceType
 
                         Case SNMP_InterfaceType.cAgentInterface
                             Dim snmpresult As List(Of SNMP_Interface)
-                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIfName.Equals(SNMPInn.NodeIfName)).ToList
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.NodeIfName.Equals(foundInterface.NodeIfName)).ToList
                             If snmpresult.Count > 0 Then
 
-                                If ServerDBlog.SNMP_UpdateInterfaceByIfName(INET_ATON(Device), SNMPInn) = False Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface WMI " & SNMPInn.NodeIfName)
+                                If ServerDBlog.SNMP_UpdateInterfaceByIfName(INET_ATON(Device), foundInterface) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface WMI " & foundInterface.NodeIfName)
                                 End If
                             Else
 
-                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), foundInterface) = False Then
                                 End If
                             End If
 
 
                         Case Else
                             Dim snmpresult As List(Of SNMP_Interface)
-                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.IfIndex.Equals(SNMPInn.NodeIndex)).ToList
+                            snmpresult = ExistingInterfaces.Select(Function(i) i).Where(Function(i) i.IfIndex.Equals(foundInterface.NodeIndex)).ToList
                             If snmpresult.Count > 0 Then
 
-                                If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), SNMPInn) = False Then
-                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface SNMP " & SNMPInn.NodeIndex)
+                                If ServerDBlog.SNMP_UpdateInterface(INET_ATON(Device), foundInterface) = False Then
+                                    ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Updating Interface SNMP " & foundInterface.NodeIndex)
                                 End If
                             Else
 
-                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), SNMPInn) = False Then
+                                If ServerDBlog.SNMP_AddInterface(INET_ATON(Device), foundInterface) = False Then
                                 End If
                             End If
                     End Select
@@ -352,51 +352,51 @@ Partial Friend Class CustomerManager
                 ' The remaining queries run only when the returned sysObjectID is numeric once its
                 ' dots are removed.
                 If IsNumeric(Replace(CStr(Result.SysObjectID), ".", "")) Then
-                    Dim snmpResults As New SNMP_Data
-                    snmpResults = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
+                    Dim sysContactData As New SNMP_Data
+                    sysContactData = snmpinfo.getSNMP_Syscontact(Device, ReadCommunity, "", snmpversion)
                     ' Each field falls back to an empty string when its read fails, so one missing
                     ' value does not discard the others.
-                    If snmpResults.Status = True Then
-                        Result.SysContact = Trim(snmpResults.Value)
+                    If sysContactData.Status = True Then
+                        Result.SysContact = Trim(sysContactData.Value)
 
                     Else
                         Result.SysContact = ""
                     End If
 
-                    Dim snmpResults2 As New SNMP_Data
-                    snmpResults2 = snmpinfo.getSNMP_SysDescr(Device, ReadCommunity, "", snmpversion)
-                    If snmpResults2.Status = True Then
-                        Result.SysDescription = Trim(snmpResults2.Value)
+                    Dim sysDescrData As New SNMP_Data
+                    sysDescrData = snmpinfo.getSNMP_SysDescr(Device, ReadCommunity, "", snmpversion)
+                    If sysDescrData.Status = True Then
+                        Result.SysDescription = Trim(sysDescrData.Value)
 
                     Else
                         Result.SysDescription = ""
                     End If
-                    Dim snmpResults3 As New SNMP_Data
+                    Dim sysLocationData As New SNMP_Data
                     ' Location and uptime take the version as the sixth argument, with the
                     ' optional middle arguments left at their defaults. Location is stored
                     ' untrimmed.
-                    snmpResults3 = snmpinfo.getSNMP_SysLocation(Device, ReadCommunity, , , , snmpversion)
-                    If snmpResults3.Status = True Then
-                        Result.SysLocation = snmpResults3.Value
+                    sysLocationData = snmpinfo.getSNMP_SysLocation(Device, ReadCommunity, , , , snmpversion)
+                    If sysLocationData.Status = True Then
+                        Result.SysLocation = sysLocationData.Value
 
                     Else
                         Result.SysLocation = ""
                     End If
-                    Dim snmpResults4 As New SNMP_Data
-                    snmpResults4 = snmpinfo.getSNMP_SysName(Device, ReadCommunity, "", snmpversion)
-                    If snmpResults4.Status = True Then
-                        Result.SysName = Trim(snmpResults4.Value)
+                    Dim sysNameData As New SNMP_Data
+                    sysNameData = snmpinfo.getSNMP_SysName(Device, ReadCommunity, "", snmpversion)
+                    If sysNameData.Status = True Then
+                        Result.SysName = Trim(sysNameData.Value)
 
                     Else
                         Result.SysName = ""
                     End If
 
-                    Dim snmpResults5 As New Int64
-                    snmpResults5 = snmpinfo.get_snmpuptime(Device, ReadCommunity, , , , snmpversion)
+                    Dim uptimeTicks As New Int64
+                    uptimeTicks = snmpinfo.get_snmpuptime(Device, ReadCommunity, , , , snmpversion)
                     ' Only a positive uptime is converted; zero or a negative value leaves
                     ' SysUptime empty.
-                    If snmpResults5 > 0 Then
-                        Result.SysUptime = snmpinfo.convertSysuptimeToStr(snmpResults5)
+                    If uptimeTicks > 0 Then
+                        Result.SysUptime = snmpinfo.convertSysuptimeToStr(uptimeTicks)
 
                     Else
                         Result.SysUptime = ""

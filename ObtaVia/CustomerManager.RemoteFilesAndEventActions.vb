@@ -71,15 +71,15 @@ Partial Class CustomerManager
             Logfile.FilePath = CStr(mHostObject(Device).deviceconfiguration.logfilefolder)
             Logfile.ArchivePath = CStr(mHostObject(Device).deviceconfiguration.archivefolder)
             Logfile.Filename = Filename
-            Dim f0fileinfo As New FileInfo(Logfile.FilePath & "\" & Logfile.Filename)
+            Dim logFileInfo As New FileInfo(Logfile.FilePath & "\" & Logfile.Filename)
             Dim LogFolderFullPath As String = Path.GetFullPath(Logfile.FilePath & "\")
-            If Not f0fileinfo.FullName.StartsWith(LogFolderFullPath, StringComparison.OrdinalIgnoreCase) OrElse f0fileinfo.FullName.Length <= LogFolderFullPath.Length Then
+            If Not logFileInfo.FullName.StartsWith(LogFolderFullPath, StringComparison.OrdinalIgnoreCase) OrElse logFileInfo.FullName.Length <= LogFolderFullPath.Length Then
                 ReturnData.Status = False
                 ReturnData.StatusText = "Failed to put logfile to Archive Queue"
                 ReturnData.RemoteDataPresent = False
                 Return ReturnData
             End If
-            Logfile.FileSize = f0fileinfo.Length
+            Logfile.FileSize = logFileInfo.Length
             'Check if the logfile exist in the database
             If ServerDBlog.checkLogfileExist(Device, Filename) = False Then
                 ' Create the file in the database
@@ -288,48 +288,44 @@ Partial Class CustomerManager
         End Try
     End Function
     Function getSyslogGraphData() As System.Array Implements ISyslogServerManager.getSyslogGraphData
-        Dim tmp As Object
         Try
 
 
-            tmp = New Object
-            tmp = SysTimeStorageMessages.Clone
-            Return tmp
+            Return SysTimeStorageMessages.Clone
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
     Function getDeviceSeverity(ByVal device As String) As DeviceSeverity Implements ISyslogServerManager.getDeviceSeverity
-        Dim returnobj = New Object
+        Dim severityCounts = New Object
         Dim tmp As New DeviceSeverity
 
         Try
-            returnobj = mHostObject(device).Getseveritystatus
-            tmp.Emergency = returnobj(0)
-            tmp.Alert = returnobj(1)
-            tmp.Critical = returnobj(2)
-            tmp.Error = returnobj(3)
-            tmp.Warning = returnobj(4)
-            tmp.Notification = returnobj(5)
-            tmp.Informational = returnobj(6)
-            tmp.Debug = returnobj(7)
-            tmp.EvtLogError = returnobj(8)
-            tmp.EvtLogWarning = returnobj(9)
-            tmp.EvtLogInformation = returnobj(10)
-            tmp.EvtLogSuccessAudit = returnobj(11)
-            tmp.EvtLogFailureAudit = returnobj(12)
+            severityCounts = mHostObject(device).Getseveritystatus
+            tmp.Emergency = severityCounts(0)
+            tmp.Alert = severityCounts(1)
+            tmp.Critical = severityCounts(2)
+            tmp.Error = severityCounts(3)
+            tmp.Warning = severityCounts(4)
+            tmp.Notification = severityCounts(5)
+            tmp.Informational = severityCounts(6)
+            tmp.Debug = severityCounts(7)
+            tmp.EvtLogError = severityCounts(8)
+            tmp.EvtLogWarning = severityCounts(9)
+            tmp.EvtLogInformation = severityCounts(10)
+            tmp.EvtLogSuccessAudit = severityCounts(11)
+            tmp.EvtLogFailureAudit = severityCounts(12)
             tmp.LastEventDate = mHostObject(device).GetLastEventDate()
             Return tmp
         Catch ex As Exception
             Return Nothing
         Finally
-            returnobj = Nothing
+            severityCounts = Nothing
             tmp = Nothing
         End Try
     End Function
 
     Function getDeviceEventSeverity(ByVal device As String, Timerange As PelbeVel.PredefinedReportTime, Time As DateTime) As DeviceSeverity Implements ISyslogServerManager.getDeviceEventSeverity
-        Dim returnobj = New Object
         Dim tmp As New DeviceSeverity
         Dim Reporttime As New ReportTime
         Try
@@ -344,7 +340,6 @@ Partial Class CustomerManager
         Catch ex As Exception
             Return Nothing
         Finally
-            returnobj = Nothing
             tmp = Nothing
         End Try
     End Function
@@ -370,14 +365,10 @@ Partial Class CustomerManager
         End Try
     End Function
     Function getDeviceDenySrcStatus(ByVal device As String) As System.Array Implements ISyslogServerManager.getDeviceDenySrcStatus
-        Dim tmp As New Object
         Try
-            tmp = mHostObject(device).Getdenysrcdststatus
-            Return tmp
+            Return mHostObject(device).Getdenysrcdststatus
         Catch ex As Exception
             Return Nothing
-        Finally
-            tmp = Nothing
         End Try
     End Function
     Sub AddEventAction(device As String, mEventAction As PelbeVel.mLogMessageEventAction) Implements ISyslogServerManager.AddEventAction
@@ -396,9 +387,7 @@ Partial Class CustomerManager
     End Function
     Function getEventActionList(Device As String) As System.Array Implements ISyslogServerManager.getEventActionList
         Try
-            Dim ReturnData As System.Array
-            ReturnData = mHostObject(Device).geteventlist
-            Return ReturnData
+            Return mHostObject(Device).geteventlist
         Catch ex As Exception
             Return Nothing
         End Try
