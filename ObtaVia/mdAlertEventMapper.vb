@@ -22,15 +22,15 @@ Module mdAlertEventMapper
         Try
             Dim myAlertEventMap As AlertEventMap
             If AlertEventCollection.Count > 0 Then
-                Dim tlme1 As IDictionaryEnumerator = AlertEventCollection.GetEnumerator
-                While tlme1.MoveNext
+                Dim alertEnumerator As IDictionaryEnumerator = AlertEventCollection.GetEnumerator
+                While alertEnumerator.MoveNext
                     myAlertEventMap = New AlertEventMap
-                    myAlertEventMap = tlme1.Value
+                    myAlertEventMap = alertEnumerator.Value
                     ' The match here ignores case, unlike the key lookup; the alert ID is written
                     ' back into the device's log message before the entry is removed.
                     If UCase(myAlertEventMap.AlertID) = UCase(AlertID) Then
                         mdConfig.mHostObject.Item(myAlertEventMap.Device).SetAlertIDinLogmessage(myAlertEventMap.AlertID, myAlertEventMap.LogMessage)
-                        AlertEventCollection.Remove(tlme1.Key)
+                        AlertEventCollection.Remove(alertEnumerator.Key)
                         DelAlertEventMapping = True
                         ' Leaving the loop right after Remove matters, because the enumerator is
                         ' invalid once the table changes.
@@ -47,14 +47,14 @@ Module mdAlertEventMapper
             Dim myAlertList As New ArrayList
             Dim i As Integer
             If AlertEventCollection.Count > 0 Then
-                Dim tlme1 As IDictionaryEnumerator = AlertEventCollection.GetEnumerator
-                While tlme1.MoveNext
+                Dim alertEnumerator As IDictionaryEnumerator = AlertEventCollection.GetEnumerator
+                While alertEnumerator.MoveNext
                     myAlertEventMap = New AlertEventMap
-                    myAlertEventMap = tlme1.Value
+                    myAlertEventMap = alertEnumerator.Value
                     If myAlertEventMap.Device = Device Then
                         ' Keys are collected first and removed after the loop, since removing
                         ' during enumeration would make MoveNext throw.
-                        myAlertList.Add(tlme1.Key)
+                        myAlertList.Add(alertEnumerator.Key)
                     End If
                 End While
                 If myAlertList.Count > 0 Then
