@@ -305,20 +305,20 @@ Public Class srcdstClass
             inSrcdst_pre = Split(inEvent, SplitDelimiter)
             If inSrcdst_pre(SplitIndex) <> "" Then
                 If inSrcdst_pre(SplitIndex).Contains(":") Then
-                    Dim helpsplitted = Split(inSrcdst_pre(SplitIndex), ":")
+                    Dim timeParts = Split(inSrcdst_pre(SplitIndex), ":")
 
                     ' CDate accepts only 0-23 for hours. Larger counts are replaced by "00" for
                     ' the date parse and added back as whole hours. Example: "25:10:05" gives 605
                     ' + 25*3600 = 90605.
-                    If CInt(helpsplitted(0)) > 23 Then
+                    If CInt(timeParts(0)) > 23 Then
                         Dim ihours As Integer
-                        ihours = CInt(helpsplitted(0))
+                        ihours = CInt(timeParts(0))
 
-                        helpsplitted(0) = "00"
+                        timeParts(0) = "00"
                         ' Only the first three colon parts are used. With fewer than three parts,
                         ' the index throws and the Catch returns 0.
                         For ientries = 0 To 2
-                            inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & helpsplitted(ientries)
+                            inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & timeParts(ientries)
                             If ientries < 2 Then
                                 inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & ":"
                             Else
@@ -367,19 +367,19 @@ Public Class srcdstClass
             ' 0.
             Dim inSrcdst_pre() = Split(Helper, SplitDelimiter)
             If inSrcdst_pre.Count > 0 Then
-                Dim helpsplitted = Split(inSrcdst_pre(0), " ")
+                Dim durationTokens = Split(inSrcdst_pre(0), " ")
                 ' A single space-separated token means there is no day part.
-                If helpsplitted.Count = 1 Then
-                    If helpsplitted(0).Contains(":") Then
-                        Dim helpsplitted2 = Split(helpsplitted(0), ":")
-                        If CInt(helpsplitted2(0).Replace("h", "")) > 23 Then
+                If durationTokens.Count = 1 Then
+                    If durationTokens(0).Contains(":") Then
+                        Dim timeParts = Split(durationTokens(0), ":")
+                        If CInt(timeParts(0).Replace("h", "")) > 23 Then
                             Dim ihours As Integer
                             Dim inSrcdst_Time_pre_date As String = ""
-                            ihours = CInt(helpsplitted2(0).Replace("h", ""))
+                            ihours = CInt(timeParts(0).Replace("h", ""))
 
-                            helpsplitted2(0) = "00"
+                            timeParts(0) = "00"
                             For ientries = 0 To 2
-                                inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & helpsplitted2(ientries).Replace("m", "").Replace("s", "")
+                                inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & timeParts(ientries).Replace("m", "").Replace("s", "")
                                 If ientries < 2 Then
                                     inSrcdst_Time_pre_date = inSrcdst_Time_pre_date & ":"
                                 Else
@@ -393,9 +393,9 @@ Public Class srcdstClass
                         Else
                             ' The h, m and s suffixes are stripped before conversion. Example:
                             ' "1h:02m:03s" gives 3600 + 120 + 3 = 3723.
-                            Dim ihours As Integer = CInt(helpsplitted2(0).Replace("h", ""))
-                            Dim iminutes As Integer = CInt(helpsplitted2(1).Replace("m", ""))
-                            Dim iseconds As Integer = CInt(helpsplitted2(2).Replace("s", ""))
+                            Dim ihours As Integer = CInt(timeParts(0).Replace("h", ""))
+                            Dim iminutes As Integer = CInt(timeParts(1).Replace("m", ""))
+                            Dim iseconds As Integer = CInt(timeParts(2).Replace("s", ""))
                             ResultSec = DateDiff(DateInterval.Second, CDate("00:00:00"), CDate(CStr(ihours) & ":" & CStr(iminutes) & ":" & CStr(iseconds)))
 
 
@@ -411,16 +411,16 @@ Public Class srcdstClass
                 Dim ideaysInSeconds As Integer = 0
                 ' The number before "d" counts whole days. Each day is added as 86400 seconds
                 ' further down.
-                If helpsplitted(0).Contains("d") = True Then
-                    ideaysInSeconds = CInt(helpsplitted(0).Replace("d", ""))
+                If durationTokens(0).Contains("d") = True Then
+                    ideaysInSeconds = CInt(durationTokens(0).Replace("d", ""))
                 End If
                 ' The second token must carry the colon-separated time. Otherwise the whole
                 ' duration is 0, even when days were found.
-                If helpsplitted(1).Contains(":") Then
-                    Dim helpsplitted2 = Split(helpsplitted(1), ":")
-                    Dim ihours As Integer = CInt(helpsplitted2(0).Replace("h", ""))
-                    Dim iminutes As Integer = CInt(helpsplitted2(1).Replace("m", ""))
-                    Dim iseconds As Integer = CInt(helpsplitted2(2).Replace("s", ""))
+                If durationTokens(1).Contains(":") Then
+                    Dim timeParts = Split(durationTokens(1), ":")
+                    Dim ihours As Integer = CInt(timeParts(0).Replace("h", ""))
+                    Dim iminutes As Integer = CInt(timeParts(1).Replace("m", ""))
+                    Dim iseconds As Integer = CInt(timeParts(2).Replace("s", ""))
                     ResultSec = DateDiff(DateInterval.Second, CDate("00:00:00"), CDate(CStr(ihours) & ":" & CStr(iminutes) & ":" & CStr(iseconds)))
                 Else
                     Return 0
@@ -491,16 +491,16 @@ Public Class srcdstClass
 
             pos = InStr(Inevent, "Authentication:")
             If pos > 0 Then
-                Dim helpString3 As String = ""
+                Dim authenticationText As String = ""
 
                 ' The kept text starts at the "Authentication:" label itself, so Ack includes the
                 ' label.
-                helpString3 = Right(Inevent, Inevent.Length - (pos - 1))
-                pos = InStr(helpString3, ",")
+                authenticationText = Right(Inevent, Inevent.Length - (pos - 1))
+                pos = InStr(authenticationText, ",")
                 ' A comma must follow the label. Otherwise pos is 0, Left receives -1 and throws,
                 ' and the method returns Nothing.
-                helpString3 = Left(helpString3, pos - 1)
-                dbentry.Ack = helpString3
+                authenticationText = Left(authenticationText, pos - 1)
+                dbentry.Ack = authenticationText
 
             End If
             Dim helpStringVpn As String = ""
