@@ -16,16 +16,16 @@ Module NetworkAgent_Lenovo_BMC
             If NetworkAgentExist(NetworkAgentID) Then
                 ' A timeout of 0 counts as unset and is replaced with 10000 before the get.
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.5.21.1.8." & MemIndex, Cred, Cred.Timeout)
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.5.21.1.8." & MemIndex, Cred, Cred.Timeout)
                 ' A reply is passed through unchanged even when its own Status is False. The
                 ' generated failure text is used only when no reply object comes back.
-                If IsNothing(obj) = False Then
-                    Return obj
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC Memory Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC Memory Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -41,14 +41,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." & DiskIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." & DiskIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC Disk Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC Disk Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -63,14 +63,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." & PSUIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." & PSUIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC PSU Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC PSU Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -85,14 +85,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." & FanIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." & FanIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC Fan Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC Fan Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -108,14 +108,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." & TempIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." & TempIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC Temperature Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC Temperature Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -131,14 +131,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.2.2.1.11." & VoltageIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.2.2.1.11." & VoltageIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC Voltage Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC Voltage Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
@@ -153,14 +153,14 @@ Module NetworkAgent_Lenovo_BMC
             If String.IsNullOrEmpty(NetworkAgentID) Then Return Nothing
             If NetworkAgentExist(NetworkAgentID) Then
                 If Cred.Timeout = 0 Then Cred.Timeout = 10000
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." & CPUIndex, Cred, Cred.Timeout)
-                If IsNothing(obj) = False Then
-                    Return obj
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." & CPUIndex, Cred, Cred.Timeout)
+                If IsNothing(SNMPReply) = False Then
+                    Return SNMPReply
                 Else
-                    obj = New SNMP_Data
-                    obj.Status = False
-                    obj.StatusText = "Failed to get Lenovo BMC CPU Health"
-                    Return obj
+                    SNMPReply = New SNMP_Data
+                    SNMPReply.Status = False
+                    SNMPReply.StatusText = "Failed to get Lenovo BMC CPU Health"
+                    Return SNMPReply
                 End If
             End If
         Catch ex As Exception
