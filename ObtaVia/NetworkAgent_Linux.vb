@@ -16,12 +16,12 @@ Module NetworkAgent_Linux
         Try
             If String.IsNullOrEmpty(NetworkAgentID) Then Return 0
             If NetworkAgentExist(NetworkAgentID) Then
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.10.1.3.2", Cred, 3000)
-                If IsNothing(obj) = False Then
-                    If obj.Status Then
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.10.1.3.2", Cred, 3000)
+                If IsNothing(SNMPReply) = False Then
+                    If SNMPReply.Status Then
                         ' CInt rounds to the nearest integer, with halves going to even: "1.6"
                         ' gives 2, "2.5" gives 2 and "0.3" gives 0.
-                        If IsNumeric(obj.Value) Then Return CInt(obj.Value) Else Return 0
+                        If IsNumeric(SNMPReply.Value) Then Return CInt(SNMPReply.Value) Else Return 0
                     Else
                         Return 0
                     End If
@@ -71,14 +71,14 @@ Module NetworkAgent_Linux
             If String.IsNullOrEmpty(NetworkAgentID) Then Return 0
 
             If NetworkAgentExist(NetworkAgentID) Then
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.5.0", Cred, 3000)
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.5.0", Cred, 3000)
 
-                If IsNothing(obj) = False Then
-                    If obj.Status Then
+                If IsNothing(SNMPReply) = False Then
+                    If SNMPReply.Status Then
                         ' Value is an object, so the multiplication is resolved at run time. A
                         ' numeric string is multiplied as Double, and the result is converted to
                         ' Long.
-                        If IsNumeric(obj.Value) Then Return obj.Value * 1024 Else Return 0
+                        If IsNumeric(SNMPReply.Value) Then Return SNMPReply.Value * 1024 Else Return 0
                     Else
                         Return 0
                     End If
@@ -97,11 +97,11 @@ Module NetworkAgent_Linux
         Try
             If String.IsNullOrEmpty(NetworkAgentID) Then Return 0
             If NetworkAgentExist(NetworkAgentID) Then
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.6.0", Cred, 3000)
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.6.0", Cred, 3000)
 
-                If IsNothing(obj) = False Then
-                    If obj.Status Then
-                        If IsNumeric(obj.Value) Then Return obj.Value * 1024 Else Return 0
+                If IsNothing(SNMPReply) = False Then
+                    If SNMPReply.Status Then
+                        If IsNumeric(SNMPReply.Value) Then Return SNMPReply.Value * 1024 Else Return 0
                     Else
                         Return 0
                     End If
@@ -118,11 +118,11 @@ Module NetworkAgent_Linux
         Try
             If String.IsNullOrEmpty(NetworkAgentID) Then Return 0
             If NetworkAgentExist(NetworkAgentID) Then
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.3.0", Cred, 3000)
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.3.0", Cred, 3000)
 
-                If IsNothing(obj) = False Then
-                    If obj.Status Then
-                        If IsNumeric(obj.Value) Then Return obj.Value * 1024 Else Return 0
+                If IsNothing(SNMPReply) = False Then
+                    If SNMPReply.Status Then
+                        If IsNumeric(SNMPReply.Value) Then Return SNMPReply.Value * 1024 Else Return 0
                     Else
                         Return 0
                     End If
@@ -140,11 +140,11 @@ Module NetworkAgent_Linux
         Try
             If String.IsNullOrEmpty(NetworkAgentID) Then Return 0
             If NetworkAgentExist(NetworkAgentID) Then
-                Dim obj As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.4.0", Cred, 3000)
+                Dim SNMPReply As SNMP_Data = NetworkAgent_SNMPGet(NetworkAgentID, IPAddress, "1.3.6.1.4.1.2021.4.4.0", Cred, 3000)
 
-                If IsNothing(obj) = False Then
-                    If obj.Status Then
-                        If IsNumeric(obj.Value) Then Return obj.Value * 1024 Else Return 0
+                If IsNothing(SNMPReply) = False Then
+                    If SNMPReply.Status Then
+                        If IsNumeric(SNMPReply.Value) Then Return SNMPReply.Value * 1024 Else Return 0
                     Else
                         Return 0
                     End If
