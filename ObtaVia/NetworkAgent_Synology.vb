@@ -75,7 +75,7 @@ Module NetworkAgent_Synology
                 ' whereas the storage queries accept whatever count comes back.
                 If SNMP_DATA_RES.Count = 2 Then
                     Dim RealTotal As Long
-                    Dim RealUsed As Long
+                    Dim RealAvailable As Long
 
                     Dim result_list As New ArrayList
 
@@ -89,7 +89,7 @@ Module NetworkAgent_Synology
                                 RealTotal = SNMPRes.Value
                             Case "1.3.6.1.4.1.2021.4.6.0"
                                 'synologyMemoryReal Usage 
-                                RealUsed = SNMPRes.Value
+                                RealAvailable = SNMPRes.Value
                         End Select
                     Next
 
@@ -97,11 +97,11 @@ Module NetworkAgent_Synology
                     ' total minus it is the memory in use. Example: total 8,000,000 and 5,000,000
                     ' available give 3,000,000 used, listed before the 5,000,000 free. A reply
                     ' whose OID matches neither case leaves its figure at 0.
-                    Dim LibreReal As Long = RealTotal - RealUsed
+                    Dim RealInUse As Long = RealTotal - RealAvailable
 
                     result_list.Add(RealTotal.ToString)
-                    result_list.Add(LibreReal.ToString)
-                    result_list.Add(RealUsed.ToString)
+                    result_list.Add(RealInUse.ToString)
+                    result_list.Add(RealAvailable.ToString)
 
                     ' This label is spelled differently from the one set on the version check, so
                     ' callers matching on OID see two strings.
