@@ -1221,9 +1221,9 @@ Public Class AgentService
     Public Shared Function AgentServicePing(ByVal DeviceID As String, Device As String) As PelbeVel.PingReplyStatus
         Dim PingResult As New PelbeVel.PingReplyStatus
         Dim Stopwatch As New Stopwatch
-        Dim Stopwatchou As New Stopwatch
-        Stopwatchou.Reset()
-        Stopwatchou.Start()
+        Dim overallStopwatch As New Stopwatch
+        overallStopwatch.Reset()
+        overallStopwatch.Start()
         If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("AgentService.AgentServicePing ", Device & " DeviceID : " & DeviceID)
         Try
 
@@ -1258,7 +1258,7 @@ Public Class AgentService
             Return PingResult
         Catch ex As ServiceModel.FaultException
 
-            Stopwatchou.Stop()
+            overallStopwatch.Stop()
             ServerDBlog.SendErrorMessage("AgentService.AgentServicePing ", "Communication Faulted " & Device & " DeviceID : " & DeviceID & " : " & ex.Message)
             PingResult.RTT = 0
             PingResult.Status = False
@@ -1266,7 +1266,7 @@ Public Class AgentService
             Return PingResult
         Catch ex As ServiceModel.CommunicationObjectAbortedException
 
-            Stopwatchou.Stop()
+            overallStopwatch.Stop()
             ServerDBlog.SendErrorMessage("AgentService.AgentServicePing ", "Communication Aborted " & Device & " DeviceID : " & DeviceID & " : " & ex.Message)
             PingResult.RTT = 0
             PingResult.Status = False
@@ -1274,7 +1274,7 @@ Public Class AgentService
             Return PingResult
         Catch ex As Exception
 
-            Stopwatchou.Stop()
+            overallStopwatch.Stop()
             ServerDBlog.SendErrorMessage("AgentService.AgentServicePing ", "Error " & Device & " DeviceID : " & DeviceID & " : " & ex.Message)
             PingResult.RTT = 0
             PingResult.Status = False
@@ -1284,7 +1284,7 @@ Public Class AgentService
         Finally
             PingResult = Nothing
             Stopwatch = Nothing
-            Stopwatchou = Nothing
+            overallStopwatch = Nothing
         End Try
 
     End Function
