@@ -94,8 +94,8 @@ Public Class remote
                 entries = New DictionaryEntry(mcolClients.Count - 1) {}
                 mcolClients.CopyTo(entries, 0)
             End SyncLock
-            For Each RealTimeClientd As DictionaryEntry In entries
-                RealTimeClient = RealTimeClientd.Value
+            For Each clientEntry As DictionaryEntry In entries
+                RealTimeClient = clientEntry.Value
                 RealTimeClient.Send(xmlErrorEvent)
             Next
         Catch ex As Exception
