@@ -365,17 +365,17 @@ Friend Module vmInfrastructure
                     'First locate if there are any dublicates in VMInfrastructureConnection
                     If Not VirtualInfrastructureConnections.checkIfInfrastructureIDExist(pvmInfrastructureConfiguration.vmInfrastructureID) Then
                         'Not already there, create it and connect only if enabled
-                        Dim lvmInfracuts As New vmInfrastructureConnection
-                        lvmInfracuts.Infrastructure = pvmInfrastructureConfiguration
+                        Dim lvmInfrastructureConnection As New vmInfrastructureConnection
+                        lvmInfrastructureConnection.Infrastructure = pvmInfrastructureConfiguration
                         If pvmInfrastructureConfiguration.Enabled = True Then
-                            lResult = lvmInfracuts.InitialiseConnection
+                            lResult = lvmInfrastructureConnection.InitialiseConnection
                             If Not IsNothing(lResult) Then
                                 ServerDBlog.SendErrorMessage("InitVirtualInfrastructue", lResult.StatusText)
                             Else
                                 ServerDBlog.SendErrorMessage("InitVirtualInfrastructue", "No result returned from InitialiseConnection")
                             End If
                         End If
-                        VirtualInfrastructureConnections.AddConnection(lvmInfracuts)
+                        VirtualInfrastructureConnections.AddConnection(lvmInfrastructureConnection)
                     End If
                 Next
             End If
