@@ -27,8 +27,8 @@ Module Network_Conf_Management
                 Dim CurrentTime = DateTime.Now
                 ' One hundredth of a second is 100,000 TimeSpan ticks. Example: runTime 360,000
                 ' (one hour) becomes 36,000,000,000 ticks, so LastBoot is one hour before now.
-                Dim rTimet As New TimeSpan(runTime * 100000)
-                Dim LastBoot = CurrentTime.AddMilliseconds(-rTimet.TotalMilliseconds)
+                Dim uptimeSpan As New TimeSpan(runTime * 100000)
+                Dim LastBoot = CurrentTime.AddMilliseconds(-uptimeSpan.TotalMilliseconds)
                 CiscoConfStatus.LastBoot = LastBoot
 
                 Dim RunningConfLastChanged As Long
