@@ -201,7 +201,7 @@ Module NetworkAgent_QNAP
     ''' <summary>
     ''' Parses "&lt;number&gt; &lt;unit&gt;" with 1024-based units. Example: "1.5 TB" becomes 1.5 *
     ''' 1,099,511,627,776 = 1,649,267,441,664. An unknown unit gives 0. A value without a space
-    ''' throws on framel(1) and also gives 0.
+    ''' throws on sizeParts(1) and also gives 0.
     ''' </summary>
     Public Function QNAP_StorageValue(StorageVal As String) As Long
         Dim result As Long = 0
@@ -210,22 +210,22 @@ Module NetworkAgent_QNAP
             ' Same decimal separator swap as the processor query, here for the Decimal conversion.
             StorageVal = StorageVal.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
 
-            Dim framel As String() = Split(StorageVal, " ")
+            Dim sizeParts As String() = Split(StorageVal, " ")
 
-            Dim unitStr = framel(1)
+            Dim unitStr = sizeParts(1)
 
 
 
             Select Case unitStr
 
                 Case "TB"
-                    result = CType(CType(framel(0), Decimal) * 1024 * 1024 * 1024 * 1024, Int64)
+                    result = CType(CType(sizeParts(0), Decimal) * 1024 * 1024 * 1024 * 1024, Int64)
                 Case "GB"
-                    result = CType(CType(framel(0), Decimal) * 1024 * 1024 * 1024, Int64)
+                    result = CType(CType(sizeParts(0), Decimal) * 1024 * 1024 * 1024, Int64)
                 Case "MB"
-                    result = CType(CType(framel(0), Decimal) * 1024 * 1024, Int64)
+                    result = CType(CType(sizeParts(0), Decimal) * 1024 * 1024, Int64)
                 Case "KB"
-                    result = CType(CType(framel(0), Decimal) * 1024, Int64)
+                    result = CType(CType(sizeParts(0), Decimal) * 1024, Int64)
 
             End Select
 
