@@ -283,38 +283,38 @@ Public Class vmInfrastructureConnections
             vmGuests = vmInfrastructure_DiscoverVMsFromConnection(vmInfrastructureID)
             If Not IsNothing(vmGuests) Then
                 vmResult.DataString.Add("Found " & vmGuests.Count & " Virtual Guests")
-                For Each ing As PelbeVel.vmGuest In vmGuests
+                For Each guest As PelbeVel.vmGuest In vmGuests
                     Dim vmInfrastructureDevice As New PelbeVel.vmInfrastructureDevice
                     ' A guest with a Nothing UUID or infrastructure ID throws in ToLower here.
                     ' The exception ends the whole pass in the Catch, which returns Status
                     ' False with the message.
-                    vmInfrastructureDevice.vmInstanceUUID = ing.vmInstanceUUID.ToLower
-                    vmInfrastructureDevice.vmInfrastructureID = ing.vmInfrastructureID.ToLower()
-                    vmInfrastructureDevice.Name = ing.Name
+                    vmInfrastructureDevice.vmInstanceUUID = guest.vmInstanceUUID.ToLower
+                    vmInfrastructureDevice.vmInfrastructureID = guest.vmInfrastructureID.ToLower()
+                    vmInfrastructureDevice.Name = guest.Name
                     ' The fallback to Name applies only when Hostname is Nothing. An empty
                     ' string is stored as it is.
-                    If IsNothing(ing.Hostname) Then
-                        vmInfrastructureDevice.Hostname = ing.Name
+                    If IsNothing(guest.Hostname) Then
+                        vmInfrastructureDevice.Hostname = guest.Name
                     Else
-                        vmInfrastructureDevice.Hostname = ing.Hostname
+                        vmInfrastructureDevice.Hostname = guest.Hostname
                     End If
 
-                    vmInfrastructureDevice.IPAddresses = ing.IPAddresses
-                    vmInfrastructureDevice.PowerState = ing.PowerState
-                    vmInfrastructureDevice.GuestState = ing.GuestState
-                    vmInfrastructureDevice.GuestToolsState = ing.GuestToolState
-                    vmInfrastructureDevice.GuestToolsVersion = ing.GuestToolsVersion
-                    vmInfrastructureDevice.GuestSnapshots = ing.vmSnapshot
-                    vmInfrastructureDevice.ConfiguredOS = ing.ConfiguredGuestOS
-                    vmInfrastructureDevice.RunningOS = ing.RunningGuestOS
-                    vmInfrastructureDevice.vmPath = ing.vmPath
-                    vmInfrastructureDevice.GuestHWVersion = ing.GuestHWVersion
-                    vmInfrastructureDevice.NumCPU = ing.NumCPU
-                    vmInfrastructureDevice.MemoryMB = ing.MemoryMB
+                    vmInfrastructureDevice.IPAddresses = guest.IPAddresses
+                    vmInfrastructureDevice.PowerState = guest.PowerState
+                    vmInfrastructureDevice.GuestState = guest.GuestState
+                    vmInfrastructureDevice.GuestToolsState = guest.GuestToolState
+                    vmInfrastructureDevice.GuestToolsVersion = guest.GuestToolsVersion
+                    vmInfrastructureDevice.GuestSnapshots = guest.vmSnapshot
+                    vmInfrastructureDevice.ConfiguredOS = guest.ConfiguredGuestOS
+                    vmInfrastructureDevice.RunningOS = guest.RunningGuestOS
+                    vmInfrastructureDevice.vmPath = guest.vmPath
+                    vmInfrastructureDevice.GuestHWVersion = guest.GuestHWVersion
+                    vmInfrastructureDevice.NumCPU = guest.NumCPU
+                    vmInfrastructureDevice.MemoryMB = guest.MemoryMB
 
                     ' The existence check passes the UUID as the guest reported it, while the
                     ' stored record carries the lower-cased UUID and infrastructure ID.
-                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceByInstanceUUID(ing.vmInstanceUUID)
+                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceByInstanceUUID(guest.vmInstanceUUID)
                     If Not IsNothing(vmRes) Then
                         If vmRes.Status Then
                             If vmRes.StatusText = "FALSE" Then
@@ -324,11 +324,11 @@ Public Class vmInfrastructureConnections
                                 ' the UUID as received before it is looked up by NIC name. An
                                 ' add or update only happens on a definite "FALSE" or "TRUE"
                                 ' reply.
-                                If Not IsNothing(ing.Nics) Then
-                                    For Each vmNic In ing.Nics
+                                If Not IsNothing(guest.Nics) Then
+                                    For Each vmNic In guest.Nics
                                         vmNic.vmInfrastructureID = vmInfrastructureID
-                                        vmNic.vmInstanceUUID = ing.vmInstanceUUID
-                                        Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, ing.vmInstanceUUID)
+                                        vmNic.vmInstanceUUID = guest.vmInstanceUUID
+                                        Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, guest.vmInstanceUUID)
                                         If Not IsNothing(vmNicRes) Then
                                             If vmNicRes.Status Then
                                                 If vmNicRes.StatusText = "FALSE" Then
@@ -348,11 +348,11 @@ Public Class vmInfrastructureConnections
                                 'Update
                                 If mdDefaults.ServerDBlog.vmUpdatevmInfrastructureDeviceByInstanceUUIDAndInfrastructureID(vmInfrastructureDevice) Then
                                     intDeviceUpdateCount += 1
-                                    If Not IsNothing(ing.Nics) Then
-                                        For Each vmNic In ing.Nics
+                                    If Not IsNothing(guest.Nics) Then
+                                        For Each vmNic In guest.Nics
                                             vmNic.vmInfrastructureID = vmInfrastructureID
-                                            vmNic.vmInstanceUUID = ing.vmInstanceUUID
-                                            Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, ing.vmInstanceUUID)
+                                            vmNic.vmInstanceUUID = guest.vmInstanceUUID
+                                            Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, guest.vmInstanceUUID)
                                             If Not IsNothing(vmNicRes) Then
                                                 If vmNicRes.Status Then
                                                     If vmNicRes.StatusText = "FALSE" Then
@@ -437,20 +437,20 @@ Public Class vmInfrastructureConnections
         Try
             vmDataStores = vmInfrastructure_DiscoverDatastoresFromConnection(vmInfrastructureID)
             If Not IsNothing(vmDataStores) Then
-                For Each ing As PelbeVel.vmDatastore In vmDataStores
+                For Each datastore As PelbeVel.vmDatastore In vmDataStores
                     ' Only a definite "FALSE" or "TRUE" leads to an add or update. A Nothing
                     ' reply or Status False skips the datastore.
-                    Dim vmIF = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDatastoreByvmMoref(ing.vmInfrastructureID, ing.vmID)
+                    Dim vmIF = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDatastoreByvmMoref(datastore.vmInfrastructureID, datastore.vmID)
                     If Not IsNothing(vmIF) Then
                         If vmIF.Status Then
                             If vmIF.StatusText = "FALSE" Then
                                 'Add 
-                                mdDefaults.ServerDBlog.vmAddInfrastructureDatastore(ing)
+                                mdDefaults.ServerDBlog.vmAddInfrastructureDatastore(datastore)
                                 intDeviceAddCount += 1
                             ElseIf vmIF.StatusText = "TRUE" Then
                                 'Update
 
-                                mdDefaults.ServerDBlog.vmUpdateInfrastructureDatastore(ing)
+                                mdDefaults.ServerDBlog.vmUpdateInfrastructureDatastore(datastore)
                                 intDeviceUpdateCount += 1
                             End If
                         Else
@@ -492,29 +492,29 @@ Public Class vmInfrastructureConnections
         Try
             vmHosts = vmInfrastructure_DiscoverHostsFromConnection(vmInfrastructureID)
             If Not IsNothing(vmHosts) Then
-                For Each ing As PelbeVel.vmHost In vmHosts
+                For Each host As PelbeVel.vmHost In vmHosts
                     Dim vmDevice As New PelbeVel.vmInfrastructureHost
-                    vmDevice.Hostname = ing.Name
-                    vmDevice.HostState = ing.vmHostState
-                    vmDevice.PowerState = ing.vmHostRuntimeState
+                    vmDevice.Hostname = host.Name
+                    vmDevice.HostState = host.vmHostState
+                    vmDevice.PowerState = host.vmHostRuntimeState
                     ' The host keeps the infrastructure ID in the caller's casing, as stamped
                     ' during discovery. Guests, by contrast, are stored lower-cased.
-                    vmDevice.vmInfrastructureID = ing.vmInfrastructureID
-                    vmDevice.vmInstanceUUID = ing.vmUUID
-                    vmDevice.IPAddress = ing.IPAddress
-                    vmDevice.CPUCount = ing.CPUCount
-                    vmDevice.CPUCores = ing.CPUCores
-                    vmDevice.CPUMhz = ing.CPUMhz
-                    vmDevice.ProductName = ing.ProductName
-                    vmDevice.ProductVersion = ing.ProductVersion
-                    vmDevice.ProductBuild = ing.ProductBuild
+                    vmDevice.vmInfrastructureID = host.vmInfrastructureID
+                    vmDevice.vmInstanceUUID = host.vmUUID
+                    vmDevice.IPAddress = host.IPAddress
+                    vmDevice.CPUCount = host.CPUCount
+                    vmDevice.CPUCores = host.CPUCores
+                    vmDevice.CPUMhz = host.CPUMhz
+                    vmDevice.ProductName = host.ProductName
+                    vmDevice.ProductVersion = host.ProductVersion
+                    vmDevice.ProductBuild = host.ProductBuild
                     ' Nothing parts become empty text when concatenated. For example, name
                     ' "N", version Nothing and build "B" give "N, , B".
-                    vmDevice.HostVersion = ing.ProductName & ", " & ing.ProductVersion & ", " & ing.ProductBuild
+                    vmDevice.HostVersion = host.ProductName & ", " & host.ProductVersion & ", " & host.ProductBuild
 
                     ' The existence check is by host UUID alone, without the infrastructure
                     ' ID. The update call below is named for both.
-                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureHostByInstanceUUID(ing.vmUUID)
+                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureHostByInstanceUUID(host.vmUUID)
                     If Not IsNothing(vmRes) Then
                         If vmRes.Status Then
                             If vmRes.StatusText = "FALSE" Then
@@ -567,17 +567,17 @@ Public Class vmInfrastructureConnections
         Try
             vmNetworks = vmInfrastructure_DiscoverNetworksFromConnection(vmInfrastructureID)
             If Not IsNothing(vmNetworks) Then
-                For Each ing As PelbeVel.vmNetwork In vmNetworks
-                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureNetworkByvmMoref(ing.vmInfrastructureID, ing.vmMoref)
+                For Each network As PelbeVel.vmNetwork In vmNetworks
+                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureNetworkByvmMoref(network.vmInfrastructureID, network.vmMoref)
                     If Not IsNothing(vmRes) Then
                         If vmRes.Status Then
                             If vmRes.StatusText = "FALSE" Then
                                 'Add 
-                                mdDefaults.ServerDBlog.vmAddInfrastructureNetwork(ing)
+                                mdDefaults.ServerDBlog.vmAddInfrastructureNetwork(network)
                                 intDeviceAddCount += 1
                             ElseIf vmRes.StatusText = "TRUE" Then
                                 'Update
-                                mdDefaults.ServerDBlog.vmUpdateInfrastructureNetwork(ing)
+                                mdDefaults.ServerDBlog.vmUpdateInfrastructureNetwork(network)
                                 intDeviceUpdateCount += 1
                             End If
                         Else
@@ -641,53 +641,53 @@ Public Class vmInfrastructureConnections
             ' counts as success.
             If Not IsNothing(vmGuests) Then
                 vmResult.DataString.Add("Found " & vmGuests.Count & " Virtual Guests")
-                For Each ing As PelbeVel.vmGuest In vmGuests
+                For Each guest As PelbeVel.vmGuest In vmGuests
                     ' Nothing entries in the guest list are skipped.
-                    If Not IsNothing(ing) Then
+                    If Not IsNothing(guest) Then
                         Dim vmInfrastructureDevice As New PelbeVel.vmInfrastructureDevice
                         ' A Nothing UUID or infrastructure ID throws in ToLower and ends the
                         ' whole run in the Catch, which returns Status False with the message.
-                        vmInfrastructureDevice.vmInstanceUUID = ing.vmInstanceUUID.ToLower
+                        vmInfrastructureDevice.vmInstanceUUID = guest.vmInstanceUUID.ToLower
 
-                        vmInfrastructureDevice.vmInfrastructureID = ing.vmInfrastructureID.ToLower()
+                        vmInfrastructureDevice.vmInfrastructureID = guest.vmInfrastructureID.ToLower()
 
-                        vmInfrastructureDevice.Name = ing.Name
+                        vmInfrastructureDevice.Name = guest.Name
                         ' The fallback to Name applies only when Hostname is Nothing. An empty
                         ' string is stored as it is.
-                        If IsNothing(ing.Hostname) Then
-                            vmInfrastructureDevice.Hostname = ing.Name
+                        If IsNothing(guest.Hostname) Then
+                            vmInfrastructureDevice.Hostname = guest.Name
                         Else
-                            vmInfrastructureDevice.Hostname = ing.Hostname
+                            vmInfrastructureDevice.Hostname = guest.Hostname
                         End If
 
-                        vmInfrastructureDevice.IPAddresses = ing.IPAddresses
-                        vmInfrastructureDevice.PowerState = ing.PowerState
-                        vmInfrastructureDevice.GuestState = ing.GuestState
-                        vmInfrastructureDevice.GuestToolsState = ing.GuestToolState
-                        vmInfrastructureDevice.GuestToolsVersion = ing.GuestToolsVersion
-                        vmInfrastructureDevice.GuestSnapshots = ing.vmSnapshot
-                        vmInfrastructureDevice.ConfiguredOS = ing.ConfiguredGuestOS
-                        vmInfrastructureDevice.RunningOS = ing.RunningGuestOS
-                        vmInfrastructureDevice.vmPath = ing.vmPath
-                        vmInfrastructureDevice.GuestHWVersion = ing.GuestHWVersion
-                        vmInfrastructureDevice.NumCPU = ing.NumCPU
-                        vmInfrastructureDevice.MemoryMB = ing.MemoryMB
+                        vmInfrastructureDevice.IPAddresses = guest.IPAddresses
+                        vmInfrastructureDevice.PowerState = guest.PowerState
+                        vmInfrastructureDevice.GuestState = guest.GuestState
+                        vmInfrastructureDevice.GuestToolsState = guest.GuestToolState
+                        vmInfrastructureDevice.GuestToolsVersion = guest.GuestToolsVersion
+                        vmInfrastructureDevice.GuestSnapshots = guest.vmSnapshot
+                        vmInfrastructureDevice.ConfiguredOS = guest.ConfiguredGuestOS
+                        vmInfrastructureDevice.RunningOS = guest.RunningGuestOS
+                        vmInfrastructureDevice.vmPath = guest.vmPath
+                        vmInfrastructureDevice.GuestHWVersion = guest.GuestHWVersion
+                        vmInfrastructureDevice.NumCPU = guest.NumCPU
+                        vmInfrastructureDevice.MemoryMB = guest.MemoryMB
 
 
                         ' The existence check passes the UUID as received, while the stored
                         ' record uses the lower-cased form built above.
-                        Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceByInstanceUUID(ing.vmInstanceUUID)
+                        Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceByInstanceUUID(guest.vmInstanceUUID)
                         If Not IsNothing(vmRes) Then
                             If vmRes.Status Then
 
                                 If vmRes.StatusText = "FALSE" Then
                                     'Add 
                                     mdDefaults.ServerDBlog.vmAddInfrastructureDevice(vmInfrastructureDevice)
-                                    If Not IsNothing(ing.Nics) Then
-                                        For Each vmNic In ing.Nics
+                                    If Not IsNothing(guest.Nics) Then
+                                        For Each vmNic In guest.Nics
                                             vmNic.vmInfrastructureID = vmInfrastructureID
-                                            vmNic.vmInstanceUUID = ing.vmInstanceUUID
-                                            Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, ing.vmInstanceUUID)
+                                            vmNic.vmInstanceUUID = guest.vmInstanceUUID
+                                            Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, guest.vmInstanceUUID)
                                             If Not IsNothing(vmNicRes) Then
                                                 If vmNicRes.Status Then
                                                     If vmNicRes.StatusText = "FALSE" Then
@@ -707,11 +707,11 @@ Public Class vmInfrastructureConnections
                                     'Update
                                     If mdDefaults.ServerDBlog.vmUpdatevmInfrastructureDeviceByInstanceUUIDAndInfrastructureID(vmInfrastructureDevice) Then
                                         iDeviceUpdateCount += 1
-                                        If Not IsNothing(ing.Nics) Then
-                                            For Each vmNic In ing.Nics
+                                        If Not IsNothing(guest.Nics) Then
+                                            For Each vmNic In guest.Nics
                                                 vmNic.vmInfrastructureID = vmInfrastructureID
-                                                vmNic.vmInstanceUUID = ing.vmInstanceUUID
-                                                Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, ing.vmInstanceUUID)
+                                                vmNic.vmInstanceUUID = guest.vmInstanceUUID
+                                                Dim vmNicRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDeviceGuestNicByNicName(vmInfrastructureID, vmNic.Name, guest.vmInstanceUUID)
                                                 If Not IsNothing(vmNicRes) Then
                                                     If vmNicRes.Status Then
                                                         If vmNicRes.StatusText = "FALSE" Then
@@ -785,25 +785,25 @@ Public Class vmInfrastructureConnections
             If Not IsNothing(vmHosts) Then
                 ' Hosts use the same add or update rule as guests. Failed updates go to
                 ' iHostNotUpdateCount, which is not reported in DataString.
-                For Each ing As PelbeVel.vmHost In vmHosts
+                For Each host As PelbeVel.vmHost In vmHosts
                     Dim vmDevice As New PelbeVel.vmInfrastructureHost
-                    vmDevice.Hostname = ing.Name
-                    vmDevice.HostState = ing.vmHostState
-                    vmDevice.PowerState = ing.vmHostRuntimeState
-                    vmDevice.vmInfrastructureID = ing.vmInfrastructureID
-                    vmDevice.vmInstanceUUID = ing.vmUUID
-                    vmDevice.IPAddress = ing.IPAddress
-                    vmDevice.CPUCount = ing.CPUCount
-                    vmDevice.CPUCores = ing.CPUCores
-                    vmDevice.CPUMhz = ing.CPUMhz
-                    vmDevice.ProductName = ing.ProductName
-                    vmDevice.ProductVersion = ing.ProductVersion
-                    vmDevice.ProductBuild = ing.ProductBuild
+                    vmDevice.Hostname = host.Name
+                    vmDevice.HostState = host.vmHostState
+                    vmDevice.PowerState = host.vmHostRuntimeState
+                    vmDevice.vmInfrastructureID = host.vmInfrastructureID
+                    vmDevice.vmInstanceUUID = host.vmUUID
+                    vmDevice.IPAddress = host.IPAddress
+                    vmDevice.CPUCount = host.CPUCount
+                    vmDevice.CPUCores = host.CPUCores
+                    vmDevice.CPUMhz = host.CPUMhz
+                    vmDevice.ProductName = host.ProductName
+                    vmDevice.ProductVersion = host.ProductVersion
+                    vmDevice.ProductBuild = host.ProductBuild
                     ' Nothing parts become empty text when concatenated. For example, name
                     ' "N", version Nothing and build "B" give "N, , B".
-                    vmDevice.HostVersion = ing.ProductName & ", " & ing.ProductVersion & ", " & ing.ProductBuild
+                    vmDevice.HostVersion = host.ProductName & ", " & host.ProductVersion & ", " & host.ProductBuild
 
-                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureHostByInstanceUUID(ing.vmUUID)
+                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureHostByInstanceUUID(host.vmUUID)
                     If Not IsNothing(vmRes) Then
                         If vmRes.Status Then
                             If vmRes.StatusText = "FALSE" Then
@@ -832,19 +832,19 @@ Public Class vmInfrastructureConnections
 
             'Ongoing Virtual Datastores
             If Not IsNothing(vmDataStores) Then
-                For Each ing As PelbeVel.vmDatastore In vmDataStores
+                For Each datastore As PelbeVel.vmDatastore In vmDataStores
                     ' Datastores are looked up by their own infrastructure ID, which was
                     ' stamped with the caller's ID during discovery.
-                    Dim vmIF = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDatastoreByvmMoref(ing.vmInfrastructureID, ing.vmID)
+                    Dim vmIF = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureDatastoreByvmMoref(datastore.vmInfrastructureID, datastore.vmID)
                     If Not IsNothing(vmIF) Then
                         If vmIF.Status Then
                             If vmIF.StatusText = "FALSE" Then
                                 'Add 
-                                mdDefaults.ServerDBlog.vmAddInfrastructureDatastore(ing)
+                                mdDefaults.ServerDBlog.vmAddInfrastructureDatastore(datastore)
                                 iDataStoreAddCount += 1
                             ElseIf vmIF.StatusText = "TRUE" Then
                                 'Update
-                                mdDefaults.ServerDBlog.vmUpdateInfrastructureDatastore(ing)
+                                mdDefaults.ServerDBlog.vmUpdateInfrastructureDatastore(datastore)
                                 iDataStoreUpdateCount += 1
                             End If
                         Else
@@ -860,17 +860,17 @@ Public Class vmInfrastructureConnections
 
             'Ongoing Virtual Networks
             If Not IsNothing(vmNetworks) Then
-                For Each ing As PelbeVel.vmNetwork In vmNetworks
-                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureNetworkByvmMoref(ing.vmInfrastructureID, ing.vmMoref)
+                For Each network As PelbeVel.vmNetwork In vmNetworks
+                    Dim vmRes = mdDefaults.ServerDBlog.vmcheckIfExistInfrastructureNetworkByvmMoref(network.vmInfrastructureID, network.vmMoref)
                     If Not IsNothing(vmRes) Then
                         If vmRes.Status Then
                             If vmRes.StatusText = "FALSE" Then
                                 'Add 
-                                mdDefaults.ServerDBlog.vmAddInfrastructureNetwork(ing)
+                                mdDefaults.ServerDBlog.vmAddInfrastructureNetwork(network)
                                 iNetworkAddCount += 1
                             ElseIf vmRes.StatusText = "TRUE" Then
                                 'Update
-                                mdDefaults.ServerDBlog.vmUpdateInfrastructureNetwork(ing)
+                                mdDefaults.ServerDBlog.vmUpdateInfrastructureNetwork(network)
                                 iNetworkUpdateCount += 1
                             End If
                         Else
@@ -934,23 +934,23 @@ Public Class vmInfrastructureConnections
         Try
             vmSnapshotList = vmInfrastructure_DiscoverGuestSnapshotsFromConnection(vmInfrastructureID)
             If Not IsNothing(vmSnapshotList) Then
-                For Each ing As PelbeVel.vmSnapshotInfo In vmSnapshotList
-                    checkGuestSnapshotAndAddOrUpdate(vmInfrastructureID, ing)
+                For Each snapshot As PelbeVel.vmSnapshotInfo In vmSnapshotList
+                    checkGuestSnapshotAndAddOrUpdate(vmInfrastructureID, snapshot)
 
                 Next
                 GuestSnapShotList = mdDefaults.ServerDBlog.vmgetInfrastructureSnapshotsByVirtualInfrastructureID(vmInfrastructureID)
                 If Not IsNothing(GuestSnapShotList) Then
-                    For Each ing In GuestSnapShotList
+                    For Each storedSnapshot In GuestSnapShotList
                         ' One agent query runs per stored snapshot, and each writes a "Found
                         ' ID" log entry.
-                        Dim vmIFSnapShotList = vmInfrastructure_checkIfExistGuestSnapshotFromConnection(vmInfrastructureID, ing.vmUUID, ing.SnapshotMoref)
+                        Dim vmIFSnapShotList = vmInfrastructure_checkIfExistGuestSnapshotFromConnection(vmInfrastructureID, storedSnapshot.vmUUID, storedSnapshot.SnapshotMoref)
                         If Not IsNothing(vmIFSnapShotList) Then
                             If vmIFSnapShotList.Status Then
                                 ' Only a definite "not found" deletes the row. A Nothing reply
                                 ' or Status False, such as no matching connection or an
                                 ' exception, leaves the stored snapshot in place.
                                 If vmIFSnapShotList.StatusText = "FALSE" Then
-                                    mdDefaults.ServerDBlog.vmDeleteInfrastructureSnapshot(vmInfrastructureID, ing.vmUUID, ing.SnapshotMoref)
+                                    mdDefaults.ServerDBlog.vmDeleteInfrastructureSnapshot(vmInfrastructureID, storedSnapshot.vmUUID, storedSnapshot.SnapshotMoref)
                                 End If
                             End If
                         End If
@@ -997,8 +997,8 @@ Public Class vmInfrastructureConnections
                     ' snapshot tree.
                     If Not IsNothing(Snapshot.ChildSnapshots) Then
                         If Snapshot.ChildSnapshots.Count > 0 Then
-                            For Each ing In Snapshot.ChildSnapshots
-                                checkGuestSnapshotAndAddOrUpdate(vmInfrastructureID, ing)
+                            For Each childSnapshot In Snapshot.ChildSnapshots
+                                checkGuestSnapshotAndAddOrUpdate(vmInfrastructureID, childSnapshot)
                             Next
                         End If
                     End If
