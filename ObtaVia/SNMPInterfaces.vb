@@ -181,13 +181,12 @@ Module SNMPInterfaces
 
                 Dim mySNMPDataArrayList As New ArrayList
                 Dim myInterface As New SNMP_IfIndexOperationalStatus
-                Dim ass = Ifinterface
                 ' One agent get per OID, each with a 3000 timeout, so an unresponsive device can
                 ' cost up to 17 × 3000 = 51000 in the agent's timeout unit.
                 For u As Integer = 0 To oidArray.Count - 1
                     ' The instance OID is the column OID plus the interface index, e.g.
                     ' "1.3.6.1.2.1.2.2.1.8" with index 3 gives "1.3.6.1.2.1.2.2.1.8.3".
-                    sOID = oidArray(u) & "." & ass
+                    sOID = oidArray(u) & "." & Ifinterface
 
                     ' Reset before each get. A failed or non-OK reply then stores Nothing, which
                     ' is the field's default, instead of the previous OID's value.
