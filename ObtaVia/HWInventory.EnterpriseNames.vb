@@ -21,13 +21,13 @@ Partial Module HWInventory
             If oidParts.Length > 5 Then
                 ' The component goes to the database exactly as Split produced it. It is not
                 ' trimmed or parsed as a number, so "09" and "9" are different keys here.
-                Dim oent As List(Of PelbeVel.Enterprises) = dbLite_Services.findEnterprisesByOID(oidParts(6))
+                Dim matchingEnterprises As List(Of PelbeVel.Enterprises) = dbLite_Services.findEnterprisesByOID(oidParts(6))
                 ' A Nothing result yields an empty name. If the list comes back empty, indexing
                 ' element 0 throws, and the Catch turns that into Nothing. When several rows share
                 ' the number, only the first row's Company is used, so the lookup's ordering
                 ' decides which name wins.
-                If IsNothing(oent) = False Then
-                    Return oent(0).Company
+                If IsNothing(matchingEnterprises) = False Then
+                    Return matchingEnterprises(0).Company
                 Else
                     ' Both branches return here. For any OID that passes the length check, the
                     ' database decides the name, and adding a Case to the table below does not
