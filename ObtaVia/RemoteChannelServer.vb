@@ -8,8 +8,7 @@ Module RemoteChannelServer
 
     Public Sub StartRemoteChannel()
         Try
-            Dim mycha As New TcpChannel(RemoteMgtPort)
-            ChannelServices.RegisterChannel(mycha, False)
+            ChannelServices.RegisterChannel(New TcpChannel(RemoteMgtPort), False)
             RemotingConfiguration.RegisterWellKnownServiceType(GetType(CustomerManager), "ObtaVia.soap", WellKnownObjectMode.Singleton)
             RemotingConfiguration.CustomErrorsMode = CustomErrorsModes.RemoteOnly
 
