@@ -81,12 +81,12 @@ Public Class NetworkAgentService
             If ServerConfiguration.DebugAgentCommunication Then ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentLogon", "Session ID " & Global.System.ServiceModel.OperationContext.Current.SessionId & " - NetworkAgentID [" & NetworkAgentID & "] - UniqueID [" & UniqeID & "] from " & OperationContext.Current.Channel.RemoteAddress.Uri.ToString)
             mdAudit.CreateEvtelinAgentAuditEvent(getLocalIPAddress.ToString(), NetworkAgentID, "NetworkAgentService.NetworkAgentLogon : Session ID " & Global.System.ServiceModel.OperationContext.Current.SessionId & " - NetworkAgentID [" & NetworkAgentID & "] - UniqueID [" & UniqeID & "] from " & OperationContext.Current.Channel.RemoteAddress.Uri.ToString, SeverityTypes.Information)
             SyncLock NetworkAgentList
-                Dim iSD1 As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.NetworkAgentID = NetworkAgentID)
-                If iSD1.Count > 0 Then
-                    For Each MA1 As NetworkAgentDevice In iSD1
-                        ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentLogon ", "Removed Device because it already exist " & MA1.NetworkAgentID & " " & MA1.UniqeID & " " & MA1.AgentIP)
-                        NetworkAgentList.Remove(MA1)
-                        mdAudit.CreateEvtelinAgentAuditEvent(getLocalIPAddress.ToString(), NetworkAgentID, "NetworkAgentService.NetworkAgentLogon : Removed Device because it already exist " & MA1.NetworkAgentID & " " & MA1.AgentIP, SeverityTypes.Information)
+                Dim existingAgents As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.NetworkAgentID = NetworkAgentID)
+                If existingAgents.Count > 0 Then
+                    For Each existingAgent As NetworkAgentDevice In existingAgents
+                        ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentLogon ", "Removed Device because it already exist " & existingAgent.NetworkAgentID & " " & existingAgent.UniqeID & " " & existingAgent.AgentIP)
+                        NetworkAgentList.Remove(existingAgent)
+                        mdAudit.CreateEvtelinAgentAuditEvent(getLocalIPAddress.ToString(), NetworkAgentID, "NetworkAgentService.NetworkAgentLogon : Removed Device because it already exist " & existingAgent.NetworkAgentID & " " & existingAgent.AgentIP, SeverityTypes.Information)
                     Next
                 End If
                 NetworkAgentCallBack = OperationContext.Current.GetCallbackChannel(Of ICallBackEvtelinNetworkAgent)()
@@ -193,11 +193,11 @@ Public Class NetworkAgentService
             mdAudit.CreateEvtelinAgentAuditEvent(AgentIP, Hostname, "NetworkAgentService.NetworkAgentConnectFirstTime : Session ID " & Global.System.ServiceModel.OperationContext.Current.SessionId & " - Hostname [" & Hostname & "]  from " & OperationContext.Current.Channel.RemoteAddress.Uri.ToString, SeverityTypes.Audit_Success)
             Dim AgentVersion As String = OperationContext.Current.GetCallbackChannel(Of ICallBackEvtelinNetworkAgent)().NetworkAgentGetNetworkAgentVersion()
             SyncLock NetworkAgentList
-                Dim iSD As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.UniqeID = UniqeID)
-                If iSD.Count > 0 Then
-                    For Each MA1 As NetworkAgentDevice In iSD
-                        ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnectionFirstTime ", "Removed Device because it already exist " & MA1.NetworkAgentID & " " & MA1.AgentIP)
-                        NetworkAgentList.Remove(MA1)
+                Dim existingAgents As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.UniqeID = UniqeID)
+                If existingAgents.Count > 0 Then
+                    For Each existingAgent As NetworkAgentDevice In existingAgents
+                        ServerDBlog.SendErrorMessage("NetworkAgentService.NetworkAgentConnectionFirstTime ", "Removed Device because it already exist " & existingAgent.NetworkAgentID & " " & existingAgent.AgentIP)
+                        NetworkAgentList.Remove(existingAgent)
                     Next
                 End If
                 NetworkAgentCallBack = OperationContext.Current.GetCallbackChannel(Of ICallBackEvtelinNetworkAgent)()
@@ -263,8 +263,8 @@ Public Class NetworkAgentService
         Try
             If Not String.IsNullOrEmpty(NetworkAgentID) Then
                 SyncLock NetworkAgentList
-                    Dim iSD As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.NetworkAgentID = NetworkAgentID)
-                    If iSD.Count > 0 Then
+                    Dim matchingAgents As List(Of NetworkAgentDevice) = NetworkAgentList.FindAll(Function(lcl) lcl.NetworkAgentID = NetworkAgentID)
+                    If matchingAgents.Count > 0 Then
                         Return True
                     End If
                     Return False
@@ -772,15 +772,15 @@ Public Class NetworkAgentService
     'Client Closed
     Private Sub NetworkclientClosed(ByVal sender As Object, ByVal e As EventArgs)
         Dim client As Global.System.ServiceModel.IClientChannel = CType(sender, Global.System.ServiceModel.IClientChannel)
-        Dim iSD1 As List(Of NetworkAgentDevice)
+        Dim sessionAgents As List(Of NetworkAgentDevice)
         Try
             SyncLock NetworkAgentList
-                iSD1 = NetworkAgentList.FindAll(Function(lcl) lcl.SessionID = client.SessionId)
-                If iSD1.Count > 0 Then
-                    For Each MA1 As NetworkAgentDevice In iSD1
-                        ServerDBlog.SendErrorMessage("NetworkAgentService.ClientClosed ", "Removed Device from NetworkAgentlist - session closed " & MA1.NetworkAgentID & " " & MA1.AgentIP)
-                        mdAudit.CreateEvtelinAgentAuditEvent(MA1.AgentIP, MA1.NetworkAgentID, "NetworkAgentService.clientClosed : Removed Device from NetworkAgentlist - session closed " & MA1.NetworkAgentID & " " & MA1.AgentIP, SeverityTypes.Informational)
-                        NetworkAgentList.Remove(MA1)
+                sessionAgents = NetworkAgentList.FindAll(Function(lcl) lcl.SessionID = client.SessionId)
+                If sessionAgents.Count > 0 Then
+                    For Each sessionAgent As NetworkAgentDevice In sessionAgents
+                        ServerDBlog.SendErrorMessage("NetworkAgentService.ClientClosed ", "Removed Device from NetworkAgentlist - session closed " & sessionAgent.NetworkAgentID & " " & sessionAgent.AgentIP)
+                        mdAudit.CreateEvtelinAgentAuditEvent(sessionAgent.AgentIP, sessionAgent.NetworkAgentID, "NetworkAgentService.clientClosed : Removed Device from NetworkAgentlist - session closed " & sessionAgent.NetworkAgentID & " " & sessionAgent.AgentIP, SeverityTypes.Informational)
+                        NetworkAgentList.Remove(sessionAgent)
                     Next
                 End If
             End SyncLock
@@ -788,7 +788,7 @@ Public Class NetworkAgentService
             ServerDBlog.SendErrorMessage("NetworkAgentService.ClientClosed ", "Error " & ex.Message)
         Finally
             client = Nothing
-            iSD1 = Nothing
+            sessionAgents = Nothing
         End Try
     End Sub
 
