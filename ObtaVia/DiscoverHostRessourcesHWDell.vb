@@ -20,8 +20,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Memory)
         Dim HWM As Asset_HW_Memory
 
@@ -57,8 +55,6 @@ Module DiscoverHostRessourcesHWDell
             ' holds its own reference to the list.
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
@@ -77,8 +73,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_PhysicalDisk)
         Dim HWD As Asset_HW_PhysicalDisk
 
@@ -114,8 +108,6 @@ Module DiscoverHostRessourcesHWDell
             ' reference.
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
@@ -134,8 +126,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_PowerSupply)
         Dim HWP As Asset_HW_PowerSupply
 
@@ -169,8 +159,6 @@ Module DiscoverHostRessourcesHWDell
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
@@ -189,8 +177,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_FAN)
         Dim HWF As Asset_HW_FAN
 
@@ -224,8 +210,6 @@ Module DiscoverHostRessourcesHWDell
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
@@ -245,8 +229,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Temp)
         Dim HWT As Asset_HW_Temp
 
@@ -278,8 +260,6 @@ Module DiscoverHostRessourcesHWDell
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
@@ -298,8 +278,6 @@ Module DiscoverHostRessourcesHWDell
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Voltage)
         Dim HWV As Asset_HW_Voltage
 
@@ -331,8 +309,6 @@ Module DiscoverHostRessourcesHWDell
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
             SNMPInfo = Nothing
         End Try
