@@ -20,8 +20,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Memory)
         Dim HWM As Asset_HW_Memory
 
@@ -58,8 +56,6 @@ Module DiscoverHostRessourcesHWIBM
             ' The returned list is unaffected, because the function name holds its own reference.
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
@@ -77,8 +73,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_PhysicalDisk)
         Dim HWM As Asset_HW_PhysicalDisk
 
@@ -110,8 +104,6 @@ Module DiscoverHostRessourcesHWIBM
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
@@ -129,8 +121,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_PowerSupply)
         Dim HWM As Asset_HW_PowerSupply
 
@@ -164,8 +154,6 @@ Module DiscoverHostRessourcesHWIBM
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
@@ -184,8 +172,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Temp)
         Dim HWM As Asset_HW_Temp
 
@@ -218,8 +204,6 @@ Module DiscoverHostRessourcesHWIBM
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
@@ -237,8 +221,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_FAN)
         Dim HWM As Asset_HW_FAN
 
@@ -270,8 +252,6 @@ Module DiscoverHostRessourcesHWIBM
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
@@ -289,8 +269,6 @@ Module DiscoverHostRessourcesHWIBM
         Dim SNMPInfo As New NSSnmpInfo.SNMP_Info
         Dim SNMPMonitorConfiguration As SNMPMonitorConfiguration
         Dim Monitor_List As ArrayList
-        Dim SNMPWALK1 As List(Of SNMP_Data_Value)
-        Dim Data As SNMP_Data_Value
         Dim SNMPHW As List(Of Asset_HW_Voltage)
         Dim HWM As Asset_HW_Voltage
 
@@ -322,8 +300,6 @@ Module DiscoverHostRessourcesHWIBM
         Finally
             Monitor_List = Nothing
             SNMPMonitorConfiguration = Nothing
-            SNMPWALK1 = Nothing
-            Data = Nothing
             SNMPHW = Nothing
         End Try
     End Function
