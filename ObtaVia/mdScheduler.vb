@@ -181,8 +181,8 @@ Module mdScheduler
                         End Try
                         ' The "Ended" line is logged even after the inner Catch has logged a
                         ' failure, so a failed run produces both lines.
-                        Dim diff1 As Long = DateDiff(DateInterval.Second, Start, Date.Now)
-                        RaiseEvent DebugError("Scheduler ", "Update Server Statistics Ended, took " & diff1.ToString & " Seconds")
+                        Dim totalSeconds As Long = DateDiff(DateInterval.Second, Start, Date.Now)
+                        RaiseEvent DebugError("Scheduler ", "Update Server Statistics Ended, took " & totalSeconds.ToString & " Seconds")
                     Catch ex As Exception
                         RaiseEvent DebugError("Scheduler_Event - Getstatistics", ex.Message)
                     End Try
