@@ -615,11 +615,11 @@ Public Class netScannerClass
             ' In VB this declares seven bytes, indexes 0 to 6. That covers the six bytes of an
             ' Ethernet MAC.
             Dim macAddr(6) As Byte
-            Dim ipAddr2 As System.Net.IPAddress = System.Net.IPAddress.Parse(Device)
+            Dim targetAddress As System.Net.IPAddress = System.Net.IPAddress.Parse(Device)
             Dim macAddrLen As Integer = macAddr.Length
             StopWatch.Start()
             ' Send ARP
-            If SendARP(CType(ipAddr2.Address, UInt32), 0, macAddr, macAddrLen) <> 0 Then macAddrLen = 0
+            If SendARP(CType(targetAddress.Address, UInt32), 0, macAddr, macAddrLen) <> 0 Then macAddrLen = 0
 
             ' Only the byte count reported by SendARP is formatted. When that count is 0 the
             ' string is empty and the address counts as not found.
