@@ -54,11 +54,11 @@ Module PingModule
                     Console.WriteLine("Address: {0}", reply.Address.ToString)
                     ' The hop's reply is not a Success, so its RoundtripTime is reported as 0. A
                     ' plain echo to the hop's address, with default options, gets a real time.
-                    Dim reply2 As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
-                    If IsNothing(reply2.Address) Then
-                        traceSB.Append(reply.Address.ToString & " " & reply2.Status.ToString)
+                    Dim echoReply As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
+                    If IsNothing(echoReply.Address) Then
+                        traceSB.Append(reply.Address.ToString & " " & echoReply.Status.ToString)
                     Else
-                        traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                        traceSB.Append(echoReply.Address.ToString & " ms " & echoReply.RoundtripTime)
                     End If
                     traceSB.Append(ControlChars.NewLine)
                 End If
@@ -104,11 +104,11 @@ Module PingModule
 
             Else
                 Console.WriteLine("Address: {0}", reply.Address.ToString)
-                Dim reply2 As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
-                If IsNothing(reply2.Address) Then
-                    traceSB.Append(reply.Address.ToString & " " & reply2.Status.ToString)
+                Dim echoReply As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
+                If IsNothing(echoReply.Address) Then
+                    traceSB.Append(reply.Address.ToString & " " & echoReply.Status.ToString)
                 Else
-                    traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                    traceSB.Append(echoReply.Address.ToString & " ms " & echoReply.RoundtripTime)
                 End If
                 traceSB.Append(ControlChars.NewLine)
             End If
@@ -154,13 +154,13 @@ Module PingModule
                 End If
             Else
                 Console.WriteLine("Address: {0}", reply.Address.ToString)
-                Dim reply2 As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
+                Dim echoReply As PingReply = pingSender.Send(reply.Address, Timeout, buffer)
                 ' The hop may not answer the direct echo. In that case its address from the first
-                ' reply is reported together with reply2's status.
-                If IsNothing(reply2.Address) Then
-                    traceSB.Append(reply.Address.ToString & " " & reply2.Status.ToString)
+                ' reply is reported together with echoReply's status.
+                If IsNothing(echoReply.Address) Then
+                    traceSB.Append(reply.Address.ToString & " " & echoReply.Status.ToString)
                 Else
-                    traceSB.Append(reply2.Address.ToString & " ms " & reply2.RoundtripTime)
+                    traceSB.Append(echoReply.Address.ToString & " ms " & echoReply.RoundtripTime)
                 End If
                 traceSB.Append(ControlChars.NewLine)
             End If
