@@ -408,11 +408,11 @@ Public Class srcdstClass
                 End If
                 ' With a day part, only the first two space-separated tokens are read: days, then
                 ' the time.
-                Dim ideaysInSeconds As Integer = 0
+                Dim iDays As Integer = 0
                 ' The number before "d" counts whole days. Each day is added as 86400 seconds
                 ' further down.
                 If durationTokens(0).Contains("d") = True Then
-                    ideaysInSeconds = CInt(durationTokens(0).Replace("d", ""))
+                    iDays = CInt(durationTokens(0).Replace("d", ""))
                 End If
                 ' The second token must carry the colon-separated time. Otherwise the whole
                 ' duration is 0, even when days were found.
@@ -426,8 +426,8 @@ Public Class srcdstClass
                     Return 0
                 End If
                 ' Example: "2d 3h:04m:05s" gives 2*86400 + 11045 = 183845.
-                If ideaysInSeconds > 0 Then
-                    Return CInt(ideaysInSeconds * 86400 + ResultSec)
+                If iDays > 0 Then
+                    Return CInt(iDays * 86400 + ResultSec)
                 Else
                     Return CInt(ResultSec)
                 End If
