@@ -357,11 +357,11 @@ Public Class srcdstClass
         Dim Helper = ""
 
         Try
-            Dim duratation = InStr(inEvent, "Duration:")
-            If duratation > 0 Then
+            Dim durationPos = InStr(inEvent, "Duration:")
+            If durationPos > 0 Then
                 ' The label is 9 characters. Subtracting pos+9 also drops the single space after
                 ' the colon. Example: "Duration: 1h:02m:03s, ..." leaves "1h:02m:03s, ...".
-                Helper = Right(inEvent, inEvent.Length - (duratation + 9))
+                Helper = Right(inEvent, inEvent.Length - (durationPos + 9))
             End If
             ' Without a "Duration:" field the text stays empty, and the method ends up returning
             ' 0.
