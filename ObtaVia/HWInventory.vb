@@ -21,7 +21,7 @@ Partial Module HWInventory
             ' IOSSWITCH always queries directly with SNMPReadCommunity and version 1. It has no
             ' network-agent path.
             If device.DeviceType = "IOSSWITCH" Then
-                If device.Status = 1 Then 'online
+                If device.Status = DeviceStatus.Up Then 'online
                     Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
                     'Entity Physical Serial Number
                     sDeviceModel = SNMPGetOctetStringByDeviceSettings(device, "1.3.6.1.4.1.9.5.1.2.16.0")
@@ -160,7 +160,7 @@ Partial Module HWInventory
                     End If
                 End If
             ElseIf device.DeviceType = "PIX" Then
-                If device.Status = 1 Then
+                If device.Status = DeviceStatus.Up Then
                     Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
 
                     ' Routing rule used in every branch that has a network agent. A non-empty
@@ -249,7 +249,7 @@ Partial Module HWInventory
                     End If
                 End If
             ElseIf device.DeviceType = "SYNOLOGYNAS" Then
-                If device.Status = 1 Then
+                If device.Status = DeviceStatus.Up Then
                     Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
                     'Model Name
                     If Not String.IsNullOrEmpty(device.NetworkAgentID) Then
@@ -318,7 +318,7 @@ Partial Module HWInventory
                     ' tests therefore decides which vendor wins. A narrower prefix must come
                     ' before a broader one that is a substring of it.
                     If (device.SNMP_SysObjectID & ".").Contains("1.3.6.1.4.1.11.") Then 'HP
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As PelbeVel.SNMP_Data = New PelbeVel.SNMP_Data
                             'Sysmodel name
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.11.2.36.1.1.2.5.0", 1)
@@ -356,7 +356,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf (device.SNMP_SysObjectID & ".").Contains("1.3.6.1.4.1.9.") Then 'Cisco
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Select Case device.SNMP_SysObjectID
                                 ' Firepower reads use entity indexes 149 and 22 rather than 1, so
                                 ' the generic index-1 fallbacks below run only for fields these
@@ -521,7 +521,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.1981") Then 'Alteon
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             ' GetNext on a column OID returns the value of the column's first row,
                             ' so no row index is needed.
@@ -549,7 +549,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.3417") Then 'Juniper
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.3.25.17.2.2.0", 1)
                             If Not IsNothing(ResultData) Then
@@ -577,7 +577,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.789.2.3") Then 'NETAPP
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             ' NetApp is always queried directly, with the version slot fixed at 2.
                             ' It has no network-agent path.
@@ -616,7 +616,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.12740.17.1") Then 'COHESITY
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             ResultData = objSNMPLocal.getSNMP_Data(device.IPAddress, device.SNMPReadCommunity, "", "1.3.6.1.4.1.12740.2.1.11.1.1.1", 2)
                             Dim ResultData2 As New PelbeVel.SNMP_Data
@@ -647,7 +647,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.5951") Then 'Ruckus (Brocade)
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             Dim ResultData2 As PelbeVel.SNMP_Data = Nothing
                             Dim ResultData3 As PelbeVel.SNMP_Data = Nothing
@@ -709,7 +709,7 @@ Partial Module HWInventory
                             sDeviceVendor = getEnterpriseOIDName(device.SNMP_SysObjectID)
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.24681") Then 'Qnap
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             Dim ResultData2 As PelbeVel.SNMP_Data = Nothing
                             Dim ResultData3 As PelbeVel.SNMP_Data = Nothing
@@ -805,7 +805,7 @@ Partial Module HWInventory
 
                         End If
                     ElseIf device.SNMP_SysObjectID.Contains("1.3.6.1.4.1.318") Then 'Apc
-                        If device.Status = 1 Then
+                        If device.Status = DeviceStatus.Up Then
                             Dim ResultData As New PelbeVel.SNMP_Data
                             Dim ResultData2 As PelbeVel.SNMP_Data = Nothing
                             Dim ResultData3 As PelbeVel.SNMP_Data = Nothing
