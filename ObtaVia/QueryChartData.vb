@@ -108,7 +108,7 @@ Public Class QueryChartData
         Try
             RaiseEvent ErrorMessage("RealTimeQuertReport", "Query Start " & RealtimeReportData.ReportToken & " " & Date.Now.ToString)
             data = New DataSetData
-            Dim tmprecover As Integer
+            Dim rangeIndex As Integer
 
             NetRanges = ServerDBlog.GetAllIPNetRanges()
             If IsNothing(NetRanges) = True Then
@@ -145,10 +145,10 @@ Public Class QueryChartData
                         Try
                             If InStr(sql, "<NOTSRCIPINTERNALIPNET>") > 0 Then
                                 NotSrcIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     NotSrcIP = NotSrcIP & "srcip not between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         NotSrcIP &= ")"
                                         Exit For
                                     Else
@@ -158,10 +158,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
                                 SrcIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     SrcIP &= "srcip between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = (NetRanges.IPnetRanges.Count - 1) Then
+                                    If rangeIndex = (NetRanges.IPnetRanges.Count - 1) Then
                                         SrcIP &= ")"
                                     Else
                                         SrcIP &= " or "
@@ -170,10 +170,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
                                 NotDstIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     NotDstIP = NotDstIP & "dstip not between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         NotDstIP &= ")"
                                         Exit For
                                     Else
@@ -183,10 +183,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
                                 DstIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     DstIP = DstIP & "dstip between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         DstIP &= ")"
                                         Exit For
                                     Else
