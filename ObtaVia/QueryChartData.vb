@@ -129,16 +129,16 @@ Public Class QueryChartData
                 If NetRanges.IPnetRanges.Count > 0 Then
                     If NetRanges.IPnetRanges.Count = 1 Then
                         If InStr(sql, "<NOTSRCIPINTERNALIPNET>") > 0 Then
-                            NotSrcIP = "and srcip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            NotSrcIP = "and srcip not between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
-                            SrcIP = "and srcip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            SrcIP = "and srcip between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
-                            NotDstIP = "and dstip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            NotDstIP = "and dstip not between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
-                            DstIP = "and dstip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            DstIP = "and dstip between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                     ElseIf NetRanges.IPnetRanges.Count > 1 Then
                         Dim tmpNetData As New ReportInternIPData
