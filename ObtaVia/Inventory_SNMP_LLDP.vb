@@ -11,7 +11,7 @@ Module Inventory_SNMP_LLDP
         Dim mAdded As Integer = 0
         Dim mUpdated As Integer = 0
         Dim mAddFailed As Integer = 0
-        Dim mUpded As Integer = 0
+        Dim mUpdateFailed As Integer = 0
         Dim mDiscoverTime As Date = Date.Now
 
         Try
@@ -46,8 +46,8 @@ Module Inventory_SNMP_LLDP
                                 End If
                             Else
                                 If Not ServerDBlog.Update_LLDP_Interface(mComingLLDP_Interface) Then
-                                    ' mUpded counts failed updates.
-                                    mUpded += 1
+                                    ' mUpdateFailed counts failed updates.
+                                    mUpdateFailed += 1
                                 Else
                                     mUpdated += 1
                                 End If
@@ -56,7 +56,7 @@ Module Inventory_SNMP_LLDP
                         ' Status is True even if every add and update failed; only the counters in
                         ' the text show failures.
                         mActionResult.Status = True
-                        mActionResult.StatusText = "LLDP Inventory [Success: " & mAdded & "] [Failed: " & mAddFailed & "] [Success Update " & mUpdated & "] [Failed Update " & mUpded & "]"
+                        mActionResult.StatusText = "LLDP Inventory [Success: " & mAdded & "] [Failed: " & mAddFailed & "] [Success Update " & mUpdated & "] [Failed Update " & mUpdateFailed & "]"
                     Else
                         mActionResult.Status = True
                         mActionResult.StatusText = "LLDP Inventory No Interfaces Collected!"
