@@ -414,8 +414,7 @@ Public Class NetworkAgentService
                     For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
-                                Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPgetArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
-                                Return CallBack
+                                Return iDevice._Callback.NetworkAgentSNMPgetArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
                             End If
                         End If
                     Next
@@ -436,8 +435,7 @@ Public Class NetworkAgentService
                     For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                         If iDevice.NetworkAgentID = SiteID Then
                             If Not IsNothing(iDevice._Callback) Then
-                                Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPgetnextArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
-                                Return CallBack
+                                Return iDevice._Callback.NetworkAgentSNMPgetnextArray(IPAddress, SNMPValues, SNMPCredential, Timeout)
                             End If
                         End If
                     Next
@@ -456,8 +454,7 @@ Public Class NetworkAgentService
             For Each iDevice As NetworkAgentDevice In NetworkAgentList.ToList
                 If iDevice.NetworkAgentID = SiteID Then
                     If Not IsNothing(iDevice._Callback) Then
-                        Dim CallBack As List(Of SNMP_Walk_Data) = iDevice._Callback.NetworkAgentSNMPWalk(IPAddress, OID, SNMPCredential, Timeout, Method)
-                        Return CallBack
+                        Return iDevice._Callback.NetworkAgentSNMPWalk(IPAddress, OID, SNMPCredential, Timeout, Method)
                     End If
                 End If
             Next
