@@ -88,8 +88,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' list.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.4.1100.50.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_Memory) = WalkTo_HW_DelliDrac_Memory(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_DelliDrac_Memory(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
@@ -237,8 +236,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' segment between them.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_PhysicalDisk) = WalkTo_HW_DelliDrac_Disk(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_DelliDrac_Disk(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
@@ -369,8 +367,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' Walks the power supply table. An empty walk result gives an empty list, not Nothing.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.4.600.12.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_PowerSupply) = WalkTo_HW_DelliDrac_PSU(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_DelliDrac_PSU(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
@@ -485,8 +482,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' 12 and 20.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.4.700.12.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_FAN) = WalkTo_HW_Dell_iDrac_FAN(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_Dell_iDrac_FAN(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
@@ -593,8 +589,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' Walks the temperature probe table under the same parent as the fans.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.4.700.20.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_Temp) = WalkTo_HW_Dell_iDrac_Temp(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_Dell_iDrac_Temp(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
@@ -707,8 +702,7 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ' columns 20 and 12.
             SnmpWalkData = NetworkAgentService.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.674.10892.5.4.600.20.1", Cred, Cred.Timeout, SNMPWalkMethod.GetBulk)
             If Not IsNothing(SnmpWalkData) Then
-                Dim data As List(Of Asset_HW_Voltage) = WalkTo_HW_Dell_iDrac_Voltage(SnmpWalkData)
-                Return data
+                Return WalkTo_HW_Dell_iDrac_Voltage(SnmpWalkData)
             End If
         Catch ex As Exception
             Return Nothing
