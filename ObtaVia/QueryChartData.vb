@@ -108,7 +108,7 @@ Public Class QueryChartData
         Try
             RaiseEvent ErrorMessage("RealTimeQuertReport", "Query Start " & RealtimeReportData.ReportToken & " " & Date.Now.ToString)
             data = New DataSetData
-            Dim tmprecover As Integer
+            Dim rangeIndex As Integer
 
             NetRanges = ServerDBlog.GetAllIPNetRanges()
             If IsNothing(NetRanges) = True Then
@@ -129,26 +129,26 @@ Public Class QueryChartData
                 If NetRanges.IPnetRanges.Count > 0 Then
                     If NetRanges.IPnetRanges.Count = 1 Then
                         If InStr(sql, "<NOTSRCIPINTERNALIPNET>") > 0 Then
-                            NotSrcIP = "and srcip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            NotSrcIP = "and srcip not between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
-                            SrcIP = "and srcip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            SrcIP = "and srcip between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
-                            NotDstIP = "and dstip not between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            NotDstIP = "and dstip not between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                         If InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
-                            DstIP = "and dstip between " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetstart)) & " and " & INET_ATON(CStr(NetRanges.IPnetRanges(0).ipnetend))
+                            DstIP = "and dstip between " & INET_ATON(NetRanges.IPnetRanges(0).ipnetstart) & " and " & INET_ATON(NetRanges.IPnetRanges(0).ipnetend)
                         End If
                     ElseIf NetRanges.IPnetRanges.Count > 1 Then
                         Dim tmpNetData As New ReportInternIPData
                         Try
                             If InStr(sql, "<NOTSRCIPINTERNALIPNET>") > 0 Then
                                 NotSrcIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     NotSrcIP = NotSrcIP & "srcip not between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         NotSrcIP &= ")"
                                         Exit For
                                     Else
@@ -158,10 +158,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<SRCIPINTERNALIPNET>") > 0 Then
                                 SrcIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     SrcIP &= "srcip between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = (NetRanges.IPnetRanges.Count - 1) Then
+                                    If rangeIndex = (NetRanges.IPnetRanges.Count - 1) Then
                                         SrcIP &= ")"
                                     Else
                                         SrcIP &= " or "
@@ -170,10 +170,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<NOTDSTIPINTERNALIPNET>") > 0 Then
                                 NotDstIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     NotDstIP = NotDstIP & "dstip not between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         NotDstIP &= ")"
                                         Exit For
                                     Else
@@ -183,10 +183,10 @@ Public Class QueryChartData
                             End If
                             If InStr(sql, "<DSTIPINTERNALIPNET>") > 0 Then
                                 DstIP = "and ("
-                                For tmprecover = 0 To NetRanges.IPnetRanges.Count - 1
-                                    tmpNetData = NetRanges.IPnetRanges(tmprecover)
+                                For rangeIndex = 0 To NetRanges.IPnetRanges.Count - 1
+                                    tmpNetData = NetRanges.IPnetRanges(rangeIndex)
                                     DstIP = DstIP & "dstip between " & INET_ATON(tmpNetData.IPnetStart) & " and " & INET_ATON(tmpNetData.IPnetEnd)
-                                    If tmprecover = NetRanges.IPnetRanges.Count - 1 Then
+                                    If rangeIndex = NetRanges.IPnetRanges.Count - 1 Then
                                         DstIP &= ")"
                                         Exit For
                                     Else
