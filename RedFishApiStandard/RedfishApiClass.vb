@@ -548,10 +548,9 @@ Public Class RedfishApiClass
     Public Sub New(Hostname As String, Optional prot As HTTPProtocol = HTTPProtocol.https)
         Try
             _Host = Hostname
-            Dim tmpval As HTTPProtocol = prot
             ' There is no Case Else. A cast value outside the enum leaves _Protocol Nothing, and
             ' URLs then start with the bare host.
-            Select Case tmpval
+            Select Case prot
                 Case HTTPProtocol.http
                     _Protocol = "http://"
                 Case HTTPProtocol.https
@@ -574,8 +573,7 @@ Public Class RedfishApiClass
             _Password = Password
             ApplicationDebug = debugstate
             _Timeout = timeout
-            Dim tmpval As HTTPProtocol = prot
-            Select Case tmpval
+            Select Case prot
                 Case HTTPProtocol.http
                     _Protocol = "http://"
                 Case HTTPProtocol.https
