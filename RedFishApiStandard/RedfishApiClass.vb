@@ -383,9 +383,7 @@ Public Class RedfishApiClass
             ' A root without a Managers link throws here, and the caller receives Nothing.
             uri = root.Managers.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
 
             Return Nothing
@@ -408,9 +406,7 @@ Public Class RedfishApiClass
             ' Nothing.
             uri = root.Chassis.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         Finally
@@ -434,9 +430,7 @@ Public Class RedfishApiClass
             End If
 
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         Finally
@@ -453,9 +447,7 @@ Public Class RedfishApiClass
             ' A root without a Systems link throws here, and the caller receives Nothing.
             uri = root.Systems.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         End Try
