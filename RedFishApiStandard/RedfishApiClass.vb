@@ -691,7 +691,7 @@ Public Class RedfishApiClass
             response = Nothing
         End Try
     End Function
-    Public Function CheckRemoteserverCertificate(ender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
+    Public Function CheckRemoteserverCertificate(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
         Try
             ' Returns True only for a certificate with no errors.
             Return sslPolicyErrors = SslPolicyErrors.None
