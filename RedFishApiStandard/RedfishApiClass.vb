@@ -602,8 +602,7 @@ Public Class RedfishApiClass
             ' passes False, so the service root is always fetched without credentials.
             If auth = True Then
                 If String.IsNullOrEmpty(_Username) = False Then
-                    Dim authenticator As New HttpBasicAuthenticator(_Username, _Password)
-                    options.Authenticator = authenticator
+                    options.Authenticator = New HttpBasicAuthenticator(_Username, _Password)
                 End If
             End If
 
