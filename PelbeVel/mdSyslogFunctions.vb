@@ -1517,10 +1517,8 @@ Public Module mdSyslogFunctions
     ''' <remarks></remarks>
     Public Function setPredefinedReportTimeAsSystemUptime(ByVal DefinedReportTime As PredefinedReportTime) As Long
         Try
-            Dim V As Long = setPredefinedReportTimeAsSeconds(DefinedReportTime)
-
             'timeticks are 1/100 of second
-            Return V * 100
+            Return setPredefinedReportTimeAsSeconds(DefinedReportTime) * 100
         Catch
         End Try
     End Function
