@@ -479,15 +479,15 @@ Public Module mdSyslogFunctions
 
 
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
-                ElseIf Mstr = 0 Then
-                    Return Sstr & " Sec."
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
+                ElseIf Msecs = 0 Then
+                    Return Secs & " Sec."
                 Else
-                    Return Sstr & " Sec. " & Mstr & " msec. "
+                    Return Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
         Catch ex As Exception
@@ -524,13 +524,13 @@ Public Module mdSyslogFunctions
                     Tmp = MinuteM & " Min. " & SecondM & " Sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = newtime.Seconds
-                Mstr = newtime.Milliseconds
-                If Sstr = 0 Then
-                    Tmp = Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = newtime.Seconds
+                Msecs = newtime.Milliseconds
+                If Secs = 0 Then
+                    Tmp = Msecs & " msec. "
                 Else
-                    Tmp = Sstr & " Sec. " & Mstr & " msec. "
+                    Tmp = Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
             Return Tmp
@@ -569,13 +569,13 @@ Public Module mdSyslogFunctions
                     Return MinuteM & " Min. " & SecondM & " Sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
                 Else
-                    Return Sstr & " Sec. " & Mstr & " msec. "
+                    Return Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
 
@@ -622,13 +622,13 @@ Public Module mdSyslogFunctions
                     Return MinuteM & " min. " & SecondM & " sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
                 Else
-                    Return Sstr & " sec. " & Mstr & " msec. "
+                    Return Secs & " sec. " & Msecs & " msec. "
 
                 End If
             End If
