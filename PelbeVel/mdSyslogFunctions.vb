@@ -1977,17 +1977,17 @@ Public Module mdSyslogFunctions
 
     Public Function ByteToMacAddress(ByVal Mac As Byte()) As String
         '(Hex:Hex:Hex:Hex:Hex:Hex)
-        Dim tmp1 As String
+        Dim HexOctet As String
         Dim MAcStr As String = ""
         Try
 
             If Not IsNothing(Mac) Then
                 For Each B As Byte In Mac
-                    tmp1 = Conversion.Hex(B)
-                    If Not tmp1.Length = 2 Then
-                        tmp1 = "0" & tmp1
+                    HexOctet = Conversion.Hex(B)
+                    If Not HexOctet.Length = 2 Then
+                        HexOctet = "0" & HexOctet
                     End If
-                    MAcStr = MAcStr & tmp1 & ":"
+                    MAcStr = MAcStr & HexOctet & ":"
                 Next
                 MAcStr = MAcStr
                 If Microsoft.VisualBasic.Len(MAcStr) > 0 Then
@@ -2020,13 +2020,13 @@ Public Module mdSyslogFunctions
             Dim Str As String
             If True = True Then
                 Dim B As Byte
-                Dim Tmp1 As String
+                Dim HexOctet As String
                 For Each B In OctetRaw
-                    Tmp1 = Conversion.Hex(B)
-                    If Not Tmp1.Length = 2 Then
-                        Tmp1 = "0" & Tmp1
+                    HexOctet = Conversion.Hex(B)
+                    If Not HexOctet.Length = 2 Then
+                        HexOctet = "0" & HexOctet
                     End If
-                    Str = Str & Tmp1 & ":"
+                    Str = Str & HexOctet & ":"
                 Next
                 Str = Str
                 If Microsoft.VisualBasic.Len(Str) > 0 Then
@@ -2048,14 +2048,14 @@ Public Module mdSyslogFunctions
             End If
             OID = Microsoft.VisualBasic.Right$(OID, OID.Length - 23)
             Dim S() As String = Split(OID, ".")
-            Dim TMP1 As String
+            Dim HexOctet As String
             For i = 0 To S.Length - 1
 
-                TMP1 = Conversion.Hex(S(i))
-                If Not TMP1.Length = 2 Then
-                    TMP1 = "0" & TMP1
+                HexOctet = Conversion.Hex(S(i))
+                If Not HexOctet.Length = 2 Then
+                    HexOctet = "0" & HexOctet
                 End If
-                TMP = TMP & TMP1 & ":"
+                TMP = TMP & HexOctet & ":"
             Next
 
             If Not String.IsNullOrEmpty(TMP) Then
@@ -2074,14 +2074,14 @@ Public Module mdSyslogFunctions
                 OID = Microsoft.VisualBasic.Right$(OID, OID.Length - 1)
             End If
             Dim S() As String = Split(OID, ".")
-            Dim TMP1 As String
+            Dim HexOctet As String
             For i = 0 To S.Length - 1
 
-                TMP1 = Conversion.Hex(S(i))
-                If Not TMP1.Length = 2 Then
-                    TMP1 = "0" & TMP1
+                HexOctet = Conversion.Hex(S(i))
+                If Not HexOctet.Length = 2 Then
+                    HexOctet = "0" & HexOctet
                 End If
-                TMP = TMP & TMP1 & ":"
+                TMP = TMP & HexOctet & ":"
             Next
 
             If Not String.IsNullOrEmpty(TMP) Then
@@ -2101,10 +2101,10 @@ Public Module mdSyslogFunctions
             End If
 
             Dim S() As String = Split(MAC, ":")
-            Dim TMP1 As String
+            Dim DecimalOctet As String
             For i = 0 To S.Length - 1
-                TMP1 = Convert.ToInt32(S(i), 16).ToString
-                TMP = TMP & TMP1 & "."
+                DecimalOctet = Convert.ToInt32(S(i), 16).ToString
+                TMP = TMP & DecimalOctet & "."
 
             Next
 
