@@ -1667,14 +1667,14 @@ Public Module mdSyslogFunctions
             eventDate = eventDate.ToUniversalTime
         End If
 
-        Dim temp2, temp3 As String
-        Dim temp1 As DateTime = New DateTime(1970, 1, 1)
-        Dim temp4 As New DateTime(eventDate.Year, eventDate.Month, eventDate.Day)
+        Dim secondsToDayStart, secondsIntoDay As String
+        Dim epoch As DateTime = New DateTime(1970, 1, 1)
+        Dim dayStart As New DateTime(eventDate.Year, eventDate.Month, eventDate.Day)
         On Error Resume Next
-        temp2 = CStr(DateDiff("s", temp1, temp4, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
-        temp3 = CStr(DateDiff("s", "00:00:00", eventDate.ToLongTimeString, FirstDayOfWeek.Sunday,
+        secondsToDayStart = CStr(DateDiff("s", epoch, dayStart, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+        secondsIntoDay = CStr(DateDiff("s", "00:00:00", eventDate.ToLongTimeString, FirstDayOfWeek.Sunday,
                               FirstWeekOfYear.Jan1))
-        Return CInt(CType(temp2, Long) + CType(temp3, Long))
+        Return CInt(CType(secondsToDayStart, Long) + CType(secondsIntoDay, Long))
     End Function
 
     Public Function DateTimeToUtc(ByVal utcdatetime As System.DateTime, Optional LocalDatabaseType As DatabaseType = DatabaseType.MSSQL) As Long
@@ -1683,13 +1683,13 @@ Public Module mdSyslogFunctions
             utcdatetime = utcdatetime.ToUniversalTime
         End If
 
-        Dim temp2, temp3 As Long
-        Dim temp1 As DateTime = New DateTime(1970, 1, 1)
-        Dim temp4 As New DateTime(utcdatetime.Year, utcdatetime.Month, utcdatetime.Day)
+        Dim secondsToDayStart, secondsIntoDay As Long
+        Dim epoch As DateTime = New DateTime(1970, 1, 1)
+        Dim dayStart As New DateTime(utcdatetime.Year, utcdatetime.Month, utcdatetime.Day)
         On Error Resume Next
-        temp2 = DateDiff("s", temp1, temp4, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        temp3 = DateDiff("s", "00:00:00", utcdatetime.ToLongTimeString, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        Return temp2 + temp3
+        secondsToDayStart = DateDiff("s", epoch, dayStart, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        secondsIntoDay = DateDiff("s", "00:00:00", utcdatetime.ToLongTimeString, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        Return secondsToDayStart + secondsIntoDay
     End Function
 
     Public Function UTCtoDate(ByVal EvtSeconds As Long) As String
