@@ -2122,8 +2122,7 @@ Public Module mdSyslogFunctions
         Try
             If Password.Length > 0 Then
 
-                Dim ArrarPwd() As Char = Password.ToCharArray
-                For Each C As Char In ArrarPwd
+                For Each C As Char In Password.ToCharArray
 
                     SecurePass.AppendChar(C)
                 Next
