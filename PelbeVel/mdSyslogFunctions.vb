@@ -1858,11 +1858,11 @@ Public Module mdSyslogFunctions
     Public Function SNMP_IfAdminStatus_ToStr(ByVal Status As Integer) As String
         Try
             Select Case Status
-                Case 1
+                Case Interface_AdminStatus.up
                     Return "up"
-                Case 2
+                Case Interface_AdminStatus.down
                     Return "down"
-                Case 3
+                Case Interface_AdminStatus.testing
                     Return "testing"
                 Case Else
                     Return "No status"
@@ -1880,19 +1880,19 @@ Public Module mdSyslogFunctions
     Public Function SNMP_IfOperStatus_ToStr(ByVal Status As Integer) As String
         Try
             Select Case Status
-                Case 1
+                Case Interface_OperStatus.up
                     Return "up"
-                Case 2
+                Case Interface_OperStatus.down
                     Return "down"
-                Case 3
+                Case Interface_OperStatus.testing
                     Return "testing"
-                Case 4
+                Case Interface_OperStatus.unknown
                     Return "unknown"
-                Case 5
+                Case Interface_OperStatus.dormant
                     Return "dormant"
-                Case 6
+                Case Interface_OperStatus.notPresent
                     Return "notPresent"
-                Case 7
+                Case Interface_OperStatus.lowerLayerDown
                     Return "lowerLayerDown"
                 Case Else
                     Return "No status"
