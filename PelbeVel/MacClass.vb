@@ -36,21 +36,21 @@ Public Class MacClass
     Public Function GetMacAddress(ByVal IP As String) As Byte()
 
         Dim pmacLong As Long
-        Dim strDestIP As Integer
+        Dim DestIP As Integer
         Dim IntPhyAddrLen As Integer
-        Dim strsrcIP As Integer
+        Dim SrcIP As Integer
 
-        strDestIP = inet_addr(IP)
+        DestIP = inet_addr(IP)
         ' This is both in and out: it gives SendARP the buffer size and comes back as the number
         ' of bytes written. The Long leaves room for eight.
         IntPhyAddrLen = 6
         ' Zero leaves the choice of source interface to Windows.
-        strsrcIP = 0
+        SrcIP = 0
         Dim IntTemp() As Byte
         Try
             ' Any nonzero result is an error code and returns Nothing, as does any exception
             ' below.
-            If SendARP(strDestIP, strsrcIP, pmacLong, IntPhyAddrLen) <> 0 Then
+            If SendARP(DestIP, SrcIP, pmacLong, IntPhyAddrLen) <> 0 Then
                 Return Nothing
             Else
                 If IntPhyAddrLen <> 0 And Not IsNothing(pmacLong) Then
