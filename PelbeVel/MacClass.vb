@@ -46,7 +46,6 @@ Public Class MacClass
         IntPhyAddrLen = 6
         ' Zero leaves the choice of source interface to Windows.
         SrcIP = 0
-        Dim IntTemp() As Byte
         Try
             ' Any nonzero result is an error code and returns Nothing, as does any exception
             ' below.
@@ -59,9 +58,7 @@ Public Class MacClass
 
                     ' Byte0 is the first hardware-address byte as written into the buffer; Byte6
                     ' and Byte7 are ignored.
-                    IntTemp = {ByteTypes.Byte0, ByteTypes.Byte1, ByteTypes.Byte2, ByteTypes.Byte3, ByteTypes.Byte4, ByteTypes.Byte5}
-
-                    Return IntTemp
+                    Return {ByteTypes.Byte0, ByteTypes.Byte1, ByteTypes.Byte2, ByteTypes.Byte3, ByteTypes.Byte4, ByteTypes.Byte5}
 
                 Else
                     Return Nothing
