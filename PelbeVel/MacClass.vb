@@ -91,8 +91,7 @@ Public Class MacClass
     ''' </summary>
     Function customformat(c As Byte) As String
         Dim d As String = Format(c, "x")
-        Dim lenght As Integer = Len(d)
-        Select Case lenght
+        Select Case Len(d)
             Case 0
                 d = "00"
             Case 1
