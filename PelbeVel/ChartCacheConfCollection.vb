@@ -157,8 +157,7 @@ Imports System.Threading
     ''' </summary>
     Public Sub Save(ByVal ChartCache As ChartCacheConf)
         Try
-            Dim _ChartCacheID As String = ChartCache.ChartCacheID
-            Dim ChartIndex As Integer = Find(_ChartCacheID)
+            Dim ChartIndex As Integer = Find(ChartCache.ChartCacheID)
             ChartCacheArray(ChartIndex) = ChartCache
         Catch ex As Exception
 
