@@ -300,7 +300,7 @@ Public Class Scheduler
     ''' set, so ScheduleEvent handlers run off the caller's thread.
     ''' </summary>
     Private Sub Timer_Event(sender As Object, e As ElapsedEventArgs)
-        Dim tmpdate As Long
+        Dim minutesPastStart As Long
         Dim datenow As DateTime = Date.Now
         Dim startdatenow As DateTime = Date.Now
         Dim newdate As DateTime
@@ -308,8 +308,8 @@ Public Class Scheduler
             ' DateDiff counts whole minutes from the next run to now, so the run fires only on a
             ' tick where that count is zero. Negative means still waiting; positive means the
             ' minute was missed.
-            tmpdate = DateDiff(DateInterval.Minute, mStartDateTime, datenow)
-            If tmpdate = 0 Then
+            minutesPastStart = DateDiff(DateInterval.Minute, mStartDateTime, datenow)
+            If minutesPastStart = 0 Then
                 ' Relative schedules step from the current clock, so each run can land up to a
                 ' tick later than planned.
                 If mScheduleDateTimeType = ScheduleDateTimeType.Now Then
@@ -380,7 +380,7 @@ Public Class Scheduler
                         RaiseEvent ScheduleError("Schedule Stopped : " & mDescription & " - because the time for the schedule event has already happened 'Run Once'.")
                     End If
 
-                ElseIf tmpdate > 0 Then
+                ElseIf minutesPastStart > 0 Then
                     If mEndDateTime = DateTime.MinValue Or mEndDateTime > Date.Now Then
                         Select Case mScheduleinterval
                             Case ScheduleInterval.Daily
