@@ -177,9 +177,7 @@ Public Class Scheduler
                             ' to tomorrow if that has passed. A start two days ago at 09:30, seen
                             ' at 14:00, becomes tomorrow at 09:30.
                             Dim tmpDateTime As New DateTime(Date.Now.Year, Date.Now.Month, Date.Now.Day, 0, 0, 0)
-                            Dim TimeSpanVal As New TimeSpan
-                            TimeSpanVal = mStartDateTime.TimeOfDay
-                            tmpDateTime = tmpDateTime.Add(TimeSpanVal)
+                            tmpDateTime = tmpDateTime.Add(mStartDateTime.TimeOfDay)
                             mStartDateTime = tmpDateTime
                             If mStartDateTime < datenow Then
                                 mStartDateTime = DateAdd(DateInterval.Day, 1, mStartDateTime)
