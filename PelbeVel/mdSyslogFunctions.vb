@@ -661,14 +661,14 @@ Public Module mdSyslogFunctions
             Dim datTR As New DateTimeRange
 
             Dim tmpDate As Date
-            Dim Years1 As Integer
-            Dim Months1 As Integer
-            Dim Days1 As Integer
+            Dim StartYear As Integer
+            Dim StartMonth As Integer
+            Dim StartDay As Integer
             tmpDate = [date]
             tmpDate = [date].AddDays(-7)
-            Years1 = tmpDate.Year()
-            Months1 = tmpDate.Month()
-            Days1 = tmpDate.Day()
+            StartYear = tmpDate.Year()
+            StartMonth = tmpDate.Month()
+            StartDay = tmpDate.Day()
             Dim Years As Integer
             Dim Months As Integer
             [date] = [date].AddDays(-1)
@@ -676,7 +676,7 @@ Public Module mdSyslogFunctions
             Years = [date].Year()
             Dim Days As Integer
             Days = [date].Day()
-            datTR.StartDatetime = New DateTime(Years1, Months1, Days1, 0, 0, 0)
+            datTR.StartDatetime = New DateTime(StartYear, StartMonth, StartDay, 0, 0, 0)
             datTR.EndDateTime = New DateTime(Years, Months, Days, 23, 59, 59)
             Return datTR
         Catch ex As Exception
@@ -689,14 +689,14 @@ Public Module mdSyslogFunctions
             Dim datTR As New DateTimeRange
 
             Dim tmpDate As Date
-            Dim Years1 As Integer
-            Dim Months1 As Integer
-            Dim Days1 As Integer
+            Dim StartYear As Integer
+            Dim StartMonth As Integer
+            Dim StartDay As Integer
             tmpDate = [date]
             tmpDate = [date].AddDays(-days)
-            Years1 = tmpDate.Year()
-            Months1 = tmpDate.Month()
-            Days1 = tmpDate.Day()
+            StartYear = tmpDate.Year()
+            StartMonth = tmpDate.Month()
+            StartDay = tmpDate.Day()
             Dim Years As Integer
             Dim Months As Integer
             [date] = [date].AddDays(-1)
@@ -704,7 +704,7 @@ Public Module mdSyslogFunctions
             Years = [date].Year()
             Dim EndDay As Integer
             EndDay = [date].Day()
-            datTR.StartDatetime = New DateTime(Years1, Months1, Days1, 0, 0, 0)
+            datTR.StartDatetime = New DateTime(StartYear, StartMonth, StartDay, 0, 0, 0)
             datTR.EndDateTime = New DateTime(Years, Months, EndDay, 23, 59, 59)
             Return datTR
         Catch ex As Exception
