@@ -1005,7 +1005,7 @@ Public Module mdSyslogFunctions
         Return genArray.ToArray
     End Function
     Public Function SetPredefinedReportTime(ByVal DefinedReportTime As PredefinedReportTime, Optional ByVal Time As DateTime = Nothing) As ReportTime
-        Dim tmp As Integer
+        Dim mondayOffset As Integer
         Try
             Dim NewReportTime As New ReportTime
             If DefinedReportTime = PredefinedReportTime.Today Then
@@ -1067,26 +1067,26 @@ Public Module mdSyslogFunctions
 
             ElseIf DefinedReportTime = PredefinedReportTime.LastWeek Then
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), 0, 0, 0)
-                tmp = 0
+                mondayOffset = 0
                 Select Case DateT.DayOfWeek
                     Case DayOfWeek.Monday
-                        tmp = 0
+                        mondayOffset = 0
                     Case DayOfWeek.Tuesday
-                        tmp = -1
+                        mondayOffset = -1
                     Case DayOfWeek.Wednesday
-                        tmp = -2
+                        mondayOffset = -2
                     Case DayOfWeek.Thursday
-                        tmp = -3
+                        mondayOffset = -3
                     Case DayOfWeek.Friday
-                        tmp = -4
+                        mondayOffset = -4
                     Case DayOfWeek.Saturday
-                        tmp = -5
+                        mondayOffset = -5
                     Case DayOfWeek.Sunday
-                        tmp = -6
+                        mondayOffset = -6
                 End Select
 
 
-                DateT = DateT.AddDays(-7 + tmp)
+                DateT = DateT.AddDays(-7 + mondayOffset)
                 Dim DateTt As New DateTime(Year(DateT), Month(DateT), Microsoft.VisualBasic.Day(DateT), 0, 0, 0)
                 Dim DateT2t As DateTime = DateT.AddDays(6)
                 Dim DateT22t As New DateTime(Year(DateT2t), Month(DateT2t), Microsoft.VisualBasic.Day(DateT2t), 23, 59, 59)
