@@ -83,11 +83,11 @@ Module PIXCode
             Dim fstr As BinaryReader
 
             fstr = New BinaryReader(File.OpenRead(filepath))
-            Dim temp As Byte() = fstr.ReadBytes(Int(fstr.BaseStream.Length))
+            Dim FileBytes As Byte() = fstr.ReadBytes(Int(fstr.BaseStream.Length))
 
             Request.Method = "POST"
             Request.KeepAlive = True
-            Request.ContentLength = temp.Length
+            Request.ContentLength = FileBytes.Length
             Request.SendChunked = False
 
 
@@ -95,8 +95,8 @@ Module PIXCode
             Request.Credentials = New NetworkCredential(Username, Password)
             Dim FileStream As System.IO.Stream = Request.GetRequestStream()
             Dim i As Long
-            For i = 0 To temp.Length - 1
-                Dim Value As Byte = CByte(temp.GetValue(i))
+            For i = 0 To FileBytes.Length - 1
+                Dim Value As Byte = CByte(FileBytes.GetValue(i))
                 FileStream.WriteByte(Value)
                 If (i Mod 4096) = 0 Then
                 End If
@@ -246,11 +246,11 @@ Module PIXCode
                     Dim fstr As BinaryReader
 
                     fstr = New BinaryReader(File.OpenRead(Filename))
-                    Dim temp As Byte() = fstr.ReadBytes(Int(fstr.BaseStream.Length))
+                    Dim FileBytes As Byte() = fstr.ReadBytes(Int(fstr.BaseStream.Length))
 
                     Request.Method = "POST"
                     Request.KeepAlive = True
-                    Request.ContentLength = temp.Length
+                    Request.ContentLength = FileBytes.Length
                     Request.SendChunked = False
 
 
@@ -259,8 +259,8 @@ Module PIXCode
                     Request.Credentials = New NetworkCredential(Username, Password)
                     Dim FileStream As System.IO.Stream = Request.GetRequestStream()
                     Dim i As Long
-                    For i = 0 To temp.Length - 1
-                        Dim Value As Byte = CByte(temp.GetValue(i))
+                    For i = 0 To FileBytes.Length - 1
+                        Dim Value As Byte = CByte(FileBytes.GetValue(i))
                         FileStream.WriteByte(Value)
                         If (i Mod 4096) = 0 Then
                         End If
