@@ -36,21 +36,20 @@ Public Class MacClass
     Public Function GetMacAddress(ByVal IP As String) As Byte()
 
         Dim pmacLong As Long
-        Dim strDestIP As Integer
+        Dim DestIP As Integer
         Dim IntPhyAddrLen As Integer
-        Dim strsrcIP As Integer
+        Dim SrcIP As Integer
 
-        strDestIP = inet_addr(IP)
+        DestIP = inet_addr(IP)
         ' This is both in and out: it gives SendARP the buffer size and comes back as the number
         ' of bytes written. The Long leaves room for eight.
         IntPhyAddrLen = 6
         ' Zero leaves the choice of source interface to Windows.
-        strsrcIP = 0
-        Dim IntTemp() As Byte
+        SrcIP = 0
         Try
             ' Any nonzero result is an error code and returns Nothing, as does any exception
             ' below.
-            If SendARP(strDestIP, strsrcIP, pmacLong, IntPhyAddrLen) <> 0 Then
+            If SendARP(DestIP, SrcIP, pmacLong, IntPhyAddrLen) <> 0 Then
                 Return Nothing
             Else
                 If IntPhyAddrLen <> 0 And Not IsNothing(pmacLong) Then
@@ -59,9 +58,7 @@ Public Class MacClass
 
                     ' Byte0 is the first hardware-address byte as written into the buffer; Byte6
                     ' and Byte7 are ignored.
-                    IntTemp = {ByteTypes.Byte0, ByteTypes.Byte1, ByteTypes.Byte2, ByteTypes.Byte3, ByteTypes.Byte4, ByteTypes.Byte5}
-
-                    Return IntTemp
+                    Return {ByteTypes.Byte0, ByteTypes.Byte1, ByteTypes.Byte2, ByteTypes.Byte3, ByteTypes.Byte4, ByteTypes.Byte5}
 
                 Else
                     Return Nothing
@@ -94,8 +91,7 @@ Public Class MacClass
     ''' </summary>
     Function customformat(c As Byte) As String
         Dim d As String = Format(c, "x")
-        Dim lenght As Integer = Len(d)
-        Select Case lenght
+        Select Case Len(d)
             Case 0
                 d = "00"
             Case 1

@@ -479,15 +479,15 @@ Public Module mdSyslogFunctions
 
 
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
-                ElseIf Mstr = 0 Then
-                    Return Sstr & " Sec."
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
+                ElseIf Msecs = 0 Then
+                    Return Secs & " Sec."
                 Else
-                    Return Sstr & " Sec. " & Mstr & " msec. "
+                    Return Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
         Catch ex As Exception
@@ -524,13 +524,13 @@ Public Module mdSyslogFunctions
                     Tmp = MinuteM & " Min. " & SecondM & " Sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = newtime.Seconds
-                Mstr = newtime.Milliseconds
-                If Sstr = 0 Then
-                    Tmp = Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = newtime.Seconds
+                Msecs = newtime.Milliseconds
+                If Secs = 0 Then
+                    Tmp = Msecs & " msec. "
                 Else
-                    Tmp = Sstr & " Sec. " & Mstr & " msec. "
+                    Tmp = Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
             Return Tmp
@@ -569,13 +569,13 @@ Public Module mdSyslogFunctions
                     Return MinuteM & " Min. " & SecondM & " Sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
                 Else
-                    Return Sstr & " Sec. " & Mstr & " msec. "
+                    Return Secs & " Sec. " & Msecs & " msec. "
                 End If
             End If
 
@@ -622,13 +622,13 @@ Public Module mdSyslogFunctions
                     Return MinuteM & " min. " & SecondM & " sec. "
                 End If
             Else
-                Dim Sstr, Mstr As Integer
-                Sstr = tmptime.Seconds
-                Mstr = tmptime.Milliseconds
-                If Sstr = 0 Then
-                    Return Mstr & " msec. "
+                Dim Secs, Msecs As Integer
+                Secs = tmptime.Seconds
+                Msecs = tmptime.Milliseconds
+                If Secs = 0 Then
+                    Return Msecs & " msec. "
                 Else
-                    Return Sstr & " sec. " & Mstr & " msec. "
+                    Return Secs & " sec. " & Msecs & " msec. "
 
                 End If
             End If
@@ -661,14 +661,14 @@ Public Module mdSyslogFunctions
             Dim datTR As New DateTimeRange
 
             Dim tmpDate As Date
-            Dim Years1 As Integer
-            Dim Months1 As Integer
-            Dim Days1 As Integer
+            Dim StartYear As Integer
+            Dim StartMonth As Integer
+            Dim StartDay As Integer
             tmpDate = [date]
             tmpDate = [date].AddDays(-7)
-            Years1 = tmpDate.Year()
-            Months1 = tmpDate.Month()
-            Days1 = tmpDate.Day()
+            StartYear = tmpDate.Year()
+            StartMonth = tmpDate.Month()
+            StartDay = tmpDate.Day()
             Dim Years As Integer
             Dim Months As Integer
             [date] = [date].AddDays(-1)
@@ -676,7 +676,7 @@ Public Module mdSyslogFunctions
             Years = [date].Year()
             Dim Days As Integer
             Days = [date].Day()
-            datTR.StartDatetime = New DateTime(Years1, Months1, Days1, 0, 0, 0)
+            datTR.StartDatetime = New DateTime(StartYear, StartMonth, StartDay, 0, 0, 0)
             datTR.EndDateTime = New DateTime(Years, Months, Days, 23, 59, 59)
             Return datTR
         Catch ex As Exception
@@ -689,14 +689,14 @@ Public Module mdSyslogFunctions
             Dim datTR As New DateTimeRange
 
             Dim tmpDate As Date
-            Dim Years1 As Integer
-            Dim Months1 As Integer
-            Dim Days1 As Integer
+            Dim StartYear As Integer
+            Dim StartMonth As Integer
+            Dim StartDay As Integer
             tmpDate = [date]
             tmpDate = [date].AddDays(-days)
-            Years1 = tmpDate.Year()
-            Months1 = tmpDate.Month()
-            Days1 = tmpDate.Day()
+            StartYear = tmpDate.Year()
+            StartMonth = tmpDate.Month()
+            StartDay = tmpDate.Day()
             Dim Years As Integer
             Dim Months As Integer
             [date] = [date].AddDays(-1)
@@ -704,7 +704,7 @@ Public Module mdSyslogFunctions
             Years = [date].Year()
             Dim EndDay As Integer
             EndDay = [date].Day()
-            datTR.StartDatetime = New DateTime(Years1, Months1, Days1, 0, 0, 0)
+            datTR.StartDatetime = New DateTime(StartYear, StartMonth, StartDay, 0, 0, 0)
             datTR.EndDateTime = New DateTime(Years, Months, EndDay, 23, 59, 59)
             Return datTR
         Catch ex As Exception
@@ -1005,7 +1005,7 @@ Public Module mdSyslogFunctions
         Return genArray.ToArray
     End Function
     Public Function SetPredefinedReportTime(ByVal DefinedReportTime As PredefinedReportTime, Optional ByVal Time As DateTime = Nothing) As ReportTime
-        Dim tmp As Integer
+        Dim mondayOffset As Integer
         Try
             Dim NewReportTime As New ReportTime
             If DefinedReportTime = PredefinedReportTime.Today Then
@@ -1067,26 +1067,26 @@ Public Module mdSyslogFunctions
 
             ElseIf DefinedReportTime = PredefinedReportTime.LastWeek Then
                 Dim DateT As New DateTime(Year(DateTime.Now), Month(DateTime.Now), Microsoft.VisualBasic.Day(DateTime.Now), 0, 0, 0)
-                tmp = 0
+                mondayOffset = 0
                 Select Case DateT.DayOfWeek
                     Case DayOfWeek.Monday
-                        tmp = 0
+                        mondayOffset = 0
                     Case DayOfWeek.Tuesday
-                        tmp = -1
+                        mondayOffset = -1
                     Case DayOfWeek.Wednesday
-                        tmp = -2
+                        mondayOffset = -2
                     Case DayOfWeek.Thursday
-                        tmp = -3
+                        mondayOffset = -3
                     Case DayOfWeek.Friday
-                        tmp = -4
+                        mondayOffset = -4
                     Case DayOfWeek.Saturday
-                        tmp = -5
+                        mondayOffset = -5
                     Case DayOfWeek.Sunday
-                        tmp = -6
+                        mondayOffset = -6
                 End Select
 
 
-                DateT = DateT.AddDays(-7 + tmp)
+                DateT = DateT.AddDays(-7 + mondayOffset)
                 Dim DateTt As New DateTime(Year(DateT), Month(DateT), Microsoft.VisualBasic.Day(DateT), 0, 0, 0)
                 Dim DateT2t As DateTime = DateT.AddDays(6)
                 Dim DateT22t As New DateTime(Year(DateT2t), Month(DateT2t), Microsoft.VisualBasic.Day(DateT2t), 23, 59, 59)
@@ -1517,10 +1517,8 @@ Public Module mdSyslogFunctions
     ''' <remarks></remarks>
     Public Function setPredefinedReportTimeAsSystemUptime(ByVal DefinedReportTime As PredefinedReportTime) As Long
         Try
-            Dim V As Long = setPredefinedReportTimeAsSeconds(DefinedReportTime)
-
             'timeticks are 1/100 of second
-            Return V * 100
+            Return setPredefinedReportTimeAsSeconds(DefinedReportTime) * 100
         Catch
         End Try
     End Function
@@ -1669,14 +1667,14 @@ Public Module mdSyslogFunctions
             eventDate = eventDate.ToUniversalTime
         End If
 
-        Dim temp2, temp3 As String
-        Dim temp1 As DateTime = New DateTime(1970, 1, 1)
-        Dim temp4 As New DateTime(eventDate.Year, eventDate.Month, eventDate.Day)
+        Dim secondsToDayStart, secondsIntoDay As String
+        Dim epoch As DateTime = New DateTime(1970, 1, 1)
+        Dim dayStart As New DateTime(eventDate.Year, eventDate.Month, eventDate.Day)
         On Error Resume Next
-        temp2 = CStr(DateDiff("s", temp1, temp4, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
-        temp3 = CStr(DateDiff("s", "00:00:00", eventDate.ToLongTimeString, FirstDayOfWeek.Sunday,
+        secondsToDayStart = CStr(DateDiff("s", epoch, dayStart, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+        secondsIntoDay = CStr(DateDiff("s", "00:00:00", eventDate.ToLongTimeString, FirstDayOfWeek.Sunday,
                               FirstWeekOfYear.Jan1))
-        Return CInt(CType(temp2, Long) + CType(temp3, Long))
+        Return CInt(CType(secondsToDayStart, Long) + CType(secondsIntoDay, Long))
     End Function
 
     Public Function DateTimeToUtc(ByVal utcdatetime As System.DateTime, Optional LocalDatabaseType As DatabaseType = DatabaseType.MSSQL) As Long
@@ -1685,13 +1683,13 @@ Public Module mdSyslogFunctions
             utcdatetime = utcdatetime.ToUniversalTime
         End If
 
-        Dim temp2, temp3 As Long
-        Dim temp1 As DateTime = New DateTime(1970, 1, 1)
-        Dim temp4 As New DateTime(utcdatetime.Year, utcdatetime.Month, utcdatetime.Day)
+        Dim secondsToDayStart, secondsIntoDay As Long
+        Dim epoch As DateTime = New DateTime(1970, 1, 1)
+        Dim dayStart As New DateTime(utcdatetime.Year, utcdatetime.Month, utcdatetime.Day)
         On Error Resume Next
-        temp2 = DateDiff("s", temp1, temp4, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        temp3 = DateDiff("s", "00:00:00", utcdatetime.ToLongTimeString, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        Return temp2 + temp3
+        secondsToDayStart = DateDiff("s", epoch, dayStart, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        secondsIntoDay = DateDiff("s", "00:00:00", utcdatetime.ToLongTimeString, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        Return secondsToDayStart + secondsIntoDay
     End Function
 
     Public Function UTCtoDate(ByVal EvtSeconds As Long) As String
@@ -1860,11 +1858,11 @@ Public Module mdSyslogFunctions
     Public Function SNMP_IfAdminStatus_ToStr(ByVal Status As Integer) As String
         Try
             Select Case Status
-                Case 1
+                Case Interface_AdminStatus.up
                     Return "up"
-                Case 2
+                Case Interface_AdminStatus.down
                     Return "down"
-                Case 3
+                Case Interface_AdminStatus.testing
                     Return "testing"
                 Case Else
                     Return "No status"
@@ -1882,19 +1880,19 @@ Public Module mdSyslogFunctions
     Public Function SNMP_IfOperStatus_ToStr(ByVal Status As Integer) As String
         Try
             Select Case Status
-                Case 1
+                Case Interface_OperStatus.up
                     Return "up"
-                Case 2
+                Case Interface_OperStatus.down
                     Return "down"
-                Case 3
+                Case Interface_OperStatus.testing
                     Return "testing"
-                Case 4
+                Case Interface_OperStatus.unknown
                     Return "unknown"
-                Case 5
+                Case Interface_OperStatus.dormant
                     Return "dormant"
-                Case 6
+                Case Interface_OperStatus.notPresent
                     Return "notPresent"
-                Case 7
+                Case Interface_OperStatus.lowerLayerDown
                     Return "lowerLayerDown"
                 Case Else
                     Return "No status"
@@ -1915,9 +1913,9 @@ Public Module mdSyslogFunctions
             Array.Copy(temp, 0, hash, 15, 16)
             AES.Key = hash
             AES.Mode = Security.Cryptography.CipherMode.ECB
-            Dim DESEncrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateEncryptor
+            Dim AESEncryptor As System.Security.Cryptography.ICryptoTransform = AES.CreateEncryptor
             Dim Buffer As Byte() = System.Text.Encoding.UTF8.GetBytes(input)
-            encrypted = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            encrypted = Convert.ToBase64String(AESEncryptor.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return encrypted
         Catch ex As Exception
 
@@ -1936,9 +1934,9 @@ Public Module mdSyslogFunctions
             Array.Copy(temp, 0, hash, 15, 16)
             AES.Key = hash
             AES.Mode = Security.Cryptography.CipherMode.ECB
-            Dim DESDecrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateDecryptor
+            Dim AESDecryptor As System.Security.Cryptography.ICryptoTransform = AES.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(input)
-            decrypted = System.Text.Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            decrypted = System.Text.Encoding.UTF8.GetString(AESDecryptor.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return decrypted
         Catch ex As Exception
             Return Nothing
@@ -1979,17 +1977,17 @@ Public Module mdSyslogFunctions
 
     Public Function ByteToMacAddress(ByVal Mac As Byte()) As String
         '(Hex:Hex:Hex:Hex:Hex:Hex)
-        Dim tmp1 As String
+        Dim HexOctet As String
         Dim MAcStr As String = ""
         Try
 
             If Not IsNothing(Mac) Then
                 For Each B As Byte In Mac
-                    tmp1 = Conversion.Hex(B)
-                    If Not tmp1.Length = 2 Then
-                        tmp1 = "0" & tmp1
+                    HexOctet = Conversion.Hex(B)
+                    If Not HexOctet.Length = 2 Then
+                        HexOctet = "0" & HexOctet
                     End If
-                    MAcStr = MAcStr & tmp1 & ":"
+                    MAcStr = MAcStr & HexOctet & ":"
                 Next
                 MAcStr = MAcStr
                 If Microsoft.VisualBasic.Len(MAcStr) > 0 Then
@@ -2022,13 +2020,13 @@ Public Module mdSyslogFunctions
             Dim Str As String
             If True = True Then
                 Dim B As Byte
-                Dim Tmp1 As String
+                Dim HexOctet As String
                 For Each B In OctetRaw
-                    Tmp1 = Conversion.Hex(B)
-                    If Not Tmp1.Length = 2 Then
-                        Tmp1 = "0" & Tmp1
+                    HexOctet = Conversion.Hex(B)
+                    If Not HexOctet.Length = 2 Then
+                        HexOctet = "0" & HexOctet
                     End If
-                    Str = Str & Tmp1 & ":"
+                    Str = Str & HexOctet & ":"
                 Next
                 Str = Str
                 If Microsoft.VisualBasic.Len(Str) > 0 Then
@@ -2050,14 +2048,14 @@ Public Module mdSyslogFunctions
             End If
             OID = Microsoft.VisualBasic.Right$(OID, OID.Length - 23)
             Dim S() As String = Split(OID, ".")
-            Dim TMP1 As String
+            Dim HexOctet As String
             For i = 0 To S.Length - 1
 
-                TMP1 = Conversion.Hex(S(i))
-                If Not TMP1.Length = 2 Then
-                    TMP1 = "0" & TMP1
+                HexOctet = Conversion.Hex(S(i))
+                If Not HexOctet.Length = 2 Then
+                    HexOctet = "0" & HexOctet
                 End If
-                TMP = TMP & TMP1 & ":"
+                TMP = TMP & HexOctet & ":"
             Next
 
             If Not String.IsNullOrEmpty(TMP) Then
@@ -2076,14 +2074,14 @@ Public Module mdSyslogFunctions
                 OID = Microsoft.VisualBasic.Right$(OID, OID.Length - 1)
             End If
             Dim S() As String = Split(OID, ".")
-            Dim TMP1 As String
+            Dim HexOctet As String
             For i = 0 To S.Length - 1
 
-                TMP1 = Conversion.Hex(S(i))
-                If Not TMP1.Length = 2 Then
-                    TMP1 = "0" & TMP1
+                HexOctet = Conversion.Hex(S(i))
+                If Not HexOctet.Length = 2 Then
+                    HexOctet = "0" & HexOctet
                 End If
-                TMP = TMP & TMP1 & ":"
+                TMP = TMP & HexOctet & ":"
             Next
 
             If Not String.IsNullOrEmpty(TMP) Then
@@ -2103,10 +2101,10 @@ Public Module mdSyslogFunctions
             End If
 
             Dim S() As String = Split(MAC, ":")
-            Dim TMP1 As String
+            Dim DecimalOctet As String
             For i = 0 To S.Length - 1
-                TMP1 = Convert.ToInt32(S(i), 16).ToString
-                TMP = TMP & TMP1 & "."
+                DecimalOctet = Convert.ToInt32(S(i), 16).ToString
+                TMP = TMP & DecimalOctet & "."
 
             Next
 
@@ -2124,8 +2122,7 @@ Public Module mdSyslogFunctions
         Try
             If Password.Length > 0 Then
 
-                Dim ArrarPwd() As Char = Password.ToCharArray
-                For Each C As Char In ArrarPwd
+                For Each C As Char In Password.ToCharArray
 
                     SecurePass.AppendChar(C)
                 Next

@@ -383,9 +383,7 @@ Public Class RedfishApiClass
             ' A root without a Managers link throws here, and the caller receives Nothing.
             uri = root.Managers.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
 
             Return Nothing
@@ -408,9 +406,7 @@ Public Class RedfishApiClass
             ' Nothing.
             uri = root.Chassis.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         Finally
@@ -434,9 +430,7 @@ Public Class RedfishApiClass
             End If
 
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         Finally
@@ -453,9 +447,7 @@ Public Class RedfishApiClass
             ' A root without a Systems link throws here, and the caller receives Nothing.
             uri = root.Systems.odataid
             Dim tmpjson As String = getRedfishJsonData(uri).JsonData
-            Dim redcol As RedfishCollection = JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
-
-            Return redcol
+            Return JsonConvert.DeserializeObject(Of RedfishCollection)(tmpjson, jsonSetting)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -548,10 +540,9 @@ Public Class RedfishApiClass
     Public Sub New(Hostname As String, Optional prot As HTTPProtocol = HTTPProtocol.https)
         Try
             _Host = Hostname
-            Dim tmpval As HTTPProtocol = prot
             ' There is no Case Else. A cast value outside the enum leaves _Protocol Nothing, and
             ' URLs then start with the bare host.
-            Select Case tmpval
+            Select Case prot
                 Case HTTPProtocol.http
                     _Protocol = "http://"
                 Case HTTPProtocol.https
@@ -574,8 +565,7 @@ Public Class RedfishApiClass
             _Password = Password
             ApplicationDebug = debugstate
             _Timeout = timeout
-            Dim tmpval As HTTPProtocol = prot
-            Select Case tmpval
+            Select Case prot
                 Case HTTPProtocol.http
                     _Protocol = "http://"
                 Case HTTPProtocol.https
@@ -612,8 +602,7 @@ Public Class RedfishApiClass
             ' passes False, so the service root is always fetched without credentials.
             If auth = True Then
                 If String.IsNullOrEmpty(_Username) = False Then
-                    Dim authenticator As New HttpBasicAuthenticator(_Username, _Password)
-                    options.Authenticator = authenticator
+                    options.Authenticator = New HttpBasicAuthenticator(_Username, _Password)
                 End If
             End If
 
@@ -701,7 +690,7 @@ Public Class RedfishApiClass
             response = Nothing
         End Try
     End Function
-    Public Function CheckRemoteserverCertificate(ender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
+    Public Function CheckRemoteserverCertificate(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
         Try
             ' Returns True only for a certificate with no errors.
             Return sslPolicyErrors = SslPolicyErrors.None
