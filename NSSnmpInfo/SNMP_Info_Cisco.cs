@@ -19,7 +19,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_PowerSupply> WalkTo_HW_Cisco_PSU(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_PowerSupply> list2;
+            List<Asset_HW_PowerSupply> powerSupplies;
             List<Asset_HW_PowerSupply> lst = new List<Asset_HW_PowerSupply>();
             try
             {
@@ -91,15 +91,15 @@ namespace NSSnmpInfo
                 }
                 // An empty list here means WalkData was null or matched no prefix. This differs
                 // from the null returned on a conversion or lookup failure.
-                list2 = lst;
+                powerSupplies = lst;
             }
             catch (Exception exception1)
             {
                 ProjectData.SetProjectError(exception1);
-                list2 = null;
+                powerSupplies = null;
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return powerSupplies;
         }
 
         /// <summary>
@@ -149,7 +149,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> WalkTo_HW_Cisco_FAN(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_FAN> list2;
+            List<Asset_HW_FAN> fans;
             List<Asset_HW_FAN> lst = new List<Asset_HW_FAN>();
             try
             {
@@ -202,15 +202,15 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                fans = lst;
             }
             catch (Exception exception1)
             {
                 ProjectData.SetProjectError(exception1);
-                list2 = null;
+                fans = null;
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return fans;
         }
 
         /// <summary>
@@ -396,12 +396,12 @@ namespace NSSnmpInfo
         /// <summary>
         /// Column 2 rows create entries keyed by their value. All other listed columns fill fields
         /// on an existing entry by the OID suffix. Unlike the walks above, a failure returns null
-        /// through list2 without an explicit assignment.
+        /// through memoryModules without an explicit assignment.
         /// </summary>
         public List<Asset_HW_Memory> WalkTo_HW_DelliDrac_Memory(List<SNMP_Walk_Data> WalkData)
         {
             List<Asset_HW_Memory> lst = new List<Asset_HW_Memory>();
-            List<Asset_HW_Memory> list2 = null;
+            List<Asset_HW_Memory> memoryModules = null;
             try
             {
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
@@ -493,14 +493,14 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                memoryModules = lst;
             }
             catch (Exception exception1)
             {
                 ProjectData.SetProjectError(exception1);
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return memoryModules;
         }
 
         /// <summary>
@@ -543,7 +543,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_PhysicalDisk> WalkTo_HW_DelliDrac_Disk(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_PhysicalDisk> list2 = null;
+            List<Asset_HW_PhysicalDisk> disks = null;
             List<Asset_HW_PhysicalDisk> lst = new List<Asset_HW_PhysicalDisk>();
             try
             {
@@ -628,14 +628,14 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                disks = lst;
             }
             catch (Exception exception1)
             {
                 ProjectData.SetProjectError(exception1);
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return disks;
         }
 
         /// <summary>
