@@ -153,7 +153,7 @@ namespace NSSnmpInfo
             List<Asset_HW_FAN> lst = new List<Asset_HW_FAN>();
             try
             {
-                long num;
+                long index;
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
                 if (!Information.IsNothing(WalkData))
                 {
@@ -167,7 +167,7 @@ namespace NSSnmpInfo
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.1."))
                             {
                                 Asset_HW_FAN item = new Asset_HW_FAN
@@ -178,22 +178,22 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.2."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_FAN asset_hw_fan2 = new Asset_HW_FAN
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_FAN namedFan = new Asset_HW_FAN
                                 {
-                                    Index = checked((int) num),
+                                    Index = checked((int) index),
                                     Name = current.Value.ToString()
                                 };
-                                lst.Add(asset_hw_fan2);
+                                lst.Add(namedFan);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.3."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // With no earlier entry for this index, Find returns null and the
                                 // Status write throws. The result for the whole walk then becomes
                                 // null.
-                                Asset_HW_FAN asset_hw_fan3 = lst.Find(new Predicate<Asset_HW_FAN>(fan => fan.Index == num));
-                                asset_hw_fan3.Status = checked((int) Conversions.ToLong(current.Value));
+                                Asset_HW_FAN listedFan = lst.Find(new Predicate<Asset_HW_FAN>(fan => fan.Index == index));
+                                listedFan.Status = checked((int) Conversions.ToLong(current.Value));
                             }
                         }
                     }
@@ -412,13 +412,13 @@ namespace NSSnmpInfo
                         enumerator = WalkData.GetEnumerator();
                         while (enumerator.MoveNext())
                         {
-                            long num;
+                            long index;
                             SNMP_Walk_Data current = enumerator.Current;
                             if (current.OID.StartsWith("."))
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             // Rows of column 1 are skipped on purpose. Only column 2 creates
                             // entries.
                             if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.1.1."))
@@ -435,56 +435,56 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.8.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // Find returns null if column 2 has not yet produced this index.
                                 // The field write then throws, and the method returns null for the
                                 // whole walk.
-                                Asset_HW_Memory asset_hw_memory2 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory2.Name = current.Value.ToString();
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Name = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.10.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory3 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory3.BankLocation = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.BankLocation = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.14.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory4 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
                                 // Size is stored as a long. Conversions.ToLong throws on a
                                 // non-numeric value, which nulls the whole result.
-                                asset_hw_memory4.Size = Conversions.ToLong(current.Value);
+                                module.Size = Conversions.ToLong(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.15.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory5 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory5.Speed = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Speed = Conversions.ToInteger(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.21.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory6 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory6.Manufacturer = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Manufacturer = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.22.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory7 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory7.Partnumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Partnumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.23.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory8 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory8.SerialNumber = Conversions.ToString(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.SerialNumber = Conversions.ToString(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.5.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory9 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory9.Status = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Status = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
@@ -547,7 +547,7 @@ namespace NSSnmpInfo
             List<Asset_HW_PhysicalDisk> lst = new List<Asset_HW_PhysicalDisk>();
             try
             {
-                long num;
+                long index;
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
                 if (!Information.IsNothing(WalkData))
                 {
@@ -561,7 +561,7 @@ namespace NSSnmpInfo
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.1."))
                             {
                                 Asset_HW_PhysicalDisk item = new Asset_HW_PhysicalDisk
@@ -572,54 +572,54 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.2."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // Find returns null when no column-1 row created this index. The
                                 // field write then throws, and the method returns null.
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk2 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk2.Name = current.Value.ToString();
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Name = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.3."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk3 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk3.Manufacturer = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Manufacturer = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.6."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk4 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk4.PartNumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.PartNumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.7."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk5 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk5.SerialNumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.SerialNumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.8."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk6 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk6.Type = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Type = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.11."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk7 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
                                 // Size is read as a long, so values beyond int range are kept.
-                                asset_hw_physicaldisk7.Size = Conversions.ToLong(current.Value);
+                                drive.Size = Conversions.ToLong(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.54."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk8 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk8.BayLocation = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.BayLocation = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.24."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk9 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk9.Status = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Status = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
