@@ -274,19 +274,19 @@ namespace NSSnmpInfo
             ArrayList list;
             try
             {
-                SNMPMonitorConfiguration configuration4;
-                ArrayList list2 = new ArrayList();
-                ArrayList list3 = new ArrayList();
-                SNMP_Data_Value value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.4", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
-                value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.8", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
-                value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.7.1.13", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
+                SNMPMonitorConfiguration monitor;
+                ArrayList monitors = new ArrayList();
+                ArrayList columns = new ArrayList();
+                SNMP_Data_Value column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.4", SNMP_DataType.sInteger, null);
+                columns.Add(column);
+                column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.8", SNMP_DataType.sInteger, null);
+                columns.Add(column);
+                column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.7.1.13", SNMP_DataType.sInteger, null);
+                columns.Add(column);
                 // The arguments 0x1388 (5000) and 0xa1 (161, the standard SNMP port) are passed as
                 // fixed values. The 3 is passed as is.
-                ArrayList list4 = this.SNMPGetNextArray(IPAddress, Community, Version, list3, 0x1388, 3, 0xa1);
-                if (Information.IsNothing(list4))
+                ArrayList rows = this.SNMPGetNextArray(IPAddress, Community, Version, columns, 0x1388, 3, 0xa1);
+                if (Information.IsNothing(rows))
                 {
                     list = null;
                 }
@@ -295,21 +295,21 @@ namespace NSSnmpInfo
                     IEnumerator enumerator = null;
                     try
                     {
-                        enumerator = list4.GetEnumerator();
+                        enumerator = rows.GetEnumerator();
                         while (enumerator.MoveNext())
                         {
-                            // Each element is assumed to be a Vb array in the order of list3, so
+                            // Each element is assumed to be a Vb array in the order of columns, so
                             // element 0 is the first requested column. A different element type
                             // throws InvalidCastException, and the method returns null.
                             Vb[] current = (Vb[]) enumerator.Current;
-                            configuration4 = new SNMPMonitorConfiguration {
+                            monitor = new SNMPMonitorConfiguration {
                                 MonAgentType = MonitorAgentType.SNMP1_V2,
                                 MonType = MonitorType.StorageTable,
                                 OID = this.getStorageID_EQUALLOGIC(current[0].Oid.ToString()),
                                 Description = current[0].Value.ToString(),
                                 Active = true
                             };
-                            list2.Add(configuration4);
+                            monitors.Add(monitor);
                         }
                     }
                     finally
@@ -321,7 +321,7 @@ namespace NSSnmpInfo
                             ((IDisposable) enumerator).Dispose();
                         }
                     }
-                    list = list2;
+                    list = monitors;
                 }
             }
             catch (Exception exception1)
