@@ -93,9 +93,9 @@ namespace NSSnmpInfo
                 // from the null returned on a conversion or lookup failure.
                 powerSupplies = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 powerSupplies = null;
                 ProjectData.ClearProjectError();
             }
@@ -130,9 +130,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_Cisco_FAN(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -204,9 +204,9 @@ namespace NSSnmpInfo
                 }
                 fans = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 fans = null;
                 ProjectData.ClearProjectError();
             }
@@ -252,9 +252,9 @@ namespace NSSnmpInfo
                     data2 = data;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
             finally
@@ -324,10 +324,10 @@ namespace NSSnmpInfo
                     list = monitors;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
+                ProjectData.SetProjectError(ex);
+                Exception exception = ex;
                 ReturnErrorEvent?.Invoke("DiscoverHostResoucesEqualogic", exception.Message.ToString());
                 list = null;
                 ProjectData.ClearProjectError();
@@ -351,9 +351,9 @@ namespace NSSnmpInfo
                 str = Strings.Right(str, str.Length - 1);
                 storageID = str;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 storageID = "";
                 ProjectData.ClearProjectError();
             }
@@ -380,9 +380,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_Memory(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -495,9 +495,9 @@ namespace NSSnmpInfo
                 }
                 memoryModules = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
             return memoryModules;
@@ -523,9 +523,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_Disk(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -630,9 +630,9 @@ namespace NSSnmpInfo
                 }
                 disks = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
             return disks;
@@ -658,9 +658,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_PSU(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
