@@ -327,8 +327,7 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ReturnErrorEvent?.Invoke("DiscoverHostResoucesEqualogic", exception.Message.ToString());
+                ReturnErrorEvent?.Invoke("DiscoverHostResoucesEqualogic", ex.Message.ToString());
                 list = null;
                 ProjectData.ClearProjectError();
             }
