@@ -219,9 +219,9 @@ namespace NSSnmpInfo
         /// </summary>
         public SNMP_Data getSNMPHWH_Cisco_PSU_HealthState(string IPAddress, DeviceCredential Cred, string PSUIndex)
         {
-            SNMP_Data data2 = null;
-            SNMP_Data data = null;
-            SNMP_Walk_Data data3 = null;
+            SNMP_Data result = null;
+            SNMP_Data health = null;
+            SNMP_Walk_Data reading = null;
             try
             {
                 // Only the timeout is defaulted here. SNMPGetData takes no port argument.
@@ -229,27 +229,27 @@ namespace NSSnmpInfo
                 {
                     Cred.Timeout = 0x2710;
                 }
-                data3 = this.SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.9.9.13.1.5.1.3." + PSUIndex, Cred.Timeout);
+                reading = this.SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.9.9.13.1.5.1.3." + PSUIndex, Cred.Timeout);
                 // A null reply gives an SNMP_Data with Status false. That differs from an
-                // exception, which leaves data2 null.
-                if (!Information.IsNothing(data3))
+                // exception, which leaves result null.
+                if (!Information.IsNothing(reading))
                 {
-                    data = new SNMP_Data();
-                    data.Status = true;
-                    data.DataType = data3.DataType;
+                    health = new SNMP_Data();
+                    health.Status = true;
+                    health.DataType = reading.DataType;
                     // GetObjectValue copies a boxed value type so the result does not share the
-                    // box with data3.
-                    data.Value = RuntimeHelpers.GetObjectValue(data3.Value);
-                    data.OID = data3.OID;
-                    data.StatusText = "TRUE";
-                    data2 = data;
+                    // box with reading.
+                    health.Value = RuntimeHelpers.GetObjectValue(reading.Value);
+                    health.OID = reading.OID;
+                    health.StatusText = "TRUE";
+                    result = health;
                 }
                 else
                 {
-                    data = new SNMP_Data();
-                    data.Status = false;
-                    data.StatusText = "Failed to get Cisco PSU Health";
-                    data2 = data;
+                    health = new SNMP_Data();
+                    health.Status = false;
+                    health.StatusText = "Failed to get Cisco PSU Health";
+                    result = health;
                 }
             }
             catch (Exception ex)
@@ -259,9 +259,9 @@ namespace NSSnmpInfo
             }
             finally
             {
-                data3 = null;
+                reading = null;
             }
-            return data2;
+            return result;
         }
 
         /// <summary>
