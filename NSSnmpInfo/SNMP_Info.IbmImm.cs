@@ -797,7 +797,7 @@ namespace NSSnmpInfo
         {
             // Reads one CPU load value. It always returns an SNMP_Data object: Status is true on
             // success, and otherwise Status is false with a reason in StatusText.
-            SNMP_Data tmpData2 = default;
+            SNMP_Data result = default;
             try
             {
                 // The default here is 5000, not the 10000 used by the table walks. It is written
@@ -810,40 +810,40 @@ namespace NSSnmpInfo
 
 
                 // This is a single get, with no walk and no port argument.
-                var tmpData = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2021.10.1.3.2", Cred.Timeout);
+                var reading = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2021.10.1.3.2", Cred.Timeout);
 
                 // A null reply is reported as a failure without an exception message.
-                if (Information.IsNothing(tmpData) == false)
+                if (Information.IsNothing(reading) == false)
                 {
-                    tmpData2 = new SNMP_Data();
-                    tmpData2.Status = true;
-                    tmpData2.DataType = tmpData.DataType;
-                    tmpData2.Value = tmpData.Value;
-                    tmpData2.OID = tmpData.OID;
-                    tmpData2.StatusText = "TRUE";
-                    return tmpData2;
+                    result = new SNMP_Data();
+                    result.Status = true;
+                    result.DataType = reading.DataType;
+                    result.Value = reading.Value;
+                    result.OID = reading.OID;
+                    result.StatusText = "TRUE";
+                    return result;
                 }
                 else
                 {
-                    tmpData2 = new SNMP_Data();
-                    tmpData2.Status = false;
-                    tmpData2.StatusText = "Failed to get Kemp CPU Utilization";
-                    return tmpData2;
+                    result = new SNMP_Data();
+                    result.Status = false;
+                    result.StatusText = "Failed to get Kemp CPU Utilization";
+                    return result;
                 }
             }
             catch (Exception ex)
             {
-                tmpData2 = new SNMP_Data();
-                tmpData2.Status = false;
+                result = new SNMP_Data();
+                result.Status = false;
                 // The exception text is appended so the caller can see why the get failed.
-                tmpData2.StatusText = "Failed to get Kemp CPU Utilization : " + ex.Message.ToString();
-                return tmpData2;
+                result.StatusText = "Failed to get Kemp CPU Utilization : " + ex.Message.ToString();
+                return result;
             }
             finally
             {
                 // The object reference has already been taken by the return, so nulling the local
                 // here does not change what the caller receives.
-                tmpData2 = null;
+                result = null;
             }
         }
         #endregion
