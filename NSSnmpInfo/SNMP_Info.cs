@@ -407,11 +407,11 @@ namespace NSSnmpInfo
                     // Make the SNMP Query
                     Org.Snmp.Snmp_pp.Pdu response = snmp.Invoke(pdu, target);
                     // Only the first variable binding is read; the request asks for exactly one.
-                    Org.Snmp.Snmp_pp.Vb vb1 = response.Vbs[0];
-                    Org.Snmp.Snmp_pp.SnmpSyntax tmp = vb1.Value;
+                    Org.Snmp.Snmp_pp.Vb responseVb = response.Vbs[0];
+                    Org.Snmp.Snmp_pp.SnmpSyntax responseValue = responseVb.Value;
                     // The agent returns the figure as text. If the reply holds any other type,
                     // such as an error marker, this cast throws and the method returns zero.
-                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)tmp;
+                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)responseValue;
                     string s_total = (string)os;
                     // The reply looks like "12.5 %". The unit suffix is stripped, including its
                     // leading space, before parsing.
@@ -427,8 +427,8 @@ namespace NSSnmpInfo
                     oid = null;
                     vb = null;
                     response = null;
-                    vb1 = null;
-                    tmp = null;
+                    responseVb = null;
+                    responseValue = null;
                     // ToInteger rounds a fractional reading to a whole percentage.
                     returnValue = Conversions.ToInteger(s_total);
                 }
@@ -483,9 +483,9 @@ namespace NSSnmpInfo
 
                     // Make the SNMP Query
                     Org.Snmp.Snmp_pp.Pdu response = snmp.Invoke(pdu, target);
-                    Org.Snmp.Snmp_pp.Vb vb1 = response.Vbs[0];
-                    Org.Snmp.Snmp_pp.SnmpSyntax tmp = vb1.Value;
-                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)tmp;
+                    Org.Snmp.Snmp_pp.Vb responseVb = response.Vbs[0];
+                    Org.Snmp.Snmp_pp.SnmpSyntax responseValue = responseVb.Value;
+                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)responseValue;
                     string s_total = os.ToString();
                     // The reply looks like "512 MB". The suffix is removed and the remaining
                     // number is taken as mebibytes.
@@ -502,8 +502,8 @@ namespace NSSnmpInfo
                     oid = null;
                     vb = null;
                     response = null;
-                    vb1 = null;
-                    tmp = null;
+                    responseVb = null;
+                    responseValue = null;
                     // The rounding only tidies the double result, which is already a whole number
                     // when the input parsed as an integer.
                     returnValue = checked((long)Math.Round(returnTEMP));
@@ -555,9 +555,9 @@ namespace NSSnmpInfo
 
                     // Make the SNMP Query
                     Org.Snmp.Snmp_pp.Pdu response = snmp.Invoke(pdu, target);
-                    Org.Snmp.Snmp_pp.Vb vb1 = response.Vbs[0];
-                    Org.Snmp.Snmp_pp.SnmpSyntax tmp = vb1.Value;
-                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)tmp;
+                    Org.Snmp.Snmp_pp.Vb responseVb = response.Vbs[0];
+                    Org.Snmp.Snmp_pp.SnmpSyntax responseValue = responseVb.Value;
+                    Org.Snmp.Snmp_pp.OctetStr os = (Org.Snmp.Snmp_pp.OctetStr)responseValue;
                     string s_total = os.ToString();
                     // The same "MB" text format and byte scaling apply as for total memory, so
                     // free and total are comparable.
@@ -570,8 +570,8 @@ namespace NSSnmpInfo
                     oid = null;
                     vb = null;
                     response = null;
-                    vb1 = null;
-                    tmp = null;
+                    responseVb = null;
+                    responseValue = null;
                     returnValue = checked((long)Math.Round(returnTEMP));
                 }
                 catch (Exception ex)
@@ -625,19 +625,19 @@ namespace NSSnmpInfo
 
                     // Make the SNMP Query
                     Org.Snmp.Snmp_pp.Pdu response = snmp.Invoke(pdu, target);
-                    Org.Snmp.Snmp_pp.Vb vb1 = response.Vbs[0];
-                    Org.Snmp.Snmp_pp.SnmpSyntax tmp = vb1.Value;
+                    Org.Snmp.Snmp_pp.Vb responseVb = response.Vbs[0];
+                    Org.Snmp.Snmp_pp.SnmpSyntax responseValue = responseVb.Value;
                     // The agent must answer with a Gauge32. Any other syntax throws the cast and
                     // the method returns zero.
-                    Org.Snmp.Snmp_pp.Gauge32 res = (Org.Snmp.Snmp_pp.Gauge32)tmp;
+                    Org.Snmp.Snmp_pp.Gauge32 res = (Org.Snmp.Snmp_pp.Gauge32)responseValue;
                     snmp.Dispose();
                     snmp = null;
                     pdu = null;
                     oid = null;
                     vb = null;
                     response = null;
-                    vb1 = null;
-                    tmp = null;
+                    responseVb = null;
+                    responseValue = null;
                     // The unsigned 32-bit gauge is widened to long, so values up to 4,294,967,295
                     // keep their sign.
                     returnValue = ((Org.Snmp.Snmp_pp.SnmpUInt32)res).ValueAsInt64;
@@ -690,19 +690,19 @@ namespace NSSnmpInfo
 
                     // Make the SNMP Query
                     Org.Snmp.Snmp_pp.Pdu response = snmp.Invoke(pdu, target);
-                    Org.Snmp.Snmp_pp.Vb vb1 = response.Vbs[0];
-                    Org.Snmp.Snmp_pp.SnmpSyntax tmp = vb1.Value;
+                    Org.Snmp.Snmp_pp.Vb responseVb = response.Vbs[0];
+                    Org.Snmp.Snmp_pp.SnmpSyntax responseValue = responseVb.Value;
                     // This reading is a signed 32-bit integer, unlike the Gauge32 used for pool
                     // memory, so a reply of a different type throws here.
-                    Org.Snmp.Snmp_pp.SnmpInt32 res = (Org.Snmp.Snmp_pp.SnmpInt32)tmp;
+                    Org.Snmp.Snmp_pp.SnmpInt32 res = (Org.Snmp.Snmp_pp.SnmpInt32)responseValue;
                     snmp.Dispose();
                     snmp = null;
                     pdu = null;
                     oid = null;
                     vb = null;
                     response = null;
-                    vb1 = null;
-                    tmp = null;
+                    responseVb = null;
+                    responseValue = null;
                     // The int value widens to long without any scaling. The figure is returned in
                     // the unit the agent reports.
                     returnValue = res.Value;
