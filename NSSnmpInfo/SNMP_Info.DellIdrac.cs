@@ -86,7 +86,6 @@ namespace NSSnmpInfo
 				// The error is recorded and cleared for the VB runtime and then dropped, so
 				// callers see only the null result.
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			return walkTo_HW_DelliDrac_PSU;
@@ -120,7 +119,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				SNMP_HW_Discover_Dell_iDrac_Temp = null;
 				ProjectData.ClearProjectError();
 			}
@@ -200,7 +198,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			return walkTo_HW_Dell_iDrac_Temp;
@@ -230,7 +227,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				SNMP_HW_Discover_Dell_iDrac_FAN = null;
 				ProjectData.ClearProjectError();
 			}
@@ -301,7 +297,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			return walkTo_HW_Dell_iDrac_FAN;
@@ -331,8 +326,7 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Console.WriteLine("Failed SNMP_HW_Discover_Dell_iDrac_Voltage " + ex2.Message.ToString());
+				Console.WriteLine("Failed SNMP_HW_Discover_Dell_iDrac_Voltage " + ex.Message.ToString());
 				SNMP_HW_Discover_Dell_iDrac_Voltage = null;
 				ProjectData.ClearProjectError();
 			}
@@ -407,10 +401,9 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				// On failure the result stays null, and the message is only written to the
 				// console.
-				Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage " + ex2.Message.ToString());
+				Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage " + ex.Message.ToString());
 				ProjectData.ClearProjectError();
 			}
 			return walkTo_HW_Dell_iDrac_Voltage;
@@ -462,7 +455,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -512,7 +504,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -562,7 +553,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -612,7 +602,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -662,7 +651,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -715,7 +703,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -766,7 +753,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
