@@ -97,7 +97,6 @@ namespace NSSnmpInfo
                 // Any exception drops all the rows parsed so far, and the method falls through to
                 // return null.
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
@@ -176,7 +175,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
@@ -264,7 +262,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
@@ -298,7 +295,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 // Sets the result to null so that a failed walk or a failed parse reaches the
                 // caller as null.
                 SNMP_HW_Discover_Lenovo_IMM_Voltage = null;
@@ -337,7 +333,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 SNMP_HW_Discover_Lenovo_IMM_FAN = null;
                 ProjectData.ClearProjectError();
             }
@@ -396,7 +391,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -439,7 +433,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -482,7 +475,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -525,7 +517,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -568,7 +559,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -612,7 +602,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -659,7 +648,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -702,7 +690,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -747,7 +734,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -790,7 +776,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -835,7 +820,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -879,7 +863,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -923,7 +906,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
