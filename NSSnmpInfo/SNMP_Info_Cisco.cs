@@ -52,15 +52,15 @@ namespace NSSnmpInfo
                                 // Conversions.ToLong throws on a non-numeric suffix, which drops
                                 // the whole result to null through the outer catch.
                                 index = Conversions.ToLong(keys[keys.Length - 1]);
-                                Asset_HW_PowerSupply supply2 = new Asset_HW_PowerSupply();
+                                Asset_HW_PowerSupply namedSupply = new Asset_HW_PowerSupply();
                                 // A checked cast throws OverflowException for an index above
                                 // int.MaxValue. The outer catch then turns the whole result into
                                 // null.
-                                supply2.Index = checked((int)index);
+                                namedSupply.Index = checked((int)index);
                                 // Each column-2 row adds its own entry keyed by the OID suffix. It
                                 // does not look up an entry created from column 1.
-                                supply2.Name = current.Value.ToString();
-                                lst.Add(supply2);
+                                namedSupply.Name = current.Value.ToString();
+                                lst.Add(namedSupply);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.5.1.3."))
                             {
@@ -68,17 +68,17 @@ namespace NSSnmpInfo
                                 // Find returns null when no earlier row created this index. The
                                 // next line then throws, and the method returns null for the whole
                                 // walk.
-                                Asset_HW_PowerSupply supply3 = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
+                                Asset_HW_PowerSupply listedSupply = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
                                 // The value goes through long first so that a numeric string or a
                                 // wider integer type converts. The checked cast still requires it
                                 // to fit in int.
-                                supply3.Status = checked((int)Conversions.ToLong(current.Value));
+                                listedSupply.Status = checked((int)Conversions.ToLong(current.Value));
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.5.1.4."))
                             {
                                 index = Conversions.ToLong(keys[keys.Length - 1]);
-                                Asset_HW_PowerSupply supply4 = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
-                                supply4.PSUType = Conversions.ToInteger(current.Value);
+                                Asset_HW_PowerSupply listedSupply = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
+                                listedSupply.PSUType = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
