@@ -18,7 +18,7 @@ namespace NSSnmpInfo
             // This stays null and is only returned when an exception is caught. A null WalkData or
             // an empty WalkData gives an empty list, while any failure during parsing gives null.
             List<Asset_HW_PhysicalDisk> WalkTo_HW_Lenovo_IMM_Disk = default;
-            long hw;
+            long rowIndex;
             List<Asset_HW_PhysicalDisk> OS = new List<Asset_HW_PhysicalDisk>();
             try
             {
@@ -62,8 +62,8 @@ namespace NSSnmpInfo
                                     // The row index is the last arc of the OID. For example,
                                     // "1.3.6.1.4.1.19046.11.1.1.12.2.1.2.3" gives 3, which is then
                                     // matched against the Index values read from column 1.
-                                    hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
                                     // If no entry with this index was added earlier, Find returns
                                     // null and the assignment below throws. The catch then makes
                                     // the method return null rather than the partly filled list.
@@ -75,8 +75,8 @@ namespace NSSnmpInfo
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.3.");
                                     if (ip == isStatusColumn)
                                     {
-                                        hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
                                         var hwPhysicalDisk2 = OS.Find(matchesRow);
                                         hwPhysicalDisk2.StatusString = Data.Value.ToString();
                                     }
@@ -110,7 +110,7 @@ namespace NSSnmpInfo
         public List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN( List<SNMP_Walk_Data> WalkData)
         {
             List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN = default;
-            long hz;
+            long rowIndex;
             List<Asset_HW_FAN> OS = new List<Asset_HW_FAN>();
             try
             {
@@ -142,8 +142,8 @@ namespace NSSnmpInfo
                                 {
                                     // The last OID arc is the row index. For example,
                                     // "...3.2.1.10.4" updates the fan whose Index is 4.
-                                    hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
                                     // A status or name row whose index was never added makes Find
                                     // return null. The resulting exception makes the whole method
                                     // return null.
@@ -155,8 +155,8 @@ namespace NSSnmpInfo
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.10.");
                                     if (ip == isStatusColumn)
                                     {
-                                        hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
                                         var hwFAN2 = OS.Find(matchesRow);
                                         hwFAN2.StatusString = Data.Value.ToString();
                                     }
@@ -189,7 +189,7 @@ namespace NSSnmpInfo
         public List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage( List<SNMP_Walk_Data> WalkData)
         {
             List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage = default;
-            long ic;
+            long rowIndex;
             List<Asset_HW_Voltage> OS = new List<Asset_HW_Voltage>();
             try
             {
@@ -216,8 +216,8 @@ namespace NSSnmpInfo
                                 bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.2.");
                                 if (ip == isNameColumn)
                                 {
-                                    ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
                                     var hwVoltage1 = OS.Find(matchesRow);
                                     hwVoltage1.Name = Data.Value.ToString();
                                 }
@@ -226,8 +226,8 @@ namespace NSSnmpInfo
                                     bool isValueColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.3.");
                                     if (ip == isValueColumn)
                                     {
-                                        ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
                                         var hwVoltage2 = OS.Find(matchesRow);
                                         // The reading is converted to a long. A non-numeric value
                                         // throws, and the whole method then returns null.
@@ -241,8 +241,8 @@ namespace NSSnmpInfo
                                         bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.11.");
                                         if (ip == isStatusColumn)
                                         {
-                                            ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                            var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
+                                            rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                            var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
                                             var hwVoltage3 = OS.Find(matchesRow);
                                             hwVoltage3.StatusString = Data.Value.ToString();
                                         }
