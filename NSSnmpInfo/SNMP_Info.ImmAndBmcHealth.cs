@@ -19,7 +19,7 @@ namespace NSSnmpInfo
             // an empty WalkData gives an empty list, while any failure during parsing gives null.
             List<Asset_HW_PhysicalDisk> WalkTo_HW_Lenovo_IMM_Disk = default;
             long rowIndex;
-            List<Asset_HW_PhysicalDisk> OS = new List<Asset_HW_PhysicalDisk>();
+            List<Asset_HW_PhysicalDisk> entries = new List<Asset_HW_PhysicalDisk>();
             try
             {
                 // A null walk still returns an empty list, not null.
@@ -52,7 +52,7 @@ namespace NSSnmpInfo
                                 // OID. The later columns look entries up by that value, so the two
                                 // must agree.
                                 hwPhysicalDisk.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwPhysicalDisk);
+                                entries.Add(hwPhysicalDisk);
                             }
                             else
                             {
@@ -67,7 +67,7 @@ namespace NSSnmpInfo
                                     // If no entry with this index was added earlier, Find returns
                                     // null and the assignment below throws. The catch then makes
                                     // the method return null rather than the partly filled list.
-                                    var hwPhysicalDisk1 = OS.Find(matchesRow);
+                                    var hwPhysicalDisk1 = entries.Find(matchesRow);
                                     hwPhysicalDisk1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -77,7 +77,7 @@ namespace NSSnmpInfo
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
-                                        var hwPhysicalDisk2 = OS.Find(matchesRow);
+                                        var hwPhysicalDisk2 = entries.Find(matchesRow);
                                         hwPhysicalDisk2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -85,11 +85,11 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
@@ -111,7 +111,7 @@ namespace NSSnmpInfo
         {
             List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN = default;
             long rowIndex;
-            List<Asset_HW_FAN> OS = new List<Asset_HW_FAN>();
+            List<Asset_HW_FAN> entries = new List<Asset_HW_FAN>();
             try
             {
                 if ((WalkData is object))
@@ -133,7 +133,7 @@ namespace NSSnmpInfo
                             {
                                 var hwFAN = new Asset_HW_FAN();
                                 hwFAN.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwFAN);
+                                entries.Add(hwFAN);
                             }
                             else
                             {
@@ -147,7 +147,7 @@ namespace NSSnmpInfo
                                     // A status or name row whose index was never added makes Find
                                     // return null. The resulting exception makes the whole method
                                     // return null.
-                                    var hwFAN1 = OS.Find(matchesRow);
+                                    var hwFAN1 = entries.Find(matchesRow);
                                     hwFAN1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -157,7 +157,7 @@ namespace NSSnmpInfo
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
-                                        var hwFAN2 = OS.Find(matchesRow);
+                                        var hwFAN2 = entries.Find(matchesRow);
                                         hwFAN2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -165,11 +165,11 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
@@ -190,7 +190,7 @@ namespace NSSnmpInfo
         {
             List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage = default;
             long rowIndex;
-            List<Asset_HW_Voltage> OS = new List<Asset_HW_Voltage>();
+            List<Asset_HW_Voltage> entries = new List<Asset_HW_Voltage>();
             try
             {
                 if ((WalkData is object))
@@ -209,7 +209,7 @@ namespace NSSnmpInfo
                             {
                                 var hwVoltage = new Asset_HW_Voltage();
                                 hwVoltage.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwVoltage);
+                                entries.Add(hwVoltage);
                             }
                             else
                             {
@@ -218,7 +218,7 @@ namespace NSSnmpInfo
                                 {
                                     rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                     var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
-                                    var hwVoltage1 = OS.Find(matchesRow);
+                                    var hwVoltage1 = entries.Find(matchesRow);
                                     hwVoltage1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -228,7 +228,7 @@ namespace NSSnmpInfo
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
-                                        var hwVoltage2 = OS.Find(matchesRow);
+                                        var hwVoltage2 = entries.Find(matchesRow);
                                         // The reading is converted to a long. A non-numeric value
                                         // throws, and the whole method then returns null.
                                         hwVoltage2.Value = Conversions.ToLong(Data.Value);
@@ -243,7 +243,7 @@ namespace NSSnmpInfo
                                         {
                                             rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                             var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
-                                            var hwVoltage3 = OS.Find(matchesRow);
+                                            var hwVoltage3 = entries.Find(matchesRow);
                                             hwVoltage3.StatusString = Data.Value.ToString();
                                         }
                                     }
@@ -252,11 +252,11 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
