@@ -401,7 +401,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHWH_IBM_IMM_Voltage;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Temp( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
             object getSNMPHWH_IBM_IMM_Temp = default;
             SNMP_Walk_Data tmpResult = default;
@@ -410,7 +410,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.1.2.1.11." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.1.2.1.11." + TempIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -443,7 +443,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHWH_IBM_IMM_Temp;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Fan( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
             object getSNMPHWH_IBM_IMM_Fan = default;
             SNMP_Walk_Data tmpResult = default;
@@ -452,7 +452,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.3.2.1.10." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.3.2.1.10." + FanIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -485,7 +485,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHWH_IBM_IMM_Fan;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_PSU( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
             object getSNMPHWH_IBM_IMM_PSU = default;
             SNMP_Walk_Data tmpResult = default;
@@ -494,7 +494,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.11.2.1.6." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.11.2.1.6." + PSUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -527,7 +527,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHWH_IBM_IMM_PSU;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Disk( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
             object getSNMPHWH_IBM_IMM_Disk = default;
             SNMP_Walk_Data tmpResult = default;
@@ -536,7 +536,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.12.2.1.3." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.12.2.1.3." + DiskIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -658,7 +658,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHW_Lenovo_BMC_Voltage;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Temp( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
             object getSNMPHW_Lenovo_BMC_Temp = default;
             SNMP_Walk_Data tmpResult = default;
@@ -667,7 +667,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." + TempIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -700,7 +700,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHW_Lenovo_BMC_Temp;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Fan( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
             object getSNMPHW_Lenovo_BMC_Fan = default;
             SNMP_Walk_Data tmpResult = default;
@@ -711,7 +711,7 @@ namespace NSSnmpInfo
                     Cred.Timeout = 10000;
                 // This is the same fan status column, 10, that WalkTo_HW_Lenovo_IMM_FAN stores in
                 // StatusString.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." + FanIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -744,7 +744,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHW_Lenovo_BMC_Fan;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_PSU( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
             object getSNMPHW_Lenovo_BMC_PSU = default;
             SNMP_Walk_Data tmpResult = default;
@@ -753,7 +753,7 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." + PSUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -786,7 +786,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHW_Lenovo_BMC_PSU;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Disk( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
             object getSNMPHW_Lenovo_BMC_Disk = default;
             SNMP_Walk_Data tmpResult = default;
@@ -797,7 +797,7 @@ namespace NSSnmpInfo
                     Cred.Timeout = 10000;
                 // This is the same disk status column, 3, that WalkTo_HW_Lenovo_IMM_Disk stores in
                 // StatusString.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." + DiskIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -873,7 +873,7 @@ namespace NSSnmpInfo
             return (SNMP_Data)getSNMPHW_Lenovo_BMC_Mem;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_CPU( string IPAddress,  DeviceCredential Cred,  string MemIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_CPU( string IPAddress,  DeviceCredential Cred,  string CPUIndex)
         {
             object getSNMPHW_Lenovo_BMC_CPU = default;
             SNMP_Walk_Data tmpResult = default;
@@ -882,9 +882,8 @@ namespace NSSnmpInfo
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                // Uses the caller's index against the processor column, even though the parameter
-                // is named MemIndex.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." + MemIndex, Cred.Timeout);
+                // Uses the caller's index against the processor column.
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." + CPUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
