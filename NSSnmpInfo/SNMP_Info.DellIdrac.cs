@@ -416,7 +416,7 @@ namespace NSSnmpInfo
 		/// Gets one status value with a single SNMP get. The caller's index is appended straight
 		/// after the column OID, so it must already hold every index segment the table needs.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_CPU(string IPAddress, FG.DeviceCredential Cred, string MemIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_CPU(string IPAddress, FG.DeviceCredential Cred, string CPUIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -427,7 +427,7 @@ namespace NSSnmpInfo
 			{
 				// Zero timeout becomes 10000 and is kept on the credential for later calls.
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.1100.30.1.5." + MemIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.1100.30.1.5." + CPUIndex, Cred.Timeout);
 
 				// A null get gives a result object with Status false and a message. An exception
 				// instead leaves the return value null, so callers must check both.
@@ -567,7 +567,7 @@ namespace NSSnmpInfo
 		/// Power-supply health reads column .5 with a fixed "1." segment, the same column the walk
 		/// parser uses for Status. The parameter name does not change which table is read.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_PSU(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_PSU(string IPAddress, FG.DeviceCredential Cred, string PSUIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -577,7 +577,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.12.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.12.1.5.1." + PSUIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
@@ -665,7 +665,7 @@ namespace NSSnmpInfo
 		/// Fan health reads column .5 with a fixed "1." segment, matching the fan walk's Status
 		/// column.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred, string FanIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -675,7 +675,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.700.12.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.700.12.1.5.1." + FanIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
@@ -717,7 +717,7 @@ namespace NSSnmpInfo
 		/// Voltage health reads column .5 with a fixed "1." segment, matching the voltage walk's
 		/// Status column.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred, string VoltageIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -727,7 +727,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.20.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.20.1.5.1." + VoltageIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
