@@ -49,19 +49,19 @@ Partial Public Class WMIClass
             If lqueryCollection.Count = 1 Then
                 '1 Process is working
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                Dim m1 As ManagementObject
-                For Each m1 In lqueryCollection
-                    lProcessIdValue = m1("IDProcess")
-                    lProcessTimestamp_Sys100NS = m1("TimeStamp_Sys100NS")
-                    lProcessCPUTime = m1("PercentProcessorTime")
-                    lProcessWorkingMem = m1("WorkingSet")
+                Dim lProcess As ManagementObject
+                For Each lProcess In lqueryCollection
+                    lProcessIdValue = lProcess("IDProcess")
+                    lProcessTimestamp_Sys100NS = lProcess("TimeStamp_Sys100NS")
+                    lProcessCPUTime = lProcess("PercentProcessorTime")
+                    lProcessWorkingMem = lProcess("WorkingSet")
                     ' Percent of total memory. For example, 2,000 over 8,000 gives 25. CInt rounds
                     ' half to even, so 2.5 becomes 2. A total of 0 gives Infinity or NaN, CInt
                     ' throws, and the catch reports the process as not running.
                     lProcessWorkingMemPercent = CInt(((CDbl(lProcessWorkingMem) / lTotalMemory) * 100))
-                    lProcessVirtualMemBytes = m1("VirtualBytes")
+                    lProcessVirtualMemBytes = lProcess("VirtualBytes")
                     lProcessVirtualMemPercent = CLng(((CDbl(lProcessVirtualMemBytes) / lTotalVirtualMemory) * 100))
-                    lProcessPageFileBytes = m1("PageFileBytes")
+                    lProcessPageFileBytes = lProcess("PageFileBytes")
                     lProcessPageFilePercent = CLng(((CDbl(lProcessPageFileBytes) / lTotalPageFile) * 100))
                     lProcessData.ProcessID = lProcessIdValue.ToString
                     lProcessData.Timestamp_Sys100NS = lProcessTimestamp_Sys100NS
@@ -85,19 +85,19 @@ Partial Public Class WMIClass
 
             ElseIf lqueryCollection.Count > 1 Then
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                Dim m1 As ManagementObject
+                Dim lProcess As ManagementObject
                 ' This loop only overwrites the locals, so the values saved below are those of the
                 ' last instance enumerated. The sample is still saved as not running with Loss
                 ' 100.
-                For Each m1 In lqueryCollection
-                    lProcessIdValue = m1("IDProcess")
-                    lProcessTimestamp_Sys100NS = m1("TimeStamp_Sys100NS")
-                    lProcessCPUTime = m1("PercentProcessorTime")
-                    lProcessWorkingMem = m1("WorkingSet")
+                For Each lProcess In lqueryCollection
+                    lProcessIdValue = lProcess("IDProcess")
+                    lProcessTimestamp_Sys100NS = lProcess("TimeStamp_Sys100NS")
+                    lProcessCPUTime = lProcess("PercentProcessorTime")
+                    lProcessWorkingMem = lProcess("WorkingSet")
                     lProcessWorkingMemPercent = CInt(((CDbl(lProcessWorkingMem) / lTotalMemory) * 100))
-                    lProcessVirtualMemBytes = m1("VirtualBytes")
+                    lProcessVirtualMemBytes = lProcess("VirtualBytes")
                     lProcessVirtualMemPercent = CLng(((CDbl(lProcessVirtualMemBytes) / lTotalVirtualMemory) * 100))
-                    lProcessPageFileBytes = m1("PageFileBytes")
+                    lProcessPageFileBytes = lProcess("PageFileBytes")
                     lProcessPageFilePercent = CLng(((CDbl(lProcessPageFileBytes) / lTotalPageFile) * 100))
 
                 Next
