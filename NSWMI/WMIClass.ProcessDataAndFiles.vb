@@ -168,24 +168,24 @@ Partial Public Class WMIClass
             Dim lProcessPageMemUsagePercent As Long = 0
 
 
-            Dim m2 As ManagementObject
-            Dim s As ManagementObjectCollection = search.Get()
+            Dim lProcess As ManagementObject
+            Dim lqueryCollection As ManagementObjectCollection = search.Get()
             ' Formatted data already holds PercentProcessorTime as a percentage, so no second
             ' sample is needed. Results go through SaveWMIPerFormattedProcessData.
-            If s.Count = 1 Then
+            If lqueryCollection.Count = 1 Then
                 'Process Found OK
                 RaiseEvent WMIError(mServer, "PROCESS_RUNNING", Monitor, " Process Running")
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                For Each m2 In s
-                    lProcessId = m2("IDProcess")
-                    lProcessCPUPercent = m2("PercentProcessorTime")
+                For Each lProcess In lqueryCollection
+                    lProcessId = lProcess("IDProcess")
+                    lProcessCPUPercent = lProcess("PercentProcessorTime")
                     ' Byte counts are divided by 1024. The `/` operator yields a Double and CLng
                     ' rounds half to even, so 1,536 bytes becomes 2.
-                    lProcessMemUsage = CLng(CLng(m2("WorkingSet")) / 1024)
+                    lProcessMemUsage = CLng(CLng(lProcess("WorkingSet")) / 1024)
                     lProcessMemUsagePercent = CInt(((CDbl(lProcessMemUsage) / lTotalMemory) * 100))
-                    lProcessVirtMemUsage = CLng(CLng(m2("VirtualBytes")) / 1024)
+                    lProcessVirtMemUsage = CLng(CLng(lProcess("VirtualBytes")) / 1024)
                     lProcessVirtMemUsagePercent = CLng(((CDbl(lProcessVirtMemUsage) / lTotalVirtualMemory) * 100))
-                    lProcessPageMemUsage = CLng(CLng(m2("PageFileBytes")) / 1024)
+                    lProcessPageMemUsage = CLng(CLng(lProcess("PageFileBytes")) / 1024)
                     lProcessPageMemUsagePercent = CLng(((CDbl(lProcessPageMemUsage) / lTotalPageFile) * 100))
                     lProcessData.ProcessID = lProcessId.ToString
                     lProcessData.CPUPercent = lProcessCPUPercent
@@ -204,7 +204,7 @@ Partial Public Class WMIClass
                     SaveWMIPerFormattedProcessData(Monitor, lProcessData)
                 Next
 
-            ElseIf s.Count > 1 Then
+            ElseIf lqueryCollection.Count > 1 Then
                 'There is more than one instance of the Process Running
                 RaiseEvent WMIError(mServer, "PROCESS_ERROR", Monitor, "More than one Process Instance is Running")
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
