@@ -41,11 +41,10 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception e = ex;
 				{
 					PelbeVel.SNMP_Data withBlock = new PelbeVel.SNMP_Data();
 					withBlock.Status = false;
-					withBlock.StatusText = "Failed to get Netscaler CPU Utilization : " + e.Message.ToString();
+					withBlock.StatusText = "Failed to get Netscaler CPU Utilization : " + ex.Message.ToString();
 					ProjectData.ClearProjectError();
 					return withBlock;
 				}
@@ -129,9 +128,8 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception e = ex;
 				Memory.Status = false;
-				Memory.StatusText = "Failed to get Netscaler Memory : " + e.Message.ToString();
+				Memory.StatusText = "Failed to get Netscaler Memory : " + ex.Message.ToString();
 				ProjectData.ClearProjectError();
 				return Memory;
 			}
