@@ -42,11 +42,11 @@ namespace NSSnmpInfo
 			{
 				ProjectData.SetProjectError(ex);
 				{
-					PelbeVel.SNMP_Data withBlock = new PelbeVel.SNMP_Data();
-					withBlock.Status = false;
-					withBlock.StatusText = "Failed to get Netscaler CPU Utilization : " + ex.Message.ToString();
+					PelbeVel.SNMP_Data failure = new PelbeVel.SNMP_Data();
+					failure.Status = false;
+					failure.StatusText = "Failed to get Netscaler CPU Utilization : " + ex.Message.ToString();
 					ProjectData.ClearProjectError();
-					return withBlock;
+					return failure;
 				}
 			}
 		} // End Function getSNMPNetscaler_CPU
