@@ -17,7 +17,7 @@ namespace NSSnmpInfo
 		{
 			// Stays default (null) unless a return inside the try runs, so any exception yields
 			// null to the caller.
-			List<FG.Asset_HW_PowerSupply> walkTo_HW_DelliDrac_PSU = default;
+			List<FG.Asset_HW_PowerSupply> result = default;
 			List<FG.Asset_HW_PowerSupply> entries = new List<FG.Asset_HW_PowerSupply>();
 			try
 			{
@@ -75,11 +75,11 @@ namespace NSSnmpInfo
 
 					// Both the null-input path and the normal path return the working list. Only
 					// the catch path falls through to the null result.
-					walkTo_HW_DelliDrac_PSU = entries;
-					return walkTo_HW_DelliDrac_PSU;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_DelliDrac_PSU = entries;
-				return walkTo_HW_DelliDrac_PSU;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
@@ -88,7 +88,7 @@ namespace NSSnmpInfo
 				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_DelliDrac_PSU;
+			return result;
 		}
 
 		/// <summary>
@@ -98,7 +98,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_Temp> SNMP_HW_Discover_Dell_iDrac_Temp(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_Temp> SNMP_HW_Discover_Dell_iDrac_Temp = default;
+			List<FG.Asset_HW_Temp> result = default;
 			try
 			{
 				// A zero timeout is replaced by 10000, and the change is written back into the
@@ -112,14 +112,14 @@ namespace NSSnmpInfo
 				{
 					// The parser's null-on-error result passes straight through, so a null here
 					// can mean either no data or a parse failure.
-					SNMP_HW_Discover_Dell_iDrac_Temp = WalkTo_HW_Dell_iDrac_Temp(Data);
-					return SNMP_HW_Discover_Dell_iDrac_Temp;
+					result = WalkTo_HW_Dell_iDrac_Temp(Data);
+					return result;
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				SNMP_HW_Discover_Dell_iDrac_Temp = null;
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -127,7 +127,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_Temp;
+			return result;
 		}
 		/// <summary>
 		/// Same pattern as the power-supply parser: entries come from column .2, then name (.8),
@@ -139,7 +139,7 @@ namespace NSSnmpInfo
 			// reassigned before each lookup, so the lookup sees the current row's index.
 			long TempIndex = default;
 
-			List<FG.Asset_HW_Temp> walkTo_HW_Dell_iDrac_Temp = default;
+			List<FG.Asset_HW_Temp> result = default;
 			List<FG.Asset_HW_Temp> entries = new List<FG.Asset_HW_Temp>();
 			try
 			{
@@ -189,18 +189,18 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Temp = entries;
-					return walkTo_HW_Dell_iDrac_Temp;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_Dell_iDrac_Temp = entries;
-				return walkTo_HW_Dell_iDrac_Temp;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_Temp;
+			return result;
 		}
 
 
@@ -210,7 +210,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_FAN> SNMP_HW_Discover_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_FAN> SNMP_HW_Discover_Dell_iDrac_FAN = default;
+			List<FG.Asset_HW_FAN> result = default;
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
@@ -220,14 +220,14 @@ namespace NSSnmpInfo
 
 				if (!Information.IsNothing(Data))
 				{
-					SNMP_HW_Discover_Dell_iDrac_FAN = WalkTo_HW_Dell_iDrac_FAN(Data);
-					return SNMP_HW_Discover_Dell_iDrac_FAN;
+					result = WalkTo_HW_Dell_iDrac_FAN(Data);
+					return result;
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				SNMP_HW_Discover_Dell_iDrac_FAN = null;
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -235,7 +235,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_FAN;
+			return result;
 		}
 		/// <summary>
 		/// Fans use column .2 for the index, .19 for the name, .6 for the reading and .5 for the
@@ -245,7 +245,7 @@ namespace NSSnmpInfo
 		{
 			long fanIndex = default;
 
-			List<FG.Asset_HW_FAN> walkTo_HW_Dell_iDrac_FAN = default;
+			List<FG.Asset_HW_FAN> result = default;
 			List<FG.Asset_HW_FAN> entries = new List<FG.Asset_HW_FAN>();
 			try
 			{
@@ -288,18 +288,18 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_FAN = entries;
-					return walkTo_HW_Dell_iDrac_FAN;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_Dell_iDrac_FAN = entries;
-				return walkTo_HW_Dell_iDrac_FAN;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_FAN;
+			return result;
 		}
 
 		/// <summary>
@@ -309,7 +309,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_Voltage> SNMP_HW_Discover_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_Voltage> SNMP_HW_Discover_Dell_iDrac_Voltage = default;
+			List<FG.Asset_HW_Voltage> result = default;
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
@@ -318,8 +318,8 @@ namespace NSSnmpInfo
 
 				if (!Information.IsNothing(Data))
 				{
-					SNMP_HW_Discover_Dell_iDrac_Voltage = WalkTo_HW_Dell_iDrac_Voltage(Data);
-					return SNMP_HW_Discover_Dell_iDrac_Voltage;
+					result = WalkTo_HW_Dell_iDrac_Voltage(Data);
+					return result;
 				}
 
 			}
@@ -327,7 +327,7 @@ namespace NSSnmpInfo
 			{
 				ProjectData.SetProjectError(ex);
 				Console.WriteLine("Failed SNMP_HW_Discover_Dell_iDrac_Voltage " + ex.Message.ToString());
-				SNMP_HW_Discover_Dell_iDrac_Voltage = null;
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -335,7 +335,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_Voltage;
+			return result;
 		}
 		/// <summary>
 		/// Voltage entries come from column .2, with name (.8), reading (.6) and status (.5)
@@ -345,7 +345,7 @@ namespace NSSnmpInfo
 		{
 			long voltIndex = default;
 
-			List<FG.Asset_HW_Voltage> walkTo_HW_Dell_iDrac_Voltage = default;
+			List<FG.Asset_HW_Voltage> result = default;
 			List<FG.Asset_HW_Voltage> entries = new List<FG.Asset_HW_Voltage>();
 			try
 			{
@@ -387,15 +387,15 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Voltage = entries;
-					return walkTo_HW_Dell_iDrac_Voltage;
+					result = entries;
+					return result;
 				} else
                 {
 					// A null walk still returns an empty list, not null, after logging.
 					Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage");
 
-					walkTo_HW_Dell_iDrac_Voltage = entries;
-					return walkTo_HW_Dell_iDrac_Voltage;
+					result = entries;
+					return result;
 				}
 			}
 			catch (Exception ex)
@@ -406,7 +406,7 @@ namespace NSSnmpInfo
 				Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage " + ex.Message.ToString());
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_Voltage;
+			return result;
 		}
 
 
