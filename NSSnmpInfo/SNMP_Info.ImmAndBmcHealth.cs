@@ -17,7 +17,7 @@ namespace NSSnmpInfo
         {
             // This stays null and is only returned when an exception is caught. A null WalkData or
             // an empty WalkData gives an empty list, while any failure during parsing gives null.
-            List<Asset_HW_PhysicalDisk> WalkTo_HW_Lenovo_IMM_Disk = default;
+            List<Asset_HW_PhysicalDisk> result = default;
             long rowIndex;
             List<Asset_HW_PhysicalDisk> entries = new List<Asset_HW_PhysicalDisk>();
             try
@@ -100,7 +100,7 @@ namespace NSSnmpInfo
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_Disk;
+            return result;
         }
 
         /// <summary>
@@ -109,7 +109,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN( List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN = default;
+            List<Asset_HW_FAN> result = default;
             long rowIndex;
             List<Asset_HW_FAN> entries = new List<Asset_HW_FAN>();
             try
@@ -178,7 +178,7 @@ namespace NSSnmpInfo
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_FAN;
+            return result;
         }
 
         /// <summary>
@@ -188,7 +188,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage( List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage = default;
+            List<Asset_HW_Voltage> result = default;
             long rowIndex;
             List<Asset_HW_Voltage> entries = new List<Asset_HW_Voltage>();
             try
@@ -265,7 +265,7 @@ namespace NSSnmpInfo
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_Voltage;
+            return result;
         }
 
         /// <summary>
@@ -274,7 +274,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_Voltage> SNMP_HW_Discover_Lenovo_IMM_Voltage( string IPAddress,  DeviceCredential Cred)
         {
-            object SNMP_HW_Discover_Lenovo_IMM_Voltage = default;
+            object result = default;
             List<SNMP_Walk_Data> WalkData = default;
             try
             {
@@ -288,8 +288,8 @@ namespace NSSnmpInfo
                 WalkData = WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.2", Cred.Timeout, Cred.Port);
                 if ((WalkData is object))
                 {
-                    SNMP_HW_Discover_Lenovo_IMM_Voltage = WalkTo_HW_Lenovo_IMM_Voltage(WalkData);
-                    return (List<Asset_HW_Voltage>)SNMP_HW_Discover_Lenovo_IMM_Voltage;
+                    result = WalkTo_HW_Lenovo_IMM_Voltage(WalkData);
+                    return (List<Asset_HW_Voltage>)result;
                 }
             }
             catch (Exception ex)
@@ -297,7 +297,7 @@ namespace NSSnmpInfo
                 ProjectData.SetProjectError(ex);
                 // Sets the result to null so that a failed walk or a failed parse reaches the
                 // caller as null.
-                SNMP_HW_Discover_Lenovo_IMM_Voltage = null;
+                result = null;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -306,7 +306,7 @@ namespace NSSnmpInfo
                 WalkData = null;
             }
 
-            return (List<Asset_HW_Voltage>)SNMP_HW_Discover_Lenovo_IMM_Voltage;
+            return (List<Asset_HW_Voltage>)result;
         }
 
         /// <summary>
@@ -315,7 +315,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> SNMP_HW_Discover_Lenovo_IMM_FAN( string IPAddress,  DeviceCredential Cred)
         {
-            object SNMP_HW_Discover_Lenovo_IMM_FAN = default;
+            object result = default;
             List<SNMP_Walk_Data> WalkData = default;
             try
             {
@@ -326,14 +326,14 @@ namespace NSSnmpInfo
                 WalkData = WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1", Cred.Timeout, Cred.Port);
                 if ((WalkData is object))
                 {
-                    SNMP_HW_Discover_Lenovo_IMM_FAN = WalkTo_HW_Lenovo_IMM_FAN(WalkData);
-                    return (List<Asset_HW_FAN>)SNMP_HW_Discover_Lenovo_IMM_FAN;
+                    result = WalkTo_HW_Lenovo_IMM_FAN(WalkData);
+                    return (List<Asset_HW_FAN>)result;
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                SNMP_HW_Discover_Lenovo_IMM_FAN = null;
+                result = null;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -341,7 +341,7 @@ namespace NSSnmpInfo
                 WalkData = null;
             }
 
-            return (List<Asset_HW_FAN>)SNMP_HW_Discover_Lenovo_IMM_FAN;
+            return (List<Asset_HW_FAN>)result;
         }
 
         /// <summary>
@@ -353,7 +353,7 @@ namespace NSSnmpInfo
         {
             // This stays null unless an exception is caught. So callers see null only when the get
             // throws, and a failure object when the device simply has no value.
-            object getSNMPHWH_IBM_IMM_Voltage = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -398,12 +398,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Voltage;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
-            object getSNMPHWH_IBM_IMM_Temp = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -440,12 +440,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Temp;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
-            object getSNMPHWH_IBM_IMM_Fan = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -482,12 +482,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Fan;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
-            object getSNMPHWH_IBM_IMM_PSU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -524,12 +524,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_PSU;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
-            object getSNMPHWH_IBM_IMM_Disk = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -566,12 +566,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Disk;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_Mem( string IPAddress,  DeviceCredential Cred,  string MemIndex)
         {
-            object getSNMPHWH_IBM_IMM_Mem = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -609,7 +609,7 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Mem;
+            return (SNMP_Data)result;
         }
 
         /// <summary>
@@ -618,7 +618,7 @@ namespace NSSnmpInfo
         /// </summary>
         public SNMP_Data getSNMPHW_Lenovo_BMC_Voltage( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Voltage = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -655,12 +655,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Voltage;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Temp = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -697,12 +697,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Temp;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Fan = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -741,12 +741,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Fan;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
-            object getSNMPHW_Lenovo_BMC_PSU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -783,12 +783,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_PSU;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Disk = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -827,12 +827,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Disk;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_Mem( string IPAddress,  DeviceCredential Cred,  string MemIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Mem = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -870,12 +870,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Mem;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_CPU( string IPAddress,  DeviceCredential Cred,  string CPUIndex)
         {
-            object getSNMPHW_Lenovo_BMC_CPU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -912,7 +912,7 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_CPU;
+            return (SNMP_Data)result;
         }
     }
 }
