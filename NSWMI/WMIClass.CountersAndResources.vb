@@ -11,7 +11,7 @@ Partial Public Class WMIClass
     Public Function WMIgetDataFromClassAndInstanceReturnMonitor(ByVal Monitor As PelbeVel.SNMPMonitorConfiguration) As PelbeVel.SNMPMonitorConfiguration
         Try
             Dim mco As ManagementObjectCollection
-            Dim StartingTime2 As Double
+            Dim newTimestampValue As Double
             Dim newcounterValue As Double
             Dim newFrequency As Double
             Dim OIDStr As String = Monitor.OID
@@ -128,48 +128,48 @@ Partial Public Class WMIClass
                                     Monitor.LastValue = newcounterValue
                                 Case 5571840
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_Sys100NS")
+                                    newTimestampValue = mo("Timestamp_Sys100NS")
                                     newFrequency = mo("Frequency_Sys100NS")
                                     ' Delta per 100ns timestamp unit; the frequency read above
                                     ' does not enter the result.
-                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue))
+                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (newTimestampValue - Monitor.OldTimestampValue))
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 558957824
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_Sys100NS")
+                                    newTimestampValue = mo("Timestamp_Sys100NS")
                                     ' Inverted 100ns timer: the counter's share of elapsed time is
                                     ' subtracted from 1. Example: a counter delta of 80,000,000
                                     ' over a timestamp delta of 100,000,000 gives (1 - 0.8) * 100
                                     ' = 20.
-                                    Monitor.LastValue = (1 - ((newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue))) * 100
+                                    Monitor.LastValue = (1 - ((newcounterValue - Monitor.OldCounterValue) / (newTimestampValue - Monitor.OldTimestampValue))) * 100
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 542180608
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_Sys100NS")
-                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue)) * 100
+                                    newTimestampValue = mo("Timestamp_Sys100NS")
+                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (newTimestampValue - Monitor.OldTimestampValue)) * 100
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 272696320
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_PerfTime")
+                                    newTimestampValue = mo("Timestamp_PerfTime")
                                     newFrequency = mo("Frequency_PerfTime")
                                     ' PerfTime ticks are turned into seconds through the
                                     ' frequency, giving a rate per second. Example: a counter
                                     ' going from 1000 to 1600 while PerfTime moves 20,000,000
                                     ' ticks at a frequency of 10,000,000 gives 600 / 2 = 300.
-                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / ((StartingTime2 - Monitor.OldTimestampValue) / newFrequency))
+                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / ((newTimestampValue - Monitor.OldTimestampValue) / newFrequency))
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 272696576
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_PerfTime")
+                                    newTimestampValue = mo("Timestamp_PerfTime")
                                     newFrequency = mo("Frequency_PerfTime")
-                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / ((StartingTime2 - Monitor.OldTimestampValue) / newFrequency))
+                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / ((newTimestampValue - Monitor.OldTimestampValue) / newFrequency))
                                     Monitor.LastTextValue = Monitor.LastValue
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 537003008
                                     Dim newBase As Double = mo(procAr(1) & "_Base")
                                     newcounterValue = mo(procAr(1))
@@ -180,30 +180,30 @@ Partial Public Class WMIClass
                                     Monitor.LastValue = (100 * newcounterValue) / newBase
                                     Monitor.LastTextValue = Monitor.LastValue.ToString
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 542573824
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_Sys100NS")
-                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue))
+                                    newTimestampValue = mo("Timestamp_Sys100NS")
+                                    Monitor.LastValue = ((newcounterValue - Monitor.OldCounterValue) / (newTimestampValue - Monitor.OldTimestampValue))
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 805438464
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_PerfTime")
+                                    newTimestampValue = mo("Timestamp_PerfTime")
                                     newFrequency = mo("Frequency_PerfTime")
                                     ' Inverse of the rate: seconds per counted event. Example: 2
                                     ' seconds across 4 events gives 0.5.
-                                    Monitor.LastValue = ((StartingTime2 - Monitor.OldTimestampValue) / newFrequency) / (newcounterValue - Monitor.OldCounterValue)
+                                    Monitor.LastValue = ((newTimestampValue - Monitor.OldTimestampValue) / newFrequency) / (newcounterValue - Monitor.OldCounterValue)
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 1073874176
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo(procAr(1) & "_Base")
+                                    newTimestampValue = mo(procAr(1) & "_Base")
                                     ' The delta is divided by the change in the matching "_Base"
                                     ' value, which is kept in the timestamp field.
-                                    Monitor.LastValue = (newcounterValue - Monitor.OldCounterValue) / (StartingTime2 - Monitor.OldTimestampValue)
+                                    Monitor.LastValue = (newcounterValue - Monitor.OldCounterValue) / (newTimestampValue - Monitor.OldTimestampValue)
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                                 Case 1073939458
                                     newcounterValue = mo(procAr(1))
                                     Monitor.LastValue = newcounterValue
@@ -212,11 +212,11 @@ Partial Public Class WMIClass
                                     Monitor.LastValue = newcounterValue
                                 Case 1073939712
                                     newcounterValue = mo(procAr(1))
-                                    StartingTime2 = mo("Timestamp_PerfTime")
+                                    newTimestampValue = mo("Timestamp_PerfTime")
                                     ' A base counter is reported as its raw value.
                                     Monitor.LastValue = newcounterValue
                                     Monitor.OldCounterValue = newcounterValue
-                                    Monitor.OldTimestampValue = StartingTime2
+                                    Monitor.OldTimestampValue = newTimestampValue
                             End Select
                             Monitor.Status = 1
                             Monitor.StatusText = "OK"
