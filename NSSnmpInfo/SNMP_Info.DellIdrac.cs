@@ -17,7 +17,7 @@ namespace NSSnmpInfo
 		{
 			// Stays default (null) unless a return inside the try runs, so any exception yields
 			// null to the caller.
-			List<FG.Asset_HW_PowerSupply> walkTo_HW_DelliDrac_PSU = default;
+			List<FG.Asset_HW_PowerSupply> result = default;
 			List<FG.Asset_HW_PowerSupply> entries = new List<FG.Asset_HW_PowerSupply>();
 			try
 			{
@@ -75,21 +75,20 @@ namespace NSSnmpInfo
 
 					// Both the null-input path and the normal path return the working list. Only
 					// the catch path falls through to the null result.
-					walkTo_HW_DelliDrac_PSU = entries;
-					return walkTo_HW_DelliDrac_PSU;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_DelliDrac_PSU = entries;
-				return walkTo_HW_DelliDrac_PSU;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
 				// The error is recorded and cleared for the VB runtime and then dropped, so
 				// callers see only the null result.
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_DelliDrac_PSU;
+			return result;
 		}
 
 		/// <summary>
@@ -99,7 +98,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_Temp> SNMP_HW_Discover_Dell_iDrac_Temp(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_Temp> SNMP_HW_Discover_Dell_iDrac_Temp = default;
+			List<FG.Asset_HW_Temp> result = default;
 			try
 			{
 				// A zero timeout is replaced by 10000, and the change is written back into the
@@ -113,15 +112,14 @@ namespace NSSnmpInfo
 				{
 					// The parser's null-on-error result passes straight through, so a null here
 					// can mean either no data or a parse failure.
-					SNMP_HW_Discover_Dell_iDrac_Temp = WalkTo_HW_Dell_iDrac_Temp(Data);
-					return SNMP_HW_Discover_Dell_iDrac_Temp;
+					result = WalkTo_HW_Dell_iDrac_Temp(Data);
+					return result;
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				SNMP_HW_Discover_Dell_iDrac_Temp = null;
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -129,7 +127,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_Temp;
+			return result;
 		}
 		/// <summary>
 		/// Same pattern as the power-supply parser: entries come from column .2, then name (.8),
@@ -141,7 +139,7 @@ namespace NSSnmpInfo
 			// reassigned before each lookup, so the lookup sees the current row's index.
 			long TempIndex = default;
 
-			List<FG.Asset_HW_Temp> walkTo_HW_Dell_iDrac_Temp = default;
+			List<FG.Asset_HW_Temp> result = default;
 			List<FG.Asset_HW_Temp> entries = new List<FG.Asset_HW_Temp>();
 			try
 			{
@@ -191,19 +189,18 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Temp = entries;
-					return walkTo_HW_Dell_iDrac_Temp;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_Dell_iDrac_Temp = entries;
-				return walkTo_HW_Dell_iDrac_Temp;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_Temp;
+			return result;
 		}
 
 
@@ -213,7 +210,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_FAN> SNMP_HW_Discover_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_FAN> SNMP_HW_Discover_Dell_iDrac_FAN = default;
+			List<FG.Asset_HW_FAN> result = default;
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
@@ -223,15 +220,14 @@ namespace NSSnmpInfo
 
 				if (!Information.IsNothing(Data))
 				{
-					SNMP_HW_Discover_Dell_iDrac_FAN = WalkTo_HW_Dell_iDrac_FAN(Data);
-					return SNMP_HW_Discover_Dell_iDrac_FAN;
+					result = WalkTo_HW_Dell_iDrac_FAN(Data);
+					return result;
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				SNMP_HW_Discover_Dell_iDrac_FAN = null;
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -239,7 +235,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_FAN;
+			return result;
 		}
 		/// <summary>
 		/// Fans use column .2 for the index, .19 for the name, .6 for the reading and .5 for the
@@ -249,7 +245,7 @@ namespace NSSnmpInfo
 		{
 			long fanIndex = default;
 
-			List<FG.Asset_HW_FAN> walkTo_HW_Dell_iDrac_FAN = default;
+			List<FG.Asset_HW_FAN> result = default;
 			List<FG.Asset_HW_FAN> entries = new List<FG.Asset_HW_FAN>();
 			try
 			{
@@ -292,19 +288,18 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_FAN = entries;
-					return walkTo_HW_Dell_iDrac_FAN;
+					result = entries;
+					return result;
 				}
-				walkTo_HW_Dell_iDrac_FAN = entries;
-				return walkTo_HW_Dell_iDrac_FAN;
+				result = entries;
+				return result;
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_FAN;
+			return result;
 		}
 
 		/// <summary>
@@ -314,7 +309,7 @@ namespace NSSnmpInfo
 		public List<FG.Asset_HW_Voltage> SNMP_HW_Discover_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred)
 		{
 			List<FG.SNMP_Walk_Data> Data = null;
-			List<FG.Asset_HW_Voltage> SNMP_HW_Discover_Dell_iDrac_Voltage = default;
+			List<FG.Asset_HW_Voltage> result = default;
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
@@ -323,17 +318,16 @@ namespace NSSnmpInfo
 
 				if (!Information.IsNothing(Data))
 				{
-					SNMP_HW_Discover_Dell_iDrac_Voltage = WalkTo_HW_Dell_iDrac_Voltage(Data);
-					return SNMP_HW_Discover_Dell_iDrac_Voltage;
+					result = WalkTo_HW_Dell_iDrac_Voltage(Data);
+					return result;
 				}
 
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Console.WriteLine("Failed SNMP_HW_Discover_Dell_iDrac_Voltage " + ex2.Message.ToString());
-				SNMP_HW_Discover_Dell_iDrac_Voltage = null;
+				Console.WriteLine("Failed SNMP_HW_Discover_Dell_iDrac_Voltage " + ex.Message.ToString());
+				result = null;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -341,7 +335,7 @@ namespace NSSnmpInfo
 				Data = null;
 
 			}
-			return SNMP_HW_Discover_Dell_iDrac_Voltage;
+			return result;
 		}
 		/// <summary>
 		/// Voltage entries come from column .2, with name (.8), reading (.6) and status (.5)
@@ -351,7 +345,7 @@ namespace NSSnmpInfo
 		{
 			long voltIndex = default;
 
-			List<FG.Asset_HW_Voltage> walkTo_HW_Dell_iDrac_Voltage = default;
+			List<FG.Asset_HW_Voltage> result = default;
 			List<FG.Asset_HW_Voltage> entries = new List<FG.Asset_HW_Voltage>();
 			try
 			{
@@ -393,27 +387,26 @@ namespace NSSnmpInfo
 					} // foreach
 
 
-					walkTo_HW_Dell_iDrac_Voltage = entries;
-					return walkTo_HW_Dell_iDrac_Voltage;
+					result = entries;
+					return result;
 				} else
                 {
 					// A null walk still returns an empty list, not null, after logging.
 					Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage");
 
-					walkTo_HW_Dell_iDrac_Voltage = entries;
-					return walkTo_HW_Dell_iDrac_Voltage;
+					result = entries;
+					return result;
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				// On failure the result stays null, and the message is only written to the
 				// console.
-				Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage " + ex2.Message.ToString());
+				Console.WriteLine("Failed WalkTo_Hw_Dell_iDrac_Voltage " + ex.Message.ToString());
 				ProjectData.ClearProjectError();
 			}
-			return walkTo_HW_Dell_iDrac_Voltage;
+			return result;
 		}
 
 
@@ -423,7 +416,7 @@ namespace NSSnmpInfo
 		/// Gets one status value with a single SNMP get. The caller's index is appended straight
 		/// after the column OID, so it must already hold every index segment the table needs.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_CPU(string IPAddress, FG.DeviceCredential Cred, string MemIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_CPU(string IPAddress, FG.DeviceCredential Cred, string CPUIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -434,7 +427,7 @@ namespace NSSnmpInfo
 			{
 				// Zero timeout becomes 10000 and is kept on the credential for later calls.
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.1100.30.1.5." + MemIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.1100.30.1.5." + CPUIndex, Cred.Timeout);
 
 				// A null get gives a result object with Status false and a message. An exception
 				// instead leaves the return value null, so callers must check both.
@@ -462,7 +455,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -512,7 +504,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -562,7 +553,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -577,7 +567,7 @@ namespace NSSnmpInfo
 		/// Power-supply health reads column .5 with a fixed "1." segment, the same column the walk
 		/// parser uses for Status. The parameter name does not change which table is read.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_PSU(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_PSU(string IPAddress, FG.DeviceCredential Cred, string PSUIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -587,7 +577,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.12.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.12.1.5.1." + PSUIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
@@ -612,7 +602,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -662,7 +651,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -677,7 +665,7 @@ namespace NSSnmpInfo
 		/// Fan health reads column .5 with a fixed "1." segment, matching the fan walk's Status
 		/// column.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_FAN(string IPAddress, FG.DeviceCredential Cred, string FanIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -687,7 +675,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.700.12.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.700.12.1.5.1." + FanIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
@@ -715,7 +703,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally
@@ -730,7 +717,7 @@ namespace NSSnmpInfo
 		/// Voltage health reads column .5 with a fixed "1." segment, matching the voltage walk's
 		/// Status column.
 		/// </summary>
-		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred, string DiskIndex)
+		public FG.SNMP_Data getSNMPHWH_Dell_iDrac_Voltage(string IPAddress, FG.DeviceCredential Cred, string VoltageIndex)
 		{
 			FG.SNMP_Data functionReturnValue = default;
 
@@ -740,7 +727,7 @@ namespace NSSnmpInfo
 			try
 			{
 				if (Cred.Timeout == 0) Cred.Timeout = 10000;
-				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.20.1.5.1." + DiskIndex, Cred.Timeout);
+				Data = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.674.10892.5.4.600.20.1.5.1." + VoltageIndex, Cred.Timeout);
 
 				if (Data != null)
 				{
@@ -766,7 +753,6 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				ProjectData.ClearProjectError();
 			}
 			finally

@@ -17,9 +17,9 @@ namespace NSSnmpInfo
         {
             // This stays null and is only returned when an exception is caught. A null WalkData or
             // an empty WalkData gives an empty list, while any failure during parsing gives null.
-            List<Asset_HW_PhysicalDisk> WalkTo_HW_Lenovo_IMM_Disk = default;
-            long hw;
-            List<Asset_HW_PhysicalDisk> OS = new List<Asset_HW_PhysicalDisk>();
+            List<Asset_HW_PhysicalDisk> result = default;
+            long rowIndex;
+            List<Asset_HW_PhysicalDisk> entries = new List<Asset_HW_PhysicalDisk>();
             try
             {
                 // A null walk still returns an empty list, not null.
@@ -52,7 +52,7 @@ namespace NSSnmpInfo
                                 // OID. The later columns look entries up by that value, so the two
                                 // must agree.
                                 hwPhysicalDisk.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwPhysicalDisk);
+                                entries.Add(hwPhysicalDisk);
                             }
                             else
                             {
@@ -62,12 +62,12 @@ namespace NSSnmpInfo
                                     // The row index is the last arc of the OID. For example,
                                     // "1.3.6.1.4.1.19046.11.1.1.12.2.1.2.3" gives 3, which is then
                                     // matched against the Index values read from column 1.
-                                    hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
                                     // If no entry with this index was added earlier, Find returns
                                     // null and the assignment below throws. The catch then makes
                                     // the method return null rather than the partly filled list.
-                                    var hwPhysicalDisk1 = OS.Find(matchesRow);
+                                    var hwPhysicalDisk1 = entries.Find(matchesRow);
                                     hwPhysicalDisk1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -75,9 +75,9 @@ namespace NSSnmpInfo
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.3.");
                                     if (ip == isStatusColumn)
                                     {
-                                        hw = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == hw);
-                                        var hwPhysicalDisk2 = OS.Find(matchesRow);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
+                                        var hwPhysicalDisk2 = entries.Find(matchesRow);
                                         hwPhysicalDisk2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -85,11 +85,11 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
@@ -97,11 +97,10 @@ namespace NSSnmpInfo
                 // Any exception drops all the rows parsed so far, and the method falls through to
                 // return null.
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_Disk;
+            return result;
         }
 
         /// <summary>
@@ -110,9 +109,9 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN( List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_FAN> WalkTo_HW_Lenovo_IMM_FAN = default;
-            long hz;
-            List<Asset_HW_FAN> OS = new List<Asset_HW_FAN>();
+            List<Asset_HW_FAN> result = default;
+            long rowIndex;
+            List<Asset_HW_FAN> entries = new List<Asset_HW_FAN>();
             try
             {
                 if ((WalkData is object))
@@ -134,7 +133,7 @@ namespace NSSnmpInfo
                             {
                                 var hwFAN = new Asset_HW_FAN();
                                 hwFAN.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwFAN);
+                                entries.Add(hwFAN);
                             }
                             else
                             {
@@ -143,12 +142,12 @@ namespace NSSnmpInfo
                                 {
                                     // The last OID arc is the row index. For example,
                                     // "...3.2.1.10.4" updates the fan whose Index is 4.
-                                    hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
                                     // A status or name row whose index was never added makes Find
                                     // return null. The resulting exception makes the whole method
                                     // return null.
-                                    var hwFAN1 = OS.Find(matchesRow);
+                                    var hwFAN1 = entries.Find(matchesRow);
                                     hwFAN1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -156,9 +155,9 @@ namespace NSSnmpInfo
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.10.");
                                     if (ip == isStatusColumn)
                                     {
-                                        hz = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == hz);
-                                        var hwFAN2 = OS.Find(matchesRow);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
+                                        var hwFAN2 = entries.Find(matchesRow);
                                         hwFAN2.StatusString = Data.Value.ToString();
                                     }
                                 }
@@ -166,21 +165,20 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_FAN;
+            return result;
         }
 
         /// <summary>
@@ -190,9 +188,9 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage( List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_Voltage> WalkTo_HW_Lenovo_IMM_Voltage = default;
-            long ic;
-            List<Asset_HW_Voltage> OS = new List<Asset_HW_Voltage>();
+            List<Asset_HW_Voltage> result = default;
+            long rowIndex;
+            List<Asset_HW_Voltage> entries = new List<Asset_HW_Voltage>();
             try
             {
                 if ((WalkData is object))
@@ -211,16 +209,16 @@ namespace NSSnmpInfo
                             {
                                 var hwVoltage = new Asset_HW_Voltage();
                                 hwVoltage.Index = Conversions.ToInteger(Data.Value);
-                                OS.Add(hwVoltage);
+                                entries.Add(hwVoltage);
                             }
                             else
                             {
                                 bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.2.");
                                 if (ip == isNameColumn)
                                 {
-                                    ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                    var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                    var hwVoltage1 = OS.Find(matchesRow);
+                                    rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                    var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
+                                    var hwVoltage1 = entries.Find(matchesRow);
                                     hwVoltage1.Name = Data.Value.ToString();
                                 }
                                 else
@@ -228,9 +226,9 @@ namespace NSSnmpInfo
                                     bool isValueColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.3.");
                                     if (ip == isValueColumn)
                                     {
-                                        ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                        var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                        var hwVoltage2 = OS.Find(matchesRow);
+                                        rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                        var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
+                                        var hwVoltage2 = entries.Find(matchesRow);
                                         // The reading is converted to a long. A non-numeric value
                                         // throws, and the whole method then returns null.
                                         hwVoltage2.Value = Conversions.ToLong(Data.Value);
@@ -243,9 +241,9 @@ namespace NSSnmpInfo
                                         bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.11.");
                                         if (ip == isStatusColumn)
                                         {
-                                            ic = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
-                                            var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == ic);
-                                            var hwVoltage3 = OS.Find(matchesRow);
+                                            rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
+                                            var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
+                                            var hwVoltage3 = entries.Find(matchesRow);
                                             hwVoltage3.StatusString = Data.Value.ToString();
                                         }
                                     }
@@ -254,21 +252,20 @@ namespace NSSnmpInfo
                         }
                     }
 
-                    return OS;
+                    return entries;
                 }
                 else
                 {
-                    return OS;
+                    return entries;
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
 
-            return WalkTo_HW_Lenovo_IMM_Voltage;
+            return result;
         }
 
         /// <summary>
@@ -277,7 +274,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_Voltage> SNMP_HW_Discover_Lenovo_IMM_Voltage( string IPAddress,  DeviceCredential Cred)
         {
-            object SNMP_HW_Discover_Lenovo_IMM_Voltage = default;
+            object result = default;
             List<SNMP_Walk_Data> WalkData = default;
             try
             {
@@ -291,17 +288,16 @@ namespace NSSnmpInfo
                 WalkData = WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.2", Cred.Timeout, Cred.Port);
                 if ((WalkData is object))
                 {
-                    SNMP_HW_Discover_Lenovo_IMM_Voltage = WalkTo_HW_Lenovo_IMM_Voltage(WalkData);
-                    return (List<Asset_HW_Voltage>)SNMP_HW_Discover_Lenovo_IMM_Voltage;
+                    result = WalkTo_HW_Lenovo_IMM_Voltage(WalkData);
+                    return (List<Asset_HW_Voltage>)result;
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 // Sets the result to null so that a failed walk or a failed parse reaches the
                 // caller as null.
-                SNMP_HW_Discover_Lenovo_IMM_Voltage = null;
+                result = null;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -310,7 +306,7 @@ namespace NSSnmpInfo
                 WalkData = null;
             }
 
-            return (List<Asset_HW_Voltage>)SNMP_HW_Discover_Lenovo_IMM_Voltage;
+            return (List<Asset_HW_Voltage>)result;
         }
 
         /// <summary>
@@ -319,7 +315,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> SNMP_HW_Discover_Lenovo_IMM_FAN( string IPAddress,  DeviceCredential Cred)
         {
-            object SNMP_HW_Discover_Lenovo_IMM_FAN = default;
+            object result = default;
             List<SNMP_Walk_Data> WalkData = default;
             try
             {
@@ -330,15 +326,14 @@ namespace NSSnmpInfo
                 WalkData = WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1", Cred.Timeout, Cred.Port);
                 if ((WalkData is object))
                 {
-                    SNMP_HW_Discover_Lenovo_IMM_FAN = WalkTo_HW_Lenovo_IMM_FAN(WalkData);
-                    return (List<Asset_HW_FAN>)SNMP_HW_Discover_Lenovo_IMM_FAN;
+                    result = WalkTo_HW_Lenovo_IMM_FAN(WalkData);
+                    return (List<Asset_HW_FAN>)result;
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                SNMP_HW_Discover_Lenovo_IMM_FAN = null;
+                result = null;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -346,7 +341,7 @@ namespace NSSnmpInfo
                 WalkData = null;
             }
 
-            return (List<Asset_HW_FAN>)SNMP_HW_Discover_Lenovo_IMM_FAN;
+            return (List<Asset_HW_FAN>)result;
         }
 
         /// <summary>
@@ -358,7 +353,7 @@ namespace NSSnmpInfo
         {
             // This stays null unless an exception is caught. So callers see null only when the get
             // throws, and a failure object when the device simply has no value.
-            object getSNMPHWH_IBM_IMM_Voltage = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -396,7 +391,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -404,19 +398,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Voltage;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Temp( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
-            object getSNMPHWH_IBM_IMM_Temp = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.1.2.1.11." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.1.2.1.11." + TempIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -439,7 +433,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -447,19 +440,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Temp;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Fan( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
-            object getSNMPHWH_IBM_IMM_Fan = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.3.2.1.10." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.3.2.1.10." + FanIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -482,7 +475,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -490,19 +482,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Fan;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_PSU( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
-            object getSNMPHWH_IBM_IMM_PSU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.11.2.1.6." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.11.2.1.6." + PSUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -525,7 +517,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -533,19 +524,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_PSU;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHWH_IBM_IMM_Disk( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHWH_IBM_IMM_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
-            object getSNMPHWH_IBM_IMM_Disk = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.12.2.1.3." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.2.3.51.3.1.12.2.1.3." + DiskIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -568,7 +559,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -576,12 +566,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Disk;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHWH_IBM_IMM_Mem( string IPAddress,  DeviceCredential Cred,  string MemIndex)
         {
-            object getSNMPHWH_IBM_IMM_Mem = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -612,7 +602,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -620,7 +609,7 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHWH_IBM_IMM_Mem;
+            return (SNMP_Data)result;
         }
 
         /// <summary>
@@ -629,7 +618,7 @@ namespace NSSnmpInfo
         /// </summary>
         public SNMP_Data getSNMPHW_Lenovo_BMC_Voltage( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Voltage = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -659,7 +648,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -667,19 +655,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Voltage;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Temp( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Temp( string IPAddress,  DeviceCredential Cred,  string TempIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Temp = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.1.2.1.11." + TempIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -702,7 +690,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -710,12 +697,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Temp;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Fan( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Fan( string IPAddress,  DeviceCredential Cred,  string FanIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Fan = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -724,7 +711,7 @@ namespace NSSnmpInfo
                     Cred.Timeout = 10000;
                 // This is the same fan status column, 10, that WalkTo_HW_Lenovo_IMM_FAN stores in
                 // StatusString.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.3.2.1.10." + FanIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -747,7 +734,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -755,19 +741,19 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Fan;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_PSU( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_PSU( string IPAddress,  DeviceCredential Cred,  string PSUIndex)
         {
-            object getSNMPHW_Lenovo_BMC_PSU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.11.2.1.6." + PSUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -790,7 +776,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -798,12 +783,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_PSU;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_Disk( string IPAddress,  DeviceCredential Cred,  string VoltageIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_Disk( string IPAddress,  DeviceCredential Cred,  string DiskIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Disk = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -812,7 +797,7 @@ namespace NSSnmpInfo
                     Cred.Timeout = 10000;
                 // This is the same disk status column, 3, that WalkTo_HW_Lenovo_IMM_Disk stores in
                 // StatusString.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." + VoltageIndex, Cred.Timeout);
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.12.2.1.3." + DiskIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -835,7 +820,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -843,12 +827,12 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Disk;
+            return (SNMP_Data)result;
         }
 
         public SNMP_Data getSNMPHW_Lenovo_BMC_Mem( string IPAddress,  DeviceCredential Cred,  string MemIndex)
         {
-            object getSNMPHW_Lenovo_BMC_Mem = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
@@ -879,7 +863,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -887,21 +870,20 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_Mem;
+            return (SNMP_Data)result;
         }
 
-        public SNMP_Data getSNMPHW_Lenovo_BMC_CPU( string IPAddress,  DeviceCredential Cred,  string MemIndex)
+        public SNMP_Data getSNMPHW_Lenovo_BMC_CPU( string IPAddress,  DeviceCredential Cred,  string CPUIndex)
         {
-            object getSNMPHW_Lenovo_BMC_CPU = default;
+            object result = default;
             SNMP_Walk_Data tmpResult = default;
             SNMP_Data Sresult = default;
             try
             {
                 if (Cred.Timeout == 0)
                     Cred.Timeout = 10000;
-                // Uses the caller's index against the processor column, even though the parameter
-                // is named MemIndex.
-                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." + MemIndex, Cred.Timeout);
+                // Uses the caller's index against the processor column.
+                tmpResult = SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.19046.11.1.1.5.20.1.11." + CPUIndex, Cred.Timeout);
                 if ((tmpResult is object))
                 {
                     Sresult = new SNMP_Data();
@@ -923,7 +905,6 @@ namespace NSSnmpInfo
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
                 ProjectData.ClearProjectError();
             }
             finally
@@ -931,7 +912,7 @@ namespace NSSnmpInfo
                 tmpResult = null;
             }
 
-            return (SNMP_Data)getSNMPHW_Lenovo_BMC_CPU;
+            return (SNMP_Data)result;
         }
     }
 }

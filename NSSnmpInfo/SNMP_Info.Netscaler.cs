@@ -41,13 +41,12 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception e = ex;
 				{
-					PelbeVel.SNMP_Data withBlock = new PelbeVel.SNMP_Data();
-					withBlock.Status = false;
-					withBlock.StatusText = "Failed to get Netscaler CPU Utilization : " + e.Message.ToString();
+					PelbeVel.SNMP_Data failure = new PelbeVel.SNMP_Data();
+					failure.Status = false;
+					failure.StatusText = "Failed to get Netscaler CPU Utilization : " + ex.Message.ToString();
 					ProjectData.ClearProjectError();
-					return withBlock;
+					return failure;
 				}
 			}
 		} // End Function getSNMPNetscaler_CPU
@@ -129,9 +128,8 @@ namespace NSSnmpInfo
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception e = ex;
 				Memory.Status = false;
-				Memory.StatusText = "Failed to get Netscaler Memory : " + e.Message.ToString();
+				Memory.StatusText = "Failed to get Netscaler Memory : " + ex.Message.ToString();
 				ProjectData.ClearProjectError();
 				return Memory;
 			}

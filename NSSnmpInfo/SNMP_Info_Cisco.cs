@@ -19,7 +19,7 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_PowerSupply> WalkTo_HW_Cisco_PSU(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_PowerSupply> list2;
+            List<Asset_HW_PowerSupply> powerSupplies;
             List<Asset_HW_PowerSupply> lst = new List<Asset_HW_PowerSupply>();
             try
             {
@@ -52,15 +52,15 @@ namespace NSSnmpInfo
                                 // Conversions.ToLong throws on a non-numeric suffix, which drops
                                 // the whole result to null through the outer catch.
                                 index = Conversions.ToLong(keys[keys.Length - 1]);
-                                Asset_HW_PowerSupply supply2 = new Asset_HW_PowerSupply();
+                                Asset_HW_PowerSupply namedSupply = new Asset_HW_PowerSupply();
                                 // A checked cast throws OverflowException for an index above
                                 // int.MaxValue. The outer catch then turns the whole result into
                                 // null.
-                                supply2.Index = checked((int)index);
+                                namedSupply.Index = checked((int)index);
                                 // Each column-2 row adds its own entry keyed by the OID suffix. It
                                 // does not look up an entry created from column 1.
-                                supply2.Name = current.Value.ToString();
-                                lst.Add(supply2);
+                                namedSupply.Name = current.Value.ToString();
+                                lst.Add(namedSupply);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.5.1.3."))
                             {
@@ -68,17 +68,17 @@ namespace NSSnmpInfo
                                 // Find returns null when no earlier row created this index. The
                                 // next line then throws, and the method returns null for the whole
                                 // walk.
-                                Asset_HW_PowerSupply supply3 = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
+                                Asset_HW_PowerSupply listedSupply = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
                                 // The value goes through long first so that a numeric string or a
                                 // wider integer type converts. The checked cast still requires it
                                 // to fit in int.
-                                supply3.Status = checked((int)Conversions.ToLong(current.Value));
+                                listedSupply.Status = checked((int)Conversions.ToLong(current.Value));
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.5.1.4."))
                             {
                                 index = Conversions.ToLong(keys[keys.Length - 1]);
-                                Asset_HW_PowerSupply supply4 = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
-                                supply4.PSUType = Conversions.ToInteger(current.Value);
+                                Asset_HW_PowerSupply listedSupply = lst.Find(new Predicate<Asset_HW_PowerSupply>(psu => psu.Index == index));
+                                listedSupply.PSUType = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
@@ -91,15 +91,15 @@ namespace NSSnmpInfo
                 }
                 // An empty list here means WalkData was null or matched no prefix. This differs
                 // from the null returned on a conversion or lookup failure.
-                list2 = lst;
+                powerSupplies = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
-                list2 = null;
+                ProjectData.SetProjectError(ex);
+                powerSupplies = null;
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return powerSupplies;
         }
 
         /// <summary>
@@ -130,9 +130,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_Cisco_FAN(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -149,11 +149,11 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_FAN> WalkTo_HW_Cisco_FAN(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_FAN> list2;
+            List<Asset_HW_FAN> fans;
             List<Asset_HW_FAN> lst = new List<Asset_HW_FAN>();
             try
             {
-                long num;
+                long index;
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
                 if (!Information.IsNothing(WalkData))
                 {
@@ -167,7 +167,7 @@ namespace NSSnmpInfo
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.1."))
                             {
                                 Asset_HW_FAN item = new Asset_HW_FAN
@@ -178,22 +178,22 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.2."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_FAN asset_hw_fan2 = new Asset_HW_FAN
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_FAN namedFan = new Asset_HW_FAN
                                 {
-                                    Index = checked((int) num),
+                                    Index = checked((int) index),
                                     Name = current.Value.ToString()
                                 };
-                                lst.Add(asset_hw_fan2);
+                                lst.Add(namedFan);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.9.9.13.1.4.1.3."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // With no earlier entry for this index, Find returns null and the
                                 // Status write throws. The result for the whole walk then becomes
                                 // null.
-                                Asset_HW_FAN asset_hw_fan3 = lst.Find(new Predicate<Asset_HW_FAN>(fan => fan.Index == num));
-                                asset_hw_fan3.Status = checked((int) Conversions.ToLong(current.Value));
+                                Asset_HW_FAN listedFan = lst.Find(new Predicate<Asset_HW_FAN>(fan => fan.Index == index));
+                                listedFan.Status = checked((int) Conversions.ToLong(current.Value));
                             }
                         }
                     }
@@ -202,15 +202,15 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                fans = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
-                list2 = null;
+                ProjectData.SetProjectError(ex);
+                fans = null;
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return fans;
         }
 
         /// <summary>
@@ -219,9 +219,9 @@ namespace NSSnmpInfo
         /// </summary>
         public SNMP_Data getSNMPHWH_Cisco_PSU_HealthState(string IPAddress, DeviceCredential Cred, string PSUIndex)
         {
-            SNMP_Data data2 = null;
-            SNMP_Data data = null;
-            SNMP_Walk_Data data3 = null;
+            SNMP_Data result = null;
+            SNMP_Data health = null;
+            SNMP_Walk_Data reading = null;
             try
             {
                 // Only the timeout is defaulted here. SNMPGetData takes no port argument.
@@ -229,39 +229,39 @@ namespace NSSnmpInfo
                 {
                     Cred.Timeout = 0x2710;
                 }
-                data3 = this.SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.9.9.13.1.5.1.3." + PSUIndex, Cred.Timeout);
+                reading = this.SNMPGetData(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.4.1.9.9.13.1.5.1.3." + PSUIndex, Cred.Timeout);
                 // A null reply gives an SNMP_Data with Status false. That differs from an
-                // exception, which leaves data2 null.
-                if (!Information.IsNothing(data3))
+                // exception, which leaves result null.
+                if (!Information.IsNothing(reading))
                 {
-                    data = new SNMP_Data();
-                    data.Status = true;
-                    data.DataType = data3.DataType;
+                    health = new SNMP_Data();
+                    health.Status = true;
+                    health.DataType = reading.DataType;
                     // GetObjectValue copies a boxed value type so the result does not share the
-                    // box with data3.
-                    data.Value = RuntimeHelpers.GetObjectValue(data3.Value);
-                    data.OID = data3.OID;
-                    data.StatusText = "TRUE";
-                    data2 = data;
+                    // box with reading.
+                    health.Value = RuntimeHelpers.GetObjectValue(reading.Value);
+                    health.OID = reading.OID;
+                    health.StatusText = "TRUE";
+                    result = health;
                 }
                 else
                 {
-                    data = new SNMP_Data();
-                    data.Status = false;
-                    data.StatusText = "Failed to get Cisco PSU Health";
-                    data2 = data;
+                    health = new SNMP_Data();
+                    health.Status = false;
+                    health.StatusText = "Failed to get Cisco PSU Health";
+                    result = health;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
             finally
             {
-                data3 = null;
+                reading = null;
             }
-            return data2;
+            return result;
         }
 
         /// <summary>
@@ -274,19 +274,19 @@ namespace NSSnmpInfo
             ArrayList list;
             try
             {
-                SNMPMonitorConfiguration configuration4;
-                ArrayList list2 = new ArrayList();
-                ArrayList list3 = new ArrayList();
-                SNMP_Data_Value value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.4", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
-                value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.8", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
-                value2 = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.7.1.13", SNMP_DataType.sInteger, null);
-                list3.Add(value2);
+                SNMPMonitorConfiguration monitor;
+                ArrayList monitors = new ArrayList();
+                ArrayList columns = new ArrayList();
+                SNMP_Data_Value column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.4", SNMP_DataType.sInteger, null);
+                columns.Add(column);
+                column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.1.1.8", SNMP_DataType.sInteger, null);
+                columns.Add(column);
+                column = new SNMP_Data_Value("1.3.6.1.4.1.12740.5.1.7.7.1.13", SNMP_DataType.sInteger, null);
+                columns.Add(column);
                 // The arguments 0x1388 (5000) and 0xa1 (161, the standard SNMP port) are passed as
                 // fixed values. The 3 is passed as is.
-                ArrayList list4 = this.SNMPGetNextArray(IPAddress, Community, Version, list3, 0x1388, 3, 0xa1);
-                if (Information.IsNothing(list4))
+                ArrayList rows = this.SNMPGetNextArray(IPAddress, Community, Version, columns, 0x1388, 3, 0xa1);
+                if (Information.IsNothing(rows))
                 {
                     list = null;
                 }
@@ -295,21 +295,21 @@ namespace NSSnmpInfo
                     IEnumerator enumerator = null;
                     try
                     {
-                        enumerator = list4.GetEnumerator();
+                        enumerator = rows.GetEnumerator();
                         while (enumerator.MoveNext())
                         {
-                            // Each element is assumed to be a Vb array in the order of list3, so
+                            // Each element is assumed to be a Vb array in the order of columns, so
                             // element 0 is the first requested column. A different element type
                             // throws InvalidCastException, and the method returns null.
                             Vb[] current = (Vb[]) enumerator.Current;
-                            configuration4 = new SNMPMonitorConfiguration {
+                            monitor = new SNMPMonitorConfiguration {
                                 MonAgentType = MonitorAgentType.SNMP1_V2,
                                 MonType = MonitorType.StorageTable,
                                 OID = this.getStorageID_EQUALLOGIC(current[0].Oid.ToString()),
                                 Description = current[0].Value.ToString(),
                                 Active = true
                             };
-                            list2.Add(configuration4);
+                            monitors.Add(monitor);
                         }
                     }
                     finally
@@ -321,14 +321,13 @@ namespace NSSnmpInfo
                             ((IDisposable) enumerator).Dispose();
                         }
                     }
-                    list = list2;
+                    list = monitors;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                ReturnErrorEvent?.Invoke("DiscoverHostResoucesEqualogic", exception.Message.ToString());
+                ProjectData.SetProjectError(ex);
+                ReturnErrorEvent?.Invoke("DiscoverHostResoucesEqualogic", ex.Message.ToString());
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -351,9 +350,9 @@ namespace NSSnmpInfo
                 str = Strings.Right(str, str.Length - 1);
                 storageID = str;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 storageID = "";
                 ProjectData.ClearProjectError();
             }
@@ -380,9 +379,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_Memory(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -396,12 +395,12 @@ namespace NSSnmpInfo
         /// <summary>
         /// Column 2 rows create entries keyed by their value. All other listed columns fill fields
         /// on an existing entry by the OID suffix. Unlike the walks above, a failure returns null
-        /// through list2 without an explicit assignment.
+        /// through memoryModules without an explicit assignment.
         /// </summary>
         public List<Asset_HW_Memory> WalkTo_HW_DelliDrac_Memory(List<SNMP_Walk_Data> WalkData)
         {
             List<Asset_HW_Memory> lst = new List<Asset_HW_Memory>();
-            List<Asset_HW_Memory> list2 = null;
+            List<Asset_HW_Memory> memoryModules = null;
             try
             {
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
@@ -412,13 +411,13 @@ namespace NSSnmpInfo
                         enumerator = WalkData.GetEnumerator();
                         while (enumerator.MoveNext())
                         {
-                            long num;
+                            long index;
                             SNMP_Walk_Data current = enumerator.Current;
                             if (current.OID.StartsWith("."))
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             // Rows of column 1 are skipped on purpose. Only column 2 creates
                             // entries.
                             if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.1.1."))
@@ -435,56 +434,56 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.8.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // Find returns null if column 2 has not yet produced this index.
                                 // The field write then throws, and the method returns null for the
                                 // whole walk.
-                                Asset_HW_Memory asset_hw_memory2 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory2.Name = current.Value.ToString();
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Name = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.10.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory3 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory3.BankLocation = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.BankLocation = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.14.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory4 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
                                 // Size is stored as a long. Conversions.ToLong throws on a
                                 // non-numeric value, which nulls the whole result.
-                                asset_hw_memory4.Size = Conversions.ToLong(current.Value);
+                                module.Size = Conversions.ToLong(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.15.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory5 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory5.Speed = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Speed = Conversions.ToInteger(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.21.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory6 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory6.Manufacturer = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Manufacturer = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.22.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory7 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory7.Partnumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Partnumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.23.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory8 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory8.SerialNumber = Conversions.ToString(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.SerialNumber = Conversions.ToString(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.1100.50.1.5.1."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_Memory asset_hw_memory9 = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == num));
-                                asset_hw_memory9.Status = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_Memory module = lst.Find(new Predicate<Asset_HW_Memory>(memory => memory.Index == index));
+                                module.Status = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
@@ -493,14 +492,14 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                memoryModules = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return memoryModules;
         }
 
         /// <summary>
@@ -523,9 +522,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_Disk(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }
@@ -543,11 +542,11 @@ namespace NSSnmpInfo
         /// </summary>
         public List<Asset_HW_PhysicalDisk> WalkTo_HW_DelliDrac_Disk(List<SNMP_Walk_Data> WalkData)
         {
-            List<Asset_HW_PhysicalDisk> list2 = null;
+            List<Asset_HW_PhysicalDisk> disks = null;
             List<Asset_HW_PhysicalDisk> lst = new List<Asset_HW_PhysicalDisk>();
             try
             {
-                long num;
+                long index;
                 List<SNMP_Walk_Data>.Enumerator enumerator = default(List<SNMP_Walk_Data>.Enumerator);
                 if (!Information.IsNothing(WalkData))
                 {
@@ -561,7 +560,7 @@ namespace NSSnmpInfo
                             {
                                 current.OID = Strings.Right(current.OID, current.OID.Length - 1);
                             }
-                            string[] strArray = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
+                            string[] keys = Strings.Split(current.OID, ".", -1, CompareMethod.Binary);
                             if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.1."))
                             {
                                 Asset_HW_PhysicalDisk item = new Asset_HW_PhysicalDisk
@@ -572,54 +571,54 @@ namespace NSSnmpInfo
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.2."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
                                 // Find returns null when no column-1 row created this index. The
                                 // field write then throws, and the method returns null.
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk2 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk2.Name = current.Value.ToString();
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Name = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.3."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk3 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk3.Manufacturer = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Manufacturer = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.6."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk4 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk4.PartNumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.PartNumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.7."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk5 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk5.SerialNumber = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.SerialNumber = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.8."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk6 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk6.Type = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Type = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.11."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk7 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
                                 // Size is read as a long, so values beyond int range are kept.
-                                asset_hw_physicaldisk7.Size = Conversions.ToLong(current.Value);
+                                drive.Size = Conversions.ToLong(current.Value);
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.54."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk8 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk8.BayLocation = current.Value.ToString();
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.BayLocation = current.Value.ToString();
                             }
                             else if (current.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.24."))
                             {
-                                num = Conversions.ToLong(strArray[strArray.Length - 1]);
-                                Asset_HW_PhysicalDisk asset_hw_physicaldisk9 = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == num));
-                                asset_hw_physicaldisk9.Status = Conversions.ToInteger(current.Value);
+                                index = Conversions.ToLong(keys[keys.Length - 1]);
+                                Asset_HW_PhysicalDisk drive = lst.Find(new Predicate<Asset_HW_PhysicalDisk>(disk => disk.Index == index));
+                                drive.Status = Conversions.ToInteger(current.Value);
                             }
                         }
                     }
@@ -628,14 +627,14 @@ namespace NSSnmpInfo
                         enumerator.Dispose();
                     }
                 }
-                list2 = lst;
+                disks = lst;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
-            return list2;
+            return disks;
         }
 
         /// <summary>
@@ -658,9 +657,9 @@ namespace NSSnmpInfo
                     list = this.WalkTo_HW_DelliDrac_PSU(walkData);
                 }
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
+                ProjectData.SetProjectError(ex);
                 list = null;
                 ProjectData.ClearProjectError();
             }

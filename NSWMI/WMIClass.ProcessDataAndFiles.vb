@@ -49,19 +49,19 @@ Partial Public Class WMIClass
             If lqueryCollection.Count = 1 Then
                 '1 Process is working
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                Dim m1 As ManagementObject
-                For Each m1 In lqueryCollection
-                    lProcessIdValue = m1("IDProcess")
-                    lProcessTimestamp_Sys100NS = m1("TimeStamp_Sys100NS")
-                    lProcessCPUTime = m1("PercentProcessorTime")
-                    lProcessWorkingMem = m1("WorkingSet")
+                Dim lProcess As ManagementObject
+                For Each lProcess In lqueryCollection
+                    lProcessIdValue = lProcess("IDProcess")
+                    lProcessTimestamp_Sys100NS = lProcess("TimeStamp_Sys100NS")
+                    lProcessCPUTime = lProcess("PercentProcessorTime")
+                    lProcessWorkingMem = lProcess("WorkingSet")
                     ' Percent of total memory. For example, 2,000 over 8,000 gives 25. CInt rounds
                     ' half to even, so 2.5 becomes 2. A total of 0 gives Infinity or NaN, CInt
                     ' throws, and the catch reports the process as not running.
                     lProcessWorkingMemPercent = CInt(((CDbl(lProcessWorkingMem) / lTotalMemory) * 100))
-                    lProcessVirtualMemBytes = m1("VirtualBytes")
+                    lProcessVirtualMemBytes = lProcess("VirtualBytes")
                     lProcessVirtualMemPercent = CLng(((CDbl(lProcessVirtualMemBytes) / lTotalVirtualMemory) * 100))
-                    lProcessPageFileBytes = m1("PageFileBytes")
+                    lProcessPageFileBytes = lProcess("PageFileBytes")
                     lProcessPageFilePercent = CLng(((CDbl(lProcessPageFileBytes) / lTotalPageFile) * 100))
                     lProcessData.ProcessID = lProcessIdValue.ToString
                     lProcessData.Timestamp_Sys100NS = lProcessTimestamp_Sys100NS
@@ -85,19 +85,19 @@ Partial Public Class WMIClass
 
             ElseIf lqueryCollection.Count > 1 Then
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                Dim m1 As ManagementObject
+                Dim lProcess As ManagementObject
                 ' This loop only overwrites the locals, so the values saved below are those of the
                 ' last instance enumerated. The sample is still saved as not running with Loss
                 ' 100.
-                For Each m1 In lqueryCollection
-                    lProcessIdValue = m1("IDProcess")
-                    lProcessTimestamp_Sys100NS = m1("TimeStamp_Sys100NS")
-                    lProcessCPUTime = m1("PercentProcessorTime")
-                    lProcessWorkingMem = m1("WorkingSet")
+                For Each lProcess In lqueryCollection
+                    lProcessIdValue = lProcess("IDProcess")
+                    lProcessTimestamp_Sys100NS = lProcess("TimeStamp_Sys100NS")
+                    lProcessCPUTime = lProcess("PercentProcessorTime")
+                    lProcessWorkingMem = lProcess("WorkingSet")
                     lProcessWorkingMemPercent = CInt(((CDbl(lProcessWorkingMem) / lTotalMemory) * 100))
-                    lProcessVirtualMemBytes = m1("VirtualBytes")
+                    lProcessVirtualMemBytes = lProcess("VirtualBytes")
                     lProcessVirtualMemPercent = CLng(((CDbl(lProcessVirtualMemBytes) / lTotalVirtualMemory) * 100))
-                    lProcessPageFileBytes = m1("PageFileBytes")
+                    lProcessPageFileBytes = lProcess("PageFileBytes")
                     lProcessPageFilePercent = CLng(((CDbl(lProcessPageFileBytes) / lTotalPageFile) * 100))
 
                 Next
@@ -168,24 +168,24 @@ Partial Public Class WMIClass
             Dim lProcessPageMemUsagePercent As Long = 0
 
 
-            Dim m2 As ManagementObject
-            Dim s As ManagementObjectCollection = search.Get()
+            Dim lProcess As ManagementObject
+            Dim lqueryCollection As ManagementObjectCollection = search.Get()
             ' Formatted data already holds PercentProcessorTime as a percentage, so no second
             ' sample is needed. Results go through SaveWMIPerFormattedProcessData.
-            If s.Count = 1 Then
+            If lqueryCollection.Count = 1 Then
                 'Process Found OK
                 RaiseEvent WMIError(mServer, "PROCESS_RUNNING", Monitor, " Process Running")
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
-                For Each m2 In s
-                    lProcessId = m2("IDProcess")
-                    lProcessCPUPercent = m2("PercentProcessorTime")
+                For Each lProcess In lqueryCollection
+                    lProcessId = lProcess("IDProcess")
+                    lProcessCPUPercent = lProcess("PercentProcessorTime")
                     ' Byte counts are divided by 1024. The `/` operator yields a Double and CLng
                     ' rounds half to even, so 1,536 bytes becomes 2.
-                    lProcessMemUsage = CLng(CLng(m2("WorkingSet")) / 1024)
+                    lProcessMemUsage = CLng(CLng(lProcess("WorkingSet")) / 1024)
                     lProcessMemUsagePercent = CInt(((CDbl(lProcessMemUsage) / lTotalMemory) * 100))
-                    lProcessVirtMemUsage = CLng(CLng(m2("VirtualBytes")) / 1024)
+                    lProcessVirtMemUsage = CLng(CLng(lProcess("VirtualBytes")) / 1024)
                     lProcessVirtMemUsagePercent = CLng(((CDbl(lProcessVirtMemUsage) / lTotalVirtualMemory) * 100))
-                    lProcessPageMemUsage = CLng(CLng(m2("PageFileBytes")) / 1024)
+                    lProcessPageMemUsage = CLng(CLng(lProcess("PageFileBytes")) / 1024)
                     lProcessPageMemUsagePercent = CLng(((CDbl(lProcessPageMemUsage) / lTotalPageFile) * 100))
                     lProcessData.ProcessID = lProcessId.ToString
                     lProcessData.CPUPercent = lProcessCPUPercent
@@ -204,7 +204,7 @@ Partial Public Class WMIClass
                     SaveWMIPerFormattedProcessData(Monitor, lProcessData)
                 Next
 
-            ElseIf s.Count > 1 Then
+            ElseIf lqueryCollection.Count > 1 Then
                 'There is more than one instance of the Process Running
                 RaiseEvent WMIError(mServer, "PROCESS_ERROR", Monitor, "More than one Process Instance is Running")
                 Dim lProcessData As PelbeVel.WMI_ProcessData = New PelbeVel.WMI_ProcessData
