@@ -368,7 +368,6 @@ Partial Public Class LogDB
     ''' </summary>
     Public Function getFirstStatsDataEntry(ByVal device As String) As String
         Dim dataset As New DataSet
-        Dim getData As New DataSetData
         Try
             Dim strSql = "SELECT min(timecollected) from srcdststats where device = @device"
             If mDBDatabaseType = DatabaseType.MYSQL Then

@@ -326,7 +326,6 @@ Partial Public Class LogDB
                 sqlstring = "Select ipnetid, description, dbo.inet_ntoa(device), dbo.inet_ntoa(ipnetstart), dbo.inet_ntoa(ipnetend) from ipnets order by ipnetstart"
 
                 Dim myCommand As New SqlCommand
-                Dim dbData As New PelbeVel.DataSetData()
 
                 Dim conn As New SqlClient.SqlConnection(mConnectionsString)
                 Try
@@ -435,7 +434,6 @@ Partial Public Class LogDB
                 sqlstring = "Select ipnetid, description, dbo.inet_ntoa(device), dbo.inet_ntoa(ipnetstart), dbo.inet_ntoa(ipnetend) from ipnets where ipnetid = " & IPNetID
 
                 Dim myCommand As New SqlCommand
-                Dim dbData As New PelbeVel.DataSetData()
 
                 Dim conn As New SqlClient.SqlConnection(mConnectionsString)
                 Try

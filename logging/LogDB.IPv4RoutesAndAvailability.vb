@@ -323,7 +323,6 @@ Partial Public Class LogDB : Implements mdInterface.LogDbClass
         Dim msSQLstring As String = ""
         Dim myResult As AvailabilityByDevice = Nothing
         Dim result As New DataSet
-        Dim mydata As New DataSetData
 
         ' The report window comes from the shared helper. TimeFrom and TimeTo are written into the
         ' SQL as their ToString text, so they must print as values that compare directly with the

@@ -23,7 +23,6 @@ Partial Public Class LogDB
 
         Dim DBData As DataSet = New DataSet
 
-        Dim DBReply As New PelbeVel.DataSetData
 
         Try
             If mDBDatabaseType = DatabaseType.MSSQL Then
@@ -176,7 +175,6 @@ Partial Public Class LogDB
 
         Dim DBData As DataSet = New DataSet
 
-        Dim DBReply As New PelbeVel.DataSetData
 
         Try
             If mDBDatabaseType = DatabaseType.MSSQL Then
@@ -319,7 +317,6 @@ Partial Public Class LogDB
 
         Dim DBData As DataSet = New DataSet
 
-        Dim DBReply As New PelbeVel.DataSetData
 
         Dim eventcount As Long = 0
         Try
@@ -437,7 +434,6 @@ Partial Public Class LogDB
         Dim vmInfrastructureType As Integer
         Dim vmEnabled As Integer
 
-        Dim retVal As Boolean = True
 
         Try
 

@@ -131,7 +131,6 @@ Partial Public Class LogDB
         Dim res As WMI_ProcessData = Nothing
 
         Dim rcdset As New DataSet
-        Dim DSData As New DataSetData
 
 
         Try
@@ -251,7 +250,6 @@ Partial Public Class LogDB
         Dim res As CPUData = Nothing
 
         Dim rcdset As New DataSet
-        Dim DSData As New DataSetData
 
 
         Try
@@ -349,7 +347,6 @@ Partial Public Class LogDB
         Dim res As MonitorData = Nothing
 
         Dim rcdset As New DataSet
-        Dim DSData As New DataSetData
 
 
         Try
@@ -476,7 +473,6 @@ Partial Public Class LogDB
         Dim res As StorageData = Nothing
 
         Dim rcdset As New DataSet
-        Dim DSData As New DataSetData
 
 
         Try

@@ -24,9 +24,7 @@ Partial Public Class LogDB
                 CMDs = "Delete ipnets where ipnetid = '" & IPnetID & "'"
 
 
-                Dim cmd As New SqlClient.SqlCommand
                 Dim Connection As SqlClient.SqlConnection = Nothing
-                Dim objDSData As New PelbeVel.DataSetData
 
                 ' Open new database connection 
                 Try

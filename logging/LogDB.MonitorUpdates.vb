@@ -201,7 +201,6 @@ Partial Public Class LogDB
         Dim sqlstring As String = ""
         Dim count As Integer = 0
         Dim mydataset As New DataSet
-        Dim dscommon As New PelbeVel.DataSetData
         Try
             If mDBDatabaseType = DatabaseType.MSSQL Then
                 ' The device column is compared with the value INET_ATON returns for Device, not

@@ -21,7 +21,6 @@ Partial Public Class LogDB
         Dim sSQL As String
 
         Dim monDataset As New DataSet
-        Dim localData As New PelbeVel.DataSetData
         Dim monitors As New List(Of SNMPMonitorConfiguration)
 
         Try
@@ -180,7 +179,6 @@ Partial Public Class LogDB
             RaiseEvent LogDBError("SNMPgetAllMonitorsByDeviceAsList", ex.ToString)
             Return Nothing
         Finally
-            localData = Nothing
 
             monDataset = Nothing
 
@@ -200,7 +198,6 @@ Partial Public Class LogDB
         Dim sSQL As String
 
         Dim monDataset As New DataSet
-        Dim localData As New PelbeVel.DataSetData
         Dim monitors As New List(Of SNMPMonitorConfiguration)
 
         Try
@@ -334,7 +331,6 @@ Partial Public Class LogDB
             RaiseEvent LogDBError("SNMPgetAllMonitorsAsList", ex.ToString)
             Return Nothing
         Finally
-            localData = Nothing
 
             monDataset = Nothing
 

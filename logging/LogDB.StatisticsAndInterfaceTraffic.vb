@@ -253,7 +253,6 @@ getfinish:
         Dim ReturnString As String = ""
 
         Dim ds As New DataSet
-        Dim dsdata As New PelbeVel.DataSetData
 
         Try
 

@@ -107,8 +107,6 @@ Partial Public Class LogDB
 
     Public Function UsrMgmt_getUserSettingsByUsername(ByVal UserName As String) As UserSettings
         Dim SQLStringParam(3, 0) As String
-        Dim RS As SqlDataReader
-        Dim RSM As MySqlDataReader
         Dim sqlstring As String
         Dim RetDS As New DataSetData
         Dim TempUserSettings As UserSettings
@@ -195,9 +193,6 @@ Partial Public Class LogDB
 
     Public Function UsrMgmt_getAllReportUsers() As DataSetData
         Dim SQLStringParam(3, 0) As String
-        Dim RS As SqlDataReader
-        Dim RST As OdbcDataReader
-        Dim RSM As MySqlDataReader
         Dim DS As New DataSet
         Dim sqlstring As String
         Dim RetDS As New DataSetData
