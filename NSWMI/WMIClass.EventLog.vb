@@ -316,7 +316,6 @@ Partial Public Class WMIClass
 
     Public Function WMISyncrounousEventWatcher(ByVal Logfile As String, ByVal SinceTime As DateTime) As String
         Try
-            Dim lEventList As New Collection()
             Dim lQuery As New ObjectQuery()
             Dim lWatch As New Stopwatch()
             Dim lLastTime As String = CStr(SinceTime)
@@ -402,7 +401,6 @@ Partial Public Class WMIClass
     Public Function WMIgetEvents(ByVal Logfile As String, ByVal EventStartTime As DateTime, ByVal EventEndTime As DateTime) As List(Of EventMessage)
         Dim lEvents As New List(Of EventMessage)
         Try
-            Dim lEventList As New Collection()
             Dim lQuery As New ObjectQuery()
             Dim lWatch As New Stopwatch()
             Dim lLastTime As String = CStr(EventTime)

@@ -38,7 +38,6 @@ Partial Public Class WMIClass
     ''' UTC offset are fixed regardless of the DateTime's Kind, and the year is not padded.
     ''' </summary>
     Public Function DateTimeToWMIString(ByVal EventTime As DateTime) As String
-        Dim tmpKey As String
         Dim tmpHour, tmpMinuts, tmpSecond As Integer
         Dim Milisecond As String = "000000"
         Dim StdLocalKey As String = "000"
@@ -84,14 +83,10 @@ Partial Public Class WMIClass
         End Try
     End Function
     Public Function DateTimeToWMIStringShort(ByVal EventTime As DateTime) As String
-        Dim tmpKey As String
         Dim tmpHour, tmpMinuts, tmpSecond, tmpYear, tmpMonth, tmpDay As Integer
         Dim Milisecond As String = "000000"
         Dim StdLocalKey As String = "000"
         Dim returnDateTimeText As String = ""
-        Dim ConvertedDateTime As String
-        Dim DateKey As String
-        Dim TimeSnmp As String
         tmpYear = 0
         tmpMonth = 0
         tmpDay = 0
@@ -148,8 +143,6 @@ Partial Public Class WMIClass
     Public Function WMIgetInterfaces() As List(Of SNMP_IfIndexOperationalStatus)
         Dim WMIQuery As String
         Dim Stopper As Stopwatch = New Stopwatch()
-        Dim isTimeOut As Boolean
-        Dim result As Boolean
         WMIQuery = "select * from Win32_NetworkAdapter"
         Dim mgmtquery As ObjectQuery
         Dim mgmtSearcher As ManagementObjectSearcher
@@ -247,8 +240,6 @@ Partial Public Class WMIClass
     Public Function WMIgetInterfaces2() As List(Of SNMP_Interface)
         Dim WMIQuery As String
         Dim Stopper As Stopwatch = New Stopwatch()
-        Dim isTimeOut As Boolean
-        Dim result As Boolean
         WMIQuery = "select * from Win32_PerfRawData_Tcpip_NetworkInterface"
         Dim mgmtquery As ObjectQuery
         Dim mgmtSearcher As ManagementObjectSearcher
@@ -296,8 +287,6 @@ Partial Public Class WMIClass
     Public Function WMIgetInterfaces3() As List(Of SNMP_Interface)
         Dim WMIQuery As String
         Dim Stopper As Stopwatch = New Stopwatch()
-        Dim isTimeOut As Boolean
-        Dim result As Boolean
         WMIQuery = "select * from Win32_NetworkAdapterConfiguration"
         Dim mgmtquery As ObjectQuery
         Dim mgmtSearcher As ManagementObjectSearcher
