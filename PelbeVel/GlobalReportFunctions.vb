@@ -8,7 +8,6 @@ Public Module GlobalReportFunctions
       Dim z As Integer
 
       Dim DeviceString As String = ""
-      Dim DeviceNameString As String = ""
 
       'if number of devices > 0 then
       If DeviceArray.Count > 0 Then

@@ -48,7 +48,6 @@ Imports System.Text
     ''' throws, for example when Data is Nothing.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim Content As New StringBuilder()
         Dim decodedBuffer As String
         Try
             decodedBuffer = System.Text.Encoding.ASCII.GetString(_Data)
