@@ -552,7 +552,6 @@ Partial Public Class SyslogHost
     Public Sub MonitorSNMPNetapp_CPU(ByVal snmpconf As SNMPMonitorConfiguration, ByVal stattime As Long)
         'Get CPU & Memory 
         Dim tempVal As Long 'total CPU USED
-        Dim tempValStr As String = ""
         Try
 
             If Not IsNothing(snmpClient) Then

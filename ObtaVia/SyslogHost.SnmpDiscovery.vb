@@ -14,13 +14,7 @@ Partial Public Class SyslogHost
     ''' SNMP and hardware inventory, then saves. State is not read.
     ''' </summary>
     Public Sub SNMPDiscovery(ByVal State As Object)
-        Dim slotFound, portFound As Boolean
-        Dim sysUpTimeChanged As Boolean = False
-        Dim SNMPObjectIDChanged As Boolean = False
-        Dim SNMPDescriptionChanged As Boolean = False
-        Dim SNMPContactChanged As Boolean = False
-        Dim SNMPLocationChanged As Boolean = False
-        Dim SNMPSysnameChanged As Boolean = False
+        Dim slotFound As Boolean
         Try
 
             ' Disabled devices get status NotManaged and return without logging or saving, so this
@@ -190,7 +184,6 @@ Partial Public Class SyslogHost
                         ' Uptime is fetched the same way whether or not a value is stored. It
                         ' grows on every run, so it is overwritten without a change event.
                         If String.IsNullOrEmpty(DeviceConfiguration.SNMP_SysUPTime) Then
-                            Dim snmpSysUptime As String = ""
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
                                 snmpres = snmpClient.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)
@@ -226,7 +219,6 @@ Partial Public Class SyslogHost
                                 End If
                             End If
                         Else
-                            Dim snmpSysUptime As String = ""
                             Dim snmpres As New PelbeVel.SNMP_Data
                             If String.IsNullOrEmpty(DeviceConfiguration.NetworkAgentID) Then
                                 snmpres = snmpClient.get_SNMPUptimeWithResponse(DeviceConfiguration.IPAddress, DeviceConfiguration.CredentialSNMP.CommunityRead, DeviceConfiguration.CredentialSNMP.CommunityWrite, 3000, 3, DeviceConfiguration.CredentialSNMP.ProtocolVersion)

@@ -30,7 +30,6 @@ Partial Public Class SyslogHost
     ''' buckets and the last value, and runs the configured memory threshold.
     ''' </summary>
     Public Sub MonitorSNMPSynology_Memory(snmpconf As SNMPMonitorConfiguration, StatTime As Long)
-        Dim ThisDevice As ArrayList
 
         ' This is taken once per call from local time and stamps only the statistics row; buckets
         ' and thresholds use the caller's StatTime.
@@ -273,7 +272,6 @@ Partial Public Class SyslogHost
     ''' refreshes the five storage buckets and runs the storage threshold.
     ''' </summary>
     Public Sub MonitorSNMPQNAP_Storage(snmpconf As SNMPMonitorConfiguration, StatTime As Long)
-        Dim ThisDevice As ArrayList
 
         ' This is taken once per call from local time and stamps only the statistics row; buckets
         ' and thresholds use the caller's StatTime.

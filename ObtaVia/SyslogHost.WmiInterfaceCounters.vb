@@ -55,7 +55,6 @@ Partial Public Class SyslogHost
 
 
         Dim dbdata As DbQueueData
-        Dim LogFileData As LogFileQueueData
         Dim dSNMPInterfaceV As SNMP_InterfaceTraffic
         Try
             Dim ifInBytes As Long = 0
@@ -424,7 +423,6 @@ Partial Public Class SyslogHost
         Catch ex As Exception
             RaiseEvent WriteToErrorLog("saveWMIInOutAllCounters " & Me.IPAddress, ex.Message)
         Finally
-            LogFileData = Nothing
             dSNMPInterfaceV = Nothing
             dbdata = Nothing
         End Try
@@ -472,7 +470,6 @@ Partial Public Class SyslogHost
     Public Sub saveSNMPInOut(timecollected As Date, ipaddress As String, IfInterface As Integer, IfInOctets As Long, IfOutOctets As Long, Failed As Boolean)
 
         Dim dbdata As DbQueueData
-        Dim LogFileData As LogFileQueueData
         Dim dSNMPInterfaceV As SNMP_InterfaceTraffic
         Dim ifInBytes As Long
         Dim ifOutBytes As Long
@@ -560,7 +557,6 @@ Partial Public Class SyslogHost
         Finally
             dbdata = Nothing
             dSNMPInterfaceV = Nothing
-            LogFileData = Nothing
 
         End Try
     End Sub
