@@ -98,7 +98,6 @@ Partial Friend Class CustomerManager
     ''' </summary>
     Public Function getDNSHostName(IPAddress As String) As String Implements ISyslogServerManager.getDNSHostName
         Try
-            Dim dnsC As New dnsClass
             Return dnsClass.GetHostname(IPAddress)
 
         Catch ex As Exception

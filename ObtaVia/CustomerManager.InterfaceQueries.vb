@@ -345,7 +345,6 @@ Partial Friend Class CustomerManager
     ''' </summary>
     Public Function SNMPGetAllMonitors(device As String) As DataSetData Implements ISyslogServerManager.SNMPGetAllMonitors
         Try
-            Dim SNMPMons As New ArrayList
             Dim returnds As New DataSetData
             returnds = mdDefaults.ServerDBlog.SNMPgetAllMonitorsByDevice(INET_ATON(device))
 

@@ -191,7 +191,6 @@ Partial Friend Class CustomerManager
     ''' 
     Public Function SNMPGetMonitorByDevice(device As String, OID As String) As SNMPMonitorConfiguration Implements ISyslogServerManager.SNMPGetMonitorByDevice
         Try
-            Dim myArray As New ArrayList
             Dim myDSD As New DataSetData
             myDSD = mdDefaults.ServerDBlog.SNMPgetAllMonitorsByDevice(mdDefaults.INET_ATON(device))
             If Not IsNothing(myDSD) Then
