@@ -99,7 +99,6 @@ Module HWInventory_Cisco
         Dim HWEntitys_New As ArrayList
         Dim mMon As PelbeVel.SNMPMonitorConfiguration
         Dim HWEntitys_OID As List(Of PelbeVel.SNMP_Data_Value)
-        Dim HWEntityOIDs As PelbeVel.SNMP_Data_Value
         Dim HW_Assets As List(Of PelbeVel.Asset_HW_PowerSupply)
         Dim mHWAsset As PelbeVel.Asset_HW_PowerSupply
 
@@ -130,7 +129,6 @@ Module HWInventory_Cisco
             HWEntitys_New = Nothing
             mMon = Nothing
             HWEntitys_OID = Nothing
-            HWEntityOIDs = Nothing
 
             HW_Assets = Nothing
 
@@ -149,7 +147,6 @@ Module HWInventory_Cisco
         Dim HWEntitys_New As ArrayList
         Dim mMon As PelbeVel.SNMPMonitorConfiguration
         Dim HWEntitys_OID As List(Of PelbeVel.SNMP_Data_Value)
-        Dim HWEntityOIDs As PelbeVel.SNMP_Data_Value
         Dim HW_Assets As List(Of PelbeVel.Asset_HW_FAN)
         Dim mHWAsset As PelbeVel.Asset_HW_FAN
 
@@ -179,7 +176,6 @@ Module HWInventory_Cisco
             HWEntitys_New = Nothing
             mMon = Nothing
             HWEntitys_OID = Nothing
-            HWEntityOIDs = Nothing
 
             HW_Assets = Nothing
 

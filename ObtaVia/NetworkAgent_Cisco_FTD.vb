@@ -99,7 +99,6 @@ Module NetworkAgent_Cisco_FTD
         Dim MySNMPWalkReturn As List(Of PelbeVel.SNMP_Walk_Data)
 
         Dim TotalCPUUsage As Double
-        Dim CPUInstance As Double
 
 
         Try

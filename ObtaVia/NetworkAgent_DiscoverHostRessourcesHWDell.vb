@@ -30,7 +30,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_Memory)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -70,7 +69,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 
@@ -192,7 +190,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_PhysicalDisk)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -223,7 +220,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 
@@ -324,7 +320,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_PowerSupply)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -355,7 +350,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 
@@ -438,7 +432,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_FAN)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -469,7 +462,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 
@@ -546,7 +538,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_Temp)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -577,7 +568,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 
@@ -658,7 +648,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
         Dim ManagedNetworkDevices As ArrayList
         Dim MonSettingDiscovery As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim Data As List(Of Asset_HW_Voltage)
         Try
             ManagedNetworkDevices = New ArrayList
@@ -689,7 +678,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWDell
             ManagedNetworkDevices = Nothing
             MonSettingDiscovery = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             Data = Nothing
         End Try
 

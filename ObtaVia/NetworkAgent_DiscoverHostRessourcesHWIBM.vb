@@ -8,7 +8,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_Memory)
         Try
 
@@ -47,7 +46,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function
@@ -145,7 +143,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_PhysicalDisk)
         Try
 
@@ -177,7 +174,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function
@@ -260,7 +256,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_PowerSupply)
         Try
 
@@ -292,7 +287,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function
@@ -375,7 +369,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_Temp)
         Try
 
@@ -407,7 +400,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function
@@ -496,7 +488,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_FAN)
         Try
 
@@ -528,7 +519,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function
@@ -608,7 +598,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
         Dim mReturn As ArrayList
         Dim MConfig As PelbeVel.SNMPMonitorConfiguration
         Dim mValues As List(Of PelbeVel.SNMP_Data_Value)
-        Dim mValue As PelbeVel.SNMP_Data_Value
         Dim R As List(Of PelbeVel.Asset_HW_Voltage)
         Try
 
@@ -640,7 +629,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWIBM
             mReturn = Nothing
             MConfig = Nothing
             mValues = Nothing
-            mValue = Nothing
             R = Nothing
         End Try
     End Function

@@ -20,7 +20,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_Voltage)
         Try
             Res = New ArrayList
@@ -63,7 +62,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -168,7 +166,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_Temp)
         Try
             Res = New ArrayList
@@ -202,7 +199,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -294,7 +290,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_PowerSupply)
         Try
             Res = New ArrayList
@@ -328,7 +323,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -415,7 +409,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_Memory)
         Try
             Res = New ArrayList
@@ -449,7 +442,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -553,7 +545,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_PhysicalDisk)
         Try
             Res = New ArrayList
@@ -587,7 +578,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -668,7 +658,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_FAN)
         Try
             Res = New ArrayList
@@ -702,7 +691,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function
@@ -783,7 +771,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
         Dim Res As ArrayList
         Dim NewMon As SNMPMonitorConfiguration
         Dim SNMPValues As List(Of SNMP_Data_Value)
-        Dim SNMPValue As SNMP_Data_Value
         Dim HW As List(Of Asset_HW_Processor)
         Try
             Res = New ArrayList
@@ -818,7 +805,6 @@ Module NetworkAgent_DiscoverHostRessourcesHWLenovo
             Res = Nothing
             NewMon = Nothing
             SNMPValues = Nothing
-            SNMPValue = Nothing
             HW = Nothing
         End Try
     End Function

@@ -43,8 +43,6 @@ Module NetworkAgent_Synology
     ''' </summary>
     Public Function NetworkAgent_getSNMPSynologyMemoryUsed(ByVal NetworkAgentID As String, ByVal ipaddress As String, ByVal Cred As DeviceCredential) As SNMP_Data
         Dim SNMP_RES As New SNMP_Data
-        Dim snmp_realTotal As Long
-        Dim snmp_realUsed As Long
 
         Try
             ' Any ProtocolVersion other than 2 or 3 is refused before a query is sent.

@@ -80,7 +80,6 @@ Public Class SMTPConnect
     Public Function Connect() As PelbeVel.SNMP_Data
         Dim SNMP_Data As New PelbeVel.SNMP_Data
         Dim TCP As System.Net.Sockets.TcpClient = Nothing
-        Dim SocketMessage As String = ""
         Dim sw As New Stopwatch
         Dim ts As TimeSpan = New TimeSpan
 
@@ -181,7 +180,6 @@ Public Class SMTPConnect
             If TCP IsNot Nothing Then TCP.Close()
             TCP = Nothing
             sw = Nothing
-            SocketMessage = Nothing
         End Try
     End Function
 End Class

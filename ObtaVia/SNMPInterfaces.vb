@@ -92,7 +92,6 @@ Module SNMPInterfaces
     ''' must test for Nothing before reading Data.
     ''' </summary>
     Function SNMPGetAllInterfacesByDatasetData(ByVal device As String) As DataSetData
-        Dim myids As New ArrayList
         Dim templdata As New DataSetData
         Try
             ' The lookup key is INET_ATON(device), not the raw device string.
@@ -114,7 +113,6 @@ Module SNMPInterfaces
         Finally
             ' Clearing the locals here does not affect the caller, because the returned reference
             ' was already taken when Return ran.
-            myids = Nothing
             templdata = Nothing
         End Try
     End Function
@@ -123,7 +121,6 @@ Module SNMPInterfaces
     ''' query.
     ''' </summary>
     Function SNMPGetAllInterfacesWithStatsByDatasetData(ByVal device As String) As DataSetData
-        Dim myids As New ArrayList
         Dim templdata As New DataSetData
         Try
             templdata = ServerDBlog.SNMPgetAllInterfacesByDeviceWithStats(INET_ATON(device))
@@ -138,7 +135,6 @@ Module SNMPInterfaces
         Catch ex As Exception
             Return Nothing
         Finally
-            myids = Nothing
             templdata = Nothing
         End Try
     End Function
@@ -146,11 +142,9 @@ Module SNMPInterfaces
         Dim mySNMPData As Byte()
         Try
             Dim sOID As String = ""
-            Dim sOIDType As String = ""
             Try
                 Dim tempdata As Object
                 Dim myData As SNMP_Data
-                Dim foundError As Boolean = False
                 Dim oidArray As New ArrayList
 
                 ' Octet and unicast counters come from the 64-bit table because a 32-bit octet
@@ -179,7 +173,6 @@ Module SNMPInterfaces
                 oidArray.Add("1.3.6.1.2.1.2.2.1.22") 'outspecific
 
 
-                Dim mySNMPDataArrayList As New ArrayList
                 Dim myInterface As New SNMP_IfIndexOperationalStatus
                 ' One agent get per OID, each with a 3000 timeout, so an unresponsive device can
                 ' cost up to 17 × 3000 = 51000 in the agent's timeout unit.

@@ -74,7 +74,6 @@ Module SQLModule
     End Function
     Public Function RetrieveDatasetMSSql(ByVal SqlString As String, Optional ByVal Page As Integer = 0, Optional ByVal PageSize As Integer = 0, Optional ByVal SQLCountString As String = "") As DataSetData
         Try
-            Dim StatusText As String = ""
             Dim DataSet As New DataSetData
             Dim DBTotalPages As Long
             'Check for Valid Connection
@@ -181,7 +180,6 @@ Module SQLModule
     End Function
     Public Function RetrieveDatasetMySql(ByVal SqlString As String, Optional ByVal Page As Integer = 0, Optional ByVal PageSize As Integer = 0, Optional ByVal SQLCountString As String = "", Optional ByVal DatasetTableName As String = "") As DataSetData
         Try
-            Dim StatusText As String = ""
             Dim DataSet As New DataSetData
             Dim DBTotalPages As Long
             Dim DBTotalRecords As Long

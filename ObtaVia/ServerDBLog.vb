@@ -62,7 +62,6 @@ Module ServerDBLogErrorHandler
     ''' per day in DefErrorFileFolder, and failures go to the Windows event log.
     ''' </summary>
     Public Sub ServerDBLog_ErrorHandler(ByVal SubRoutine As String, ByVal ErrorMessage As String)
-        Dim ServerDBLogErrorEvent As New ServerDBLogErrorClass
         Dim ServerDBLogErrorEntry As New LogFileQueueData
 
         Try
@@ -93,7 +92,6 @@ Module ServerDBLogErrorHandler
 
         Finally
             ServerDBLogErrorEntry = Nothing
-            ServerDBLogErrorEvent = Nothing
         End Try
     End Sub
 

@@ -270,7 +270,6 @@ Module WindowsServicesBaselineModule
                             myreturnevent = myFgswremotefile.ReturnRemoteDirFiles(ServerConfiguration.DefWindowsServicesBaselineFolder & "\" & Devsettings.DeviceID, "*.servicesdump")
                             If myreturnevent.Status Then
                                 For Each myfile As String In myreturnevent.RemoteData
-                                    Dim myheaderfile As New WindowsServicesDumpHeaderFile
                                     Dim myFileInstalledWinServices As List(Of WindowsServiceInfo) = LoadWindowsServicesDumpFromDisk(myfile)
                                     If Not IsNothing(myFileInstalledWinServices) Then
                                         Dim newdumpheaderfile As New WindowsServicesDumpHeaderFile
@@ -340,13 +339,11 @@ Module WindowsServicesBaselineModule
 
                     Console.WriteLine("Windows Services Changes : " & myDiffinfoonlyChangedWindowsServices.Count)
                     Console.WriteLine("")
-                    Dim mybaselinestatus As Boolean = True
                     For Each itm In myDiffinfoonlyChangedWindowsServices
                         Console.WriteLine(itm.InstallState.ToString & " : " & itm.DisplayName)
                     Next
                     Return myDiffinfoonlyChangedWindowsServices
                 Else
-                    Dim mybaselinestatus As Boolean = False
                     Return myDiffinfoonlyChangedWindowsServices
                 End If
             Else

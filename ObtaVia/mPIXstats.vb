@@ -64,7 +64,6 @@ Public Class PIXConnectionStatsClass
 
 
         Dim xRtn As New PIXStatsRecord
-        Dim Loopc As Integer = 0
 
         Try
             If DebugPixConnectionStats = True Then
@@ -94,7 +93,6 @@ Public Class PIXConnectionStatsClass
             ' The return value is fixed before Finally runs, so clearing xRtn here does not change
             ' what the caller gets.
             xRtn = Nothing
-            Loopc = 0
         End Try
 
     End Function

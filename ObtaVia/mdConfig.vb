@@ -29,11 +29,9 @@ Module mdConfig
             ' The ServerID is generated once and written by the final save, so later starts reuse
             ' it.
             If ServerConfiguration.ServerID = "" Then
-                Dim m_Guid As New Guid
                 ServerConfiguration.ServerID = Guid.NewGuid.ToString
             End If
             If ServerConfiguration.RegistrationNr = "" Then
-                Dim m_Guid As New Guid
                 ServerConfiguration.RegistrationNr = Guid.NewGuid.ToString
             End If
             ' An error folder that is missing on disk falls back to the default under AppPath. The

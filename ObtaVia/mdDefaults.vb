@@ -585,9 +585,6 @@ Module mdDefaults
             Dim lngval As Double
             Dim sVals() As String
             Dim i As Integer
-            Dim shift As Integer
-            Dim localipAddress As String
-            shift = 256
 
             sVals = Split(ipaddress, ".")
             If UBound(sVals) = 3 Then
@@ -604,7 +601,6 @@ Module mdDefaults
     Public Function INET_NTOA(ByVal Longip As Long) As String
         Try
             Dim sdotIp As String, lCurrent As Long, iCount As Integer
-            Dim byteIp As Object
             sdotIp = ""
 
             For iCount = 1 To 4
@@ -664,13 +660,8 @@ Module mdDefaults
     Public Function getDrivesFromDeviceSettingsCollection() As ArrayList
 
         Dim myDeviceSettings As DeviceSettings
-        Dim myCustomerDevices As New DeviceSettingsCollection
-        Dim dr As Object
-        Dim CustomerID As String
-        Dim currentCustomerID As String
         Dim currentDevice As DictionaryEntry
         Dim myArray As ArrayList
-        Dim currentcustomer As String
         Dim myDiscoveredDeviceTypeList As List(Of DiscoveredDevice)
         Dim rootpath As String = Nothing
         Dim devicename As String = Nothing
@@ -870,9 +861,6 @@ Module mdDefaults
             Dim selectedtextcolor As String = "'#A0A0A0'"
 
             Dim message As String
-            Dim mydateinttoday As Integer
-            Dim mydateintweek As Integer
-            Dim mydateintpreviousweek As Integer
 
             Dim sb As New StringBuilder
             sb.AppendLine("<html>")

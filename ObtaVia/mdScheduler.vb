@@ -135,7 +135,6 @@ Module mdScheduler
 
                 Case PelbeVel.ScheduleActions.GETPUBLICSERVERINFO
                     Try
-                        Dim DNS As New dnsClass
 
                         Dim sIPAddress As String
                         sIPAddress = dnsClass.GetIPAddress
@@ -780,7 +779,6 @@ Module mdScheduler
                 'if startet then stop
                 Dim Stopschedulerstatus As StopScheduleStatus = ScheduleList.Item(ScheduleID).stopscheduler
 
-                Dim Ok As Boolean = True
                 SaveScheduleSettingsToDisk(mdSyslogfilesfolders.AppPath & "/schedules.xml", ScheduleSettingsList)
                 RaiseEvent DebugError("StopSchedule - Successfull", ScheduleID)
 
@@ -803,7 +801,6 @@ Module mdScheduler
 
                 Dim Stopschedulerstatus As StopScheduleStatus = ScheduleList.Item(ScheduleID).stopscheduler
 
-                Dim Ok As Boolean = True
                 ScheduleList.Remove(ScheduleID)
                 ScheduleSettingsList.Remove(ScheduleID)
                 SaveScheduleSettingsToDisk(mdSyslogfilesfolders.AppPath & "/schedules.xml", ScheduleSettingsList)

@@ -742,7 +742,6 @@ Module mdThresholdHandler
     ''' </summary>
     Public Function checkSystemMonitorThreshold(ByVal snmpconf As SNMPMonitorConfiguration, ByVal newdata As Double, ByVal DeviceConfiguration As DeviceSettings, ByVal StatTime As Long, ByVal EventAction As mLogMessageEventAction) As SNMPMonitorConfiguration
         Try
-            Dim lv As Long = 0
 
             If snmpconf.EnableThreshold = True Then
 
@@ -906,7 +905,6 @@ Module mdThresholdHandler
     ''' </summary>
     Public Function checkStringBasedMonitorThreshold(ByVal snmpconf As SNMPMonitorConfiguration, ByVal StringVal As String, ByVal DeviceConfiguration As DeviceSettings, ByVal StatTime As Long, ByVal EventAction As mLogMessageEventAction) As SNMPMonitorConfiguration
         Dim ThresHoldStrArray As ArrayList
-        Dim lv As Long = 0
         Dim myeventreturn As LogMessageEventReturn
         Try
 

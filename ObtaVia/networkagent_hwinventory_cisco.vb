@@ -15,7 +15,6 @@ Module NetworkAgent_HWInventory_Cisco
         Dim returnValue As ArrayList
         Dim m As SNMPMonitorConfiguration
         Dim ListSNMPOIDs As List(Of SNMP_Data_Value) 'Liste aller notwendigen OID zum Discovern, in Abhängkeit welche OID Werte eingegeben wurden
-        Dim OIDData As SNMP_Data_Value
         Dim TempListOfSNMPHWPSU As List(Of Asset_HW_PowerSupply)
         Try
             returnValue = New ArrayList
@@ -43,7 +42,6 @@ Module NetworkAgent_HWInventory_Cisco
             returnValue = Nothing
             m = Nothing
             ListSNMPOIDs = Nothing
-            OIDData = Nothing
             TempListOfSNMPHWPSU = Nothing
             SNMPHWInfo = Nothing
         End Try
@@ -161,7 +159,6 @@ Module NetworkAgent_HWInventory_Cisco
         Dim returnValue As ArrayList
         Dim m As SNMPMonitorConfiguration
         Dim ListSNMPOIDs As List(Of SNMP_Data_Value) 'Liste aller notwendigen OID zum Discovern, in Abhängkeit welche OID Werte eingegeben wurden
-        Dim OIDData As SNMP_Data_Value
         Dim TempListOfSNMPHWFAN As List(Of Asset_HW_FAN)
         Try
             returnValue = New ArrayList
@@ -187,7 +184,6 @@ Module NetworkAgent_HWInventory_Cisco
             returnValue = Nothing
             m = Nothing
             ListSNMPOIDs = Nothing
-            OIDData = Nothing
             TempListOfSNMPHWFAN = Nothing
             SNMPHWInfo = Nothing
         End Try

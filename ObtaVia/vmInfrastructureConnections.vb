@@ -625,10 +625,8 @@ Public Class vmInfrastructureConnections
         Dim iHostNotUpdateCount As Integer = 0
         Dim iDataStoreAddCount As Integer = 0
         Dim iDataStoreUpdateCount As Integer = 0
-        Dim iDataStoreNotUpdateCount As Integer = 0
         Dim iNetworkAddCount As Integer = 0
         Dim iNetworkUpdateCount As Integer = 0
-        Dim iNetworkNotUpdateCount As Integer = 0
         Try
             ' All four inventories are fetched before any database write. Each section below
             ' then runs on its own, so a Nothing list in one section skips only that section
@@ -928,8 +926,6 @@ Public Class vmInfrastructureConnections
     Public Function vmInfrastructure_DiscoverVirtualResourcesFromConnectionGuestSnapshots(vmInfrastructureID As String) As PelbeVel.VMActionResult
         Dim vmSnapshotList As List(Of PelbeVel.vmSnapshotInfo)
         Dim GuestSnapShotList As List(Of PelbeVel.vmSnapshotInfo)
-        Dim iSnapshotAddCount As Integer = 0
-        Dim iSnapshotUpdateCount As Integer = 0
         Dim vmResult As New PelbeVel.VMActionResult
         Try
             vmSnapshotList = vmInfrastructure_DiscoverGuestSnapshotsFromConnection(vmInfrastructureID)
