@@ -98,8 +98,6 @@ Module NetworkAgent_Cisco_FTD
         Dim MyreturnSNMPData As New PelbeVel.SNMP_Data
         Dim MySNMPWalkReturn As List(Of PelbeVel.SNMP_Walk_Data)
 
-        Dim TotalCPUUsage As Double
-
 
         Try
             If String.IsNullOrEmpty(NetworkAgentID) = True Then Return Nothing

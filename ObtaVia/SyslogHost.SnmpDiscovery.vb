@@ -14,7 +14,6 @@ Partial Public Class SyslogHost
     ''' SNMP and hardware inventory, then saves. State is not read.
     ''' </summary>
     Public Sub SNMPDiscovery(ByVal State As Object)
-        Dim slotFound As Boolean
         Try
 
             ' Disabled devices get status NotManaged and return without logging or saving, so this

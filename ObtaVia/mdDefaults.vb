@@ -584,7 +584,6 @@ Module mdDefaults
         Try
             Dim lngval As Double
             Dim sVals() As String
-            Dim i As Integer
 
             sVals = Split(ipaddress, ".")
             If UBound(sVals) = 3 Then
@@ -662,7 +661,6 @@ Module mdDefaults
         Dim myDeviceSettings As DeviceSettings
         Dim currentDevice As DictionaryEntry
         Dim myArray As ArrayList
-        Dim myDiscoveredDeviceTypeList As List(Of DiscoveredDevice)
         Dim rootpath As String = Nothing
         Dim devicename As String = Nothing
         Try

@@ -305,7 +305,6 @@ Partial Public Class LogDB
 
         ' Delete the events of an alert
         Dim deleteEventsSQL As String
-        Dim deleteAlertEventColSQL As String
 
         Try
 

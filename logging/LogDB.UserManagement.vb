@@ -107,7 +107,6 @@ Partial Public Class LogDB
 
     Public Function UsrMgmt_getUserSettingsByUsername(ByVal UserName As String) As UserSettings
         Dim SQLStringParam(3, 0) As String
-        Dim sqlstring As String
         Dim RetDS As New DataSetData
         Dim TempUserSettings As UserSettings
 
