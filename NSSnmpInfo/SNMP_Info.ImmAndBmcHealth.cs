@@ -36,7 +36,6 @@ namespace NSSnmpInfo
                                 Data.OID = Strings.Right(Data.OID, Data.OID.Length - 1);
                             }
                             string[] TmpOid = Strings.Split(Data.OID, ".");
-                            bool ip = true;
                             // The trailing dot keeps column 1 from also matching columns 10 to 19.
                             // For example, "...12.2.1.1." does not match an OID beginning
                             // "...12.2.1.10.", so each column prefix picks out exactly one column
@@ -45,7 +44,7 @@ namespace NSSnmpInfo
                             // Only index-column rows create list entries. A walk returns a table
                             // column by column in OID order, so every index row arrives before the
                             // name and status rows that look those entries up.
-                            if (ip == isIndexColumn)
+                            if (isIndexColumn)
                             {
                                 var hwPhysicalDisk = new Asset_HW_PhysicalDisk();
                                 // Index comes from the value of the index column, not from the
@@ -57,7 +56,7 @@ namespace NSSnmpInfo
                             else
                             {
                                 bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.2.");
-                                if (ip == isNameColumn)
+                                if (isNameColumn)
                                 {
                                     // The row index is the last arc of the OID. For example,
                                     // "1.3.6.1.4.1.19046.11.1.1.12.2.1.2.3" gives 3, which is then
@@ -73,7 +72,7 @@ namespace NSSnmpInfo
                                 else
                                 {
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.12.2.1.3.");
-                                    if (ip == isStatusColumn)
+                                    if (isStatusColumn)
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_PhysicalDisk>(x => x.Index == rowIndex);
@@ -124,12 +123,11 @@ namespace NSSnmpInfo
                                 Data.OID = Strings.Right(Data.OID, Data.OID.Length - 1);
                             }
                             string[] TmpOid = Strings.Split(Data.OID, ".");
-                            bool ip = true;
                             // The trailing dot keeps column 1 from matching column 10, which this
                             // method reads for status. For example, "...3.2.1.1." does not match
                             // "...3.2.1.10.5".
                             bool isIndexColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.1.");
-                            if (ip == isIndexColumn)
+                            if (isIndexColumn)
                             {
                                 var hwFAN = new Asset_HW_FAN();
                                 hwFAN.Index = Conversions.ToInteger(Data.Value);
@@ -138,7 +136,7 @@ namespace NSSnmpInfo
                             else
                             {
                                 bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.2.");
-                                if (ip == isNameColumn)
+                                if (isNameColumn)
                                 {
                                     // The last OID arc is the row index. For example,
                                     // "...3.2.1.10.4" updates the fan whose Index is 4.
@@ -153,7 +151,7 @@ namespace NSSnmpInfo
                                 else
                                 {
                                     bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.3.2.1.10.");
-                                    if (ip == isStatusColumn)
+                                    if (isStatusColumn)
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_FAN>(x => x.Index == rowIndex);
@@ -203,9 +201,8 @@ namespace NSSnmpInfo
                                 Data.OID = Strings.Right(Data.OID, Data.OID.Length - 1);
                             }
                             string[] TmpOid = Strings.Split(Data.OID, ".");
-                            bool ip = true;
                             bool isIndexColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.1.");
-                            if (ip == isIndexColumn)
+                            if (isIndexColumn)
                             {
                                 var hwVoltage = new Asset_HW_Voltage();
                                 hwVoltage.Index = Conversions.ToInteger(Data.Value);
@@ -214,7 +211,7 @@ namespace NSSnmpInfo
                             else
                             {
                                 bool isNameColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.2.");
-                                if (ip == isNameColumn)
+                                if (isNameColumn)
                                 {
                                     rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                     var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
@@ -224,7 +221,7 @@ namespace NSSnmpInfo
                                 else
                                 {
                                     bool isValueColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.3.");
-                                    if (ip == isValueColumn)
+                                    if (isValueColumn)
                                     {
                                         rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                         var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
@@ -239,7 +236,7 @@ namespace NSSnmpInfo
                                         // failed to match. Its prefix "...2.2.1.11." cannot be
                                         // caught by the column 1 test because of the trailing dot.
                                         bool isStatusColumn = Data.OID.StartsWith("1.3.6.1.4.1.19046.11.1.1.2.2.1.11.");
-                                        if (ip == isStatusColumn)
+                                        if (isStatusColumn)
                                         {
                                             rowIndex = Conversions.ToLong(TmpOid[TmpOid.Length - 1]);
                                             var matchesRow = new Predicate<Asset_HW_Voltage>(x => x.Index == rowIndex);
