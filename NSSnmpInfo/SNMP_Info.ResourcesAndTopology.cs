@@ -125,7 +125,7 @@ namespace NSSnmpInfo
         }
 
         /// <summary>
-        /// Total, free and used real memory as text in an ArrayList, in that order.
+        /// Total, used and available (free) real memory as text in an ArrayList, in that order.
         /// </summary>
         public SNMP_Data getSNMPSynologyMemoryUsed(string IPAddress, string readcommunity, int version)
         {
@@ -140,8 +140,8 @@ namespace NSSnmpInfo
             if (Values != null)
             {
                 long RealTotal = Conversions.ToLong(Values[0]);
-                long RealUsed = Conversions.ToLong(Values[1]);
-                Result.Value = new ArrayList { RealTotal.ToString(), (RealTotal - RealUsed).ToString(), RealUsed.ToString() };
+                long RealAvailable = Conversions.ToLong(Values[1]);
+                Result.Value = new ArrayList { RealTotal.ToString(), (RealTotal - RealAvailable).ToString(), RealAvailable.ToString() };
             }
             return Result;
         }
