@@ -216,7 +216,8 @@ Public Class InfrastructureTests
             Using Archive As New ICSharpCode.SharpZipLib.Zip.ZipFile(Zip)
                 Assert.NotNull(Archive.GetEntry(Name))
             End Using
-            Assert.False(File.Exists(LogPath))
+            ' The archiving thread marks the row archived before it deletes the log file.
+            Assert.True(ServerFixture.WaitFor(Function() Not File.Exists(LogPath), 30), "log file removed")
             File.Delete(Zip)
         Finally
             Server.Sql("DELETE FROM logfiles WHERE filename = @p", Name)

@@ -20,7 +20,8 @@ Public Class LogDBTests
         Dim Data = NewEventAlert("10.77.2.1")
         Db.StartDBWriteThread()
         Db.PutToDBQueue(Data)
-        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 15), String.Join(Environment.NewLine, Errors))
+        ' The alert, its mapping and the event are three statements; the event is written last.
+        Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString) AndAlso Db.getEventProperties(Data.EventID.ToString).Status, 15), String.Join(Environment.NewLine, Errors))
         Dim EventRow = Db.getEventProperties(Data.EventID.ToString)
         Assert.Equal(1, EventRow.Data.Tables(0).Rows.Count)
         Assert.Equal(Data.EventMessage, EventRow.Data.Tables(0).Rows(0)("event").ToString)
@@ -56,7 +57,7 @@ Public Class LogDBTests
         ' and the file-queue timer StartDBWriteThread started hands the file on to the writer.
         Db.refreshDBConnectionCredentials(DbUser, DbPassword, DbHost, DbName, DatabaseType.MYSQL)
         Assert.True(WaitFor(Function() Db.checkIfAlertExist(Data.AlertID.ToString), 45))
-        Assert.Empty(Directory.GetFiles(Folder, "*.dbtr"))
+        Assert.True(WaitFor(Function() Directory.GetFiles(Folder, "*.dbtr").Length = 0, 10))
     End Sub
 
     <Fact>
