@@ -111,7 +111,7 @@ Partial Public Class LogDB
                 ", " & _
                 "statusseverity = " & SNMPMonitor.Status & _
                 ", " & _
-                "lastvalue = " & SNMPMonitor.LastValue & _
+                "lastvalue = " & SNMPMonitor.LastValue.ToString(Globalization.CultureInfo.InvariantCulture) & _
                 ", lasttextvalue = @lasttextvalue" & _
                 " where id = " & SNMPMonitor.MonitorID
 

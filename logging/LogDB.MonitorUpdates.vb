@@ -414,7 +414,7 @@ Partial Public Class LogDB
                 "clearthresholdvalue = @clearthresholdvalue, " &
                 "thresholdstrvalue = @thresholdstrvalue, " &
                 "clearthresholdstrvalue = @clearthresholdstrvalue, " &
-                "valuescale=" & SNMPMonitor.ValueScale & ", " &
+                "valuescale=" & SNMPMonitor.ValueScale.ToString(Globalization.CultureInfo.InvariantCulture) & ", " &
                 "valuescaletype=" & SNMPMonitor.ValueScaleType & ", " &
                 "enablenotification=" & _EnableNotification & ", " &
                 "notificationlistid = @notificationlistid" &
@@ -469,7 +469,7 @@ Partial Public Class LogDB
                         "clearthresholdvalue = @clearthresholdvalue, " &
                         "thresholdstrvalue = @thresholdstrvalue, " &
                         "clearthresholdstrvalue = @clearthresholdstrvalue, " &
-                        "valuescale=" & SNMPMonitor.ValueScale & ", " &
+                        "valuescale=" & SNMPMonitor.ValueScale.ToString(Globalization.CultureInfo.InvariantCulture) & ", " &
                         "valuescaletype=" & SNMPMonitor.ValueScaleType & ", " &
                         "enablenotification=" & _EnableNotification & ", " &
                         "notificationlistid = @notificationlistid" &
