@@ -61,7 +61,7 @@ Public Class LogDBTests
     End Sub
 
     <Fact>
-    Public Sub MonitorUpdate_KeepsScaleAndNotificationList()
+    Public Sub MonitorUpdate_KeepsScaleNotificationListAndLastValue()
         Dim Db = NewLogDB()
         Dim Errors As New List(Of String)
         AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
@@ -72,11 +72,23 @@ Public Class LogDBTests
         Monitor.ValueScale = 2.5
         Monitor.ValueScaleType = ScaleType.PercentageValue
         Monitor.NotificationListID = "list-1"
-        Assert.True(Db.SNMP_UpdateMonitor(Monitor), String.Join(Environment.NewLine, Errors))
+        Monitor.LastValue = 12.5
+        ' Fractional values under a comma-decimal culture still make valid SQL.
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(Db.SNMP_UpdateMonitor(Monitor), String.Join(Environment.NewLine, Errors))
+            Assert.True(Db.SNMP_UpdateMonitorStatus(Monitor), String.Join(Environment.NewLine, Errors))
+            Monitor.ThresholdValue = 85.5
+            Assert.True(Db.SNMP_AddMonitor(Monitor) > 0, String.Join(Environment.NewLine, Errors))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
         Dim Stored = Db.SNMPgetMonitorByDevice(Device, ID)
         Assert.Equal(2.5, Stored.ValueScale)
         Assert.Equal(ScaleType.PercentageValue, Stored.ValueScaleType)
         Assert.Equal("list-1", Stored.NotificationListID)
+        Assert.Equal(12.5, Stored.LastValue)
     End Sub
 
     <Fact>
@@ -105,6 +117,28 @@ Public Class LogDBTests
         Assert.True(Db.Delete_Asset_ServiceContract_Device_ByDeviceID(DeviceID, First).Status)
         Assert.Null(Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(First))
         Assert.Equal(DeviceID, Db.Get_Asset_ServiceContracts_Devices_ByServiceContractID(Second).Single().deviceID)
+    End Sub
+
+    <Fact>
+    Public Sub FeatureRole_AddedIsDeleted()
+        Dim Db = NewLogDB()
+        Dim Role As New Asset_SW_FeatureRole With {.DeviceID = Guid.NewGuid.ToString, .RoleName = "Web Server", .RoleID = 2}
+        Assert.True(Db.Add_Asset_SW_FeatureRole(Role))
+        Assert.True(Db.Delete_Asset_SW_FeatureRole(Role.DeviceID, Role.RoleName))
+        Assert.Empty(Db.Get_Asset_SW_FeatureRolesAsList(Role.DeviceID))
+    End Sub
+
+    <Fact>
+    Public Sub InterfaceByDevice_ReadsTheRequestedInterfaceAndItsType()
+        Dim Db = NewLogDB()
+        Dim Device As Long = New Random().Next(100000, 900000)
+        For Each Index In {5, 6}
+            Dim Port As New SNMP_IfIndexOperationalStatus With {.NodeIndex = Index, .NodeDescr = "eth" & Index, .NodeIfName = "eth" & Index, .NodeIfAlias = "", .NodePhysAddress = "", .NodeLastChange = "0", .InterfaceType = SNMP_InterfaceType.WMIInterface}
+            Assert.True(Db.SNMP_AddInterface(Device, Port))
+        Next
+        Dim Found = Db.SNMPgetInterfaceByDevice(Device, 6, SNMP_InterfaceType.WMIInterface)
+        Assert.Equal(6, CInt(Found.IfIndex))
+        Assert.Equal(SNMP_InterfaceType.WMIInterface, Found.InterfaceType)
     End Sub
 
     <Fact>
