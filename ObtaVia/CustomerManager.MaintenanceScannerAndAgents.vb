@@ -149,11 +149,11 @@ Partial Friend Class CustomerManager
     End Function
     Public Function deviceIDExist(ByVal DeviceID As String) As Boolean Implements ISyslogServerManager.deviceIDExist
         Try
-            Dim tmpHost As DeviceSettings
+            Dim tmpHost As SyslogHost
             Dim hostEnumerator As IDictionaryEnumerator
             hostEnumerator = mHostObject.GetEnumerator
             Do While hostEnumerator.MoveNext
-                tmpHost = hostEnumerator.Current
+                tmpHost = hostEnumerator.Value
                 If tmpHost.DeviceID = DeviceID Then
                     Return True
                 End If
