@@ -88,6 +88,7 @@ Partial Friend Class CustomerManager
 
                 WMIInterfaces = mHostObject(Device).WMIgetAllInterfacesFromDevice
                 If IsNothing(WMIInterfaces) = False Then
+                    If IsNothing(FoundInterfaces) Then FoundInterfaces = New List(Of SNMP_IfIndexOperationalStatus)
                     For Each discoveredInterface In WMIInterfaces
                         FoundInterfaces.Add(discoveredInterface)
                     Next
@@ -104,7 +105,7 @@ Partial Friend Class CustomerManager
             If IsNothing(WMIInterfaces) = False Then
                 ' The count logged is the whole merged list, including SNMP entries, not only the
                 ' WMI ones.
-                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & FoundInterfaces.Count & " WMI Interfaces ")
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - found " & If(IsNothing(FoundInterfaces), 0, FoundInterfaces.Count) & " WMI Interfaces ")
             Else
                 ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " No WMI Interfaces found")
             End If
@@ -142,7 +143,8 @@ Partial Friend Class CustomerManager
                         Dim h = vm_getInfrastructureHostByDeviceID(DeviceConfig.DeviceID)
 
                         If IsNothing(h) = False Then
-                            FoundInterfaces.AddRange(VirtualInfrastructureConnections.vmInfrastructure_DiscoverHostNicsFromConnection(h.vmInfrastructureID, h.vmInstanceUUID))
+                            Dim hostNics As List(Of SNMP_IfIndexOperationalStatus) = VirtualInfrastructureConnections.vmInfrastructure_DiscoverHostNicsFromConnection(h.vmInfrastructureID, h.vmInstanceUUID)
+                            If IsNothing(FoundInterfaces) Then FoundInterfaces = hostNics Else FoundInterfaces.AddRange(hostNics)
                         End If
 
                     End If
