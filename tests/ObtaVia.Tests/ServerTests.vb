@@ -178,6 +178,7 @@ Public Class ServerTests
 
             ' Maintenance by DeviceID finds the added device with the discovered one in the list.
             Dim DeviceID As String = Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID
+            Assert.True(Server.Manager.deviceIDExist(DeviceID), "device ID found")
             Dim Entered As ActionResult = Server.Manager.Maint_DeviceEnterMaintenanceModeByDeviceID(DeviceID, "obtatests", "obtatests")
             Assert.True(Entered.Status, Entered.StatusText)
             Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByDeviceID(DeviceID).StatusText)
@@ -190,6 +191,40 @@ Public Class ServerTests
         Assert.True(Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(ServerFixture.TestDevice).DeviceID, ServerFixture.TestDevice))
         Assert.DoesNotContain(ServerFixture.TestDevice, File.ReadAllText(GrantedFile))
         Assert.Equal(0L, Server.Sql("SELECT COUNT(*) FROM devices WHERE ipaddress = INET_ATON(@p)", ServerFixture.TestDevice))
+    End Sub
+
+    <Fact>
+    Public Sub VMHost_WhoseSnmpGivesNothing_IsRediscoveredWithItsHostNics()
+        Const VMHost As String = "127.0.0.8"
+        Dim ID As String = "obtatests-rediscover"
+        Server.Sql("DELETE FROM snmpinterfaces WHERE device = INET_ATON(@p)", VMHost)
+        For Each Credential In {New DeviceCredential With {.ID = ID, .Name = ID, .CredentialType = DeviceCredentialType.VMware, .Username = "administrator@vsphere.local", .Password = "StandIn-vCenter-1", .Port = 443},
+                                New DeviceCredential With {.ID = ID & "-snmp", .Name = ID, .CredentialType = DeviceCredentialType.SNMP, .CommunityRead = "public", .ProtocolVersion = 2}}
+            Server.Manager.DeleteDeviceCredential(Credential.ID)
+            Assert.True(Server.Manager.CreateDeviceCredential(Credential))
+        Next
+        Try
+            ' No snmpd answers on the host's address.
+            Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = VMHost, .HostName = ID, .DeviceType = "VMHOST", .CredentialSNMP_ID = ID & "-snmp"}).State)
+            Assert.True(Server.Manager.vm_AddvmInfrastructureConfiguration(New vmInfrastructureConfiguration With {.vmInfrastructureID = ID, .Hostname = "127.0.0.1",
+                .vmCredentialID = ID, .vmInfrastructureType = vmInfrastructureType.VMwareVirtualCenter, .Enabled = True}))
+            Assert.True(Server.Manager.vm_ConnectVirtualInfrastructureConnectionToVirtualInfrastructure(ID).Status)
+            Assert.True(Server.Manager.vm_DiscoverVirtualResourcesFromVirtualInfrastructureConnection(ID).Status)
+            Dim Host As vmInfrastructureHost = Server.Manager.vm_getInfrastructureHostsByVirtualInfrastructureID(ID).First()
+            Host.DeviceID = Server.Manager.getDeviceSettings(VMHost).DeviceID
+            Assert.True(Server.Manager.vm_MapInfrastructureHostToDeviceID(Host))
+
+            ' The rediscovery runs through with the host's NICs and returns the stored list.
+            Assert.NotNull(Server.Manager.SNMPReDiscoverAllInterfacesReturnList(VMHost))
+        Finally
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(VMHost)?.DeviceID, VMHost)
+            Server.Manager.vm_DeletevmInfrastructureConfiguration(ID)
+            For Each Table As String In {"configuration", "device", "deviceguestnic", "host", "datastore", "network", "snapshot"}
+                Server.Sql("DELETE FROM vminfrastructure" & Table & " WHERE vminfrastructureid = @p", ID)
+            Next
+            Server.Manager.DeleteDeviceCredential(ID)
+            Server.Manager.DeleteDeviceCredential(ID & "-snmp")
+        End Try
     End Sub
 
     Private Function ProfileFile(Device As String) As String
