@@ -428,6 +428,10 @@ Partial Public Class SyslogHost
                     Return False
                 End If
             Else
+                If Not IsNothing(MaintenanceTimer) Then
+                    MaintenanceTimer.Dispose()
+                    MaintenanceTimer = Nothing
+                End If
                 DeviceConfiguration.State = DeviceState.Maintenance
                 DeviceConfiguration.MaintenanceScheduled = False
                 DeviceConfiguration.MaintenanceStartDateTime = DateTime.Now
@@ -454,12 +458,16 @@ Partial Public Class SyslogHost
     End Function
 
     ''' <summary>
-    ''' Immediate, unscheduled maintenance. No timer is armed, so only a call to ExitMaintenanceMode
-    ''' ends it.
+    ''' Immediate, unscheduled maintenance. No timer is armed and a pending scheduled end is
+    ''' cancelled, so only a call to ExitMaintenanceMode ends it.
     ''' </summary>
     Public Function EnterMaintenanceMode(Optional ByVal Description As String = "", Optional Username As String = "") As Boolean
         Try
             ServerDBlog.SendErrorMessage("EnterMaintenanceMode", "EnterMaintenanceMode Called for Device : " & DeviceConfiguration.IPAddress)
+            If Not IsNothing(MaintenanceTimer) Then
+                MaintenanceTimer.Dispose()
+                MaintenanceTimer = Nothing
+            End If
             DeviceConfiguration.State = DeviceState.Maintenance
             DeviceConfiguration.MaintenanceScheduled = False
             DeviceConfiguration.MaintenanceStartDateTime = DateTime.Now
