@@ -181,9 +181,17 @@ Partial Public Class SyslogHost
 
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
-                    ''Lets calculate percent free and used memory :
-                    freeMemPercent = CLng(usedMem / totalMem * 100)
-                    usedMemPercent = CLng(freeMem / totalMem * 100)
+                    SNMPRetrieved = snmpClient.getSNMPKemp_Memory(IPAddress, DeviceConfiguration.CredentialSNMP)
+                    If IsNothing(SNMPRetrieved) = False Then
+                        If SNMPRetrieved.Status = True Then
+                            totalMem = SNMPRetrieved.Value(0)
+                            usedMem = SNMPRetrieved.Value(1)
+                            freeMem = SNMPRetrieved.Value(2)
+                            ''Lets calculate percent free and used memory :
+                            freeMemPercent = CLng(usedMem / totalMem * 100)
+                            usedMemPercent = CLng(freeMem / totalMem * 100)
+                        End If
+                    End If
                 Else
                     SNMPRetrieved = NetworkAgent_Kemp.NetworkAgent_getSNMPKempMemory(NetworkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP)
                     If IsNothing(SNMPRetrieved) = False Then
@@ -544,7 +552,7 @@ Partial Public Class SyslogHost
         End Try
     End Sub
     ''' <summary>
-    ''' Same flow as the Kemp memory poll; here both the local and the agent route read the three
+    ''' Same flow as the Kemp memory poll; both the local and the agent route read the three
     ''' memory figures.
     ''' </summary>
     Public Sub MonitorSNMP_Netscaler_Memory(ByVal snmpconf As PelbeVel.SNMPMonitorConfiguration, ByVal StatTime As Long)
