@@ -195,6 +195,29 @@ Public Class MonitorTests
     End Sub
 
     <Fact>
+    Public Sub KempMemoryMonitor_PolledDirectly_StoresTheDevicesMemory()
+        Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
+        Dim ID As Long
+        Try
+            ' A Kemp load balancer's memory is read from the objects snmpd answers too.
+            Dim Settings As DeviceSettings = DeviceUp(Original)
+            Settings.SNMP_SysObjectID = "1.3.6.1.4.1.12196.250.10"
+            Server.Manager.SaveDeviceSettings(Device, Settings)
+            Dim Added As SNMP_Data = Server.Manager.SNMPAddMonitor(New SNMPMonitorConfiguration With {.Device = DeviceNumber, .OID = "MEMORY",
+                .Description = "jmon-kemp-" & Guid.NewGuid.ToString("N"), .Active = True, .MonType = MonitorType.Memory, .MonAgentType = MonitorAgentType.SNMP, .Interval = 1})
+            Assert.True(Added.Status, Added.StatusText)
+            ID = CType(Added.Value, SNMPMonitorConfiguration).MonitorID
+
+            StartStatistics()
+
+            Assert.True(ServerFixture.WaitFor(Function() Server.Sql("SELECT COUNT(*) FROM snmpmonitors WHERE id = " & ID & " AND statusseverity = 1 AND lastvalue <> 0") = 1, 40), "memory read")
+        Finally
+            RemoveMonitor(ID)
+            Server.Manager.SaveDeviceSettings(Device, Original)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SnmpDiscovery_FillsSystemGroup_ChangedNameRaisesDiscChanged()
         Dim Original As DeviceSettings = Server.Manager.getDeviceSettings(Device)
         Dim OldName As String = "jmon-old-" & Guid.NewGuid.ToString("N")
