@@ -14,7 +14,9 @@ Module NetworkScannerModule
             AddHandler NS.FinishedScan, AddressOf NetworkScanFinished
             ' The scanner stays in this list until NetworkScanFinished removes it. While it is
             ' listed, it counts as active.
-            NetworkScannerList.Add(NS)
+            SyncLock NetworkScannerList
+                NetworkScannerList.Add(NS)
+            End SyncLock
             ' Task.Run returns at once. Exceptions thrown inside Scan are not caught by this Try.
             Dim tScan As Task = Task.Run(Sub() NS.Scan())
         Catch ex As Exception
@@ -69,14 +71,16 @@ Module NetworkScannerModule
     Public Function getNetworkScannerList() As List(Of ScannerDeviceCollectionInfo)
         Dim list As New List(Of ScannerDeviceCollectionInfo)
         Try
-            For Each scanner In NetworkScannerList
-                Dim NewCollectInfo As New ScannerDeviceCollectionInfo
-                NewCollectInfo.ScanGUID = scanner.ScanGUID
-                NewCollectInfo.DiscoveredDevices = scanner.DeviceCollection.DiscoveredDevices
-                NewCollectInfo.NotDiscoveredDevices = scanner.DeviceCollection.NotDiscoveredetDevices
-                NewCollectInfo.DiscoverTimeTicks = scanner.DeviceCollection.DiscoveryTimeTicks
-                list.Add(NewCollectInfo)
-            Next
+            SyncLock NetworkScannerList
+                For Each scanner In NetworkScannerList
+                    Dim NewCollectInfo As New ScannerDeviceCollectionInfo
+                    NewCollectInfo.ScanGUID = scanner.ScanGUID
+                    NewCollectInfo.DiscoveredDevices = scanner.DeviceCollection.DiscoveredDevices
+                    NewCollectInfo.NotDiscoveredDevices = scanner.DeviceCollection.NotDiscoveredetDevices
+                    NewCollectInfo.DiscoverTimeTicks = scanner.DeviceCollection.DiscoveryTimeTicks
+                    list.Add(NewCollectInfo)
+                Next
+            End SyncLock
             Return list
         Catch ex As Exception
             Return list
@@ -88,7 +92,10 @@ Module NetworkScannerModule
         Try
             ' SingleOrDefault throws if two scanners share a GUID. The catch then reports Status
             ' False.
-            Dim ActiveScan = NetworkScannerList.Where(Function(n) n.ScanGUID = NetworkScanID).SingleOrDefault
+            Dim ActiveScan As netScannerClass
+            SyncLock NetworkScannerList
+                ActiveScan = NetworkScannerList.Where(Function(n) n.ScanGUID = NetworkScanID).SingleOrDefault
+            End SyncLock
 
             If IsNothing(ActiveScan) = False Then
                 result.Status = True
@@ -152,7 +159,9 @@ Module NetworkScannerModule
         Try
             ' A duplicate GUID makes SingleOrDefault throw, which returns Nothing, the same as no
             ' match.
-            Return NetworkScannerList.Where(Function(d) d.ScanGUID = NetworkScanGUID).Select(Function(d) d.ScanSettings).SingleOrDefault
+            SyncLock NetworkScannerList
+                Return NetworkScannerList.Where(Function(d) d.ScanGUID = NetworkScanGUID).Select(Function(d) d.ScanSettings).SingleOrDefault
+            End SyncLock
         Catch ex As Exception
             Return Nothing
         End Try
@@ -161,7 +170,10 @@ Module NetworkScannerModule
         Dim result As New ActionResult
         Try
             ' Every entry with this GUID is removed. A count of 0 reports Status False.
-            Dim count = NetworkScannerList.RemoveAll(Function(x) x.ScanGUID = ScanGUID)
+            Dim count As Integer
+            SyncLock NetworkScannerList
+                count = NetworkScannerList.RemoveAll(Function(x) x.ScanGUID = ScanGUID)
+            End SyncLock
             If count > 0 Then
                 result.Status = True
                 result.StatusText = "Removed NetworkScanner from List"

@@ -400,7 +400,9 @@ Module mdScheduler
 
                                     ' The scanner is kept in NetworkScannerList, so a reference to
                                     ' it remains after this method returns.
-                                    mdDefaults.NetworkScannerList.Add(netScanner)
+                                    SyncLock mdDefaults.NetworkScannerList
+                                        mdDefaults.NetworkScannerList.Add(netScanner)
+                                    End SyncLock
 
                                     netScanner.Scan()
                                 End If
