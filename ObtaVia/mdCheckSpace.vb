@@ -20,15 +20,15 @@ Module mdCheckSpace
 					If tmpDriveInfo.DriveType = IO.DriveType.Network Or tmpDriveInfo.DriveType = IO.DriveType.Fixed Then
 						Console.Write(tmpDriveInfo.Name & " " &
 										tmpDriveInfo.DriveType.ToString)
-						' VolumeLabel and DriveFormat are read before IsReady. If they throw,
-						' checkspace returns False and later drives go unchecked.
-						If tmpDriveInfo.VolumeLabel.Length > 0 Then
-							Console.Write(" Label:" &
-										 tmpDriveInfo.VolumeLabel.ToString)
-						End If
-						Console.Write(" " &
-									 tmpDriveInfo.DriveFormat.ToString)
+						' A drive that is not ready is skipped before VolumeLabel and DriveFormat are
+						' read, as they throw on it.
 						If tmpDriveInfo.IsReady Then
+							If tmpDriveInfo.VolumeLabel.Length > 0 Then
+								Console.Write(" Label:" &
+											 tmpDriveInfo.VolumeLabel.ToString)
+							End If
+							Console.Write(" " &
+										 tmpDriveInfo.DriveFormat.ToString)
 							Dim FreeSpaceMB As Long
 							' Example: 1610612736 bytes / 1024 / 1024 = 1536 MB.
 							FreeSpaceMB = tmpDriveInfo.TotalFreeSpace / 1024 / 1024
