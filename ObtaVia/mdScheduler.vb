@@ -977,6 +977,7 @@ Module mdScheduler
     ''' </summary>
     Public Function ScheduleRebootDevice(ByVal Settings As RebootDeviceMaintenanceModeSettings) As Boolean
         Dim TimeNow As DateTime = DateTime.Now
+        Dim Rebooted As Boolean = True
         Try
             If Not IsNothing(Settings) Then
                 Select Case Settings.RebootMaintenanceMode
@@ -988,9 +989,9 @@ Module mdScheduler
                                     For Each Device In Devices
                                         If Device.State = DeviceState.Activated Then
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
 
                                         End If
@@ -1006,15 +1007,15 @@ Module mdScheduler
                                 If Not IsNothing(Device) Then
                                     If Device.State = DeviceState.Activated Then
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                     Case MaintenanceMode.Manual
                         If Not IsNothing(Settings.DeviceGroups) Then
                             For Each DeviceGroupID In Settings.DeviceGroups
@@ -1024,9 +1025,9 @@ Module mdScheduler
                                         If Device.State = DeviceState.Activated Then
                                             mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
                                         End If
                                     Next
@@ -1042,15 +1043,15 @@ Module mdScheduler
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                     Case MaintenanceMode.Scheduled
                         Dim Report As ReportTime = SetPredefinedTimeRange(Settings.MaintenanceTimeRange, TimeNow)
                         If Not IsNothing(Settings.DeviceGroups) Then
@@ -1061,9 +1062,9 @@ Module mdScheduler
                                         If Device.State = DeviceState.Activated Then
                                             mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
                                         End If
                                     Next
@@ -1079,15 +1080,15 @@ Module mdScheduler
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                 End Select
             End If
         Catch ex As Exception
