@@ -398,13 +398,14 @@ Module mdScheduler
                                     ' be raised before anyone is listening.
                                     AddHandler netScanner.FinishedScan, AddressOf saveNetworkScannerDeviceCollection
 
-                                    ' The scanner is kept in NetworkScannerList, so a reference to
-                                    ' it remains after this method returns.
+                                    ' The scanner is kept in NetworkScannerList while it scans, so
+                                    ' it counts as active until Scan has saved its results.
                                     SyncLock mdDefaults.NetworkScannerList
                                         mdDefaults.NetworkScannerList.Add(netScanner)
                                     End SyncLock
 
                                     netScanner.Scan()
+                                    removeNetworkScannerFromList(netScanner.ScanGUID)
                                 End If
                             End If
                         End If
