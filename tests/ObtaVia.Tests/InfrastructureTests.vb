@@ -183,6 +183,50 @@ Public Class InfrastructureTests
     End Sub
 
     <Fact>
+    Public Sub NetworkScanSchedule_RunNow_SavesItsScan_AndNoLongerCountsAsActive()
+        Dim ScanID As String = "obtatests-" & Guid.NewGuid.ToString("N")
+        Dim Schedule As New ScheduleSettings With {.Description = ScanID, .Action = ScheduleActions.NetworkScanning, .Interval = ScheduleInterval.RunOnce,
+            .Every = 1, .ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime, .StartdateTime = Date.Now.AddYears(1)}
+        Schedule.ScheduleData.Add(New DiscoverySettings With {.ID = ScanID, .ICMPTimeout = 1000, .StartIP = INET_ATON("127.0.0.1"), .EndIP = INET_ATON("127.0.0.1")})
+        Server.Manager.AddSchedule(Schedule)
+        Dim ScheduleID As String = Server.Manager.getschedules().Cast(Of ScheduleSettings).Single(Function(s) s.Description = ScanID).ScheduleSettingsID
+        Try
+            Assert.True(Server.Manager.RunnowSchedule(ScheduleID), "run now")
+            Assert.Single(Server.Manager.NetScanner_getAllNetworkScanFilesByID(ScanID))
+            Assert.Equal("FALSE", Server.Manager.Netscanner_checkIfNetworkScanIsActive(ScanID).StatusText)
+        Finally
+            Server.Manager.DeleteSchedule(ScheduleID)
+            For Each ScanFile As String In Directory.GetFiles(Path.Combine(Server.Folder, "Networkscan"), "networkscan_" & ScanID & "*")
+                File.Delete(ScanFile)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RebootSchedule_RunNow_PutsEveryListedDeviceIntoMaintenance()
+        Const Second As String = "127.0.0.8"
+        If Server.Manager.getDeviceSettings(Second) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
+        Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = Second, .HostName = "obtatests-reboot", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled}).State)
+        Dim Description As String = "obtatests-" & Guid.NewGuid.ToString("N")
+        Dim Schedule As New ScheduleSettings With {.Description = Description, .Action = ScheduleActions.RebootDevice, .Interval = ScheduleInterval.RunOnce,
+            .Every = 1, .ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime, .StartdateTime = Date.Now.AddYears(1)}
+        Schedule.ScheduleData.Add(New RebootDeviceMaintenanceModeSettings With {.Description = Description, .RebootMaintenanceMode = MaintenanceMode.Manual,
+            .Devices = New List(Of String) From {Server.Manager.getDeviceSettings(LocalDevice).DeviceID, Server.Manager.getDeviceSettings(Second).DeviceID}})
+        Server.Manager.AddSchedule(Schedule)
+        Dim ScheduleID As String = Server.Manager.getschedules().Cast(Of ScheduleSettings).Single(Function(s) s.Description = Description).ScheduleSettingsID
+        Try
+            Assert.True(Server.Manager.RunnowSchedule(ScheduleID), "run now")
+            ' No WMI host answers here, so each reboot fails; each device still enters maintenance first.
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(Second).StatusText)
+        Finally
+            Server.Manager.DeleteSchedule(ScheduleID)
+            Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP(LocalDevice)
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PixActions_ShowVersionAndPushedLines_ThroughTheApi()
         Using Pix As New StandIn("pix-admin/pix_admin.py", "--user obtatests --password pix-secret")
             Assert.Contains("Cisco PIX Firewall", Server.Manager.getPIXShowVersion("obtatests", "pix-secret", LocalDevice, Port:=Pix.Port))
