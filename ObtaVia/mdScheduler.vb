@@ -398,11 +398,14 @@ Module mdScheduler
                                     ' be raised before anyone is listening.
                                     AddHandler netScanner.FinishedScan, AddressOf saveNetworkScannerDeviceCollection
 
-                                    ' The scanner is kept in NetworkScannerList, so a reference to
-                                    ' it remains after this method returns.
-                                    mdDefaults.NetworkScannerList.Add(netScanner)
+                                    ' The scanner is kept in NetworkScannerList while it scans, so
+                                    ' it counts as active until Scan has saved its results.
+                                    SyncLock mdDefaults.NetworkScannerList
+                                        mdDefaults.NetworkScannerList.Add(netScanner)
+                                    End SyncLock
 
                                     netScanner.Scan()
+                                    removeNetworkScannerFromList(netScanner.ScanGUID)
                                 End If
                             End If
                         End If
@@ -975,6 +978,7 @@ Module mdScheduler
     ''' </summary>
     Public Function ScheduleRebootDevice(ByVal Settings As RebootDeviceMaintenanceModeSettings) As Boolean
         Dim TimeNow As DateTime = DateTime.Now
+        Dim Rebooted As Boolean = True
         Try
             If Not IsNothing(Settings) Then
                 Select Case Settings.RebootMaintenanceMode
@@ -986,9 +990,9 @@ Module mdScheduler
                                     For Each Device In Devices
                                         If Device.State = DeviceState.Activated Then
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
 
                                         End If
@@ -1004,15 +1008,15 @@ Module mdScheduler
                                 If Not IsNothing(Device) Then
                                     If Device.State = DeviceState.Activated Then
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                     Case MaintenanceMode.Manual
                         If Not IsNothing(Settings.DeviceGroups) Then
                             For Each DeviceGroupID In Settings.DeviceGroups
@@ -1022,9 +1026,9 @@ Module mdScheduler
                                         If Device.State = DeviceState.Activated Then
                                             mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
                                         End If
                                     Next
@@ -1040,15 +1044,15 @@ Module mdScheduler
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceMode(Settings.Description, "EVTELIN_SCHEDULER")
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                     Case MaintenanceMode.Scheduled
                         Dim Report As ReportTime = SetPredefinedTimeRange(Settings.MaintenanceTimeRange, TimeNow)
                         If Not IsNothing(Settings.DeviceGroups) Then
@@ -1059,9 +1063,9 @@ Module mdScheduler
                                         If Device.State = DeviceState.Activated Then
                                             mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")
                                             If Device.AgentEnabled Then
-                                                Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                                If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                             Else
-                                                Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                                If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                             End If
                                         End If
                                     Next
@@ -1077,15 +1081,15 @@ Module mdScheduler
                                     If Device.State = DeviceState.Activated Then
                                         mHostObject(Device.IPAddress).EnterMaintenanceModeScheduled(True, Report.TimeToDate, Settings.Description, "EVTELIN_SCHEDULER")
                                         If Device.AgentEnabled Then
-                                            Return AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10)
+                                            If Not AgentService.AgentServiceWMIRebootDevice(Device.DeviceID, Device.IPAddress, True, Settings.Description, 10) Then Rebooted = False
                                         Else
-                                            Return mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10)
+                                            If Not mHostObject(Device.IPAddress).WMIRebootDevice(True, Settings.Description, 10) Then Rebooted = False
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        Return True
+                        Return Rebooted
                 End Select
             End If
         Catch ex As Exception
