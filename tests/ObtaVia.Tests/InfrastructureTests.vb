@@ -183,6 +183,19 @@ Public Class InfrastructureTests
     End Sub
 
     <Fact>
+    Public Sub ManualMaintenance_OverScheduledOne_OutlivesTheOldEndTime()
+        ' Scheduled to end in 90 s (its timer fires after one whole minute), then made manual.
+        Assert.True(Server.Manager.Maint_DeviceEnterMaintenanceMode(LocalDevice, True, Date.Now.AddSeconds(90), "obtatests", "obtatests"))
+        Try
+            Assert.True(Server.Manager.Maint_DeviceEnterMaintenanceMode(LocalDevice, False, Nothing, "obtatests", "obtatests"))
+            Thread.Sleep(65000)
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
+        Finally
+            Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP(LocalDevice)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NetworkScanSchedule_RunNow_SavesItsScan_AndNoLongerCountsAsActive()
         Dim ScanID As String = "obtatests-" & Guid.NewGuid.ToString("N")
         Dim Schedule As New ScheduleSettings With {.Description = ScanID, .Action = ScheduleActions.NetworkScanning, .Interval = ScheduleInterval.RunOnce,

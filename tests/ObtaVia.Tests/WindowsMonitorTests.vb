@@ -41,26 +41,3 @@ Public Class WindowsMonitorTests
         End Try
     End Sub
 End Class
-
-''' <summary>Maintenance of the granted device through the running server's Remoting API.</summary>
-<Collection("Server")>
-Public Class MaintenanceTimerTests
-    Private ReadOnly Server As ServerFixture
-
-    Public Sub New(Fixture As ServerFixture)
-        Server = Fixture
-    End Sub
-
-    <Fact>
-    Public Sub ManualMaintenance_OverScheduledOne_OutlivesTheOldEndTime()
-        ' Scheduled to end in 90 s (its timer fires after one whole minute), then made manual.
-        Assert.True(Server.Manager.Maint_DeviceEnterMaintenanceMode("127.0.0.1", True, Date.Now.AddSeconds(90), "obtatests", "obtatests"))
-        Try
-            Assert.True(Server.Manager.Maint_DeviceEnterMaintenanceMode("127.0.0.1", False, Nothing, "obtatests", "obtatests"))
-            Thread.Sleep(65000)
-            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress("127.0.0.1").StatusText)
-        Finally
-            Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP("127.0.0.1")
-        End Try
-    End Sub
-End Class
