@@ -372,6 +372,8 @@ Partial Public Class LogDB
                         dbAdapt.SelectCommand = dbcmd
                         dbAdapt.Fill(ds)
                         dbconn.Close()
+                        DbReturnValue.Data = ds
+                        DbReturnValue.Status = True
                         Return DbReturnValue
 
                     End If
