@@ -218,7 +218,7 @@ Partial Public Class LogDB
 
     ''' <summary>
     ''' Writes to SQL Server through ConnEvents, or to MySQL on its own connection. Failures are
-    ''' reported only when DebugDBClass is set, and the caller gets no result.
+    ''' reported through LogDBError, as the caller gets no result.
     ''' </summary>
     Public Sub SaveAlertview(ByVal AlertViewName As String, ByVal SQLAlertView As String, Optional ByVal AlertViewDescription As String = "") Implements mdInterface.LogDbClass.SaveAlertview
 
@@ -246,9 +246,7 @@ Partial Public Class LogDB
                 myComm.ExecuteNonQuery()
             End Using
         Catch ex As Exception
-            If DebugDBClass Then
-                RaiseEvent LogDBError("SaveAlertView", ex.ToString & " sqlString " & SQLstring)
-            End If
+            RaiseEvent LogDBError("SaveAlertView", ex.ToString & " sqlString " & SQLstring)
         End Try
 
     End Sub
