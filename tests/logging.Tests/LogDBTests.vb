@@ -29,6 +29,33 @@ Public Class LogDBTests
     End Sub
 
     <Fact>
+    Public Sub QueuedEventWithoutMessage_IsMappedToItsAlert()
+        Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
+        Dim Alert = NewEventAlert("10.77.4.1")
+        Dim Mapped = NewEventAlert("10.77.4.1")
+        Mapped.CreateAlert = False
+        Mapped.CreateAlertEventMapping = True
+        Mapped.AlertID = Alert.AlertID
+        Mapped.EventMessage = Nothing
+        Db.StartDBWriteThread()
+        Db.PutToDBQueue(Alert)
+        Db.PutToDBQueue(Mapped)
+        Assert.True(WaitFor(Function() Db.getEventProperties(Mapped.EventID.ToString).Status, 15), String.Join(Environment.NewLine, Errors))
+        Assert.Equal("", Db.getEventProperties(Mapped.EventID.ToString).Data.Tables(0).Rows(0)("event").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub AlertViewNotSaved_IsReported()
+        Dim Db = NewLogDB("wrong-password")
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine)
+        Db.SaveAlertview("test view", "select * from alerts")
+        Assert.Contains("SaveAlertView", Errors)
+    End Sub
+
+    <Fact>
     Public Sub MonitorData_LatestValueIsReadBack()
         Dim Db = NewLogDB()
         Dim Errors As New List(Of String)
