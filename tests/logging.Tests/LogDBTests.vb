@@ -47,6 +47,16 @@ Public Class LogDBTests
     End Sub
 
     <Fact>
+    Public Sub AlertViewSaved_IsListed()
+        Dim Db = NewLogDB()
+        Dim Name As String = "view " & Guid.NewGuid.ToString
+        Db.SaveAlertview(Name, "select * from alerts", "test")
+        Dim Views = Db.getAllAlertViews()
+        Assert.NotNull(Views)
+        Assert.Contains(Views, Function(View) View.Name = Name AndAlso View.AlertViewSQLString = "select * from alerts")
+    End Sub
+
+    <Fact>
     Public Sub AlertViewNotSaved_IsReported()
         Dim Db = NewLogDB("wrong-password")
         Dim Errors As New List(Of String)
