@@ -66,8 +66,7 @@ Module PIXCode
     End Function
     Public Function CiscoPIX_HTTPS_Push_File_Action(url As String, Username As String, Password As String, Filename As String) As String
         Dim filepath As String
-        filepath = "C:\Program Files\Cisco TFTP Server\pdm-302.bin"
-        url = "https://10.1.101.25/flash/pdm"
+        filepath = Filename
 
         Dim uri As Uri
         Try
