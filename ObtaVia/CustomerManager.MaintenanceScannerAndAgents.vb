@@ -8,8 +8,7 @@ Partial Friend Class CustomerManager
 
     Public Function Maint_DeviceExitMaintenanceMode(ByVal Device As String, Optional ByVal Username As String = "") As Boolean Implements ISyslogServerManager.Maint_DeviceExitMaintenanceMode
         Try
-            mHostObject(Device).ExitMaintenanceMode(Username)
-            Return True
+            Return mHostObject(Device).ExitMaintenanceMode(Username)
         Catch ex As Exception
             Return False
         End Try
@@ -225,10 +224,15 @@ Partial Friend Class CustomerManager
     End Function
 
     Public Function Netscanner_StartNetworkScan(ByVal NetworkScanID As String) As ActionResult Implements ISyslogServerManager.Netscanner_StartNetworkScan
+        Dim tmpresult As New ActionResult
         Try
             Dim tmpsettings As DiscoverySettings = NetworkScannerModule.loadDiscoverySettingsFromdiskByNetworkScanID(NetworkScanID)
             If Not IsNothing(tmpsettings) Then
-                NetworkScannerModule.NetworkScannerStartScan(tmpsettings)
+                Return NetworkScannerModule.NetworkScannerStartScan(tmpsettings)
+            Else
+                tmpresult.Status = False
+                tmpresult.StatusText = "No Network Scan Settings found for " & NetworkScanID
+                Return tmpresult
             End If
         Catch ex As Exception
 

@@ -6,6 +6,7 @@ Imports FGServerCommGeneral
 
 Module NetworkScannerModule
     Public Function NetworkScannerStartScan(ByVal ScanSettings As DiscoverySettings) As ActionResult
+        Dim result As New ActionResult
         Try
             Dim NS As New netScannerClass
             NS.ScanSettings = ScanSettings
@@ -19,8 +20,13 @@ Module NetworkScannerModule
             End SyncLock
             ' Task.Run returns at once. Exceptions thrown inside Scan are not caught by this Try.
             Dim tScan As Task = Task.Run(Sub() NS.Scan())
+            result.Status = True
+            result.StatusText = "Network Scan Started"
+            Return result
         Catch ex As Exception
-
+            result.Status = False
+            result.StatusText = "Error in NetworkScannerStartScan " & ex.Message.ToString
+            Return result
         End Try
     End Function
     Private Sub NetworkScanFinished(DeviceList As DiscoveredDevicesCollection)
