@@ -33,7 +33,7 @@ Public Class DNSCacheClass
             ' interleave for the same address.
             SyncLock DNSCacheTable
                 If DNSCacheTable.Contains(IPAddress) Then
-                    DNSCacheTable.Remove(IPAddress)
+                    DNSCacheTable(IPAddress).DNSNames = DNSNames
                 Else
                     Dim DNSCacheEntry As New DNSCacheEntry
                     Dim DbQueueData As New DbQueueData
