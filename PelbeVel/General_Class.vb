@@ -854,7 +854,7 @@ End Class
     ''' The device VLAN Domain name
     ''' </summary>
     ''' <remarks></remarks>
-    Public cdpCacheVTPMgmtDomain As System.Runtime.Serialization.StreamingContext
+    Public cdpCacheVTPMgmtDomain As String
 End Class
 ''' <summary>
 ''' In the etherLikeTable we have each Bridge table. The Bridge table contains MAC Learning infomation foer the Bridge including Corresponding switch port
