@@ -78,6 +78,19 @@ Public Class PIXActionsTests
     End Sub
 
     <Fact>
+    Public Sub FilePushSendsTheGivenFileToTheGivenUrl()
+        Device()
+        Dim Pdm As String = Path.GetTempFileName()
+        File.WriteAllBytes(Pdm, New Byte(2344) {})
+        ' No PIXActions member calls the push, so it is called on the module.
+        Dim Push = GetType(PIXActions).Assembly.GetType("NSPIXActions.PIXCode").GetMethod("CiscoPIX_HTTPS_Push_File_Action")
+
+        Dim Answer As String = CStr(Push.Invoke(Nothing, {"https://127.0.0.1:" & Port & "/flash/pdm", "admin", "cisco", Pdm}))
+        File.Delete(Pdm)
+        Assert.Contains("Writing 2345 bytes to flash:pdm", Answer)
+    End Sub
+
+    <Fact>
     Public Sub MissingPasswordAndRefusedLoginRaisePIXError()
         Dim obj As New PIXActions
         Dim Errors As New List(Of String)

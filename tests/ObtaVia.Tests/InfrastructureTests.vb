@@ -79,9 +79,11 @@ Public Class InfrastructureTests
             Try
                 Assert.True(Server.Manager.Netscanner_SaveDiscoverySettings(Settings).Status)
                 Assert.Equal(Settings.EndIP, Server.Manager.Netscanner_getDiscoverySettings(ScanID).EndIP)
-                Server.Manager.Netscanner_StartNetworkScan(ScanID)
+                Dim Started As ActionResult = Server.Manager.Netscanner_StartNetworkScan(ScanID)
 
                 Assert.True(ServerFixture.WaitFor(Function() Server.Manager.NetScanner_getAllNetworkScanFilesByID(ScanID).Count > 0, 60), "scan result file")
+                Assert.True(Started.Status, "scan started")
+                Assert.False(Server.Manager.Netscanner_StartNetworkScan("obtatests-none").Status, "unknown scan")
                 Dim Found As DiscoveredDevicesCollection = Server.Manager.Netscanner_getLatestNetworkScanResults(ScanID)
                 Dim First As DiscoveredDevice = Found.Discoveries.Cast(Of DiscoveredDevice).Single(Function(d) d.IPAddress = INET_ATON("127.0.0.1"))
                 Dim Second As DiscoveredDevice = Found.Discoveries.Cast(Of DiscoveredDevice).Single(Function(d) d.IPAddress = INET_ATON("127.0.0.2"))
@@ -192,6 +194,23 @@ Public Class InfrastructureTests
             Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
         Finally
             Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP(LocalDevice)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExitMaintenance_OfDeviceMarkedDeleting_ReportsFailure()
+        Const Second As String = "127.0.0.8"
+        If Server.Manager.getDeviceSettings(Second) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
+        Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = Second, .HostName = "obtatests-deleting", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled}).State)
+        Try
+            ' Saved by the console as being deleted: the device stays so, and the exit says it failed.
+            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Second)
+            Settings.State = DeviceState.Deleting
+            Server.Manager.SaveDeviceSettings(Second, Settings)
+
+            Assert.False(Server.Manager.Maint_DeviceExitMaintenanceMode(Second))
+        Finally
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
         End Try
     End Sub
 
