@@ -182,31 +182,21 @@ Partial Public Class SyslogHost
 
                 If String.IsNullOrEmpty(NetworkAgentID) = True Then
                     SNMPRetrieved = snmpClient.getSNMPKemp_Memory(IPAddress, DeviceConfiguration.CredentialSNMP)
-                    If IsNothing(SNMPRetrieved) = False Then
-                        If SNMPRetrieved.Status = True Then
-                            totalMem = SNMPRetrieved.Value(0)
-                            usedMem = SNMPRetrieved.Value(1)
-                            freeMem = SNMPRetrieved.Value(2)
-                            ''Lets calculate percent free and used memory :
-                            freeMemPercent = CLng(usedMem / totalMem * 100)
-                            usedMemPercent = CLng(freeMem / totalMem * 100)
-                        End If
-                    End If
                 Else
                     SNMPRetrieved = NetworkAgent_Kemp.NetworkAgent_getSNMPKempMemory(NetworkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP)
-                    If IsNothing(SNMPRetrieved) = False Then
-                        If SNMPRetrieved.Status = True Then
-                            ' The reply is read by position: 0 is total, 1 is used and 2 is free
-                            ' bytes. Free is taken as reported, not derived from total minus used.
-                            ' If total comes back as zero the division yields NaN or infinity and
-                            ' CLng throws, which ends in the outer Catch.
-                            totalMem = SNMPRetrieved.Value(0)
-                            usedMem = SNMPRetrieved.Value(1)
-                            freeMem = SNMPRetrieved.Value(2)
-                            ''Lets calculate percent free and used memory :
-                            freeMemPercent = CLng(usedMem / totalMem * 100)
-                            usedMemPercent = CLng(freeMem / totalMem * 100)
-                        End If
+                End If
+                If IsNothing(SNMPRetrieved) = False Then
+                    If SNMPRetrieved.Status = True Then
+                        ' The reply is read by position: 0 is total, 1 is used and 2 is free
+                        ' bytes. Free is taken as reported, not derived from total minus used.
+                        ' If total comes back as zero the division yields NaN or infinity and
+                        ' CLng throws, which ends in the outer Catch.
+                        totalMem = SNMPRetrieved.Value(0)
+                        usedMem = SNMPRetrieved.Value(1)
+                        freeMem = SNMPRetrieved.Value(2)
+                        ''Lets calculate percent free and used memory :
+                        freeMemPercent = CLng(usedMem / totalMem * 100)
+                        usedMemPercent = CLng(freeMem / totalMem * 100)
                     End If
                 End If
 

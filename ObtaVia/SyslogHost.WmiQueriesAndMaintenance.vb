@@ -406,6 +406,15 @@ Partial Public Class SyslogHost
         End Try
 
     End Function
+    ''' <summary>
+    ''' Cancels a pending scheduled end of maintenance, if one is armed.
+    ''' </summary>
+    Private Sub StopMaintenanceTimer()
+        If Not IsNothing(MaintenanceTimer) Then
+            MaintenanceTimer.Dispose()
+            MaintenanceTimer = Nothing
+        End If
+    End Sub
     Public Function EnterMaintenanceModeScheduled(Scheduled As Boolean, Optional ByVal ScheduledDateTime As DateTime = Nothing, Optional ByVal Description As String = "", Optional ByVal Username As String = "") As Boolean
         Try
             ServerDBlog.SendErrorMessage("EnterMaintenanceModeScheduled", "EnterMaintenanceModeScheduled Called for Device : " & DeviceConfiguration.IPAddress)
@@ -428,10 +437,7 @@ Partial Public Class SyslogHost
                     Return False
                 End If
             Else
-                If Not IsNothing(MaintenanceTimer) Then
-                    MaintenanceTimer.Dispose()
-                    MaintenanceTimer = Nothing
-                End If
+                StopMaintenanceTimer()
                 DeviceConfiguration.State = DeviceState.Maintenance
                 DeviceConfiguration.MaintenanceScheduled = False
                 DeviceConfiguration.MaintenanceStartDateTime = DateTime.Now
@@ -464,10 +470,7 @@ Partial Public Class SyslogHost
     Public Function EnterMaintenanceMode(Optional ByVal Description As String = "", Optional Username As String = "") As Boolean
         Try
             ServerDBlog.SendErrorMessage("EnterMaintenanceMode", "EnterMaintenanceMode Called for Device : " & DeviceConfiguration.IPAddress)
-            If Not IsNothing(MaintenanceTimer) Then
-                MaintenanceTimer.Dispose()
-                MaintenanceTimer = Nothing
-            End If
+            StopMaintenanceTimer()
             DeviceConfiguration.State = DeviceState.Maintenance
             DeviceConfiguration.MaintenanceScheduled = False
             DeviceConfiguration.MaintenanceStartDateTime = DateTime.Now
@@ -519,10 +522,7 @@ Partial Public Class SyslogHost
             ' A device being deleted stays in Deleting. This also covers a scheduled timer that
             ' fires during deletion.
             If DeviceConfiguration.State = DeviceState.Deleting Then Return False
-            If Not IsNothing(MaintenanceTimer) Then
-                MaintenanceTimer.Dispose()
-                MaintenanceTimer = Nothing
-            End If
+            StopMaintenanceTimer()
             DeviceConfiguration.State = DeviceState.Managed
             ' Schedule fields are cleared only for scheduled maintenance. After manual
             ' maintenance, MaintenanceStartDateTime keeps its value.
