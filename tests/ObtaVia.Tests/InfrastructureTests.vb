@@ -7,6 +7,7 @@ Imports System.Xml.Serialization
 <Collection("Server")>
 Public Class InfrastructureTests
     Private Const LocalDevice As String = "127.0.0.1"
+    Private Const SecondDevice As String = "127.0.0.8"
     Private ReadOnly Server As ServerFixture
 
     Public Sub New(Fixture As ServerFixture)
@@ -199,18 +200,16 @@ Public Class InfrastructureTests
 
     <Fact>
     Public Sub ExitMaintenance_OfDeviceMarkedDeleting_ReportsFailure()
-        Const Second As String = "127.0.0.8"
-        If Server.Manager.getDeviceSettings(Second) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
-        Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = Second, .HostName = "obtatests-deleting", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled}).State)
+        AddSecondDevice("obtatests-deleting")
         Try
             ' Saved by the console as being deleted: the device stays so, and the exit says it failed.
-            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(Second)
+            Dim Settings As DeviceSettings = Server.Manager.getDeviceSettings(SecondDevice)
             Settings.State = DeviceState.Deleting
-            Server.Manager.SaveDeviceSettings(Second, Settings)
+            Server.Manager.SaveDeviceSettings(SecondDevice, Settings)
 
-            Assert.False(Server.Manager.Maint_DeviceExitMaintenanceMode(Second))
+            Assert.False(Server.Manager.Maint_DeviceExitMaintenanceMode(SecondDevice))
         Finally
-            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(SecondDevice).DeviceID, SecondDevice)
         End Try
     End Sub
 
@@ -236,25 +235,23 @@ Public Class InfrastructureTests
 
     <Fact>
     Public Sub RebootSchedule_RunNow_PutsEveryListedDeviceIntoMaintenance()
-        Const Second As String = "127.0.0.8"
-        If Server.Manager.getDeviceSettings(Second) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
-        Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = Second, .HostName = "obtatests-reboot", .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled}).State)
+        AddSecondDevice("obtatests-reboot")
         Dim Description As String = "obtatests-" & Guid.NewGuid.ToString("N")
         Dim Schedule As New ScheduleSettings With {.Description = Description, .Action = ScheduleActions.RebootDevice, .Interval = ScheduleInterval.RunOnce,
             .Every = 1, .ScheduleDatetimeType = ScheduleDateTimeType.ByDateTime, .StartdateTime = Date.Now.AddYears(1)}
         Schedule.ScheduleData.Add(New RebootDeviceMaintenanceModeSettings With {.Description = Description, .RebootMaintenanceMode = MaintenanceMode.Manual,
-            .Devices = New List(Of String) From {Server.Manager.getDeviceSettings(LocalDevice).DeviceID, Server.Manager.getDeviceSettings(Second).DeviceID}})
+            .Devices = New List(Of String) From {Server.Manager.getDeviceSettings(LocalDevice).DeviceID, Server.Manager.getDeviceSettings(SecondDevice).DeviceID}})
         Server.Manager.AddSchedule(Schedule)
         Dim ScheduleID As String = Server.Manager.getschedules().Cast(Of ScheduleSettings).Single(Function(s) s.Description = Description).ScheduleSettingsID
         Try
             Assert.True(Server.Manager.RunnowSchedule(ScheduleID), "run now")
             ' No WMI host answers here, so each reboot fails; each device still enters maintenance first.
             Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(LocalDevice).StatusText)
-            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(Second).StatusText)
+            Assert.Equal("TRUE", Server.Manager.Maint_isDeviceInMaintenanceModeByIPAddress(SecondDevice).StatusText)
         Finally
             Server.Manager.DeleteSchedule(ScheduleID)
             Server.Manager.Maint_DeviceExitMaintenanceModeByDeviceIP(LocalDevice)
-            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(Second).DeviceID, Second)
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(SecondDevice).DeviceID, SecondDevice)
         End Try
     End Sub
 
@@ -299,6 +296,12 @@ Public Class InfrastructureTests
             Server.Sql("DELETE FROM logfiles WHERE filename = @p", Name)
             File.Delete(LogPath)
         End Try
+    End Sub
+
+    ''' <summary>Adds a syslog device at SecondDevice, in place of one an earlier run left behind.</summary>
+    Private Sub AddSecondDevice(HostName As String)
+        If Server.Manager.getDeviceSettings(SecondDevice) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(SecondDevice).DeviceID, SecondDevice)
+        Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = SecondDevice, .HostName = HostName, .DeviceType = "STDSYSLOG", .State = DeviceState.Enabled}).State)
     End Sub
 
     Private Sub CleanVMRows()
