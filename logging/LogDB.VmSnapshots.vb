@@ -167,7 +167,7 @@ Partial Public Class LogDB
             CreationTimeInEpochTime = PelbeVel.mdSyslogFunctions.DateTimeToUtc(Snapshot.Createtime, 1)
 
             If String.IsNullOrEmpty(Snapshot.vmName) Then
-                Snapshot.Name = ""
+                Snapshot.vmName = ""
             End If
 
             If mDBDatabaseType = DatabaseType.MSSQL Then
