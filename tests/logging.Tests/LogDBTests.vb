@@ -206,4 +206,16 @@ Public Class LogDBTests
         Assert.True(Result.Data IsNot Nothing, String.Join(Environment.NewLine, Errors))
         Assert.Contains(Result.Data.Tables(0).Rows.Cast(Of System.Data.DataRow)(), Function(Row) CLng(Row("device")) = Device AndAlso CLng(Row("Interface ID")) = 5)
     End Sub
+
+    <Fact>
+    Public Sub SnapshotWithoutVmName_KeepsItsName()
+        Dim Db = NewLogDB()
+        Dim Errors As New List(Of String)
+        AddHandler Db.LogDBError, Sub(SubRoutine, Message) Errors.Add(SubRoutine & ": " & Message)
+        Dim Infrastructure As String = Guid.NewGuid.ToString
+        Dim Snapshot As New vmSnapshotInfo With {.SnapshotMoref = "snapshot-" & Guid.NewGuid.ToString, .Name = "before upgrade", .vmMoref = "vm-42", .vmUUID = Guid.NewGuid.ToString, .Createtime = DateTime.UtcNow}
+        Assert.True(Db.vmAddInfrastructureSnapshot(Infrastructure, Snapshot), String.Join(Environment.NewLine, Errors))
+        Assert.Equal("before upgrade", Snapshot.Name)
+        Assert.Equal("TRUE", Db.vmcheckIfExistInfrastructureSnapshotByvmMorefAndvmUUID(Infrastructure, Snapshot.SnapshotMoref, Snapshot.vmUUID).StatusText)
+    End Sub
 End Class
