@@ -376,6 +376,9 @@ Partial Public Class WMIClass
 
                     End If
 
+                    ' The monitor keeps one value and one baseline, so only the first instance
+                    ' returned is read, and each poll is diffed against that instance's last sample.
+                    Exit For
                 Next
                 End Using
                 End Using

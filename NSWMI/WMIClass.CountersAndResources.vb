@@ -51,10 +51,9 @@ Partial Public Class WMIClass
                 For Each mo As ManagementObject In mco
                     Dim CounterTpe As Long
                     Dim defaultScale As Integer
-                    ' RunFirstTime means "baseline stored". Monitor fields carry over between loop
-                    ' passes, so when several instances come back, each later instance goes
-                    ' through the second branch against the one before it. The last instance's
-                    ' result is kept.
+                    ' RunFirstTime means "baseline stored". The monitor keeps one value and one
+                    ' baseline, so when several instances come back only the first is read, and
+                    ' each poll is diffed against that same instance's previous sample.
                     If Not Monitor.RunFirstTime Then
 
                         ' The counter type comes back as a String. When the property has no
@@ -226,6 +225,7 @@ Partial Public Class WMIClass
                             Monitor.ResponseTime = resp
                         End If
                     End If
+                    Exit For
                 Next
                 Return Monitor
                 End Using
