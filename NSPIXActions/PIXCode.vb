@@ -7,10 +7,8 @@ Module PIXCode
 
 
     Public Event PIXImageReturn(Host As String, Message As String)
-    Public CiscoPIXImageSettingsData As UploadPIXImageSettings
     Public Event PIXActionError(SubRoutine As String, Message As String)
-    Public CallUpdateThread As New ThreadStart(AddressOf UploadPIXImage)
-    Public UpdateThread As Thread
+    Public CallUpdateThread As New ParameterizedThreadStart(AddressOf UploadPIXImage)
 
 
     Public Function CiscoPIX_HTTPS_Action(url As String, Username As String, Password As String, Optional NocallBack As Boolean = False) As String
@@ -167,7 +165,7 @@ Module PIXCode
         End Try
     End Function
     Public Function SendCiscoPIXImage(ipAddress As String, FileArea As PelbeVel.FlashFileArea, Filename As String, Username As String, Password As String, Port As Integer) As String
-        CiscoPIXImageSettingsData = New UploadPIXImageSettings
+        Dim CiscoPIXImageSettingsData As New UploadPIXImageSettings
         CiscoPIXImageSettingsData.Username = Username
         CiscoPIXImageSettingsData.Password = Password
         CiscoPIXImageSettingsData.FlasArea = FileArea
@@ -176,11 +174,11 @@ Module PIXCode
         CiscoPIXImageSettingsData.HostPort = Port
 
         Try
-            UpdateThread = New Thread(CallUpdateThread)
+            Dim UpdateThread As New Thread(CallUpdateThread)
             UpdateThread.IsBackground = True
 
             UpdateThread.Name = "UpdateThread"
-            UpdateThread.Start()
+            UpdateThread.Start(CiscoPIXImageSettingsData)
         Catch ex As Exception
 
         End Try
@@ -189,7 +187,7 @@ Module PIXCode
         Return ""
 
     End Function
-    Public Sub UploadPIXImage()
+    Public Sub UploadPIXImage(CiscoPIXImageSettingsData As Object)
         Try
 
             Dim CiscoPIXImageSettings As UploadPIXImageSettings

@@ -434,7 +434,7 @@ namespace RedfishApiStandardClasses
 		public string? Country { get; set; }
 		public long HouseNumber { get; set; }
 		public string? Name { get; set; }
-		public long PostalCode { get; set; }
+		public string? PostalCode { get; set; }
 		public string? Street { get; set; }
 		public string? Territory { get; set; }
 	}
