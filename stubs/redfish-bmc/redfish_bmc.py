@@ -22,6 +22,7 @@ MODEL = {
         "PartNumber": "PN-1U", "AssetTag": "rack-a", "PowerState": "On", "IndicatorLED": "Off",
         "HeightMm": 44.45, "WidthMm": 482.6, "DepthMm": 700, "WeightKg": 15.5, "Status": OK,
         "Thermal": {"@odata.id": ROOT + "/Chassis/1/Thermal"},
+        "Location": {"PostalAddress": {"Country": "GB", "City": "London", "PostalCode": "EC1A 1BB"}},
         "Links": {"ComputerSystems": [{"@odata.id": ROOT + "/Systems/1"}]},
     },
     ROOT + "/Chassis/1/Thermal": {

@@ -60,21 +60,26 @@ Public Class PIXActionsTests
     End Sub
 
     <Fact>
-    Public Sub ImageUploadReachesFlash()
+    Public Sub TwoImageUploadsStartedTogetherEachReachTheirFlashArea()
         Dim obj As PIXActions = Device()
         Dim Image As String = Path.GetTempFileName()
+        Dim Pdm As String = Path.GetTempFileName()
         File.WriteAllBytes(Image, New Byte(1233) {})
+        File.WriteAllBytes(Pdm, New Byte(2344) {})
 
         obj.PIX_Push_CiscoPIXImage(FlashFileArea.Image, Image)
+        obj.PIX_Push_CiscoPIXImage(FlashFileArea.ASDM, Pdm)
 
         Dim Flash As String = ""
         For i As Integer = 1 To 100
             Flash = obj.PIX_CLI("show flash")
-            If Flash.Contains("flash:image 1234 bytes") Then Exit For
+            If Flash.Contains("flash:image 1234 bytes") AndAlso Flash.Contains("flash:pdm 2345 bytes") Then Exit For
             Thread.Sleep(100)
         Next
         File.Delete(Image)
+        File.Delete(Pdm)
         Assert.Contains("flash:image 1234 bytes", Flash)
+        Assert.Contains("flash:pdm 2345 bytes", Flash)
     End Sub
 
     <Fact>

@@ -57,6 +57,7 @@ Public Class RedfishApiClassTests
 
         Dim ByUri As RedfishChassisResult = Api.redfishGetChassisByChassisURI(ChassisResult.ChassisList(0).odataid)
         Assert.Equal("RackMount", ByUri.Chassis.ChassisType)
+        Assert.Equal("EC1A 1BB", ByUri.Chassis.Location.PostalAddress.PostalCode)
     End Sub
 
     <Fact>
