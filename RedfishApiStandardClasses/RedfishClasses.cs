@@ -513,7 +513,7 @@ namespace RedfishApiStandardClasses
 		/// </summary>
 		public long LowerThresholdFatal { get; set; }
 		public long MaxReadingRange { get; set; }
-		public long MemberId { get; set; }
+		public string MemberId { get; set; }
 		public long MinReadingRange { get; set; }
 		public string PhysicalContext { get; set; }
 		public long Reading { get; set; }
@@ -531,7 +531,7 @@ namespace RedfishApiStandardClasses
 		public string OdataId { get; set; }
 		public string Name { get; set; }
 		public long MaxNumSupported { get; set; }
-		public long MemberId { get; set; }
+		public string MemberId { get; set; }
 		public long MinNumNeeded { get; set; }
 		public string Mode { get; set; }
 		public List<object> RedundancySet { get; set; }
@@ -549,7 +549,7 @@ namespace RedfishApiStandardClasses
 		/// using other key names leaves them at 0.
 		/// </summary>
 		public long MaxReadingRangeTemp { get; set; }
-		public long MemberId { get; set; }
+		public string MemberId { get; set; }
 		public long MinReadingRangeTemp { get; set; }
 		public string PhysicalContext { get; set; }
 		public long ReadingCelsius { get; set; }
