@@ -133,7 +133,7 @@ Imports System.Collections
             If GrantedArray.Count > 0 Then
                 For i As Long = 0 To GrantedArray.Count - 1
                     SingleGrantedDevice = CType(GrantedArray(CInt(i)), GrantedDeviceClass)
-                    If SingleGrantedDevice.IPAddress = Hostname Then
+                    If SingleGrantedDevice.Hostname = Hostname Then
                         Return True
                     End If
                 Next i
