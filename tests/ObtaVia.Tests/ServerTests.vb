@@ -194,6 +194,15 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub GrantedDeviceCollection_FindsAListedHostByItsName()
+        Dim Granted As New GrantedDeviceCollection
+        Granted.Add(New GrantedDeviceClass With {.Hostname = "obtatests-device", .IPAddress = ServerFixture.TestDevice})
+
+        Assert.True(Granted.Exist("obtatests-device"))
+        Assert.False(Granted.Exist("obtatests-other"))
+    End Sub
+
+    <Fact>
     Public Sub VMHost_WhoseSnmpGivesNothing_IsRediscoveredWithItsHostNics()
         Const VMHost As String = "127.0.0.8"
         Dim ID As String = "obtatests-rediscover"
