@@ -133,7 +133,8 @@ Partial Friend Class CustomerManager
             End Try
 
             ' VM host NICs are added only for devices of type "VMHOST" that have an infrastructure
-            ' host record. Any failure here is ignored so discovery carries on without them.
+            ' host record. A failure here is logged and ends the rediscovery with Nothing, so the
+            ' stored VM host NICs are not removed below as undiscovered.
             Try
 
                 'add any vm infrastructure nics
@@ -151,7 +152,8 @@ Partial Friend Class CustomerManager
                 End If
 
             Catch ex As Exception
-
+                ServerDBlog.SendErrorMessage("SNMPReDiscoverAllInterfacesReturnList", "Device = " & Device & " - Error when checking for VM host NICs " & ex.Message)
+                Return Nothing
             End Try
 
             ' This snapshot is taken before any removal or add, and the same snapshot decides
