@@ -69,6 +69,42 @@ Public Class InfrastructureTests
     End Sub
 
     <Fact>
+    Public Sub VMHostRediscovery_WithItsConnectionGone_KeepsTheStoredHostNics()
+        Dim ID As String = "obtatests-vmnics"
+        Dim Count As Func(Of Long) = Function() Server.Sql("SELECT COUNT(*) FROM snmpinterfaces WHERE device = INET_ATON(@p)", SecondDevice)
+        If Server.Manager.getDeviceSettings(SecondDevice) IsNot Nothing Then Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(SecondDevice).DeviceID, SecondDevice)
+        Server.Sql("DELETE FROM snmpinterfaces WHERE device = INET_ATON(@p)", SecondDevice)
+        Server.Manager.DeleteDeviceCredential(ID)
+        Assert.True(Server.Manager.CreateDeviceCredential(New DeviceCredential With {.ID = ID, .Name = ID, .CredentialType = DeviceCredentialType.VMware,
+            .Username = "administrator@vsphere.local", .Password = "StandIn-vCenter-1", .Port = 443}))
+        Try
+            Assert.True(Server.Manager.AddNewDevice(New DeviceSettings With {.IPAddress = SecondDevice, .HostName = ID, .DeviceType = "VMHOST"}).State)
+            Assert.True(Server.Manager.vm_AddvmInfrastructureConfiguration(New vmInfrastructureConfiguration With {.vmInfrastructureID = ID, .Hostname = LocalDevice,
+                .vmCredentialID = ID, .vmInfrastructureType = vmInfrastructureType.VMwareVirtualCenter, .Enabled = True}))
+            Assert.True(Server.Manager.vm_ConnectVirtualInfrastructureConnectionToVirtualInfrastructure(ID).Status)
+            Assert.True(Server.Manager.vm_DiscoverVirtualResourcesFromVirtualInfrastructureConnection(ID).Status)
+            Dim Host As vmInfrastructureHost = Server.Manager.vm_getInfrastructureHostsByVirtualInfrastructureID(ID).First()
+            Host.DeviceID = Server.Manager.getDeviceSettings(SecondDevice).DeviceID
+            Assert.True(Server.Manager.vm_MapInfrastructureHostToDeviceID(Host))
+            ' The host's two NICs as an earlier rediscovery stored them.
+            Server.Sql("INSERT INTO snmpinterfaces (device, nodeid, ifname, interfacetype) VALUES (INET_ATON(@p), 1, 'vmnic0', " & CInt(SNMP_InterfaceType.VMwareInterfaces) & "), " &
+                "(INET_ATON(@p), 2, 'vmnic1', " & CInt(SNMP_InterfaceType.VMwareInterfaces) & ")", SecondDevice)
+
+            ' The connection is removed; the host stays mapped, so its NIC lookup now fails.
+            Assert.True(Server.Manager.vm_DeletevmInfrastructureConfiguration(ID))
+            Dim Rediscovered As List(Of SNMP_Interface) = Server.Manager.SNMPReDiscoverAllInterfacesReturnList(SecondDevice)
+            Assert.Equal(2L, Count())
+            Assert.Null(Rediscovered)
+        Finally
+            Server.Manager.DeleteDevice(Server.Manager.getDeviceSettings(SecondDevice)?.DeviceID, SecondDevice)
+            Server.Sql("DELETE FROM snmpinterfaces WHERE device = INET_ATON(@p)", SecondDevice)
+            Server.Manager.vm_DeletevmInfrastructureConfiguration(ID)
+            CleanVMRows()
+            Server.Manager.DeleteDeviceCredential(ID)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NetworkScan_OverLocalRange_SavesWhatEachProbeFound()
         Using Bmc As New StandIn("redfish-bmc/redfish_bmc.py", "--user obtatests --password bmc-secret")
             Dim ScanID As String = "obtatests-" & Guid.NewGuid.ToString("N")
