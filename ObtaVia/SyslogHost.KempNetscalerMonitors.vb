@@ -564,34 +564,20 @@ Partial Public Class SyslogHost
                     'SNMP is Probed from local syslog event log server 
 
                     SNMPRetrieved = snmpClient.getSNMPNetscaler_Memory(IPAddress, DeviceConfiguration.CredentialSNMP)
-                    If IsNothing(SNMPRetrieved) = False Then
-                        If SNMPRetrieved.Status = True Then
-
-                            ' The reply is read by position: 0 total, 1 used, 2 free bytes. A zero
-                            ' total makes the division yield NaN or infinity, and CLng then throws
-                            ' into the outer Catch.
-                            totalMem = SNMPRetrieved.Value(0)
-                            usedMem = SNMPRetrieved.Value(1)
-                            freeMem = SNMPRetrieved.Value(2)
-                            ''Lets calculate percent free and used memory :
-                            freeMemPercent = CLng(usedMem / totalMem * 100)
-                            usedMemPercent = CLng(freeMem / totalMem * 100)
-                        End If
-                    Else
-                    End If
                 Else
                     SNMPRetrieved = NetworkAgent_Netscaler.NetworkAgent_getSNMPNetscalerMemory(NetworkAgentID, IPAddress, DeviceConfiguration.CredentialSNMP)
-                    If IsNothing(SNMPRetrieved) = False Then
-                        If SNMPRetrieved.Status = True Then
-                            ' Same positional layout as the local reply: 0 total, 1 used, 2 free.
-                            totalMem = SNMPRetrieved.Value(0)
-                            usedMem = SNMPRetrieved.Value(1)
-                            freeMem = SNMPRetrieved.Value(2)
-                            ''Lets calculate percent free and used memory :
-                            freeMemPercent = CLng(usedMem / totalMem * 100)
-                            usedMemPercent = CLng(freeMem / totalMem * 100)
-                        End If
-                    Else
+                End If
+                If IsNothing(SNMPRetrieved) = False Then
+                    If SNMPRetrieved.Status = True Then
+                        ' The reply, local or through the agent, is read by position: 0 total, 1
+                        ' used, 2 free bytes. A zero total makes the division yield NaN or
+                        ' infinity, and CLng then throws into the outer Catch.
+                        totalMem = SNMPRetrieved.Value(0)
+                        usedMem = SNMPRetrieved.Value(1)
+                        freeMem = SNMPRetrieved.Value(2)
+                        ''Lets calculate percent free and used memory :
+                        freeMemPercent = CLng(usedMem / totalMem * 100)
+                        usedMemPercent = CLng(freeMem / totalMem * 100)
                     End If
                 End If
                 ' Keeps LastmemFreeVal non-negative: zero totals, or used above total, store 0.
